@@ -1,0 +1,236 @@
+Imports BelveNex.PrintPreview
+
+Namespace App
+    Partial Friend Class CodeElementPrinter
+        Implements IDisposable
+
+        ''' <summary>
+        ''' Renders the 1-based lines in toPrint in the chosen view into one print document and adds
+        ''' it to the returned multi-document. If anything throws, the error is logged and the
+        ''' multi-document is returned as it stands, which may hold no document.
+        ''' </summary>
+        Friend Function BuildPrintDocument(ByVal selectedView As Defaults.MarkupKind, ByVal listLineNumbers As SortedList, ByVal toPrint As Collection) As S1MultiDocument
+            Dim sTextOfRegion As String = ""
+            Dim errorContext As String = ""
+            Dim projectItemDetails = New IndexBuilder
+            Dim oMultiDocument As New S1MultiDocument()
+            Dim oPrintDocument As New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, False)
+
+
+            Try
+                ApplyPrinterSettings(oPrintDocument)
+                Dim oRenderSourceCode = New S1RenderSourceCode(oPrintDocument)
+
+                ' PageHeight carries the 1-based index of the line being processed, and stays 1
+                ' when toPrint is empty.
+                FormatCommand.PageHeight = 1
+                Dim specialKindBefore As EnvDTE.vsCMElement
+                Dim specialKind As EnvDTE.vsCMElement
+                Dim findIncludeKind As Boolean
+                Dim markupLanguage As Boolean
+                Dim orderKind As FormatCommand.SortOrder
+                Dim connectionMode As Defaults.ConnectionMode
+                Dim projectItemMember As CodeWindowRtfParser = Nothing
+                Dim projectItemMembers As New VScodePrint.clsProjectItemMembers()
+                ' Views not listed here keep the renderer's own indent size.
+                Select Case selectedView
+                    Case Defaults.MarkupKind.Pretty
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboPrettyIndentSize
+                    Case Defaults.MarkupKind.Classy
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboClassyIndentSize
+                    Case Defaults.MarkupKind.CB_ColorsBar
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_ColorsBarIndentSize
+                    Case Defaults.MarkupKind.Cb_End2EndBar
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.Cb_End2EndBarIndentSize
+                    Case Defaults.MarkupKind.RB_BlackBar
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_5BlocksIndentSize
+                    Case Defaults.MarkupKind.CB_Rectangular
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_RectangularIndentSize
+                    Case Defaults.MarkupKind.CB_Compact
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_CompactIndentSize
+                    Case Defaults.MarkupKind.cbTraditional
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cbTraditionalIndentSize
+                End Select
+
+
+                oPrintDocument.SetPageHeaderFooter(StringTable.ReadString(1296), StringTable.ReadString(1349), 0, False, False)
+                Dim pageNumberToShow As Integer = 1
+                Dim projectDefaults As New Defaults()
+
+                ProjectMembers = projectItemMembers
+                BuildDocument(oPrintDocument, oRenderSourceCode)
+
+                Dim oProjectItemMembers = ClassWriter
+                Dim projectItemMembers1 = AttributeWriter
+                Dim oStarFormatter = Configuration
+                Dim oStarFormatter1 = Formats
+                Dim oStarFormatter2 = Templates
+
+
+                ' Both writers read the same line-number list.
+                oProjectItemMembers.Variables = listLineNumbers
+                projectItemMembers1.LabelMap = listLineNumbers
+                ' Starting with Class means the first ordinary line gets Class as its kind even
+                ' when no marker line came before it.
+                specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass
+                oRenderSourceCode.ProcessingMarkupLanguage = False
+
+                FormatCommand.CurrentPage = 1
+                FormatCommand.IncludeKindPending = False
+                ' toPrint is a VB Collection, so indexing starts at 1. An empty collection skips
+                ' the loop but still yields a document with the header and footer.
+                For index As Integer = 1 To toPrint.Count
+                    FormatCommand.PageHeight = index
+                    ' Every line gets the same template and ends with a carriage return. The
+                    ' buffered views below build their text the same way.
+                    Dim rawSourecLine = String.Format(StringTable.ReadString(1452), toPrint(index), ControlChars.Cr)
+                    Select Case selectedView
+                        Case Defaults.MarkupKind.Pretty, Defaults.MarkupKind.Classy, Defaults.MarkupKind.CB_ColorsBar, Defaults.MarkupKind.cbTraditional
+
+                            ' A marker line only records a pending kind for the next ordinary
+                            ' line. The marker line itself is rendered with the kind left over
+                            ' from the previous line. orderKind changes only when the hotkey
+                            ' option is Left, and otherwise keeps its last value.
+                            If rawSourecLine.IndexOf(StringTable.ReadString(1465)) >= 0 Then
+                                findIncludeKind = True
+                                specialKindBefore = EnvDTE.vsCMElement.vsCMElementNamespace
+                                Select Case FormatCommand.Preferences.VSHotKeys(4).commandOptions
+                                    Case FormatCommand.PageAlignment.Left
+                                        orderKind = FormatCommand.SortOrder.Region
+                                    Case Else
+                                End Select
+                            ElseIf rawSourecLine.IndexOf(StringTable.ReadString(1488)) >= 0 Then
+                                findIncludeKind = True
+                                specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass
+                                Select Case FormatCommand.Preferences.VSHotKeys(3).commandOptions
+                                    Case FormatCommand.PageAlignment.Left
+                                        orderKind = FormatCommand.SortOrder.Member
+                                    Case Else
+                                End Select
+                            ElseIf rawSourecLine.IndexOf(StringTable.ReadString(1503)) >= 0 Then
+                                ' Line numbering restarts at 1 only when numbering is enabled and
+                                ' its mode is Restart.
+                                If FormatCommand.Preferences.LineNumbering.Enabled And FormatCommand.Preferences.LineNumbering.Mode = FormatCommand.TextAlignment.Restart Then FormatCommand.CurrentPage = 1
+                                findIncludeKind = True
+                                specialKindBefore = EnvDTE.vsCMElement.vsCMElementFunction
+                                Select Case FormatCommand.Preferences.VSHotKeys(1).commandOptions
+                                    Case FormatCommand.PageAlignment.Left
+                                        orderKind = FormatCommand.SortOrder.Import
+                                    Case Else
+                                End Select
+                            Else
+                                ' A pending kind applies to exactly one following line and is then
+                                ' reset to Other. For example, marker, line A, line B gives A the
+                                ' marker's kind and B gets Other.
+                                If specialKindBefore = EnvDTE.vsCMElement.vsCMElementNamespace Or specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass Or specialKindBefore = EnvDTE.vsCMElement.vsCMElementFunction Then
+                                    specialKind = specialKindBefore
+                                    specialKindBefore = EnvDTE.vsCMElement.vsCMElementOther
+                                Else
+                                    specialKind = EnvDTE.vsCMElement.vsCMElementOther
+
+                                End If
+                            End If
+
+                        ' These views render nothing per line here. They only switch the renderer
+                        ' to markup mode and are drawn from the buffered text after the loop.
+                        Case Else
+                            oRenderSourceCode.ProcessingMarkupLanguage = True
+                    End Select
+
+
+                    FormatCommand.IsPreviewing = False
+
+                    If selectedView = Defaults.MarkupKind.Pretty Then
+                        oProjectItemMembers.RenderLine(rawSourecLine, specialKind, "", findIncludeKind, True, False, False, False, False, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboPrettyIndentSize
+                        ' Clearing the flag after each render keeps a marker's flag from reaching
+                        ' later lines.
+                        findIncludeKind = False
+
+                    ElseIf selectedView = Defaults.MarkupKind.Classy Then
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboClassyIndentSize
+                        projectItemMembers1.RenderLine(Defaults.MarkupKind.Classy, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
+                        findIncludeKind = False
+
+                    ElseIf selectedView = Defaults.MarkupKind.CB_ColorsBar Then
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_ColorsBarIndentSize
+                        projectItemMembers1.RenderLine(Defaults.MarkupKind.CB_ColorsBar, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
+                        findIncludeKind = False
+
+                    ElseIf selectedView = Defaults.MarkupKind.cbTraditional Then
+                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cbTraditionalIndentSize
+                        oStarFormatter.EmitLine(Defaults.MarkupKind.cbTraditional, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
+                        findIncludeKind = False
+
+                    End If
+                    pageNumberToShow += 1
+
+                Next
+
+                ' The loop ends only when RenderTokens moves bufferIndex to the end of s, because
+                ' nothing else advances it.
+                If selectedView = Defaults.MarkupKind.RB_BlackBar Then
+                    Dim bufferIndex As Integer = 0
+                    Dim buffer As List(Of IniScanner.Token) = Nothing
+                    Dim bufferString = New System.Text.StringBuilder
+                    Dim s As Char()
+                    For index As Integer = 1 To toPrint.Count
+                        bufferString.Append(String.Format(StringTable.ReadString(1452), toPrint(index), ControlChars.Cr))
+                    Next
+
+
+                    s = bufferString.ToString.ToCharArray()
+
+                    oRenderSourceCode.ProcessingMarkupLanguage = True
+                    While bufferIndex < s.Length
+                        oStarFormatter2.RenderTokens(s, bufferIndex, buffer, FormatCommand.Preferences.CollapseSettings.IsEnabled)
+
+                    End While
+                ElseIf selectedView = Defaults.MarkupKind.Cb_End2EndBar Or selectedView = Defaults.MarkupKind.CB_Rectangular Or selectedView = Defaults.MarkupKind.CB_Compact Then
+                    Dim m_buffer As List(Of Defaults.PrintItem) = Nothing
+                    Dim bufferString = New System.Text.StringBuilder
+
+                    For index As Integer = 1 To toPrint.Count
+                        bufferString.Append(String.Format(StringTable.ReadString(1452), toPrint(index), ControlChars.Cr))
+                    Next
+
+                    Dim s = bufferString.ToString.ToCharArray()
+
+                    oRenderSourceCode.ProcessingMarkupLanguage = True
+                    Dim bufferIndex = 0
+
+                    ' For these views the per-line loop never touches CurrentPage, so the
+                    ' renderer's line numbering starts at the 1 set before the loop. CurrentPage
+                    ' then becomes 2 while the buffer is processed.
+                    oRenderSourceCode.CurrentLineNumber = FormatCommand.CurrentPage
+                    FormatCommand.CurrentPage = 2
+                    ' As with the token loop, StarProcessLine must advance bufferIndex for this
+                    ' loop to end.
+                    While bufferIndex < s.Length
+
+                        oStarFormatter1.StarProcessLine(s, bufferIndex, sTextOfRegion, connectionMode, True, m_buffer, selectedView, True)
+
+                    End While
+
+                End If
+
+
+                ' Finalising happens only after every line, from either path, has been handed to
+                ' the renderer, and before the document joins the multi-document.
+                oRenderSourceCode.FinaliseSourceCodeLines()
+
+                oMultiDocument.AddDocument(oPrintDocument, False)
+
+                projectItemMembers = Nothing
+                oPrintDocument.Dispose()
+                oPrintDocument = Nothing
+            Catch ex As System.Exception
+                FormatCommand.LogError(ex, errorContext)
+            End Try
+
+            Return oMultiDocument
+        End Function
+
+
+    End Class
+End Namespace

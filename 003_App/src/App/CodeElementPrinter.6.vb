@@ -1,0 +1,371 @@
+Option Compare Text
+
+Imports EnvDTE
+Imports BelveNex.Outlines
+Imports BelveNex.PrintPreview
+
+Namespace App
+Partial Friend Class CodeElementPrinter
+    Implements IDisposable
+#Region " Code Parsing "
+
+    ''' <summary>
+    ''' Prints the source lines of SelectedCodeElement, or from CurrentLine when it is Nothing, one
+    ''' line per pass. On return CurrentLine holds the line after the last one handled, so the
+    ''' caller can continue from there.
+    ''' </summary>
+    Friend Sub PrintCodeElement(ByVal SelectedCodeElement As EnvDTE.CodeElement, _
+                                ByRef CurrentLine As Integer, _
+                                ByVal PrintImplementation As Boolean, _
+                                ByVal CurrentPosEdPoint As EnvDTE.EditPoint, _
+                                ByVal FollowVerticalPosition As Boolean)
+
+        Dim FileLanguage As FormatCommand.ZoomLevel
+        Dim ElementEndLine As Integer
+        Dim MultiLine As Boolean
+        Dim InElement As Boolean
+        Dim PrintCodeElType As vsCMElement
+        Dim ErrorContext As String = ""
+        Dim ProjectMissing As Boolean
+        Dim ElementStartLine As Integer
+        Dim SelectedCodeElementFontColor As FormatCommand.CodeElementInfo
+        Dim EndRowIndex As Integer
+        Dim LineNumber As Integer
+        Dim CommentBlockBegin As Boolean
+        Dim StartRowIndex As Integer
+        Dim ThisLine As String
+        Dim i2 As Integer
+        Dim LineOffset As Integer
+        Dim LineIndex As Integer
+        Dim StartLine As Integer
+        Dim SelectedCodeElementLine As Integer
+        Dim mg As EnvDTE.Configuration
+        Dim pr As EnvDTE.Properties
+        Dim co As String
+        Dim ss As String()
+        Dim s1 As String
+        Dim ss2 As String()
+        Dim i3 As Integer
+        Dim ln As String
+        Dim s2 As String
+        Dim CurrentElement As EnvDTE.CodeElement
+
+        Try
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
+            ThisLine = ""
+            StartRowIndex = 0
+            EndRowIndex = 0
+            CommentBlockBegin = False
+            ProjectMissing = False
+
+            ' With no element the project found on an earlier call is kept, so a Nothing element
+            ' relies on that earlier state.
+            If SelectedCodeElement IsNot Nothing Then
+                FormatCommand.ActiveProjectItem = SelectedCodeElement.ProjectItem
+                FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
+                If FormatCommand.CurrentProject Is Nothing Then
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString), MsgBoxStyle.Exclamation)
+                    ' Without a containing project nothing is printed; the message is the only
+                    ' result.
+                    ProjectMissing = True
+                End If
+            End If
+
+            If Not ProjectMissing Then
+
+                FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
+
+                If FormatCommand.IsBasicFile(FormatCommand.ActiveProjectItem) Then
+                    FileLanguage = FormatCommand.ZoomLevel.Basic
+                ElseIf FormatCommand.IsCSharpFile(FormatCommand.ActiveProjectItem) Then
+                    FileLanguage = FormatCommand.ZoomLevel.CSharp
+                ElseIf FormatCommand.IsJSharpFile(FormatCommand.ActiveProjectItem) Then
+                    FileLanguage = FormatCommand.ZoomLevel.JSharp
+                ElseIf FormatCommand.IsCppFile(FormatCommand.ActiveProjectItem) Then
+                    FileLanguage = FormatCommand.ZoomLevel.Cpp
+                ElseIf FormatCommand.ActiveProjectItem IsNot Nothing Then
+                    ' An unrecognised language leaves FileLanguage at its default, so no printer
+                    ' below matches and lines are walked but not written.
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8347)), FormatCommand.GetProjectItemFileName(FormatCommand.ActiveProjectItem)), "", MsgBoxStyle.Critical)
+                End If
+
+                FormatCommand.OutputMode = FormatCommand.BorderStyle2.Source
+                _pageCursor = FormatCommand.SortOrder.None2
+
+                StartLine = CurrentLine
+                If SelectedCodeElement IsNot Nothing Then
+                    If CurrentLine > 0 And SelectedCodeElement.StartPoint.Line > 1 Then
+                        StartLine = CurrentLine
+                    Else
+                        StartLine = SelectedCodeElement.StartPoint.Line
+                    End If
+                End If
+
+                If Not FormatCommand.Dte.Version.StartsWith(FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(FormatCommand.StatusMessage, StringTable.ReadString(8356)), StringTable.ReadString(1239))) Then
+                    _isRendering = True
+                End If
+
+                _pageTable.Clear()
+
+                ' Configuration names are read into _pageTable as a comma-separated list of
+                ' name=value pairs, keeping only the names. A failure here is logged and printing
+                ' goes on with whatever was added.
+                Try
+
+                    mg = FormatCommand.CurrentProject.ConfigurationManager.ActiveConfiguration
+                    pr = mg.Properties
+                    If pr Is Nothing = False Then
+                        If Not mg.Properties.Item(StringTable.ReadString(8373)) Is Nothing Then
+                            co = mg.Properties.Item(StringTable.ReadString(8373)).Value.ToString
+                            ss = co.Split(","c)
+                            For i3 = 0 To ss.Length - 1
+                                s1 = ss(i3)
+                                ss2 = s1.Split("="c)
+                                If co.Length > 1 Then
+                                    _pageTable.Add(ss2(0), ss2(0))
+                                End If
+                            Next
+                        End If
+                    End If
+                Catch ex As Exception
+                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(8404), ex.ToString))
+                End Try
+
+                FormatCommand.PageHeight = StartLine
+                FormatCommand.CurrentPage = FormatCommand.PageHeight
+                ' LineNumber is one past the last line to print, so the loop's test is exclusive.
+                If SelectedCodeElement Is Nothing Then
+                    LineNumber = CurrentLine + 1
+                Else
+                    LineNumber = SelectedCodeElement.EndPoint.Line + 1
+                End If
+                LineOffset = 1
+                SelectedCodeElementLine = LineNumber - StartLine
+                ' i2 becomes the smallest leading whitespace over non-empty lines, e.g. lines
+                ' indented 8 and 12 give 8. Integer.MaxValue marks "no non-empty line seen" and is
+                ' turned into 0.
+                i2 = Integer.MaxValue
+                If FollowVerticalPosition Then
+                    ' FollowVerticalPosition needs a non-null SelectedCodeElement, since its start
+                    ' point is read here.
+                    CurrentPosEdPoint = SelectedCodeElement.StartPoint.CreateEditPoint
+                    For LineIndex = StartLine To LineNumber - 1
+                        ThisLine = FormatCommand.GetLineWithoutIndent(CurrentPosEdPoint, LineIndex, -1)
+                        ThisLine = ReplaceSpecialCharacters(ThisLine)
+                        ln = LTrim(ThisLine)
+                        If ThisLine.Length > 0 Then
+                            If (ThisLine.Length - ln.Length) < i2 Then
+                                i2 = ThisLine.Length - ln.Length
+                            End If
+                        End If
+                    Next
+                    If i2 = Integer.MaxValue Then
+                        i2 = 0
+                    Else
+                        If FormatCommand.TrimIndent Then
+                            _lineTokens.IndentOffset = i2
+                        End If
+                    End If
+                End If
+
+                StartRowIndex = -1
+                FormatCommand.PageHeight = StartLine
+                ' PageHeight serves as the current source line. The loop also stops as soon as a
+                ' preview is showing.
+                While (Not FormatCommand.IsPreviewing) _
+                    AndAlso (FormatCommand.PageHeight < LineNumber)
+                    ' Progress is reported every tenth line; LineOffset starts at 1, so the first
+                    ' report comes on the tenth pass.
+                    If LineOffset Mod 10 = 0 Then
+                        Logger.ReportProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8455)), LineOffset, SelectedCodeElementLine))
+                    End If
+                    LineOffset = LineOffset + 1
+                    ' An outline applies only to the line it is keyed by; every other line gets
+                    ' Nothing.
+                    If _nodeIndex Is Nothing Then
+                        _outline = Nothing
+                    ElseIf _nodeIndex.ContainsKey(FormatCommand.PageHeight) Then
+                        _outline = CType(_nodeIndex.Item(FormatCommand.PageHeight), Outline)
+                    Else
+                        _outline = Nothing
+                    End If
+                    If CurrentPosEdPoint Is Nothing Then
+                        CurrentPosEdPoint = SelectedCodeElement.StartPoint.CreateEditPoint
+                    End If
+                    ThisLine = FormatCommand.GetLineWithoutIndent(CurrentPosEdPoint, FormatCommand.PageHeight, i2)
+                    ThisLine = ReplaceSpecialCharacters(ThisLine)
+
+                    CurrentPosEdPoint.MoveToLineAndOffset(FormatCommand.PageHeight, 1) ' set cursor to line start
+
+                    ' A line ending with this marker flips the comment-block state: the first one
+                    ' opens the block, the next one closes it.
+                    If ThisLine.EndsWith(StringTable.ReadString(8464)) Then
+                        If CommentBlockBegin Then
+                            CommentBlockBegin = False
+                        Else
+                            CommentBlockBegin = True
+                        End If
+                    End If
+
+                    ' Reset every pass, so only a line where a member entry is found sets a start
+                    ' line.
+                    ElementStartLine = -1
+                    If _projectItemMembers.Items.ContainsKey(FormatCommand.PageHeight) Then
+                        SelectedCodeElementFontColor = CType(_projectItemMembers.Items.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+                        PrintCodeElType = SelectedCodeElementFontColor.Kind
+
+                        Select Case SelectedCodeElementFontColor.Kind
+                            Case vsCMElement.vsCMElementClass, vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementModule, _
+                                 vsCMElement.vsCMElementNamespace, vsCMElement.vsCMElementDelegate, vsCMElement.vsCMElementProperty
+                                InElement = True
+                                ElementStartLine = SelectedCodeElementFontColor.StartLine
+                                ElementEndLine = SelectedCodeElementFontColor.EndLine
+                                ' The starting row of a function or property is kept so that all
+                                ' of its rows can be grouped when its last line is printed.
+                                If FormatCommand.Options.CollapseSettings.KeepMembersTogether Then
+                                    Select Case SelectedCodeElementFontColor.Kind
+                                        Case vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty
+                                            StartRowIndex = _renderSource.CurrentRowIndex
+                                    End Select
+                                End If
+                        End Select
+
+                        CurrentElement = SelectedCodeElement
+                        If Not (CurrentElement Is Nothing) Then
+                            If FileLanguage = FormatCommand.ZoomLevel.Basic Then
+                                _renderSource.IndentSize = FormatCommand.Options.BasicIndentSize
+                            Else
+                                If FileLanguage = FormatCommand.ZoomLevel.CSharp Then
+                                    _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
+                                Else
+                                    If FileLanguage = FormatCommand.ZoomLevel.JSharp Then
+                                        _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
+                                    End If
+                                End If
+                            End If
+                            Select Case PrintCodeElType
+                                Case vsCMElement.vsCMElementNamespace
+                                    _pageCursor = FormatCommand.SortOrder.NamespaceLevel
+                                Case vsCMElement.vsCMElementClass, vsCMElement.vsCMElementModule
+                                    _pageCursor = FormatCommand.SortOrder.TypeLevel
+                                Case vsCMElement.vsCMElementFunction
+                                    _pageCursor = FormatCommand.SortOrder.MethodLevel
+                                Case vsCMElement.vsCMElementProperty
+                                    _pageCursor = FormatCommand.SortOrder.PropertyLevel
+                                    If FormatCommand.Options.LineNumbering.Enabled Then
+                                        If FormatCommand.Options.LineNumbering.RestartMode = FormatCommand.TextAlignment.PerMember Then
+                                            ' With per-member numbering, line numbers restart at 1
+                                            ' at this member.
+                                            FormatCommand.CurrentPage = 1
+                                        End If
+                                    End If
+                                    If PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty Then
+                                        FormatCommand.MemberLevel = 1
+                                        Logger.BeginBlock(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, SelectedCodeElementFontColor.Name)
+                                        Me.WriteLog(String.Format(StringTable.ReadString(8469), SelectedCodeElementFontColor.Name))
+                                    End If
+                            End Select
+                        End If
+                    Else
+                        ' In C# a line without a member entry keeps InElement from the previous
+                        ' line; other languages clear it.
+                        If FileLanguage = FormatCommand.ZoomLevel.CSharp Then
+                        Else
+                            InElement = False
+                        End If
+                    End If
+
+                    s2 = ThisLine.Trim(FormatCommand.Separators).ToLower
+                    SelectedCodeElementFontColor = CType(_projectItemMembers.Items.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+
+                    ' When regions are not expanded, a line starting with either marker collapses
+                    ' the outline attached to that line.
+                    If Not FormatCommand.Options.CollapseSettings.ExpandRegions And _
+                       (s2.StartsWith(StringTable.ReadString(8494)) Or s2.StartsWith(StringTable.ReadString(8591))) Then
+                        If Not _outline Is Nothing Then
+                            _outline.IsCollapsed = True
+                        End If
+                    End If
+
+                    FormatCommand.CurrentPage = FormatCommand.PageHeight
+
+                    ' Bookmarks are made only for lines whose member entry has a declaration,
+                    ' anchoring the member's signature to the current render position.
+                    If FormatCommand.Options.CollapseSettings.CreateBookmarks Then
+                        If Not SelectedCodeElementFontColor.Declaration Is Nothing Then
+                            AddProjectItemAnchor(_printDocument, FormatCommand.ActiveProjectItem)
+                            Me.AttachAnchorToNode(FormatCommand.ActiveProjectItem, FormatCommand.BuildMethodSignature(FormatCommand.CurrentProject, SelectedCodeElementFontColor.CodeElement), _renderSource.RenderAnchor())
+                        End If
+                    End If
+
+                    ' Each language has its own printer and indent size. C++ gets its indent size
+                    ' only here, not in the block above.
+                    If FileLanguage = FormatCommand.ZoomLevel.Basic Then
+                        _renderSource.IndentSize = FormatCommand.Options.BasicIndentSize
+                        ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
+                        _bookmarkMap.PrintLine(ThisLine, PrintCodeElType, "", InElement, True, False, False, ThisLine.EndsWith(StringTable.ReadString(8464)), CommentBlockBegin, _
+                                               _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                    Else
+                        If FileLanguage = FormatCommand.ZoomLevel.CSharp Then
+                            _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
+                            ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
+                            _bodyWriter.PrintLine(Defaults.MarkupKind.CSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                                                  _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                        Else
+                            If FileLanguage = FormatCommand.ZoomLevel.JSharp Then
+                                _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
+                                ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
+                                _bodyWriter.PrintLine(Defaults.MarkupKind.JSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                                                      _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                            Else
+                                If FileLanguage = FormatCommand.ZoomLevel.Cpp Then
+                                    _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
+                                    ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
+                                    _configurationStore.PrintLine(Defaults.MarkupKind.Cpp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                                                                  _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                End If
+                            End If
+                        End If
+                    End If
+
+                    If IsOutlineCollapsed() And Not FormatCommand.Options.CollapseSettings.ShowCollapsedBodies Then
+                        FormatCommand.PageHeight = _outline.EndLine
+                    End If
+
+                    ' At a member's last line, the rows from its first row to the current row are
+                    ' grouped with split behaviour 3. This only happens while KeepMembersTogether
+                    ' is set.
+                    If (PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty) And FormatCommand.PageHeight = ElementEndLine Then
+                        If FormatCommand.Options.CollapseSettings.KeepMembersTogether Then
+                            EndRowIndex = _renderSource.CurrentRowIndex
+                            _renderSource.SetRowGroupPageSplitBehaviour(StartRowIndex, EndRowIndex, CType(3, C1.C1Preview.SplitBehaviorEnum))
+                        End If
+                    End If
+
+                    ' The font goes back to the plain text style before the next line is printed.
+                    LoadFontStyle(enFonts.Text)
+
+                    FormatCommand.PageHeight = FormatCommand.PageHeight + 1
+                    FormatCommand.CurrentPage = FormatCommand.PageHeight
+                End While
+
+                ' Hands the next unprinted line back to the caller, including any jump made past a
+                ' collapsed outline.
+                CurrentLine = FormatCommand.PageHeight
+
+                ' Closes the logger's member block for function and property elements.
+                If TypeOf SelectedCodeElement Is EnvDTE.CodeFunction Or TypeOf SelectedCodeElement Is EnvDTE.CodeProperty Then
+                    Logger.EndBlock(FormatCommand.BorderSide.Member)
+                End If
+            End If
+
+        Catch ex As Exception
+            ' Errors are logged and not rethrown. A failure before the loop ends leaves
+            ' CurrentLine as the caller passed it.
+            FormatCommand.LogError(ex, ErrorContext)
+        End Try
+    End Sub
+
+#End Region
+End Class
+End Namespace

@@ -1,0 +1,208 @@
+Imports System
+Imports System.Diagnostics
+Imports System.IO
+
+
+Namespace App
+''' <summary>
+''' класс осуществляет трассировку по ходу выполнения любого записываемого
+''' модуля - обычно нужно при отладке записываемого скрипта,для записи на диск
+''' ничего не требуется - там другая "трассируемость"
+''' </summary>
+Friend Class DiagnosticLogger
+    ''' <summary>
+    ''' These fields are Shared, so all instances share one switch, one module context and one log
+    ''' path; constructing a second logger replaces them for every caller.
+    ''' </summary>
+    Private Shared bSwitch As BooleanSwitch
+    Private Shared ts As TraceSwitch
+
+    Private Shared sModuleName2 As String
+    Private Shared sModuleName3 As String
+    Private Shared sLastString As String
+    Private Shared fs As FileStream
+
+    Friend Sub New()
+        bSwitch = New BooleanSwitch(StringTable.ReadString(38648), StringTable.ReadString(38669))
+        ts = New TraceSwitch(StringTable.ReadString(38754), StringTable.ReadString(38779))
+        ' The per-run file name includes the current tick count, so each construction starts a new
+        ' file in the temporary folder instead of appending to an earlier run's file.
+        FormatCommand.EmptyText = Path.Combine(Path.GetTempPath(), Application2.AssemblyHost.Info.AssemblyName &
+            String.Format(StringTable.ReadString(39099), Now.Ticks))
+    End Sub
+
+    Friend Sub WriteEntry(ByVal NModuleName2 As String, ByVal NModuleName3 As String, ByVal NLastString As String)
+        '---This subroutine used to write out trace information to a logfile
+        WriteToFile(String.Format(StringTable.ReadString(39026), Now.ToString, NModuleName2, NModuleName3,
+                  NLastString))
+    End Sub
+
+    ''' <summary>
+    ''' основной метод записи строки в файл
+    ''' </summary>
+    ''' <param name="ModuleNameShort">строка записи</param>
+    Friend Sub WriteToFile(ByVal ModuleNameShort As String)
+        '---This subroutine used to write out trace information to a logfile
+        Dim sw As StreamWriter = Nothing
+
+        ' A failure to open or write is caught here, so tracing never interrupts the caller; that
+        ' line is simply lost.
+        Try
+            ' FileMode.Append creates the file if it is missing, and the file is reopened for
+            ' every line, so no handle stays open between calls.
+            fs = New FileStream(FormatCommand.EmptyText, FileMode.Append, FileAccess.Write)
+            sw = New StreamWriter(fs)
+            Dim nPos As Long = sw.BaseStream.Seek(0, SeekOrigin.End)       'встаем в конец потока
+            sw.WriteLine(ModuleNameShort)
+            sw.Flush()
+            sw.Close()
+
+        Catch ex As Exception           'пока для проверки
+
+        Finally
+            If sw IsNot Nothing Then
+                sw.Close()
+            End If
+        End Try
+    End Sub
+
+    Friend Property Enabled() As Boolean
+        Get
+            Return bSwitch.Enabled
+        End Get
+        Set(ByVal value As Boolean)
+            bSwitch.Enabled = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' ставим начало трассируемого блока - производится запись полных имен + главная строка
+    ''' </summary>
+    ''' <param name="NModuleNameShort">Имя элемента</param>
+    ''' <param name="NModuleNameLong">Название файла</param>
+    ''' <param name="NLastString">текст основного сообщения</param>
+    Friend Sub BeginAction(ByVal NModuleNameShort As String, ByVal NModuleNameLong As String,
+                     Optional ByVal NLastString As String = "")
+        ' This context prefixes every later LogStep, LogEnd and AppendLog line until Reset or the
+        ' next BeginAction.
+        sModuleName2 = NModuleNameShort
+        sModuleName3 = NModuleNameLong
+        sLastString = NLastString
+
+        'если в параметре пустая строка, то останется пустая строка
+        AppendLog(NLastString)
+    End Sub
+
+    Friend Sub Reset()
+        sModuleName2 = ""
+        sModuleName3 = ""
+        sLastString = ""
+    End Sub
+
+    ''' <summary>
+    ''' пишем в файл отстуцп + строка
+    ''' </summary>
+    ''' <param name="NLastString">Строка записи</param>
+    Friend Sub LogStep(ByVal NLastString As String)
+        ' This writes only while the switch is on; LogStep and LogEnd differ only in the separator
+        ' placed between the two names.
+        If bSwitch.Enabled Then
+            AppendLog(sModuleName2 & StringTable.ReadString(39059) & sModuleName3 & StringTable.ReadString(465) & NLastString)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' пишем в файл отступ + строка
+    ''' </summary>
+    ''' <param name="NLastString">Строка записи</param>
+    Friend Sub LogEnd(ByVal NLastString As String)
+        If bSwitch.Enabled Then
+            AppendLog(sModuleName2 & StringTable.ReadString(39074) & sModuleName3 & StringTable.ReadString(465) & NLastString)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' просто пишем строку
+    ''' </summary>
+    Friend Sub LogMessage(ByVal NLastString As String, ByVal AloneAppend As Boolean)
+        ' The message goes to two files: the fixed-name log through AppendLog, only when enabled,
+        ' and the per-run file through WriteEntry, which ignores the switch.
+        AppendLog(NLastString)
+        WriteEntry(sModuleName2, sModuleName3, NLastString)
+    End Sub
+
+    ''' <summary>
+    ''' просто пишем строку
+    ''' </summary>
+    Friend Sub AppendLog(ByVal NLastString As String)
+        '---Used for ad hoc errors - not part of an outer Try/Catch block
+        sLastString = NLastString
+        Dim sw As StreamWriter = Nothing
+
+        ' sLastString is updated even when logging is off, so LastMessage returns the latest text
+        ' regardless of the switch.
+        If bSwitch.Enabled Then
+            Try
+                ' This file name has no tick count, so every run appends to the same file.
+                sw = File.AppendText(Path.Combine(Path.GetTempPath(), Application2.AssemblyHost.Info.AssemblyName & StringTable.ReadString(28528)))
+                sw.WriteLine(Now & StringTable.ReadString(465) & sModuleName2 & StringTable.ReadString(39089) & sModuleName3 & StringTable.ReadString(39094) & NLastString)
+                sw.Flush()
+
+            Catch ex As Exception
+                Dim I As Microsoft.VisualBasic.MsgBoxResult
+                ' With logging enabled, a failed write shows a message box with the exception
+                ' text, which interrupts the user.
+                I = MsgBox(StringTable.ReadString(38235) & ex.Message, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.MsgBoxSetForeground)
+            Finally
+                If sw IsNot Nothing Then
+                    sw.Close()
+                End If
+            End Try
+        End If
+    End Sub
+    ''' <summary>
+    ''' пишем в файл строку - предназначена для вставки XmlString
+    ''' </summary>
+    Friend Sub WriteRawLine(ByVal NLastString As String)
+        '---Used for ad hoc errors - not part of an outer Try/Catch block
+
+        Dim sw As StreamWriter = Nothing
+
+        Try
+
+            ' This is written regardless of the switch, to a third fixed-name file, and errors are
+            ' dropped.
+            sw = File.AppendText(Path.Combine(Path.GetTempPath(), Application2.AssemblyHost.Info.AssemblyName & StringTable.ReadString(17528)))
+            sw.WriteLine(NLastString)
+            sw.Flush()
+
+        Catch ex As Exception
+
+        Finally
+            If sw IsNot Nothing Then
+                sw.Close()
+            End If
+        End Try
+
+    End Sub
+
+    Friend WriteOnly Property LoggingEnabled() As Boolean
+        Set(ByVal value As Boolean)
+            bSwitch.Enabled = value
+        End Set
+    End Property
+
+    Friend Property LastMessage() As String
+        Get
+            Return sLastString
+        End Get
+        Set(ByVal value As String)
+            ' Setting LastMessage also appends it to the log when logging is enabled.
+            sLastString = value
+            AppendLog(value)
+        End Set
+    End Property
+
+End Class
+
+End Namespace

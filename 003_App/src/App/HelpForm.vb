@@ -1,0 +1,29 @@
+Option Strict On
+Option Explicit On 
+
+Namespace App
+Friend Class HelpForm
+
+	Friend Sub ShowHelpTopic(Optional ByVal Nav As HelpNavigator = HelpNavigator.TableOfContents, Optional ByVal nTopic As Integer = 1)
+        Dim sPath As String
+
+		' No separator is added, so GetAssemblyDirectory must return a path ending in one.
+		sPath = FormatCommand.GetAssemblyDirectory() & "Help/BelveNexHelp.CHM"
+
+		System.Windows.Forms.Help.ShowHelp(Me, sPath, Nav)
+
+	End Sub
+
+	Friend Sub New()
+		MyBase.New()
+
+		'This call is required by the Windows Form Designer.
+		InitializeComponent()
+
+	End Sub
+
+	Private Sub frmHelpGeneric_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+
+	End Sub
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace App
+Partial Class OptionsForm
+
+End Class
+End Namespace

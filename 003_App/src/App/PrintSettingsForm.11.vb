@@ -1,0 +1,347 @@
+Imports System.Windows.Forms
+
+
+Namespace App
+Partial Class PrintSettingsForm
+    Inherits System.Windows.Forms.Form
+
+#Region " Event Handlers "
+
+    Private Sub OnAlignmentButtonClick( _
+                              ByVal sender As Object, _
+                              ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs)
+
+        Dim o As String = ""
+
+        Try
+
+            ' While IsAddInLoaded2 is True the handlers do nothing. This keeps values written back
+            ' into the controls from storing themselves again and re-rendering.
+            If Not FormatCommand.IsAddInLoaded2 Then
+
+                ' Buttons are matched by their Tag text. Buttons 0, 1 and 2 are left, centre and
+                ' right, and exactly one is left pushed. A tag that matches none of them changes
+                ' nothing.
+                Select Case e.Button.Tag
+                    Case StringTable.ReadString(32442)
+                        FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Left
+                        AlignmentToolBar.Buttons(0).Pushed = True
+                        AlignmentToolBar.Buttons(1).Pushed = False
+                        AlignmentToolBar.Buttons(2).Pushed = False
+                    Case StringTable.ReadString(44542)
+                        FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Center
+                        AlignmentToolBar.Buttons(0).Pushed = False
+                        AlignmentToolBar.Buttons(1).Pushed = True
+                        AlignmentToolBar.Buttons(2).Pushed = False
+                    Case StringTable.ReadString(32458)
+                        FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Right
+                        AlignmentToolBar.Buttons(0).Pushed = False
+                        AlignmentToolBar.Buttons(1).Pushed = False
+                        AlignmentToolBar.Buttons(2).Pushed = True
+
+                End Select
+
+            End If
+
+        Catch ex As System.Exception
+            FormatCommand.LogError(ex, o)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Clicking a branch moves the selection down to its first leaf, since only leaves carry a
+    ''' settings page.
+    ''' </summary>
+    Private Sub SelectFirstLeaf( _
+                              ByVal sender As Object, _
+                              ByVal e As System.Windows.Forms.TreeViewEventArgs)
+
+        Dim oTree As TreeNode = e.Node
+
+        While True
+
+            ' GetNodeCount(True) counts all descendants, so zero means a leaf. A node with
+            ' children always has a FirstNode, so the descent ends.
+            If oTree.GetNodeCount(True) = 0 Then
+                If _optionsTreeNode Is Nothing Then
+                    NavigationTree.SelectedNode = oTree
+                ElseIf oTree.Parent Is _optionsTreeNode.Parent Then
+                    NavigationTree.SelectedNode = _optionsTreeNode
+                Else
+                    NavigationTree.SelectedNode = oTree
+                End If
+                Exit While
+            Else
+                oTree = oTree.FirstNode
+            End If
+
+        End While
+
+    End Sub
+
+    Private Sub OnNodeSelected( _
+                              ByVal sender As Object, _
+                              ByVal e As System.Windows.Forms.TreeViewEventArgs)
+
+        ' The selected node is kept in otree; ot climbs to its root.
+        Dim otree As TreeNode = e.Node
+        Dim ot As TreeNode = otree
+
+        ' Go to the root
+        '-----------------
+        While True
+            If ot.Parent Is Nothing Then
+                Exit While
+            Else
+                ot = ot.Parent
+            End If
+        End While
+
+        ' If the previous page sits under another root, that root is collapsed and shown with the
+        ' closed icon (1). A root without children keeps its icon.
+        If Not _optionsTreeNode Is Nothing Then
+            Dim p As TreeNode = _optionsTreeNode
+            While True
+                If p.Parent Is Nothing Then
+                    If Not ot Is p Then
+                        If p.GetNodeCount(True) > 0 Then
+                            p.Collapse()
+                            p.ImageIndex = 1
+                        End If
+                    End If
+
+                    Exit While
+                Else
+                    p = p.Parent
+                End If
+            End While
+        End If
+
+        If Not otree.IsExpanded Then
+            otree.Expand()
+        End If
+
+        ShowNodePage(otree)
+
+        ' Only nodes using the folder icons 0 (open) and 1 (closed) are updated here. Other image
+        ' indices are left as they are.
+        Select Case otree.ImageIndex
+            Case 0, 1
+                If otree.IsExpanded Then
+                    otree.ImageIndex = 0
+                Else
+                    otree.ImageIndex = 1
+                End If
+        End Select
+
+        ' The node is stored as the current page, which the next selection compares against.
+        _optionsTreeNode = otree
+        If Not otree.Parent Is Nothing Then
+            Dim s As PrintSettingsForm = Me
+            s.MarkParentNode(otree.Parent)
+        End If
+
+    End Sub
+
+    Private Sub OnZoomChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        Dim o As String = ""
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            Try
+                Dim v As Decimal = ScaleNumeric.Value
+                ' Unchanged values are skipped, so only a real change re-renders the preview.
+                If Not FormatCommand.Options.AlternateLines.Zoom = v Then
+                    FormatCommand.Options.AlternateLines.Zoom = v
+                    ' The flag is raised around the render so that control events fired during it
+                    ' are ignored.
+                    FormatCommand.IsAddInLoaded2 = True
+                    PrintReport(False, Defaults.MarkupKind.Standard)
+                    FormatCommand.IsAddInLoaded2 = False
+                End If
+            Catch ex As System.Exception
+                FormatCommand.LogError(ex, o)
+            End Try
+        End If
+    End Sub
+
+#Region " Settings Handlers "
+
+    Private Sub OnWatermarkChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+        ' This stores the value only, with no guard or refresh. The watermark shows at the next
+        ' render.
+        FormatCommand.Options.PrintOptions.Watermark = FilePathTextBox.Text
+    End Sub
+
+#Region " Top Margin "
+
+    Private Sub OnTopMarginChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            Dim v As Decimal = PointSizeNumeric.Value
+            ' The margin is written and the preview rebuilt only when the value differs. The same
+            ' pattern applies to the other margins.
+            If Not FormatCommand.Options.PageLayout2.Margins.Top = v Then
+                FormatCommand.Options.PageLayout2.Margins.Top = v
+                PrintReport(False, Defaults.MarkupKind.Standard)
+            End If
+        End If
+
+    End Sub
+#End Region
+
+#Region " Header "
+
+    Private Sub OnHeaderChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            FormatCommand.Options.HeaderText.Title = HeaderInput.Text
+            PrintReport(False, Defaults.MarkupKind.Standard)
+        End If
+
+    End Sub
+#End Region
+
+#Region " Title "
+
+    Private Sub OnTitleChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+        '------------------------------------------------
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            Dim o As String = ""
+            ' Leading and trailing blanks are trimmed. The title is stored without refreshing the
+            ' preview.
+            o = FooterTextBox.Text.Trim
+            FormatCommand.Options.DocumentTitle = o
+
+
+        End If
+
+    End Sub
+#End Region
+
+#Region " Right Margin "
+
+    Private Sub OnRightMarginChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            Dim v As Decimal = RightMarginInput.Value
+            If Not FormatCommand.Options.PageLayout2.Margins.Right = v Then
+                FormatCommand.Options.PageLayout2.Margins.Right = v
+                PrintReport(False, Defaults.MarkupKind.Standard)
+            End If
+        End If
+
+    End Sub
+#End Region
+
+#Region " Line Spacing "
+
+    Private Sub OnLineSpacingChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            Dim v As Decimal = LineSpacingInput.Value
+            ' Unlike the margins, line spacing re-renders even when the value is unchanged.
+            FormatCommand.Options.LineNumbering.LineSpacing = v
+            PrintReport(False, Defaults.MarkupKind.Standard)
+        End If
+
+    End Sub
+#End Region
+
+#Region " Left Margin "
+
+    Private Sub OnLeftMarginChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            Dim v As Decimal = BottomMarginUpDown.Value
+            If Not FormatCommand.Options.PageLayout2.Margins.Left = v Then
+                FormatCommand.Options.PageLayout2.Margins.Left = v
+                PrintReport(False, Defaults.MarkupKind.Standard)
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+
+    Private Sub OnBottomMarginChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            Dim v As Decimal = BottomMarginInput.Value
+            If Not FormatCommand.Options.PageLayout2.Margins.Bottom = v Then
+                FormatCommand.Options.PageLayout2.Margins.Bottom = v
+                PrintReport(False, Defaults.MarkupKind.Standard)
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+    Private Sub OnFooterChanged( _
+                              ByVal sender As Object, _
+                              ByVal e As System.EventArgs)
+
+        If Not FormatCommand.IsAddInLoaded2 Then
+            ' Footer edits re-render on every text change.
+            FormatCommand.Options.FooterText.Title = DataPathBox.Text
+            PrintReport(False, Defaults.MarkupKind.Standard)
+        End If
+
+    End Sub
+
+
+    ''' <summary>
+    ''' The sample label is rebuilt from the font, size, bold and colour controls.
+    ''' </summary>
+    Private Sub UpdatePreview()
+
+        '----------------------------------------------------------
+        With Me.ColorLabel2
+            '----------------------------------------------------------
+
+            .BorderStyle = BorderStyle.FixedSingle
+            ' The size text must convert to Single; otherwise CType throws. EncodingComboBox
+            ' supplies the font family name.
+            .Font = New Drawing.Font(EncodingComboBox.Text, CType(FontSizeBox.Text, Single))
+            If BoldCheck.Checked Then
+                ' The font built just above has Regular style, so Xor with Bold gives bold.
+                ' Applied to a font that was already bold, it would clear bold.
+                .Font = New Drawing.Font(Me.ColorLabel2.Font.Name, Me.ColorLabel2.Font.Size, Me.ColorLabel2.Font.Style Xor Drawing.FontStyle.Bold)
+            End If
+
+            ' The border picker's colour is used as the text colour.
+            .ForeColor = Me.BorderColorPicker.Color
+            .BackColor = Me.BackgroundColorPicker.Color
+
+
+            '----------------------------------------------------------
+        End With
+        '----------------------------------------------------------
+
+    End Sub
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,194 @@
+Option Explicit On
+
+Namespace App
+Partial Friend Class PrintSettingsForm
+    Inherits System.Windows.Forms.Form
+
+#Region " Windows Form Designer generated code "
+
+#End Region
+
+    Private Sub OnElementSelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        ' Runs only when a single element is selected, outside form loading and with refresh
+        ' allowed. With zero or several elements selected, no choice is saved.
+        If Not FormatCommand.IsAddInLoaded2 And (Not _suppressRefresh) Then
+            If ElementList.SelectedItems.Count = 1 Then
+                Dim item As ColorItem = ElementList.SelectedItem
+                Dim header As FormatCommand.SortOrder = CInt(item.Value)
+
+                ' Each radio change also fires for the button being unchecked. The Checked tests
+                ' mean only the newly checked button writes its kind.
+                If sender Is MonochromeRadio Then
+                    If MonochromeRadio.Checked Then
+                        FormatCommand.Options.Entries(header).Kind = FormatCommand.PageAlignment.Top
+                        ColorGroupBox3.Visible = False
+                        If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
+                    End If
+                ElseIf sender Is AllPagesRadio Then
+                    If AllPagesRadio.Checked Then
+                        FormatCommand.Options.Entries(header).Kind = FormatCommand.PageAlignment.Left
+                        ColorGroupBox3.Visible = True
+                        ' Loads the entry's current font size and color into the now visible
+                        ' group, so the group never shows values left from another element.
+                        With FormatCommand.Options.Entries(header)
+                            ColorLevelCombo.Text = .Font.Size 'fontsize
+                            ElementColorPicker.Color = .Font.Color 'fontcolor
+                            ColorLevelCombo.Refresh()
+                        End With
+                        If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
+                    End If
+                ElseIf sender Is GrayscaleRadio Then
+                    If GrayscaleRadio.Checked Then
+                        FormatCommand.Options.Entries(header).Kind = FormatCommand.PageAlignment.Right
+                        ColorGroupBox3.Visible = False
+                        ColorLevelCombo.Refresh()
+                        If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub SaveTitleTextValues(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If FormatCommand.IsAddInLoaded2 = True Then Exit Sub
+        Dim footerslist As DocumentPropertySync = FormatCommand.Options
+        ' The title combos map to fixed positions: ScaleComboBox to Middle, PaperSizeComboBox to
+        ' OddPages and DpiComboBox to EvenPages.
+        If sender Is ScaleComboBox Then
+            Dim x As VScodePrint.clsListItem = ScaleComboBox.SelectedItem
+            If x Is Nothing Then
+                ' No selected item means the user typed text that is not in the list. The typed
+                ' text is read from the combo and stored under a fixed id from the string table,
+                ' not a list item id.
+                footerslist.Alignment.Title.Middle.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Title.Middle.Id = StringTable.ReadString(49025)
+            Else
+                footerslist.Alignment.Title.Middle.Text = x.Text
+                footerslist.Alignment.Title.Middle.Id = x.ID
+            End If
+        ElseIf sender Is PaperSizeComboBox Then
+            Dim x As VScodePrint.clsListItem = PaperSizeComboBox.SelectedItem
+            If x Is Nothing Then
+                footerslist.Alignment.Title.OddPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Title.OddPages.Id = StringTable.ReadString(49025)
+            Else
+                footerslist.Alignment.Title.OddPages.Text = x.Text
+                footerslist.Alignment.Title.OddPages.Id = x.ID
+            End If
+        ElseIf sender Is DpiComboBox Then
+            Dim x As VScodePrint.clsListItem = DpiComboBox.SelectedItem
+            If x Is Nothing Then
+                footerslist.Alignment.Title.EvenPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Title.EvenPages.Id = StringTable.ReadString(49025)
+            Else
+                footerslist.Alignment.Title.EvenPages.Text = x.Text
+                footerslist.Alignment.Title.EvenPages.Id = x.ID
+            End If
+        End If
+    End Sub
+
+    Private Sub OnRefreshClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        Call RefreshDisplay()
+    End Sub
+
+    Private Sub OnFormLoad(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Every save handler exits while this flag is set, so filling the controls in LoadOptions
+        ' does not write back to the shared options.
+        FormatCommand.IsAddInLoaded2 = True
+        ' Called while the flag is still set, so any messages it dispatches reach handlers that
+        ' ignore them.
+        Call FormatCommand.ProcessMessages()
+
+        Call LoadOptions()
+
+        Call FormatCommand.ProcessMessages()
+
+        ' Falls back to the first node when no node was chosen before. This needs at least one
+        ' node in the tree.
+        If _optionsTreeNode Is Nothing Then
+            Call SelectNode(NavigationTree.Nodes(0))
+        Else
+            Call SelectNode(_optionsTreeNode)
+        End If
+        FormatCommand.IsAddInLoaded2 = False
+    End Sub
+
+    Private Sub SaveFooterTextValues(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If FormatCommand.IsAddInLoaded2 = True Then Exit Sub
+
+        Dim footerslist As DocumentPropertySync = FormatCommand.Options
+        ' The footer combos map to CollationComboBox for Middle, CenterComboBox for OddPages and
+        ' DuplexComboBox for EvenPages.
+        If sender Is CollationComboBox Then
+            Dim x As VScodePrint.clsListItem = CollationComboBox.SelectedItem
+            If x Is Nothing Then
+                footerslist.Alignment.Footer.Middle.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Footer.Middle.Id = StringTable.ReadString(49025)
+            Else
+                footerslist.Alignment.Footer.Middle.Text = x.Text
+                footerslist.Alignment.Footer.Middle.Id = x.ID
+            End If
+        ElseIf sender Is CenterComboBox Then
+            Dim x As VScodePrint.clsListItem = CenterComboBox.SelectedItem
+            If x Is Nothing Then
+                footerslist.Alignment.Footer.OddPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Footer.OddPages.Id = StringTable.ReadString(49025)
+            Else
+                footerslist.Alignment.Footer.OddPages.Text = x.Text
+                footerslist.Alignment.Footer.OddPages.Id = x.ID
+            End If
+        ElseIf sender Is DuplexComboBox Then
+            Dim x As VScodePrint.clsListItem = DuplexComboBox.SelectedItem
+            If x Is Nothing Then
+                footerslist.Alignment.Footer.EvenPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Footer.EvenPages.Id = StringTable.ReadString(49025)
+            Else
+                footerslist.Alignment.Footer.EvenPages.Text = x.Text
+                footerslist.Alignment.Footer.EvenPages.Id = x.ID
+            End If
+        End If
+    End Sub
+
+    Private Sub OnOutputModeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim senderButton As System.Windows.Forms.RadioButton = sender
+        ' The checked branch never tests PortraitRadio. Portrait is written only from the event of
+        ' another button being unchecked while PortraitRadio is checked.
+        If senderButton.Checked Then
+            If ActualSizeRadio.Checked Then
+                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.ActualSize
+            ElseIf FitRadio.Checked Then
+                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.Fit
+            ElseIf RadioOptionThird.Checked Then
+                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.ThirdOption
+            ElseIf LandscapeRadio.Checked Then
+                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.Landscape
+            End If
+        ElseIf PortraitRadio.Checked Then
+            FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.Portrait
+        End If
+    End Sub
+
+    Friend Sub LoadEntries(ByVal ParamArray lineNumbers() As Integer)
+        ' Clears the map first, so entries from an earlier call never remain. An empty argument
+        ' list leaves the map empty, since the loop runs from 0 to -1.
+        _entryMap.Clear()
+        For counter As Integer = LBound(lineNumbers) To UBound(lineNumbers)
+            Dim info As FormatCommand.CodeElementInfo = Nothing
+            info.Name = ""
+            info.StartLine = lineNumbers(counter)
+            info.EndLine = lineNumbers(counter) + 10
+            info.Kind = EnvDTE.vsCMElement.vsCMElementFunction
+            info.Element = Nothing
+            info.Signature = ""
+            info.Comment = ""
+            ' Entries are keyed by start line, so passing the same number twice makes
+            ' SortedList.Add throw.
+            _entryMap.Add(lineNumbers(counter), info)
+        Next
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,238 @@
+Option Compare Text
+Option Explicit On
+Option Strict Off
+
+Imports BelveNex.PrintPreview
+Imports BelveNex.Outlines
+
+Namespace App
+''' <summary>
+''' Renders code from a project item or a selection into the preview, one styled text run per word.
+''' It creates the parser and the analyser it holds and releases both in Dispose.
+''' </summary>
+Friend Class RenderTextBuilder
+    Inherits OutlineRenderer
+    Implements IDisposable
+
+#Region "Private Attributes"
+
+    Private Const C_MODULE = "clsRenderText"
+
+    'Reference to the progress form
+    Private _rc As ProgressForm
+
+    'Reference to RTF collection and Debug collection. Used in RTF Only
+    Private _DbgObjs As New ArrayList
+    Private _Rtfs As New ArrayList
+
+    'Used as internal flag to detect copy text process
+    Private _GenEvns As Boolean
+    Private _LastRTF As Boolean
+
+    'Collection of code objects
+    Private _VsCodeObjs As SortedList
+
+    'Position in the RenderText
+    Private _LastPos As Integer
+
+    'Current font style
+    Private _FontStyle As C1.C1Preview.Style
+
+    'A reference to the index builder
+    Private _pDoc As IndexBuilder
+
+    'Source code renderer
+    Private _renderSource As BelveNex.PrintPreview.S1RenderSourceCode
+
+    'Code parser
+    Private _WWControl As BasicCodeParser
+
+    'A reference to the Print Opt collection
+    Private _VSCodeOptsObjs As SortedList
+
+    'A reference to the Last RTF word node
+    Private _LastWordFont As FormatCommand.PrintNode
+
+    Private _LastColor As ConnectionAnalyser
+
+    Private _disposedValue As Boolean        ' To detect redundant calls
+
+#End Region
+
+#Region "Private and Friend Functions"
+
+    Friend Sub New(ByVal rc As ProgressForm, _
+                   ByRef RenderSource As BelveNex.PrintPreview.S1RenderSourceCode, _
+                   ByRef VsCodeObjs As SortedList, _
+                   ByRef pDoc As IndexBuilder, _
+                   ByRef VsCodeOptsObjs As SortedList)
+        MyBase.New(RenderSource, rc, VsCodeOptsObjs)
+        _rc = rc
+        _renderSource = RenderSource
+        _VsCodeObjs = VsCodeObjs
+        _pDoc = pDoc
+        _VSCodeOptsObjs = VsCodeOptsObjs
+        'Reset the processing flags
+        _LastRTF = False
+        _GenEvns = False
+        _WWControl = New BasicCodeParser()
+        _LastColor = New ConnectionAnalyser()
+    End Sub
+
+    Friend Function HasFont(ByVal extension As String) As Boolean
+        Return _WWControl.IsKeyword(extension)
+    End Function
+
+    '/ <summary>
+    '/ The render procedure for RTF Document
+    '/ </summary>
+    Friend Sub RenderItem(ByRef item As EnvDTE.ProjectItem, ByVal parser As CodeWindowRtfParser)
+        Dim bld As Boolean = False
+        Dim fgColor As String, bgColor As String, cRTF As String
+        Dim ciRTF As Integer
+        Dim Pos As Integer = 0
+        Dim Font As BelveNex.PrintPreview.clsFontItem
+
+        fgColor = ""
+        bgColor = ""
+        ciRTF = 0
+        Dim LastWord As C1.C1Preview.RenderObject = Nothing
+
+        'Reset to first Line in RTF
+        FormatCommand.CurrentPage = 1
+        cRTF = ""
+
+        _rc.StartProgress(FormatCommand.BorderSide.Lines, parser.LineCount, item.Name)
+        If parser.ConvertProjectItem(item, Nothing) Then
+            Font = FormatCommand.Options.PrintPreview.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
+            ' Each pass handles one source line. CurrentPage is the 1-based line counter here, and
+            ' PageHeight passes the same number to TryGetLineInfo.
+            While FormatCommand.CurrentPage <= parser.LineCount
+                Pos = 0
+                FormatCommand.PageHeight = FormatCommand.CurrentPage
+                RenderLineNumber(False)
+                ' Pos is the word index within the line. The loop ends when the parser has no word
+                ' at that index, so an empty line gets only its number and header line.
+                While parser.TryGetLineInfo(FormatCommand.PageHeight, Pos, _
+                    ciRTF, cRTF, fgColor, bgColor, bld)
+                    ' The same Comment font item is reused for every word, so its colours and
+                    ' weight always come from the latest TryGetLineInfo call.
+                    With Font
+                        .Foreground = fgColor
+                        .Background = bgColor
+                        .Bold = bld
+                    End With
+                    _FontStyle = GetStyle4(Font, FormatCommand.Options.PrintPreview.ColorMode)
+                    ' Falls back to the Default style when none can be built for the colour mode,
+                    ' so RenderText always gets a style.
+                    If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
+                    LastWord = RenderText(cRTF, _FontStyle)
+                    Pos = Pos + 1
+                End While
+                WriteHeaderLine(True)
+                _rc.UpdateProgress(FormatCommand.BorderSide.Lines, FormatCommand.CurrentPage, "")
+                ' Rendering stops after the current line once IsPreviewing is set, and the
+                ' remaining lines are not rendered.
+                If FormatCommand.IsPreviewing Then Exit While
+            End While
+            parser = Nothing
+        End If
+    End Sub
+
+    '/ <summary>
+    '/ The render procedure for checking the text in selection type
+    '/ </summary>
+    Friend Sub RenderPage(ByVal text As String, ByVal noLineNumber As Boolean, ByVal parser As CodeWindowRtfParser)
+        Dim CTR As String = ""
+        Try
+            FormatCommand.Logger.Enter(StringTable.ReadString(74569), StringTable.ReadString(3836), "")
+            Dim FgColor As String = ""
+            Dim firsLine As Boolean = True
+            Dim LastWord As C1.C1Preview.RenderObject = Nothing
+            Dim outText As String = "", TextStyle As String = ""
+            Dim textBuffer As FormatCommand.PrintNode = Nothing
+            Dim debugWords As New ArrayList
+            ' Pending window messages are handled before IsPreviewing is checked, so a change made
+            ' by the UI is seen here.
+            ProcessMessages()
+            If FormatCommand.IsPreviewing Then Exit Sub
+
+            ' outText is used only on the plain-text path. The rich-text path takes its words from
+            ' the parser.
+            outText = FormatCommand.WrapText(text, FormatCommand.Options.MaxLineLength, Defaults.MarkupKind.Text2)
+
+            If Not (noLineNumber) Then RenderLineNumber(True)
+            Dim n As Integer = -1
+            _LastWordFont = Nothing
+            'Renders using rich text functions
+            If FormatCommand.UseRichText Then
+                Dim Pos As Integer = 0
+                Dim FOnt As BelveNex.PrintPreview.clsFontItem
+                Dim bgColor As String, cRTF As String
+                Dim Bld As Boolean
+                Dim ciRTF As Integer
+                fgColor = ""
+                bgColor = ""
+                ciRTF = 0
+                cRTF = ""
+                FOnt = FormatCommand.Options.PrintPreview.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
+                ' Reads words for the line number already held in PageHeight. Unlike RenderItem,
+                ' this method never sets or advances it.
+                While parser.TryGetLineInfo(FormatCommand.PageHeight, _
+                                            Pos, ciRTF, cRTF, fgColor, bgColor, Bld)
+                    With FOnt
+                        .Foreground = fgColor
+                        .Background = bgColor
+                        .Bold = Bld
+                    End With
+                    _FontStyle = GetStyle4(FOnt, FormatCommand.Options.PrintPreview.ColorMode)
+                    If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
+                    LastWord = RenderText(cRTF, _FontStyle)
+                    Pos = Pos + 1
+                End While
+                WriteHeaderLine(True)
+            Else
+                _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Text)
+                LastWord = RenderText(outText, _FontStyle)
+                WriteHeaderLine(True)
+            End If
+        Catch ex As Exception
+            FormatCommand.LogError(ex, CTR)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "IDisposable Support"
+
+    ''' <summary>
+    ''' Members are released only when disposing is True. The flag is set either way, so any later
+    ''' call does nothing.
+    ''' </summary>
+    Protected Overridable Sub DisposeResources(ByVal disposing As Boolean)
+        If Not Me._disposedValue Then
+            If disposing Then
+                If Not (_LastColor Is Nothing) Then
+                    _LastColor.Dispose()
+                    _LastColor = Nothing
+                End If
+                If Not (_WWControl Is Nothing) Then
+                    _WWControl.Dispose()
+                    _WWControl = Nothing
+                End If
+            End If
+        End If
+        Me._disposedValue = True
+    End Sub
+
+    ' This code added to correctly implement the disposable pattern.
+    Friend Sub Dispose() Implements IDisposable.Dispose
+        ' Put cleanup code in DisposeResources(ByVal disposing As Boolean) above.
+        DisposeResources(True)
+        GC.SuppressFinalize(Me)
+    End Sub
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,823 @@
+Option Compare Text
+
+Imports EnvDTE
+Imports C1.C1Preview
+Imports BelveNex.Outlines
+Imports BelveNex.PrintPreview
+
+Namespace App
+
+    Friend Class SourceCodeRenderer
+        Inherits OutlineRenderer
+        Implements IDisposable
+
+        ''' <summary>
+        ''' Each entry is lineNumber, element, kind and line text joined with
+        ''' StringTable.ReadString(3272). BufferOutLineCommand splits on the same string and reads
+        ''' fields 0 to 3.
+        ''' </summary>
+        Dim mcolComment As New ArrayList
+        Dim mcolCodeCommands As New ArrayList
+        Dim mblnCurrentAreaIsComment As Boolean
+        Dim mblnCurrentAreaIsCode As Boolean
+        Dim ms As New SortedList
+
+        ''' <summary>
+        ''' 1-based column of the first character after the leading run of
+        ''' StringTable.ReadString(465) in the current line; three leading copies give 4.
+        ''' </summary>
+        Dim mintLineNumber As Integer
+
+        Dim mOutLine As Outline
+        Dim m_fnt As Style
+        Dim PrintState As ProgressForm
+        Dim m_strTextLine As String
+
+        Dim RenderHelper As IndexBuilder
+        Dim LineWriter As JScriptTokenParser
+
+        Dim mLocalRenderSourceCode As S1RenderSourceCode
+        Dim mColApisOutline1 As SortedList
+
+        Private mclsCurrentMethodReturnValue As FormatCommand.PrintNode
+
+        Dim clsSEHComments As ConnectionAnalyser
+
+        Private Const FormName As String = "clsRenderBasic"
+
+        Private disposedValue As Boolean
+
+        ''' <summary>
+        ''' Only references are kept. ms becomes colFonts itself, replacing the list created at its
+        ''' declaration, and the index, renderer and outline list are the caller's objects.
+        ''' </summary>
+        Friend Sub New(ByVal frmProgress As ProgressForm, _
+            ByRef rs As S1RenderSourceCode, _
+            ByRef colFonts As SortedList, _
+            ByRef clsIndex As IndexBuilder, _
+            ByRef ColApisOutline1 As SortedList)
+
+            MyBase.New(rs, frmProgress, ColApisOutline1)
+
+            PrintState = frmProgress
+
+            mLocalRenderSourceCode = rs
+
+            ms = colFonts
+
+            RenderHelper = clsIndex
+
+            mColApisOutline1 = ColApisOutline1
+
+            mblnCurrentAreaIsCode = False
+            mblnCurrentAreaIsComment = False
+
+            LineWriter = New JScriptTokenParser
+
+            clsSEHComments = New ConnectionAnalyser
+
+        End Sub
+
+        ''' <summary>
+        ''' True only when the line starts with StringTable.ReadString(72826) and the counts of
+        ''' ReadString(462) and ReadString(33077) match. Order is not checked, so a closer before an
+        ''' opener still balances. strPartialTextLine gets the stripped text after the last closer,
+        ''' or "" when the closer ends it. It is left unchanged when no closer lies past index 0.
+        ''' </summary>
+        Private Function IsFunctionBlockLine(ByVal strTextLine As String, _
+                ByRef strPartialTextLine As String) As Boolean
+
+            Dim mblnFunctionBlock As Boolean
+
+            Dim strWork As String = strTextLine.Replace(StringTable.ReadString(465), "").Replace(StringTable.ReadString(3822), "").Replace(StringTable.ReadString(3272), "").Replace(StringTable.ReadString(10511), "")
+
+            Dim sc As Char() = strTextLine.ToCharArray()
+
+            Dim p As Integer
+
+            Dim mintPareStack As Integer
+            mintPareStack = 0
+            mblnFunctionBlock = True
+            Dim NextStartBracePos As Integer
+
+            If strTextLine.StartsWith(StringTable.ReadString(72826)) Then
+
+                For p = 0 To sc.Length - 1
+                    ' Option Compare Text makes this comparison case-insensitive.
+                    If CStr(sc(p)) = StringTable.ReadString(462) Then
+                        mintPareStack = mintPareStack + 1
+                    Else
+                        If CStr(sc(p)) = StringTable.ReadString(33077) Then
+                            mintPareStack = mintPareStack - 1
+                        End If
+                    End If
+                Next
+                If mintPareStack = 0 Then
+                    NextStartBracePos = strWork.LastIndexOf(StringTable.ReadString(33077))
+                    If (NextStartBracePos > 0) Then
+                        If (NextStartBracePos + 1) < strWork.Length Then
+                            strPartialTextLine = strWork.Substring(NextStartBracePos + 1)
+                        Else
+                            strPartialTextLine = ""
+                        End If
+                    End If
+                Else
+                    mblnFunctionBlock = False
+                End If
+            Else
+                mblnFunctionBlock = False
+            End If
+
+            Return mblnFunctionBlock
+
+        End Function
+
+        Private Sub BufferOutLineCommand(ByVal bPrintCodeBeforeLine As Boolean, _
+            ByRef sc As ArrayList, _
+            ByRef cmdNEW As FormatCommand.SortOrder, _
+            ByVal bPrintCodeAfterLine As Boolean, _
+            ByVal clsParser As CodeWindowRtfParser)
+
+            Dim buf As String = ""
+
+            Try
+
+                Call FormatCommand.Logger2.Enter2(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
+
+                Dim SaveintLineNumber As Integer, blnFoundStaticFunction As Boolean
+                Dim intLineNumber As Integer
+                Dim blnPrintIntoOutline As Boolean, blnPrintAtStartOfLine As Boolean
+                Dim blnIsConstant As Boolean
+
+                Dim strImageCodeText() As String
+                Dim fightType As vsCMElement
+                Dim markup As Defaults.MarkupKind
+                Dim strPartText As String
+
+                blnFoundStaticFunction = True
+                blnIsConstant = False
+                blnPrintAtStartOfLine = False
+                blnPrintIntoOutline = False
+                strPartText = ""
+
+                ' PageHeight and CurrentPage follow each replayed line number, and both are set
+                ' back to this saved PageHeight value afterwards.
+                SaveintLineNumber = FormatCommand.PageHeight
+
+                If bPrintCodeAfterLine Then
+
+                    If sc.Count > 0 Then
+
+                        For i As Integer = 0 To sc.Count - 1
+                            strImageCodeText = Split(sc.Item(i).ToString(), StringTable.ReadString(3272))
+                            ' CInt throws on a non-numeric field; the handler logs it and the
+                            ' remaining lines are not replayed.
+                            fightType = CType(CInt(strImageCodeText(1)), vsCMElement)
+                            markup = CType(CInt(strImageCodeText(2)), Defaults.MarkupKind)
+                            strPartText = strImageCodeText(3) & StringTable.ReadString(3272)
+
+                            intLineNumber = CInt(strImageCodeText(0))
+
+                            FormatCommand.CurrentPage = intLineNumber
+
+                            FormatCommand.PageHeight = intLineNumber
+
+                            ' blnReplaying is True here, so EmitLine neither rebuffers the line
+                            ' nor adds index entries for it. The ByRef flags are shared by all
+                            ' replayed lines, so state left by one line carries into the next.
+                            Call EmitLine(markup, intLineNumber, strPartText, fightType, "", blnPrintIntoOutline, blnPrintAtStartOfLine, blnIsConstant, blnFoundStaticFunction, True, cmdNEW, bPrintCodeAfterLine, clsParser)
+                        Next
+                        FormatCommand.PageHeight = SaveintLineNumber
+                        FormatCommand.CurrentPage = SaveintLineNumber
+                    End If
+                End If
+
+                ' cmdNEW is the caller's sortOrder. When lines were replayed, the first replayed
+                ' line has already drawn any pending divider. When they were not, the divider is
+                ' dropped, so the current line never draws it.
+                If (sc.Count > 0) Then
+                    cmdNEW = FormatCommand.SortOrder.None2
+                End If
+                ' Buffered lines are discarded whether or not they were replayed. If the loop
+                ' throws, this is skipped and the lines stay buffered for the next call.
+                sc.Clear()
+
+            Catch ex As Exception
+
+                Call FormatCommand.LogError(ex, buf)
+
+            End Try
+
+        End Sub
+
+        ''' <summary>
+        ''' Tracks a documentation block across calls in m_strTextLine. A block opens on a
+        ''' normalised, lower-cased line starting with StringTable.ReadString(304). Later lines are
+        ''' appended until the text forms a complete function block line or a line ends with
+        ''' ReadString(12872).
+        ''' </summary>
+        Private Sub RenderDocumentationLine(ByVal strTextLine As String)
+
+            Dim buf As String = ""
+
+            strTextLine = strTextLine.Trim(FormatCommand.Separators).Replace(StringTable.ReadString(465), "").Replace(StringTable.ReadString(10785), "").Replace(StringTable.ReadString(3822), "").ToLower()
+
+            Dim objRender As RenderObject
+
+            If m_strTextLine = "" Then
+                If strTextLine.StartsWith(StringTable.ReadString(304)) Then
+                    m_strTextLine = strTextLine
+                End If
+            Else
+                If IsFunctionBlockLine(m_strTextLine, buf) And strTextLine.StartsWith(StringTable.ReadString(413)) Then
+                    m_strTextLine = ""
+                Else
+                    ' Empty lines neither extend nor end the block.
+                    If strTextLine = "" Then
+                    Else
+                        If IsFunctionBlockLine(m_strTextLine, buf) Then
+                            ' buf starts empty and stays so unless text follows the last closer.
+                            If buf = "" Then
+                                objRender = RenderText(StrDup(FormatCommand.Preferences.CommentSpacing, StringTable.ReadString(465)), m_fnt)
+                            End If
+                            m_strTextLine = ""
+                        Else
+                            m_strTextLine = m_strTextLine & strTextLine
+                        End If
+                    End If
+                End If
+                ' Not checked on the opening line, so an opening line ending with this string
+                ' still starts a block.
+                If strTextLine.EndsWith(StringTable.ReadString(12872)) Then
+                    m_strTextLine = ""
+                End If
+            End If
+
+        End Sub
+
+        Friend WriteOnly Property FontMap() As SortedList
+            Set(ByVal Value As SortedList)
+                Dim p As Integer
+
+                ' After construction ms is the very list passed in as colFonts, so this clears and
+                ' refills the caller's list. Passing that same list leaves it empty, since it is
+                ' cleared before the copy.
+                ms.Clear()
+                For p = 0 To Value.Count - 1
+                    ms.Add(Value.GetKey(p), Value.GetByIndex(p))
+                Next
+
+            End Set
+        End Property
+
+        Friend Sub EmitLine(ByVal kind As Defaults.MarkupKind, _
+            ByVal lineNumber As Integer, _
+            ByVal text As String, _
+            ByVal element As vsCMElement, _
+            ByVal strComment As String, _
+            ByRef isExpanded As Boolean, _
+            ByRef isEnabled As Boolean, _
+            ByVal blnSkipLineNumber As Boolean, _
+            ByVal blnReplaying As Boolean, _
+            ByVal blnInOutline As Boolean, _
+            ByRef sortOrder As FormatCommand.SortOrder, _
+            ByVal blnCollapse As Boolean, _
+            ByVal IndentContext As CodeWindowRtfParser)
+
+            Dim intIndex As Integer
+            Dim blnBold As Boolean
+            Dim alignment As FlowAlignEnum
+            Dim buf As String = ""
+            Dim strBanner As String
+            Dim chrTitle() As Char
+            Dim i As Integer
+            Dim objOptions As RenderOptions
+            Dim objRender As RenderObject
+            Dim strLine As String, strWork As String
+            Dim q As FormatCommand.PrintNode
+            Dim colItems As ArrayList
+            Dim strCheck As String
+            Dim objParser As JScriptTokenParser
+            Dim chrWork() As Char
+            Dim intWorkPos As Integer
+            Dim strParts() As String
+            Dim y As Integer
+            Dim chrBanner() As Char
+            Dim intBannerPos As Integer
+            Dim chrLine() As Char
+            Dim intLinePos As Integer
+            Dim strBackground As String, strPart As String, strForeground As String
+            Dim intStart As Integer, intPart As Integer
+            Dim objFontItem As clsFontItem
+            Dim colParts As ArrayList
+            Dim chrPart() As Char
+            Dim intPartPos As Integer
+            Dim strIndent As String, strAfterIndent As String, strAfterStart As String
+            Dim strTitle As String, strImagePath As String
+
+            Try
+
+                Call FormatCommand.Logger2.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+
+                colItems = New ArrayList
+                strBanner = ""
+                objOptions = Nothing
+                objRender = Nothing
+                strLine = ""
+                strWork = ""
+
+                ProcessMessages()
+
+                ' Nothing is rendered or buffered while FormatCommand.IsPreviewing is set.
+                If Not FormatCommand.IsPreviewing Then
+
+                    ' Only Opening lines take their wrapped text; for every other kind strLine
+                    ' stays empty here.
+                    If kind = Defaults.MarkupKind.Opening Then
+                        strLine = FormatCommand.WrapText(text, FormatCommand.Preferences.WrapWidth, Defaults.MarkupKind.Text2)
+                    End If
+
+                    m_fnt = GetStyle3(CType(3, enFonts))
+
+                    If Not blnReplaying Then
+                        strWork = strLine.Trim()
+
+                        ' While a comment block is open, or when a line starts with
+                        ' StringTable.ReadString(38835), the line is buffered and nothing is
+                        ' drawn. The joined text of all buffered lines is reparsed on each such
+                        ' line only to learn whether the block is still open.
+                        If mblnCurrentAreaIsComment OrElse strWork.StartsWith(StringTable.ReadString(38835)) Then
+                            mcolComment.Add(CStr(lineNumber) & StringTable.ReadString(3272) & CStr(CInt(element)) & StringTable.ReadString(3272) & CStr(CInt(kind)) & StringTable.ReadString(3272) & strLine)
+
+                            strWork = ""
+                            For y = 0 To mcolComment.Count - 1
+                                strParts = Split(mcolComment.Item(y).ToString(), StringTable.ReadString(3272))
+                                strWork = strWork & strParts(3) & StringTable.ReadString(3272)
+                            Next
+
+                            chrWork = strWork.ToCharArray()
+                            intWorkPos = 0
+                            objParser = New JScriptTokenParser
+                            ' mOutLine still holds the outline of the last line that reached the
+                            ' lookup below, because buffered lines exit before it is refreshed. A
+                            ' fresh parser reads the whole joined block from its start and leaves
+                            ' LineWriter untouched; only InCommentBlock is kept and colItems is
+                            ' thrown away.
+                            objParser.ParseTokens(kind, chrWork, intWorkPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                            mblnCurrentAreaIsComment = objParser.InCommentBlock
+                            Exit Sub
+                        End If
+
+                        ' These lines are buffered without changing the comment state. They print
+                        ' only when the next ordinary line flushes the buffer.
+                        If strWork.StartsWith(StringTable.ReadString(38830)) Then
+                            mcolComment.Add(CStr(lineNumber) & StringTable.ReadString(3272) & CStr(CInt(element)) & StringTable.ReadString(3272) & CStr(CInt(kind)) & StringTable.ReadString(3272) & strLine)
+                            Exit Sub
+                        End If
+                    End If
+
+                    ' Buffered comment lines are flushed before the current line, so they print
+                    ' above it.
+                    If Not blnReplaying Then
+                        BufferOutLineCommand(blnInOutline, mcolComment, sortOrder, blnCollapse, IndentContext)
+                    End If
+
+                    mblnCurrentAreaIsComment = False
+
+                    ' Measured before any banner replaces the line, so a banner keeps the original
+                    ' indentation.
+                    mintLineNumber = 1
+                    Do While Mid(strLine, mintLineNumber, 1) = StringTable.ReadString(465) And strLine.Length > 0
+                        mintLineNumber = mintLineNumber + 1
+                    Loop
+
+                    If mColApisOutline1 Is Nothing Then
+                        mOutLine = Nothing
+                    Else
+                        ' Keys are compared as Integer line numbers. A key of another type makes
+                        ' the lookup throw, which the outer handler logs.
+                        If mColApisOutline1.ContainsKey(lineNumber) Then
+                            mOutLine = CType(mColApisOutline1.Item(lineNumber), Outline)
+                        Else
+                            mOutLine = Nothing
+                        End If
+                    End If
+
+                    strCheck = strLine.Replace(StringTable.ReadString(465), "")
+                    ' Lines containing any of these markers get no line number here. With
+                    ' blnCollapse set, such a title starts a new page and renders the line number
+                    ' there instead.
+                    If FormatCommand.ContainsText(strCheck, StringTable.ReadString(72705)) Or FormatCommand.ContainsText(strCheck, StringTable.ReadString(72728)) Or FormatCommand.ContainsText(strCheck, StringTable.ReadString(72749)) Then
+                    Else
+                        If Not blnSkipLineNumber Then
+                            RenderLineNumber(True)
+                        End If
+                    End If
+
+                    ' sortOrder is ByRef, so clearing it stops the caller from drawing the same
+                    ' divider again.
+                    If sortOrder <> FormatCommand.SortOrder.None2 Then
+                        DrawOutlineDivider(sortOrder, mintLineNumber, mOutLine)
+                        sortOrder = FormatCommand.SortOrder.None2
+                    End If
+
+                    If ShouldHideOutline(mOutLine) Then
+                        strBanner = mOutLine.BannerText
+                        ' With this banner text the line is still parsed and drawn, with
+                        ' StringTable.ReadString(72696) appended. Any other banner replaces the
+                        ' line text entirely.
+                        If strBanner.Equals(StringTable.ReadString(72689)) Then
+                            strBanner = StringTable.ReadString(72696)
+                            strLine = strLine & StringTable.ReadString(72696)
+                            chrBanner = strLine.ToCharArray()
+                            intBannerPos = 0
+                            LineWriter.ParseTokens(kind, chrBanner, intBannerPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                        Else
+                            If mintLineNumber > 1 Then
+                                ' Example: code starting in column 5 puts four spaces before the
+                                ' banner.
+                                strLine = Space(mintLineNumber - 1) & strBanner
+                            Else
+                                strLine = strBanner
+                            End If
+
+                            ' The hidden region becomes one Assignment node holding the banner,
+                            ' followed by an EndBlock that ends the line.
+                            q = New FormatCommand.PrintNode
+                            q.Title = strLine
+                            q.ItemKind = FormatCommand.ItemKind.Assignment
+                            q.IsExpanded = False
+                            q.IsEnabled = False
+                            colItems.Add(q)
+
+                            q = New FormatCommand.PrintNode
+                            q.Title = ""
+                            q.ItemKind = FormatCommand.ItemKind.EndBlock
+                            q.IsExpanded = False
+                            q.IsEnabled = False
+                            colItems.Add(q)
+
+                            colItems.TrimToSize()
+                        End If
+                    Else
+                        chrLine = strLine.ToCharArray()
+                        intLinePos = 0
+                        LineWriter.ParseTokens(kind, chrLine, intLinePos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                    End If
+
+                    ' With collapsing disabled, the first item that is not EndOfItems decides.
+                    ' EndOfInput ends the call after only the line number and divider have been
+                    ' drawn.
+                    If Not FormatCommand.Preferences.CollapseSettings.Enabled Then
+                        intIndex = -1
+                        Do While True
+                            q = FetchNextItem(colItems, intIndex)
+                            If q.ItemKind <> FormatCommand.ItemKind.EndOfItems Then
+                                If q.ItemKind = FormatCommand.ItemKind.EndOfInput Then
+                                    Exit Sub
+                                End If
+                                Exit Do
+                            End If
+                        Loop
+                    End If
+
+                    ' An empty line becomes the separator string; the hidden-banner branch strips
+                    ' it again.
+                    If Len(strLine) = 0 Then
+                        strLine = StringTable.ReadString(3272)
+                    End If
+
+                    If FormatCommand.UseCodeWindowColors Then
+
+                        intPart = 0
+                        strForeground = ""
+                        strBackground = ""
+                        intStart = 0
+                        strPart = ""
+
+                        ' Foreground, Background and Bold of this item are overwritten for each
+                        ' part before its style is built.
+                        objFontItem = FormatCommand.Preferences.PrintPreviewSettings.CurrentFontItems.Font(CType(61, enFonts))
+
+                        If ShouldHideOutline(mOutLine) Then
+                            strPart = strLine.Replace(StringTable.ReadString(3272), "").Trim()
+                            m_fnt = GetStyle3(CType(4, enFonts))
+                            objRender = RenderText(strPart, m_fnt)
+                        Else
+                            ' TryGetLineInfo is keyed on FormatCommand.PageHeight, which is why
+                            ' BufferOutLineCommand points PageHeight at each buffered line number
+                            ' before replaying it. intPart counts the parts from 0.
+                            Do While IndentContext.TryGetLineInfo(FormatCommand.PageHeight, intPart, intStart, strPart, strForeground, strBackground, blnBold)
+
+                                With objFontItem
+                                    .Foreground = strForeground
+                                    .Background = strBackground
+                                    .Bold = blnBold
+                                End With
+
+                                m_fnt = GetStyle4(objFontItem, FormatCommand.Preferences.PrintPreviewSettings.ColorMode)
+                                If m_fnt Is Nothing Then
+                                    m_fnt = GetStyle3(CType(3, enFonts))
+                                End If
+
+                                ' Only the first part carries the leading indent. Its width is
+                                ' CurrentIndentLevel times the dominant indent when that exceeds
+                                ' TabSize, otherwise times TabSize. Level 2 with TabSize 4 gives
+                                ' 8, or 12 when the dominant indent is 6.
+                                If intPart = 0 Then
+                                    strIndent = ""
+                                    If mLocalRenderSourceCode.CurrentIndentLevel > 0 Then
+                                        If IndentContext.FindDominantIndent() > FormatCommand.Preferences.TabSize Then
+                                            strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * IndentContext.FindDominantIndent())
+                                        Else
+                                            strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * FormatCommand.Preferences.TabSize)
+                                        End If
+                                    End If
+
+                                    ' The computed indent is cut when the part's start reaches it,
+                                    ' otherwise the part is cut at intStart. With an 8-wide
+                                    ' indent, intStart 10 cuts 8 characters and intStart 3 cuts 3.
+                                    ' At level 0 the indent is empty and the part is kept whole.
+                                    If intStart >= strIndent.Length And strIndent.Length <= strPart.Length Then
+                                        strAfterIndent = strPart.Substring(strIndent.Length)
+                                        strPart = strAfterIndent
+                                    Else
+                                        If intStart > 0 And intStart <= strPart.Length Then
+                                            strAfterStart = strPart.Substring(intStart)
+                                            strPart = strAfterStart
+                                        End If
+                                    End If
+                                End If
+
+                                IndentContext.Column = 0
+
+                                chrPart = strPart.ToCharArray()
+                                intPartPos = 0
+                                colParts = New ArrayList
+                                LineWriter.ParseTokensSimple(chrPart, intPartPos, colParts)
+
+                                intIndex = -1
+                                q = FetchNextItem(colParts, intIndex)
+                                Do While True
+                                    ' Directive ends the part's simple token list.
+                                    If q.ItemKind = FormatCommand.ItemKind.Directive Then
+                                        Exit Do
+                                    End If
+                                    objRender = RenderText(q.Title, m_fnt)
+                                    q = FetchNextItem(colParts, intIndex)
+                                Loop
+
+                                ' Index entries come from the first part only and never from
+                                ' replayed lines. Each is tied to objRender, the last text drawn
+                                ' for that part.
+                                If Not blnReplaying And intPart = 0 Then
+                                    intIndex = -1
+                                    q = FetchNextItem(colItems, intIndex)
+                                    Do While True
+                                        Select Case q.ItemKind
+                                            Case FormatCommand.ItemKind.Directive, FormatCommand.ItemKind.EndBlock, FormatCommand.ItemKind.Tab
+                                                Exit Do
+                                            Case FormatCommand.ItemKind.Link2
+                                                RenderHelper.AddEntry(q.Title, objRender)
+                                        End Select
+                                        q = FetchNextItem(colItems, intIndex)
+                                    Loop
+                                End If
+
+                                intPart = intPart + 1
+                            Loop
+                        End If
+
+                        WriteHeaderLine(True)
+
+                        If Not objOptions Is Nothing Then
+                            If objOptions.IsLocked Then
+                                mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
+                            Else
+                                If objOptions.UseCache Then
+                                    mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
+                                End If
+                            End If
+                        End If
+
+                    Else
+
+                        intIndex = -1
+                        ' A new node on every line, so the checks in case 19 never see a title
+                        ' from an earlier line.
+                        mclsCurrentMethodReturnValue = New FormatCommand.PrintNode
+
+                        ' Runs before the token walk, while m_fnt still holds the style chosen at
+                        ' the top of the method.
+                        RenderDocumentationLine(strLine)
+
+                        buf = StringTable.ReadString(72768)
+
+                        q = FetchNextItem(colItems, intIndex)
+
+                        m_fnt = GetStyle3(CType(3, enFonts))
+
+                        Do While True
+
+                            strWork = q.Title
+
+                            If q.IsEnabled Then
+                                isExpanded = True
+                            End If
+                            ' isExpanded leaves the method holding the IsExpanded of the last
+                            ' token visited.
+                            isExpanded = q.IsExpanded
+
+                            Select Case q.ItemKind
+
+                                Case CType(63, FormatCommand.ItemKind)
+                                    ' This kind ends the walk without writing a line end.
+                                    Exit Do
+
+                                Case CType(61, FormatCommand.ItemKind), CType(62, FormatCommand.ItemKind)
+                                    ' Of these two kinds only EndBlock writes the line end.
+                                    If q.ItemKind = FormatCommand.ItemKind.EndBlock Then
+                                        WriteHeaderLine(True)
+                                    End If
+                                    If Not objOptions Is Nothing Then
+                                        If objOptions.IsLocked Then
+                                            mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
+                                        Else
+                                            If objOptions.UseCache Then
+                                                mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
+                                            End If
+                                        End If
+                                    End If
+                                    Exit Do
+
+                                Case CType(0, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(57, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+
+                                Case CType(26, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(26, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+                                    m_fnt = GetStyle3(CType(1, enFonts))
+                                    ' Exit Do below leaves only this inner loop. The outer walk
+                                    ' then fetches the item after the terminator and carries on.
+                                    Do While True
+                                        q = FetchNextItem(colItems, intIndex)
+                                        If q.ItemKind = FormatCommand.ItemKind.EndBlock Or q.ItemKind = FormatCommand.ItemKind.Tab Or q.ItemKind = FormatCommand.ItemKind.Directive Then
+                                            WriteHeaderLine(q.ItemKind = FormatCommand.ItemKind.EndBlock)
+                                            Exit Do
+                                        End If
+                                        objRender = RenderText(q.Title, m_fnt)
+                                    Loop
+
+                                Case CType(33, FormatCommand.ItemKind)
+                                    objRender = RenderText(q.Title, m_fnt)
+
+                                Case CType(9, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(26, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+
+                                Case CType(1, FormatCommand.ItemKind)
+                                    strTitle = ""
+                                    If blnCollapse Then
+                                        strTitle = q.Title
+                                        strTitle = Replace(strTitle, StringTable.ReadString(465), "")
+                                        ' Mirrors the marker check near the top: the title starts
+                                        ' a new page and gets the line number withheld there.
+                                        If FormatCommand.ContainsText(strTitle, StringTable.ReadString(72705)) Or FormatCommand.ContainsText(strTitle, StringTable.ReadString(72728)) Or FormatCommand.ContainsText(strTitle, StringTable.ReadString(72749)) Then
+                                            mLocalRenderSourceCode.NewPage()
+                                            RenderLineNumber(True)
+                                        End If
+                                        m_fnt = GetStyle3(CType(5, enFonts))
+                                        If q.Title <> "" Then
+                                            chrTitle = q.Title.ToCharArray()
+                                            ' Each character is drawn with its own RenderText
+                                            ' call.
+                                            For i = 0 To chrTitle.Length - 1
+                                                objRender = RenderText(CStr(chrTitle(i)), m_fnt)
+                                            Next
+                                        End If
+                                    End If
+
+                                    ' Image references are handled whether or not blnCollapse is
+                                    ' set. The path is the text between the markers, with one
+                                    ' leading and one trailing StringTable.ReadString(67715)
+                                    ' removed.
+                                    If FormatCommand.ContainsText(q.Title, StringTable.ReadString(72797)) Then
+                                        strImagePath = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(FormatCommand.GetTextAfter(q.Title, StringTable.ReadString(72806)), StringTable.ReadString(72817)), StringTable.ReadString(110))
+
+                                        If FormatCommand.StartsWithIgnoreCase(strImagePath, StringTable.ReadString(67715)) Then
+                                            strImagePath = FormatCommand.GetTextAfter(strImagePath, StringTable.ReadString(67715))
+                                        End If
+                                        If FormatCommand.EndsWithText(strImagePath, StringTable.ReadString(67715)) Then
+                                            strImagePath = FormatCommand.GetTextBefore(strImagePath, StringTable.ReadString(67715))
+                                        End If
+
+                                        ' Folder and path are joined with exactly one
+                                        ' StringTable.ReadString(1236) between them.
+                                        If FormatCommand.Preferences.PrintOptions.ImageFolder.EndsWith(StringTable.ReadString(1236)) Then
+                                            strImagePath = FormatCommand.Preferences.PrintOptions.ImageFolder & strImagePath
+                                        Else
+                                            strImagePath = FormatCommand.Preferences.PrintOptions.ImageFolder & StringTable.ReadString(1236) & strImagePath
+                                        End If
+
+                                        ' Missing files are skipped without notice. Pending code
+                                        ' lines are finalised first, so the image follows them.
+                                        If System.IO.File.Exists(strImagePath) Then
+                                            mLocalRenderSourceCode.FinaliseSourceCodeLines()
+                                            ' Any other setting leaves alignment at its zero
+                                            ' default.
+                                            Select Case CInt(FormatCommand.Preferences.PrintOptions.ImageAlignment)
+                                                Case 2
+                                                    alignment = CType(2, FlowAlignEnum)
+                                                Case 1
+                                                    alignment = CType(1, FlowAlignEnum)
+                                                Case 3
+                                                    alignment = CType(3, FlowAlignEnum)
+                                            End Select
+                                            mLocalRenderSourceCode.RenderImage(strImagePath, alignment)
+                                        End If
+                                    End If
+
+                                Case CType(29, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(28, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+
+                                Case CType(21, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(24, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+
+                                Case CType(19, FormatCommand.ItemKind)
+                                    ' A keyword gets style 23 and no index entry unless the
+                                    ' current return-value title is one of these two strings.
+                                    ' Every other identifier is indexed.
+                                    If FormatCommand.TextMatcher.IsKeyword(q.Title, kind) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(1239) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(71017) Then
+                                        m_fnt = GetStyle3(CType(23, enFonts))
+                                        objRender = RenderText(q.Title, m_fnt)
+                                    Else
+                                        m_fnt = GetStyle3(CType(22, enFonts))
+                                        objRender = RenderText(q.Title, m_fnt)
+                                        RenderHelper.AddEntry(q.Title, objRender)
+                                    End If
+
+                                Case CType(18, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(22, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+                                    RenderHelper.AddEntry(q.Title, objRender)
+
+                                Case CType(22, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(25, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+
+                                Case CType(25, FormatCommand.ItemKind)
+                                    m_fnt = GetStyle3(CType(1, enFonts))
+                                    objRender = RenderText(q.Title, m_fnt)
+
+                                Case Else
+                                    m_fnt = GetStyle3(CType(22, enFonts))
+                                    ' Empty titles of unlisted kinds draw nothing.
+                                    If q.Title <> "" Then
+                                        objRender = RenderText(q.Title, m_fnt)
+                                    End If
+
+                            End Select
+
+                            ' buf is the context passed to LogError if a later step throws.
+                            buf = StringTable.ReadString(72768)
+                            q = FetchNextItem(colItems, intIndex)
+
+                        Loop
+
+                    End If
+
+                End If
+
+            Catch ex As Exception
+
+                Call FormatCommand.LogError(ex, buf)
+
+            End Try
+
+        End Sub
+
+        ''' <summary>
+        ''' Drops references only; nothing held is disposed. disposedValue is set even when
+        ''' disposing is False, so later calls do nothing.
+        ''' </summary>
+        Protected Overridable Sub DisposeResources(ByVal disposing As Boolean)
+            If Not disposedValue Then
+                If disposing Then
+                    clsSEHComments = Nothing
+                    LineWriter = Nothing
+                End If
+            End If
+            disposedValue = True
+        End Sub
+
+        Friend Sub Dispose() Implements IDisposable.Dispose
+            DisposeResources(True)
+            GC.SuppressFinalize(Me)
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,274 @@
+Imports EnvDTE
+Imports BelveNex.PrintPreview
+
+Namespace App
+Friend Class TocBuilder
+
+#Region "Const/Variables/Events/Propertys"
+    ''' <summary>
+    ''' 1440 twips make an inch, so 720 twips is half an inch.
+    ''' </summary>
+    Private Const cTwipsPerHalfInch As Double = 720
+    Private _Rpt As String = StringTable.ReadString(27696)
+    Private _docPrint As BelveNex.PrintPreview.S1PrintDocument
+    Private _rendertoc As C1.C1Preview.RenderToc
+    Private _tvView As TreeView
+    Private _tvOutline As System.Windows.Forms.TreeView
+    Private _C1Anchor As C1.C1Preview.C1Anchor = Nothing
+
+#End Region
+
+#Region "Methods"
+    ''' <summary>
+    ''' Adds one node's contents line and bookmark, then recurses into its children. Parents are
+    ''' handled before children, because each child hangs its bookmark under the parent's
+    ''' OutlineEntry.
+    ''' </summary>
+    Private Sub Load_PDoc_to_View_Recursively(ByVal PD As S1MultiDocument, ByVal _tvPnode As TreeNode,
+                                              ByVal blChk As Boolean, ByVal blMustToc As Boolean, ByVal blSkipfunction As Boolean)
+        Const cFncNm As String = ""
+        Try
+            FormatCommand.Logger2.Enter2(_Rpt, StringTable.ReadString(38840), "")
+            Dim sbDspNm As New Text.StringBuilder, i As Integer = 1
+            Dim sCurItmId As String = "", curElement As EnvDTE.CodeElement = Nothing
+            Dim ciParent As TreeNode = Nothing
+            Dim _ns As C1.C1Preview.OutlineNode = Nothing
+            Dim _Otlnstchd As FormatCommand.ControlProperties = Nothing
+            ' Every tree node's Tag must hold a ControlProperties. A missing Tag throws, and the
+            ' Catch then skips this node and its whole subtree.
+            Dim otcur As FormatCommand.ControlProperties = CType(_tvPnode.Tag, FormatCommand.ControlProperties)
+
+            ' The bookmark parent comes from the tree parent's OutlineEntry. The root has no
+            ' parent, so _ns stays Nothing, and only the Solution branch works there.
+            ciParent = _tvPnode.Parent
+            If ciParent IsNot Nothing Then
+                _Otlnstchd = CType(ciParent.Tag, FormatCommand.ControlProperties)
+                _ns = _Otlnstchd.OutlineEntry
+            End If
+            ' A node with no anchor of its own borrows the first anchor found depth-first in its
+            ' subtree. Its link then jumps to where that descendant is printed.
+            If otcur.Anchor Is Nothing Then
+                Dim ciItm As TreeNode = FindNodeWithAnchor(_tvPnode)
+                If ciItm IsNot Nothing Then
+                    Dim _OtParNode As FormatCommand.ControlProperties = CType(ciItm.Tag, FormatCommand.ControlProperties)
+                    otcur.Anchor = _OtParNode.Anchor
+                End If
+            End If
+            ' With no anchor anywhere below, only a message is shown. The children are still
+            ' visited afterwards.
+            If otcur.Anchor Is Nothing Then
+                FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(38861), _tvPnode.FullPath))
+            Else
+                With _docPrint
+                    sbDspNm.Append(otcur.DisplayName)
+                    ' Items of this kind get a line only when they have child nodes, so empty ones
+                    ' leave no entry.
+                    If TypeOf otcur.Element Is EnvDTE.ProjectItem AndAlso FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(12999) Then
+                        If _tvPnode.FirstNode IsNot Nothing AndAlso otcur.Anchor IsNot Nothing Then
+                            Dim rt As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
+                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+                            Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                            otcur.OutlineEntry = _ns.Children(ci)
+                            ' Children read OutlineEntry back from this Tag, so the Tag must be
+                            ' stored before recursing.
+                            _tvPnode.Tag = otcur
+                        End If
+                    ElseIf TypeOf otcur.Element Is EnvDTE.Solution Or TypeOf otcur.Element Is EnvDTE.SolutionClass Then
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
+                                  New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+
+                        Dim _nitmPart As New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name))
+                        otcur.OutlineEntry = PD.Outlines(PD.Outlines.Add(_nitmPart))
+                        _tvPnode.Tag = otcur
+                        Dim _lvlLastPage As Integer
+                        ' Adds a bookmark back to the anchor that BuildToc placed at the start of
+                        ' the body.
+                        _nitmPart.Children.Add(New C1.C1Preview.OutlineNode(Me._C1Anchor.Name, New C1.C1Preview.C1LinkTargetAnchor(Me._C1Anchor.Name)))
+                        ' The totals bookmark exists only when a TotalAnchor was set, and it nests
+                        ' under the solution node.
+                        If Not otcur.TotalAnchor Is Nothing Then
+                            Dim sDspTotal As String = FormatCommand.Localizer.GetResourceString(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            _lvlLastPage = _nitmPart.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
+                                                                              New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
+                        End If
+                    ElseIf TypeOf otcur.Element Is EnvDTE.Project Then
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
+                                                           New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+                        Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                        otcur.OutlineEntry = _ns.Children(ci)
+                        _tvPnode.Tag = otcur
+
+                        If Not otcur.TotalAnchor Is Nothing Then
+                            Dim sDspTotal As String = FormatCommand.Localizer.GetResourceString(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            ' A project's totals bookmark is added as a sibling after the
+                            ' project's own entry, not as its child.
+                            _ns.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
+                                                                          New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
+                        End If
+                    ElseIf TypeOf otcur.Element Is EnvDTE.ProjectItem AndAlso (FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(12999) _
+                        Or FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(13153) Or FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(38923) _
+                        Or FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(13076)) Then
+                        ' These item kinds get no totals line and are listed only when they have
+                        ' children.
+                        If _tvPnode.FirstNode IsNot Nothing Then
+                            If Not otcur.Anchor Is Nothing Then
+                                Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
+                                                                                    New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+                                Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                                otcur.OutlineEntry = _ns.Children(ci)
+                                _tvPnode.Tag = otcur
+                            End If
+                        End If
+                    ElseIf TypeOf otcur.Element Is EnvDTE.ProjectItem Then
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
+                                                          New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+                        Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                        otcur.OutlineEntry = _ns.Children(ci)
+                        _tvPnode.Tag = otcur
+
+                        If Not otcur.TotalAnchor Is Nothing Then
+                            Dim sDspTotal As String = FormatCommand.Localizer.GetResourceString(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            _ns.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
+                                                                          New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
+                        End If
+
+
+                    ElseIf TypeOf otcur.Element Is EnvDTE.CodeFunction Or TypeOf otcur.Element Is EnvDTE.CodeProperty Then
+                        ' And binds tighter than Or. Properties are listed only when blMustToc is
+                        ' set, and functions only when blSkipfunction is set. Without an entry,
+                        ' OutlineEntry is left as it was, and children use that value as their
+                        ' parent.
+                        If blMustToc And TypeOf otcur.Element Is EnvDTE.CodeProperty Or blSkipfunction And TypeOf otcur.Element Is EnvDTE.CodeFunction Then
+                            Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                            otcur.OutlineEntry = _ns.Children(ci)
+                            Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
+                                    New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+                            _tvPnode.Tag = otcur
+                        End If
+                    Else
+                        Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                        otcur.OutlineEntry = _ns.Children(ci)
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
+                                                  New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+                        _tvPnode.Tag = otcur
+
+                    End If
+                End With
+            End If
+
+            ' Each child call has its own Try, so a failing child skips only its own subtree. Its
+            ' later siblings are still processed.
+            For Each tv As TreeNode In _tvPnode.Nodes
+                Load_PDoc_to_View_Recursively(PD, tv, blChk, blSkipfunction, blMustToc)
+            Next
+        Catch ex As Exception
+            FormatCommand.LogError(ex, cFncNm)
+        End Try
+    End Sub
+
+
+    ''' <summary>
+    ''' Depth-first search on ItemPath that returns the first match in pre-order, or Nothing if none
+    ''' matches.
+    ''' </summary>
+    Private Function _FindNode(ByVal RootNode As TreeNode, ByVal _strPath As String) As TreeNode
+        Dim CurParentNode As FormatCommand.ControlProperties = CType(RootNode.Tag, FormatCommand.ControlProperties)
+        If CurParentNode.ItemPath = _strPath Then
+            Return RootNode
+        Else
+            Dim resultNode As TreeNode
+
+            For Each CurNode As TreeNode In RootNode.Nodes
+                resultNode = _FindNode(CurNode, _strPath)
+                If Not resultNode Is Nothing Then
+                    Return resultNode
+                End If
+            Next
+            Return Nothing
+        End If
+    End Function
+    Friend Sub WriteIndentedNode(ByVal _nd As TreeNode, ByVal Level As Integer)
+        Dim otcur As FormatCommand.ControlProperties = CType(_nd.Tag, FormatCommand.ControlProperties)
+        ' Indents three spaces per level, so Level 2 gives six spaces ahead of the node text and
+        ' its suffix.
+        Dim rtd As New C1.C1Preview.RenderText(String.Format(StringTable.ReadString(37345), New String(" "c, Level * 3), _nd.Text, otcur.Suffix))
+        Dim ci = _docPrint.Body.Children.Add(rtd)
+        If _nd.Nodes.Count > 0 Then
+            Level += 1
+            For Each cinode As TreeNode In _nd.Nodes
+                WriteIndentedNode(cinode, Level)
+            Next
+        End If
+        Level -= 1
+    End Sub
+    ''' <summary>
+    ''' Any exception is logged and swallowed, so the document may be left with a partly built
+    ''' contents page.
+    ''' </summary>
+    Friend Sub BuildToc(ByVal PD As S1MultiDocument, ByVal _cu As S1PrintDocument, ByVal _ts As TreeView,
+                              ByVal frmPreview As PreviewForm,
+                              ByVal blSkipnonMustToc As Boolean, ByVal blSkipfunction As Boolean)
+        Const cFncNm As String = ""
+        Try
+            FormatCommand.Logger2.Enter2(_Rpt, StringTable.ReadString(3836), "")
+            Dim _strTxt As String = "", _nodeParentOutline As New C1.C1Preview.OutlineNode()
+            _tvView = _ts
+            _docPrint = _cu
+            ' This empty element is inserted at index 0 so its anchor marks the very start of the
+            ' body. The solution bookmark links back to it.
+            Dim reBegin As New C1.C1Preview.RenderEmpty()
+            _C1Anchor = New C1.C1Preview.C1Anchor(FormatCommand.Localizer.Translate(StringTable.ReadString(35268)))
+
+            Dim ci As Integer = reBegin.Anchors.Add(_C1Anchor)
+            With _docPrint
+                .Body.Children.Insert(0, reBegin)
+                .SetPageHeaderFooter(String.Format(StringTable.ReadString(39000),
+                    FormatCommand.Localizer.Translate(StringTable.ReadString(35268))), FormatCommand.BuildHeader(), 0, False, True)
+                ' Only the first root node is walked, and any further roots are ignored.
+                If _tvView.Nodes.Count > 0 Then
+                    Dim _stvRoot As TreeNode = _tvView.Nodes(0)
+                    ' Units are set to twips before the contents element is created and styled.
+                    .DefaultUnit = C1.C1Preview.UnitTypeEnum.Twip
+                    .ResolvedUnit = C1.C1Preview.UnitTypeEnum.Twip
+                    Dim s1 As C1.C1Preview.Style = .getStyle(BelveNex.PrintPreview.enFonts.foArialB10)
+                    _rendertoc = New C1.C1Preview.RenderToc()
+                    _rendertoc.Style.Parent = s1
+                    _rendertoc.Style.AmbientParent = s1
+                    ' The spacing text must convert to a C1Preview Unit. If it doesn't, the cast
+                    ' throws before the contents element is added.
+                    _rendertoc.LevelSpacing = CType(StringTable.ReadString(39011), C1.C1Preview.Unit)
+                    ci = .Body.Children.Add(_rendertoc)
+                    Load_PDoc_to_View_Recursively(PD, _stvRoot, _stvRoot.Checked, blSkipfunction, blSkipnonMustToc)
+                End If
+            End With
+        Catch ex As Exception
+            FormatCommand.LogError(ex, cFncNm)
+
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Returns the node itself when it has an anchor. Otherwise it returns the first anchored
+    ''' descendant in pre-order, or Nothing.
+    ''' </summary>
+    Friend Function FindNodeWithAnchor(ByVal RootNode As TreeNode) As TreeNode
+        Dim CurParentNode As FormatCommand.ControlProperties = CType(RootNode.Tag, FormatCommand.ControlProperties)
+        Dim ca As C1.C1Preview.C1Anchor = CurParentNode.Anchor
+        If Not ca Is Nothing Then
+            Return RootNode
+        Else
+            Dim resultNode As TreeNode
+            For Each curNode As TreeNode In RootNode.Nodes
+                resultNode = FindNodeWithAnchor(curNode)
+                If resultNode IsNot Nothing Then
+                    Return resultNode
+                End If
+            Next
+            Return Nothing
+        End If
+    End Function
+
+#End Region
+
+
+End Class
+End Namespace
