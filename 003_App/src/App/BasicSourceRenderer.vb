@@ -154,7 +154,7 @@ Friend Class BasicSourceRenderer
         Dim parts() As String
         Dim index As Integer
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(72553), StringTable.ReadString(74526), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(74526), "")
             '
             isReplay = True
             suppressLineNumber = False
@@ -360,7 +360,7 @@ Friend Class BasicSourceRenderer
         Dim imageText As String
         Dim firstToken As String
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
             '
             tokens = New ArrayList
             bannerText = ""

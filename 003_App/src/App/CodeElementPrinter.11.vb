@@ -55,7 +55,7 @@ Partial Friend Class CodeElementPrinter
 
             ' It is paired with ExitScope in the Finally block, so the scope closes on every path,
             ' including the early Exit Sub and exceptions.
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10927), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10927), "")
             strModuleName = ""
             blNoPrinting = False
             strprojectFileName = ""
@@ -79,7 +79,7 @@ Partial Friend Class CodeElementPrinter
                 FormatCommand.ItemCounter += 1
                 blNoPrinting = False
 
-                FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(10962), prjItem Is Nothing))
+                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(10962), prjItem Is Nothing))
                 ' The outline index is per file. Clearing it here stops outlines from the previous
                 ' item from matching line numbers in this one; LoadOutlines refills it before
                 ' printing.
@@ -100,10 +100,10 @@ Partial Friend Class CodeElementPrinter
                     ' ".C" counts as listed when the list holds ".CS". A file with no extension
                     ' passes an empty search string, which InStr reports as found at position 1,
                     ' so it counts as listed.
-                    If InStr(FormatCommand.Preferences.CollapseSettings.PrintFileTypes, strProjectFileExt, CompareMethod.Text) = 0 Then
+                    If InStr(FormatCommand.Options.CollapseSettings.PrintFileTypes, strProjectFileExt, CompareMethod.Text) = 0 Then
                         ' With PrintReadme off, any item whose lower-cased name contains the table
                         ' string is skipped, whatever its extension.
-                        If FormatCommand.Preferences.CollapseSettings.PrintReadme = False And prjItem.Name.ToLower.Contains(StringTable.ReadString(7453)) = True Then
+                        If FormatCommand.Options.CollapseSettings.PrintReadme = False And prjItem.Name.ToLower.Contains(StringTable.ReadString(7453)) = True Then
                             '**************************************************************************************************
                             'Print Readme file
                             '**************************************************************************************************
@@ -121,7 +121,7 @@ Partial Friend Class CodeElementPrinter
                         End If
                     Else
                         ' Listed file types still obey the readme setting.
-                        If FormatCommand.Preferences.CollapseSettings.PrintReadme = False And prjItem.Name.ToLower.Contains(StringTable.ReadString(7453)) = True Then
+                        If FormatCommand.Options.CollapseSettings.PrintReadme = False And prjItem.Name.ToLower.Contains(StringTable.ReadString(7453)) = True Then
                             Me.WriteLog(StringTable.ReadString(10927), String.Format(StringTable.ReadString(11423), prjItem.Name))
                             blNoPrinting = True
                         End If
@@ -145,12 +145,12 @@ Partial Friend Class CodeElementPrinter
 
                 If blNoPrinting = True Then
                     ' A skipped item only updates the status text; no document is created.
-                    Logger.StatusText = String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(8076)), prjItem.Name)
+                    Logger.StatusText = String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8076)), prjItem.Name)
                 Else
                     If FormatCommand.GetItemKind(prjItem) = StringTable.ReadString(7376) Then
                         strExtension = System.IO.Path.GetExtension(FormatCommand.GetProjectItemFileName(prjItem)).ToUpper
                         Try
-                            If FormatCommand.GetItemKind(prjItem) = StringTable.ReadString(7376) And FormatCommand.Preferences.CollapseSettings.PrintMode <> FormatCommand.PrintTag.Outline And FormatCommand.Preferences.CollapseSettings.PrintMode <> FormatCommand.PrintTag.Summary Then
+                            If FormatCommand.GetItemKind(prjItem) = StringTable.ReadString(7376) And FormatCommand.Options.CollapseSettings.PrintMode <> FormatCommand.PrintTag.Outline And FormatCommand.Options.CollapseSettings.PrintMode <> FormatCommand.PrintTag.Summary Then
                                 ' blWindowWasOpen records whether the document was already open
                                 ' before this call; the close in the fallback branch depends on
                                 ' it. In Outline and Summary modes no window is opened,
@@ -158,7 +158,7 @@ Partial Friend Class CodeElementPrinter
                                 wndDocument = FormatCommand.OpenDocumentWindow(prjItem, blWindowWasOpen)
                             End If
                         Catch exOpen As Exception
-                            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(11617), FormatCommand.GetProjectItemFileName(prjItem), StringTable.ReadString(3822), exOpen.ToString))
+                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11617), FormatCommand.GetProjectItemFileName(prjItem), StringTable.ReadString(3822), exOpen.ToString))
                             Me.WriteLog(String.Format(StringTable.ReadString(11617), FormatCommand.GetProjectItemFileName(prjItem), StringTable.ReadString(3822), exOpen.ToString))
                             ' A failure to open the window skips this item entirely, including its
                             ' child items, instead of printing from an unopened document.
@@ -178,7 +178,7 @@ Partial Friend Class CodeElementPrinter
                             ' With no containing project the user is warned and nothing is printed
                             ' for this item or its children.
                             If FormatCommand.CurrentProject Is Nothing Then
-                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                 blError = True
                             Else
                                 FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -186,7 +186,7 @@ Partial Friend Class CodeElementPrinter
                                 ' Each printable item gets a new print document. The render source
                                 ' is built on it next, so the printer settings are applied first
                                 ' and the render source must be created after the document.
-                                _printDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Preferences.FontItems, False)
+                                _printDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.FontItems, False)
                                 ApplyPrinterSettings(_printDocument)
 
                                 'Create the VSCode render class
@@ -194,7 +194,7 @@ Partial Friend Class CodeElementPrinter
                                 'Initialize some parameters for the VSCode render class
                                 ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
                                 _renderSource.ProcessingMarkupLanguage = False
-                                _renderSource.Trace = FormatCommand.Preferences.DebugOptions.TraceRendering
+                                _renderSource.Trace = FormatCommand.Options.DebugOptions.TraceRendering
 
                                 FormatCommand.CurrentLanguage = FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)
 
@@ -204,23 +204,23 @@ Partial Friend Class CodeElementPrinter
                                 ' the J# test above.
                                 blNoIndentFound = False
                                 If FormatCommand.IsBasicFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.BasicIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.BasicIndent
                                 ElseIf FormatCommand.IsCSharpFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.CSharpIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.CSharpIndent
                                 ElseIf FormatCommand.IsJSharpFile(prjItem) = True Or FormatCommand.IsJavaScriptFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.JavaScriptIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndent
                                 ElseIf FormatCommand.IsSupportedLanguage(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.DefaultIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.DefaultIndent
                                 ElseIf FormatCommand.IsXmlFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.XmlIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.XmlIndent
                                 ElseIf FormatCommand.IsXamlFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.XamlIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.XamlIndent
                                 ElseIf FormatCommand.IsCssFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.CssIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.CssIndent
                                 ElseIf FormatCommand.IsCppFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.CppIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.CppIndent
                                 ElseIf FormatCommand.IsJavaScriptFile(prjItem) = True Then
-                                    _renderSource.IndentSize = FormatCommand.Preferences.JavaScriptIndent
+                                    _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndent
                                 Else
                                     blNoIndentFound = True
                                 End If
@@ -250,25 +250,25 @@ Partial Friend Class CodeElementPrinter
 
                                     ' With per-file or per-item numbering, the page count restarts
                                     ' at 1 for each file.
-                                    If FormatCommand.Preferences.LineNumbering.Enabled = True Then
-                                        If FormatCommand.Preferences.LineNumbering.Position = FormatCommand.TextAlignment.PerFile OrElse FormatCommand.Preferences.LineNumbering.Position = FormatCommand.TextAlignment.PerItem Then
+                                    If FormatCommand.Options.LineNumbering.Enabled = True Then
+                                        If FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerFile OrElse FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerItem Then
                                             FormatCommand.CurrentPage = 1
                                         End If
                                     End If
 
-                                    FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(11676), prjItem.Name, FormatCommand.GetItemKind(prjItem)))
+                                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11676), prjItem.Name, FormatCommand.GetItemKind(prjItem)))
 
                                     If FormatCommand.IsTextFile(prjItem) = True Then
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
-                                            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(11857), prjItem.Name))
+                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11857), prjItem.Name))
                                             ' This is the one-argument overload, not a recursive
                                             ' call to this method.
                                             PrintProjectItem(prjItem)
@@ -280,13 +280,13 @@ Partial Friend Class CodeElementPrinter
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                             ' DirectCast needs S1PrintDocument to derive from
                                             ' C1PrintDocument; otherwise it throws
                                             ' InvalidCastException, which the outer handler logs.
                                             ' UserData carries the file path with the document.
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Preferences.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                             ' The reference is dropped once the document is added,
                                             ' so the next item must build a new one.
                                             _printDocument = Nothing
@@ -298,13 +298,13 @@ Partial Friend Class CodeElementPrinter
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
-                                            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(11924), prjItem.Name))
+                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11924), prjItem.Name))
                                             ' The anchor is added before any content so that it
                                             ' marks the start of the file. The plain-text branch
                                             ' adds none.
@@ -314,9 +314,9 @@ Partial Friend Class CodeElementPrinter
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Preferences.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.PrintingCaption = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
@@ -326,7 +326,7 @@ Partial Friend Class CodeElementPrinter
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
@@ -336,14 +336,14 @@ Partial Friend Class CodeElementPrinter
                                             ' list before printing; the text and CSS branches do
                                             ' not.
                                             _projectItemMembers.Build(prjItem, _nodeLocator, Logger)
-                                            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(11979), prjItem.Name))
+                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11979), prjItem.Name))
                                             AddProjectItemAnchor(_printDocument, prjItem)
                                             PrintCodeFile(prjItem)
                                             FormatCommand.PrintItemLines = False
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             ' C++ files pass False, so they ignore the
                                             ' StartOnNewPage preference that the other branches
@@ -358,34 +358,34 @@ Partial Friend Class CodeElementPrinter
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
                                             _projectItemMembers.Build(prjItem, _nodeLocator, Logger)
-                                            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(12034), prjItem.Name))
+                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(12034), prjItem.Name))
                                             AddProjectItemAnchor(_printDocument, prjItem)
                                             PrintProjectItem2(prjItem)
                                             FormatCommand.PrintItemLines = False
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Preferences.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.PrintingCaption = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
                                         End If
 
                                     ElseIf FormatCommand.IsSupportedLanguage(prjItem) = True Then
-                                        FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(12097), prjItem.Name))
+                                        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(12097), prjItem.Name))
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
@@ -397,9 +397,9 @@ Partial Friend Class CodeElementPrinter
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Preferences.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Me.WriteLog(StringTable.ReadString(10067))
                                             Logger.PrintingCaption = ""
@@ -409,12 +409,12 @@ Partial Friend Class CodeElementPrinter
                                         strFilePath = FormatCommand.GetProjectItemFileName(prjItem)
                                         If System.IO.File.Exists(strFilePath) = True Then
                                             Try
-                                                FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(12184), prjItem.Name))
+                                                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(12184), prjItem.Name))
                                                 ' With no code model, or with no code elements, no
                                                 ' document is added for the file. Only a zero count
                                                 ' leaves no log entry.
                                                 If prjItem.FileCodeModel Is Nothing Then
-                                                    Logger.StatusText = String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(12261)), prjItem.Name)
+                                                    Logger.StatusText = String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(12261)), prjItem.Name)
                                                     Me.WriteLog(String.Format(StringTable.ReadString(12270), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), strError)
                                                 Else
                                                     objCodeElements = prjItem.FileCodeModel.CodeElements
@@ -425,7 +425,7 @@ Partial Friend Class CodeElementPrinter
                                                             FormatCommand.ActiveProjectItem = prjItem
                                                             FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                                             If FormatCommand.CurrentProject Is Nothing Then
-                                                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                                                 blError = True
                                                             Else
                                                                 FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -433,7 +433,7 @@ Partial Friend Class CodeElementPrinter
                                                                 AddProjectItemAnchor(_printDocument, prjItem)
                                                                 Logger.CurrentItemName = FormatCommand.ActiveProjectItem.Name
 
-                                                                If FormatCommand.Preferences.CollapseSettings.PrintReadme = False And prjItem.Name.ToLower.Contains(StringTable.ReadString(7453)) = True Then
+                                                                If FormatCommand.Options.CollapseSettings.PrintReadme = False And prjItem.Name.ToLower.Contains(StringTable.ReadString(7453)) = True Then
                                                                     ' Returning here skips everything after it: the line
                                                                     ' loop, the summary, closing the window and visiting
                                                                     ' child items. The anchor added above stays in the
@@ -447,7 +447,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' print.
                                                                 If prjItem.SubProject IsNot Nothing Then
                                                                     Try
-                                                                        FormatCommand.Logger2.ShowMessage(StringTable.ReadString(12563))
+                                                                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(12563))
                                                                         Me.ProcessProject(prjItem.SubProject, 1, 1)
                                                                     Catch exProject As Exception
                                                                     End Try
@@ -461,7 +461,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' positions even when line numbering is disabled.
                                                                 ' CurrentPage takes PageHeight, which is set to 1
                                                                 ' just before.
-                                                                If FormatCommand.Preferences.LineNumbering.Position = FormatCommand.TextAlignment.PerFile Or FormatCommand.Preferences.LineNumbering.Position = FormatCommand.TextAlignment.PerItem Then
+                                                                If FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerFile Or FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerItem Then
                                                                     FormatCommand.PageHeight = 1
                                                                     FormatCommand.CurrentPage = FormatCommand.PageHeight
                                                                 End If
@@ -469,7 +469,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' In Appended summary mode the page state is reset
                                                                 ' so that the summary built after the loop covers
                                                                 ' this file only.
-                                                                If FormatCommand.Preferences.CollapseSettings.SummaryMode = FormatCommand.ContentAlignment2.Appended Then
+                                                                If FormatCommand.Options.CollapseSettings.SummaryMode = FormatCommand.ContentAlignment2.Appended Then
                                                                     _pageState.Reset()
                                                                 End If
 
@@ -511,7 +511,7 @@ Partial Friend Class CodeElementPrinter
                                                                         _outline = Nothing
                                                                     End If
 
-                                                                    PrintCodeElement(objCodeElement, intLine, FormatCommand.Preferences.CollapseSettings.PrintComments, objEditPoint, False)
+                                                                    PrintCodeElement(objCodeElement, intLine, FormatCommand.Options.CollapseSettings.PrintComments, objEditPoint, False)
 
                                                                     ' The test comes after printing, so PrintCodeElement
                                                                     ' is always called at least once, even for a
@@ -527,8 +527,8 @@ Partial Friend Class CodeElementPrinter
                                                                 AddWatermark(_printDocument)
                                                                 AddReservedNotice(_printDocument)
                                                                 DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                                                Logger.PrintingCaption = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
-                                                                AddDocument(_printDocument, FormatCommand.Preferences.PageLayout2.Sheet.StartOnNewPage)
+                                                                Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                                                AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                                                 _printDocument = Nothing
                                                                 Logger.PrintingCaption = ""
                                                                 Logger.EndProgress(FormatCommand.BorderSide.Lines)
@@ -538,17 +538,17 @@ Partial Friend Class CodeElementPrinter
                                                                 ' the appended summary. The file's own document has
                                                                 ' already been added above.
                                                                 If Not FormatCommand.IsPreviewing Then
-                                                                    If FormatCommand.Preferences.CollapseSettings.SummaryMode = FormatCommand.ContentAlignment2.Appended Then
+                                                                    If FormatCommand.Options.CollapseSettings.SummaryMode = FormatCommand.ContentAlignment2.Appended Then
                                                                         ' The summary is a separate document that takes the
                                                                         ' Landscape preference, whereas the file document is
                                                                         ' created with False. It goes straight to
                                                                         ' _multiDocument2 with False rather than through
                                                                         ' AddDocument.
-                                                                        objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Preferences.FontItems, FormatCommand.Preferences.PageLayout2.Sheet.Landscape)
+                                                                        objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.FontItems, FormatCommand.Options.PageLayout2.Sheet.Landscape)
                                                                         AddProjectItemAnchor(objSummaryDocument, prjItem)
                                                                         ApplyPrinterSettings(objSummaryDocument)
                                                                         Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_pageState.CreateSummary(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
-                                                                        Logger.PrintingCaption = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                                                        Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                                                         _multiDocument2.AddDocument(objSummaryDocument, False)
                                                                         Logger.PrintingCaption = ""
                                                                     End If
@@ -564,7 +564,7 @@ Partial Friend Class CodeElementPrinter
                                             ' When the file is missing on disk, a heading and the
                                             ' missing path are rendered in place of the code.
                                             LoadFontStyle(BelveNex.PrintPreview.enFonts.Heading1)
-                                            Dim roTitle As RenderObject = Me.CreateRenderObject(FormatCommand.Localizer.Translate(StringTable.ReadString(12712)), _previewStyle)
+                                            Dim roTitle As RenderObject = Me.CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
                                             UpdateClosedOutline()
                                             Dim roFile As RenderObject = Me.CreateRenderObject(String.Format(StringTable.ReadString(12721), strFilePath), _previewStyle)
                                             UpdateClosedOutline()
@@ -589,7 +589,7 @@ Partial Friend Class CodeElementPrinter
                                     Else
                                         prjOrg = FormatCommand.GetContainingProject(prjItem)
                                         If prjOrg Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                         Else
                                             If prjItem.ProjectItems IsNot Nothing Then
                                                 If prjItem.ProjectItems.Count > 0 Then
@@ -613,7 +613,7 @@ Partial Friend Class CodeElementPrinter
                             Else
                                 prjParent = FormatCommand.GetContainingProject(prjItem)
                                 If prjParent Is Nothing Then
-                                    Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                    Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                 Else
                                     If prjItem.ProjectItems IsNot Nothing Then
                                         If prjItem.ProjectItems.Count > 0 Then
@@ -637,7 +637,7 @@ Partial Friend Class CodeElementPrinter
             ' item.
             FormatCommand.LogError(ex, strError)
         Finally
-            FormatCommand.Logger2.ExitScope()
+            FormatCommand.Logger.ExitScope()
         End Try
     End Sub
 #End Region

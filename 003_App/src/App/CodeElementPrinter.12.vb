@@ -33,14 +33,14 @@ Partial Class CodeElementPrinter
             Dim projectDefaults As Defaults
             Dim result As String
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
 
             Dim CodeFilePath As String = ""
             Dim CodeText As String = "" '原始代码
             Dim projItemsMembers As New ArrayList()
             Dim s1RenderSource As String = ""
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Standard
             FormatCommand.AutoFreeMemoryStage = 1
@@ -57,7 +57,7 @@ Partial Class CodeElementPrinter
             ' A Nothing item only shows a message. The Finally block still closes the logger
             ' scope.
             If SelectedProjectItem Is Nothing Then
-                FormatCommand.Logger2.ShowMessage(StringTable.ReadString(12777))
+                FormatCommand.Logger.ShowMessage(StringTable.ReadString(12777))
             Else
                 result = ""
                 Dim hasProccessedSuccess As Boolean = True
@@ -66,7 +66,7 @@ Partial Class CodeElementPrinter
                 FormatCommand.ActiveProjectItem = SelectedProjectItem
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                 If FormatCommand.CurrentProject Is Nothing Then
-                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                 Else
 
                     FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -99,7 +99,7 @@ Partial Class CodeElementPrinter
                         Logger.StartProgress(FormatCommand.BorderSide.Overall, FormatCommand.TotalItemCount, Title)
 
                         ' Code uses BlockIndentSize, while markup uses MarkupIndentSize.
-                        _renderSource.IndentSize = FormatCommand.Preferences.BlockIndentSize
+                        _renderSource.IndentSize = FormatCommand.Options.BlockIndentSize
 
                         ' Header and footer are applied before the font is loaded and before the
                         ' first line is emitted.
@@ -114,7 +114,7 @@ Partial Class CodeElementPrinter
                         Dim sourceLines As String() = CodeText.Split(vbCr)
                         Dim isReadingCodeOneLineComment As Boolean = False
                         Dim isReadingCode As Boolean = False
-                        Dim collapseRegions As Boolean = FormatCommand.Preferences.CollapseSettings.Enabled
+                        Dim collapseRegions As Boolean = FormatCommand.Options.CollapseSettings.Enabled
 
                         Logger.ProjectItemText = SelectedProjectItem.Name
                         Logger.MemberText = ""
@@ -132,7 +132,7 @@ Partial Class CodeElementPrinter
                                     vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _pageCursor, collapseRegions, _lineTokens)
 
                             If i Mod 10 = 0 Then
-                                Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(8455)), i, sourceLines.Length))
+                                Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8455)), i, sourceLines.Length))
                                 Logger.UpdateProgress(FormatCommand.BorderSide.RenderSourceCodeInfo, i, "")
                             End If
 
@@ -149,7 +149,7 @@ Partial Class CodeElementPrinter
                         Call LoadFontStyle(CType(1, enFonts))
                         ' Each render object is followed by UpdateClosedOutline, and this order is
                         ' kept for both the title and the path entry.
-                        CreateRenderObject(FormatCommand.Localizer.Translate(StringTable.ReadString(12712)), _previewStyle)
+                        CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
                         UpdateClosedOutline()
                         ' The file path is inserted into the format string so the output names the
                         ' missing file.
@@ -167,7 +167,7 @@ Partial Class CodeElementPrinter
             ' failed.
             FormatCommand.LogError(ex, METHOD_NAME)
         Finally
-            FormatCommand.Logger2.ExitScope()
+            FormatCommand.Logger.ExitScope()
         End Try
 
 
@@ -196,14 +196,14 @@ Partial Class CodeElementPrinter
             Dim projectDefaults As Defaults
             Dim result As String
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
 
             Dim CodeFilePath As String = ""
             Dim CodeText As String = "" '原始代码
             Dim projItemsMembers As New ArrayList()
             Dim s1RenderSource As String = ""
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Standard
             FormatCommand.AutoFreeMemoryStage = 1
@@ -216,7 +216,7 @@ Partial Class CodeElementPrinter
             _renderSource.ProcessingMarkupLanguage = True
 
             If SelectedProjectItem Is Nothing Then
-                FormatCommand.Logger2.ShowMessage(StringTable.ReadString(12777))
+                FormatCommand.Logger.ShowMessage(StringTable.ReadString(12777))
             Else
                 result = ""
                 Dim hasProccessedSuccess As Boolean = True
@@ -225,7 +225,7 @@ Partial Class CodeElementPrinter
                 FormatCommand.ActiveProjectItem = SelectedProjectItem
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                 If FormatCommand.CurrentProject Is Nothing Then
-                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                 Else
 
                     FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -240,7 +240,7 @@ Partial Class CodeElementPrinter
 
                     FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem(SelectedProjectItem, _lineTokens, Logger)
                     If FormatCommand.ItemPrintable Then
-                        _chunkRenderer.RenderProjectItem(SelectedProjectItem, FormatCommand.Preferences.CollapseSettings.Enabled, _lineTokens, 1, _lineTokens.LineCount)
+                        _chunkRenderer.RenderProjectItem(SelectedProjectItem, FormatCommand.Options.CollapseSettings.Enabled, _lineTokens, 1, _lineTokens.LineCount)
                     Else
                         CodeFilePath = FormatCommand.GetProjectItemFileName(SelectedProjectItem)
                         FormatCommand.LastMessage = CodeFilePath
@@ -264,7 +264,7 @@ Partial Class CodeElementPrinter
                             Dim mLen As Integer = CodeText.Length
 
                             ' Markup uses MarkupIndentSize, while code uses BlockIndentSize.
-                            _renderSource.IndentSize = FormatCommand.Preferences.MarkupIndentSize
+                            _renderSource.IndentSize = FormatCommand.Options.MarkupIndentSize
 
                             Call ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
 
@@ -288,13 +288,13 @@ Partial Class CodeElementPrinter
                             ' previewing starts, so each RenderTokens call must move charIndex
                             ' forward. An empty file gives zero chars, and nothing is rendered.
                             Do While charIndex < codeChars.Length
-                                _chunkRenderer.RenderTokens(codeChars, charIndex, tokens, FormatCommand.Preferences.CollapseSettings.Enabled)
+                                _chunkRenderer.RenderTokens(codeChars, charIndex, tokens, FormatCommand.Options.CollapseSettings.Enabled)
 
                                 ' This fires only when charIndex lands on a multiple of 10 after a
                                 ' call. If charIndex moves by more than one per call, updates can
                                 ' be sparse.
                                 If charIndex Mod 10 = 0 Then
-                                    Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(12863)), charIndex, mLen))
+                                    Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(12863)), charIndex, mLen))
                                     Logger.UpdateProgress(FormatCommand.BorderSide.RenderSourceCodeInfo, charIndex, "")
                                 End If
 
@@ -306,7 +306,7 @@ Partial Class CodeElementPrinter
                         Else
 
                             Call LoadFontStyle(CType(1, enFonts))
-                            Dim titleObj As C1.C1Preview.RenderObject = CreateRenderObject(FormatCommand.Localizer.Translate(StringTable.ReadString(12712)), _previewStyle)
+                            Dim titleObj As C1.C1Preview.RenderObject = CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
                             UpdateClosedOutline()
                             ' The file path is inserted into the format string so the output names
                             ' the missing file.
@@ -323,7 +323,7 @@ Partial Class CodeElementPrinter
         Catch ex As Exception
             FormatCommand.LogError(ex, METHOD_NAME)
         Finally
-            FormatCommand.Logger2.ExitScope()
+            FormatCommand.Logger.ExitScope()
         End Try
 
 

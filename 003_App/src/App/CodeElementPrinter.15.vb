@@ -24,7 +24,7 @@ Partial Friend Class CodeElementPrinter
         Dim fp As FormatCommand.ControlProperties = node.Tag
         Try
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12962), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12962), "")
 
             Dim tier As Tier = _nodeLocator.SolutionView.GetNodeTier(node)
 
@@ -51,9 +51,9 @@ Partial Friend Class CodeElementPrinter
                         End If
 
 
-                        If FormatCommand.Preferences.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Solution Then
+                        If FormatCommand.Options.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Solution Then
 
-                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, FormatCommand.Preferences.PageLayout2.Grouping.GroupDocuments)
+                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.Grouping.GroupDocuments)
 
                             Me.AddSolutionAnchor(print_doc, FormatCommand.Dte.Solution)
 
@@ -71,7 +71,7 @@ Partial Friend Class CodeElementPrinter
 
                             AddReservedNotice(print_doc)
 
-                            Logger.CurrentStatus = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                            Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
 
                             _multiDocument2.AddDocument(print_doc, False)
 
@@ -91,10 +91,10 @@ Partial Friend Class CodeElementPrinter
 
                         ProcessProject(FormatCommand.CurrentProject, 1, 1)
 
-                        If FormatCommand.Preferences.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Project Then
+                        If FormatCommand.Options.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Project Then
 
                             ' Print the project to the print document
-                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, FormatCommand.Preferences.PageLayout2.Grouping.GroupDocuments)
+                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.Grouping.GroupDocuments)
 
                             AddProjectAnchor(print_doc, FormatCommand.CurrentProject)
 
@@ -138,7 +138,7 @@ Partial Friend Class CodeElementPrinter
                         ' With no containing project only a message is shown; the children stay
                         ' unmarked and are visited by the recursion at the end.
                         If FormatCommand.CurrentProject Is Nothing Then
-                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
 
                         Else
                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -159,7 +159,7 @@ Partial Friend Class CodeElementPrinter
 
                         ' A new document per code element; grouping is off here and is applied
                         ' when the document is added to the preview instead.
-                        _printDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, False)
+                        _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
 
                         ApplyPrinterSettings(_printDocument)
 
@@ -167,7 +167,7 @@ Partial Friend Class CodeElementPrinter
                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
 
                         If FormatCommand.CurrentProject Is Nothing Then
-                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                         Else
                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
 
@@ -190,7 +190,7 @@ Partial Friend Class CodeElementPrinter
                             _bodyWriter.OutlinesByEndLine = _nodeIndex
 
                             _renderSource.ProcessingMarkupLanguage = False
-                            _renderSource.Trace = FormatCommand.Preferences.DebugSettings.TraceRendering
+                            _renderSource.Trace = FormatCommand.Options.DebugSettings.TraceRendering
 
                             Dim nodesByLine As SortedList = New SortedList()
                             ' Every node indexed under the parent goes into this one document; the
@@ -199,8 +199,8 @@ Partial Friend Class CodeElementPrinter
 
                             ' Alignment is forced to Left only while the elements are printed and
                             ' put back once the loop completes.
-                            Dim savedAlignment As FormatCommand.PageAlignment = FormatCommand.Preferences.ElementFormats(1).Alignment
-                            FormatCommand.Preferences.ElementFormats(1).Alignment = FormatCommand.PageAlignment.Left
+                            Dim savedAlignment As FormatCommand.PageAlignment = FormatCommand.Options.ElementFormats(1).Alignment
+                            FormatCommand.Options.ElementFormats(1).Alignment = FormatCommand.PageAlignment.Left
 
                             Dim index As Integer
                             Dim n As TreeNode
@@ -222,7 +222,7 @@ Partial Friend Class CodeElementPrinter
 
                             Next index
 
-                            FormatCommand.Preferences.ElementFormats(1).Alignment = savedAlignment
+                            FormatCommand.Options.ElementFormats(1).Alignment = savedAlignment
 
                             ' Finalised after every element is rendered and before the watermark
                             ' and notice are added.
@@ -232,9 +232,9 @@ Partial Friend Class CodeElementPrinter
 
                             AddReservedNotice(_printDocument)
 
-                            Logger.CurrentStatus = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                            Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
 
-                            _multiDocument2.AddDocument(_printDocument, FormatCommand.Preferences.PageLayout2.Grouping.GroupDocuments)
+                            _multiDocument2.AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Grouping.GroupDocuments)
 
                         End If
                     End If
@@ -252,7 +252,7 @@ Partial Friend Class CodeElementPrinter
 
         Finally
             ' Runs on every exit path, so each Enter2 is always paired with ExitScope.
-            FormatCommand.Logger2.ExitScope()
+            FormatCommand.Logger.ExitScope()
         End Try
 
 
@@ -268,7 +268,7 @@ Partial Friend Class CodeElementPrinter
         Dim node As TreeNode
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13230), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13230), "")
             node = _nodeLocator.GetRootNode()
 
             ' With no root node nothing is printed; only a warning is shown.
@@ -286,7 +286,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.LogError(ex, methodName)
 
         Finally
-            FormatCommand.Logger2.ExitScope()
+            FormatCommand.Logger.ExitScope()
         End Try
     End Sub
 
@@ -296,7 +296,7 @@ Partial Friend Class CodeElementPrinter
         Dim builder As ProjectReportBuilder
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13413), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13413), "")
 
             builder = New ProjectReportBuilder()
 
@@ -311,7 +311,7 @@ Partial Friend Class CodeElementPrinter
                 ' preview document.
                 builder = New ProjectReportBuilder()
 
-                _printDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, False)
+                _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
 
                 ApplyPrinterSettings(_printDocument)
 
@@ -333,7 +333,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.LogError(ex, methodName)
 
         Finally
-            FormatCommand.Logger2.ExitScope()
+            FormatCommand.Logger.ExitScope()
         End Try
     End Sub
 

@@ -14,7 +14,7 @@ Namespace App
             Dim errorContext As String = ""
             Dim projectItemDetails = New IndexBuilder
             Dim oMultiDocument As New S1MultiDocument()
-            Dim oPrintDocument As New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, False)
+            Dim oPrintDocument As New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
 
 
             Try
@@ -35,21 +35,21 @@ Namespace App
                 ' Views not listed here keep the renderer's own indent size.
                 Select Case selectedView
                     Case Defaults.MarkupKind.Pretty
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboPrettyIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cboPrettyIndentSize
                     Case Defaults.MarkupKind.Classy
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboClassyIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cboClassyIndentSize
                     Case Defaults.MarkupKind.CB_ColorsBar
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_ColorsBarIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cb_ColorsBarIndentSize
                     Case Defaults.MarkupKind.Cb_End2EndBar
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.Cb_End2EndBarIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.Cb_End2EndBarIndentSize
                     Case Defaults.MarkupKind.RB_BlackBar
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_5BlocksIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cb_5BlocksIndentSize
                     Case Defaults.MarkupKind.CB_Rectangular
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_RectangularIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cb_RectangularIndentSize
                     Case Defaults.MarkupKind.CB_Compact
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_CompactIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cb_CompactIndentSize
                     Case Defaults.MarkupKind.cbTraditional
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cbTraditionalIndentSize
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cbTraditionalIndentSize
                 End Select
 
 
@@ -94,7 +94,7 @@ Namespace App
                             If rawSourecLine.IndexOf(StringTable.ReadString(1465)) >= 0 Then
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementNamespace
-                                Select Case FormatCommand.Preferences.VSHotKeys(4).commandOptions
+                                Select Case FormatCommand.Options.VSHotKeys(4).commandOptions
                                     Case FormatCommand.PageAlignment.Left
                                         orderKind = FormatCommand.SortOrder.Region
                                     Case Else
@@ -102,7 +102,7 @@ Namespace App
                             ElseIf rawSourecLine.IndexOf(StringTable.ReadString(1488)) >= 0 Then
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass
-                                Select Case FormatCommand.Preferences.VSHotKeys(3).commandOptions
+                                Select Case FormatCommand.Options.VSHotKeys(3).commandOptions
                                     Case FormatCommand.PageAlignment.Left
                                         orderKind = FormatCommand.SortOrder.Member
                                     Case Else
@@ -110,10 +110,10 @@ Namespace App
                             ElseIf rawSourecLine.IndexOf(StringTable.ReadString(1503)) >= 0 Then
                                 ' Line numbering restarts at 1 only when numbering is enabled and
                                 ' its mode is Restart.
-                                If FormatCommand.Preferences.LineNumbering.Enabled And FormatCommand.Preferences.LineNumbering.Mode = FormatCommand.TextAlignment.Restart Then FormatCommand.CurrentPage = 1
+                                If FormatCommand.Options.LineNumbering.Enabled And FormatCommand.Options.LineNumbering.Mode = FormatCommand.TextAlignment.Restart Then FormatCommand.CurrentPage = 1
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementFunction
-                                Select Case FormatCommand.Preferences.VSHotKeys(1).commandOptions
+                                Select Case FormatCommand.Options.VSHotKeys(1).commandOptions
                                     Case FormatCommand.PageAlignment.Left
                                         orderKind = FormatCommand.SortOrder.Import
                                     Case Else
@@ -141,25 +141,25 @@ Namespace App
                     FormatCommand.IsPreviewing = False
 
                     If selectedView = Defaults.MarkupKind.Pretty Then
-                        oProjectItemMembers.RenderLine(rawSourecLine, specialKind, "", findIncludeKind, True, False, False, False, False, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboPrettyIndentSize
+                        oProjectItemMembers.RenderLine(rawSourecLine, specialKind, "", findIncludeKind, True, False, False, False, False, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cboPrettyIndentSize
                         ' Clearing the flag after each render keeps a marker's flag from reaching
                         ' later lines.
                         findIncludeKind = False
 
                     ElseIf selectedView = Defaults.MarkupKind.Classy Then
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cboClassyIndentSize
-                        projectItemMembers1.RenderLine(Defaults.MarkupKind.Classy, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cboClassyIndentSize
+                        projectItemMembers1.RenderLine(Defaults.MarkupKind.Classy, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
                         findIncludeKind = False
 
                     ElseIf selectedView = Defaults.MarkupKind.CB_ColorsBar Then
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cb_ColorsBarIndentSize
-                        projectItemMembers1.RenderLine(Defaults.MarkupKind.CB_ColorsBar, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cb_ColorsBarIndentSize
+                        projectItemMembers1.RenderLine(Defaults.MarkupKind.CB_ColorsBar, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
                         findIncludeKind = False
 
                     ElseIf selectedView = Defaults.MarkupKind.cbTraditional Then
-                        oRenderSourceCode.IndentSize = FormatCommand.Preferences.cbTraditionalIndentSize
-                        oStarFormatter.EmitLine(Defaults.MarkupKind.cbTraditional, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Preferences.CollapseSettings.IsEnabled, projectItemMember)
+                        oRenderSourceCode.IndentSize = FormatCommand.Options.cbTraditionalIndentSize
+                        oStarFormatter.EmitLine(Defaults.MarkupKind.cbTraditional, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
                         findIncludeKind = False
 
                     End If
@@ -183,7 +183,7 @@ Namespace App
 
                     oRenderSourceCode.ProcessingMarkupLanguage = True
                     While bufferIndex < s.Length
-                        oStarFormatter2.RenderTokens(s, bufferIndex, buffer, FormatCommand.Preferences.CollapseSettings.IsEnabled)
+                        oStarFormatter2.RenderTokens(s, bufferIndex, buffer, FormatCommand.Options.CollapseSettings.IsEnabled)
 
                     End While
                 ElseIf selectedView = Defaults.MarkupKind.Cb_End2EndBar Or selectedView = Defaults.MarkupKind.CB_Rectangular Or selectedView = Defaults.MarkupKind.CB_Compact Then

@@ -18,8 +18,8 @@ Partial Friend Class CodeElementPrinter
         Dim ErrorMsg As String = ""
         Dim columnStyle As Style
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(1077), "")
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3314), ""))
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(1077), "")
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3314), ""))
 
             _printDocument = doc
             _renderSource = sourceCode
@@ -27,54 +27,54 @@ Partial Friend Class CodeElementPrinter
 
             With _renderSource
                 columnStyle = _printDocument.getStyle(enFonts.Column)
-                .OutputLineNumbers = FormatCommand.Preferences.LineNumbering.Enabled
-                .LineNumberIncrement = FormatCommand.Preferences.LineNumbering.Increment
+                .OutputLineNumbers = FormatCommand.Options.LineNumbering.Enabled
+                .LineNumberIncrement = FormatCommand.Options.LineNumbering.Increment
                 .LineNumberStyle.Parent = columnStyle
                 .LineNumberStyle.AmbientParent = columnStyle
 
-                .DrawConnectingLines = FormatCommand.Preferences.ConnectingLines.Enabled
-                .LabelConnectingLines = FormatCommand.Preferences.ConnectingLines.LabelLines
-                .ConnectingLinesColor = IIf(FormatCommand.Preferences.PrintPreviewSettings.ColorMode, FormatCommand.Preferences.ConnectingLines.Pen.Color, Color.Black)
-                .ConnectingLinesThickness = FormatCommand.Preferences.ConnectingLines.Pen.Thickness
+                .DrawConnectingLines = FormatCommand.Options.ConnectingLines.Enabled
+                .LabelConnectingLines = FormatCommand.Options.ConnectingLines.LabelLines
+                .ConnectingLinesColor = IIf(FormatCommand.Options.PrintPreviewSettings.ColorMode, FormatCommand.Options.ConnectingLines.Pen.Color, Color.Black)
+                .ConnectingLinesThickness = FormatCommand.Options.ConnectingLines.Pen.Thickness
 
                 .CurrentIndentLevel = 0
 
                 .ResetLineNumber = True
 
-                If FormatCommand.Preferences.AlternateLines.Active Then
-                    .AlternativeLineColor = FormatCommand.Preferences.AlternateLines.Color
-                    .AlternativeLineColorAlphaBlend = FormatCommand.Preferences.AlternateLines.AlphaBlend
+                If FormatCommand.Options.AlternateLines.Active Then
+                    .AlternativeLineColor = FormatCommand.Options.AlternateLines.Color
+                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.AlternateLines.AlphaBlend
                 Else
                     .AlternativeLineColor = Color.White
-                    .AlternativeLineColorAlphaBlend = FormatCommand.Preferences.AlternateLines.AlphaBlend
+                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.AlternateLines.AlphaBlend
                 End If
             End With
 
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3359), ""))
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3359), ""))
 
             _bookmarkMap = New BasicRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3416), ""))
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3416), ""))
 
             _bodyWriter = New BasicSourceRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3473), ""))
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3473), ""))
 
             _anchorMap = New SourceCodeRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3534), ""))
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3534), ""))
 
             _configurationStore = New PreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3587), ""))
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3587), ""))
 
             _appendixWriter = New RenderBasic(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3664), ""))
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3664), ""))
 
             _chunkRenderer = New CssPreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(3717), ""))
+            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3717), ""))
 
             _closingWriter = New RenderTextBuilder(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
@@ -178,7 +178,7 @@ Partial Friend Class CodeElementPrinter
         Dim ErrorMsg As String = ""
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3777), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3777), "")
             '-------------------------------------------------------------------------------------------------------------
             If searchNode IsNot Nothing Then
                 With searchNode
@@ -209,12 +209,12 @@ Partial Friend Class CodeElementPrinter
         Return rvalue
     End Function
     Friend Sub GeneratePages(ByVal scope As FormatCommand.ScopeKind, ByVal loader As SolutionTreeLoader)
-        _progressTextFormat = FormatCommand.Localizer.Translate(StringTable.ReadString(3827))
+        _progressTextFormat = FormatCommand.Messages.Translate(StringTable.ReadString(3827))
 
         Dim ErrorMsg As String = ""
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
-            FormatCommand.Preferences.CollapseSettings.Mode = FormatCommand.PrintTag.Print
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
+            FormatCommand.Options.CollapseSettings.Mode = FormatCommand.PrintTag.Print
             RunPrintPreview(scope, loader, True)
 
         Catch ex As Exception

@@ -20,7 +20,7 @@ Partial Friend Class CodeElementPrinter
     ''' </summary>
     Friend Sub RunPrintPreview(ByVal scope As FormatCommand.ScopeKind, treeLoader As SolutionTreeLoader, ByVal keepOpen As Boolean)
 
-        _progressTextFormat = FormatCommand.Localizer.Translate(StringTable.ReadString(3827))
+        _progressTextFormat = FormatCommand.Messages.Translate(StringTable.ReadString(3827))
 
         Dim l_tpPrintObj As FormatCommand.PrintTag
         Dim l_DTEActive As Project
@@ -28,7 +28,7 @@ Partial Friend Class CodeElementPrinter
         Dim l_ErrNumber As Integer = 0
         Dim l_failed As Boolean
 
-        FormatCommand.Logger2.Silent = False
+        FormatCommand.Logger.Silent = False
         ' Set first so that later branches, the TOC and ResetNodeTags all use this run's tree
         ' loader.
         _nodeLocator = treeLoader
@@ -37,11 +37,11 @@ Partial Friend Class CodeElementPrinter
         ' shared FormatCommand flags, clears _isPrinting, releases _lineTokens and closes the
         ' windows in _documentCollection, even when nothing was printed.
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
-            FormatCommand.Logger2.ShowMessage(StringTable.ReadString(3849))
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.ShowMessage(StringTable.ReadString(3849))
 
             ' An Unsupported target stops the run before any form or document is created.
-            If FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.Unsupported Then
+            If FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.Unsupported Then
                 FormatCommand.ShowMessage(StringTable.ReadString(3874), StringTable.ReadString(3883), MsgBoxStyle.Critical)
                 Exit Sub
             End If
@@ -56,7 +56,7 @@ Partial Friend Class CodeElementPrinter
             ' to NoAction.
             If (FormatCommand.IsPreviewing) Then
                 FormatCommand.ProjectSettings = FormatCommand.Corner.NoAction
-                FormatCommand.Logger2.ShowMessage(StringTable.ReadString(4149))
+                FormatCommand.Logger.ShowMessage(StringTable.ReadString(4149))
                 Cursor.Current = Cursors.Default
                 WriteLog(StringTable.ReadString(3836), StringTable.ReadString(4228))
                 Exit Sub
@@ -86,7 +86,7 @@ Partial Friend Class CodeElementPrinter
 
             l_failed = False
 
-            FormatCommand.Logger2.ShowMessage(StringTable.ReadString(4540))
+            FormatCommand.Logger.ShowMessage(StringTable.ReadString(4540))
 
             ' Create objects for preview forms
             Logger = New ProgressForm
@@ -97,21 +97,21 @@ Partial Friend Class CodeElementPrinter
 
             ' Set the report printer name
             _previewControl = Preview.PreviewControl
-            _previewControl.PrinterName = FormatCommand.Preferences.PrinterSetup.PrinterName
+            _previewControl.PrinterName = FormatCommand.Options.PrinterSetup.PrinterName
 
             ' The cover document exists only when HeaderText is enabled. It is filled and inserted
             ' later under the same test.
-            If FormatCommand.Preferences.HeaderText.Enabled Then
-                _headerDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, False)
+            If FormatCommand.Options.HeaderText.Enabled Then
+                _headerDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
                 ApplyPrinterSettings(_headerDocument)
             End If
 
             ' Always created, because it is the target for the table of contents. StartOnNewPage
             ' controls its page break.
-            _footerDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, FormatCommand.Preferences.PageLayout2.PageBreaks.StartOnNewPage)
+            _footerDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
             ApplyPrinterSettings(_footerDocument)
 
-            FormatCommand.Logger2.ShowMessage(StringTable.ReadString(4567))
+            FormatCommand.Logger.ShowMessage(StringTable.ReadString(4567))
             FormatCommand.IsPrinting = False
             ' Page, line and column counters start at 1 for each run. Language and project are
             ' reset so the first printed item sets them.
@@ -144,7 +144,7 @@ Partial Friend Class CodeElementPrinter
 
             ' The target is read once, so the Select below uses one value even if preferences
             ' change while printing.
-            l_tpPrintObj = FormatCommand.Preferences.CollapseSettings.PrintTarget
+            l_tpPrintObj = FormatCommand.Options.CollapseSettings.PrintTarget
             ' PromptBeforeSave is turned off while documents are processed. The old value is kept
             ' in _isInitializing and restored both after the Select and in Finally, so it comes
             ' back even after an exception.
@@ -162,7 +162,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' A fresh parser is created per run and released in Finally.
                 _lineTokens = New CodeWindowRtfParser
-                FormatCommand.Logger2.ShowMessage(StringTable.ReadString(4672))
+                FormatCommand.Logger.ShowMessage(StringTable.ReadString(4672))
 
                 Select Case l_tpPrintObj
                     Case FormatCommand.PrintTag.ActiveProject
@@ -189,7 +189,7 @@ Partial Friend Class CodeElementPrinter
                             Else
                                 Dim l_builder As ProjectReportBuilder
                                 l_builder = New ProjectReportBuilder
-                                _printDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, False)
+                                _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
                                 ApplyPrinterSettings(_printDocument)
 
                                 WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
@@ -215,12 +215,12 @@ Partial Friend Class CodeElementPrinter
                                     l_DTEActive = FormatCommand.GetContainingProject(FormatCommand.Dte.ActiveDocument.ProjectItem)
 
                                     If (l_DTEActive Is Nothing) Then
-                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.Dte.ActiveDocument.ProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind).ToString(), FormatCommand.GetLanguageFromName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind)), MsgBoxStyle.Exclamation)
+                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.Dte.ActiveDocument.ProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind).ToString(), FormatCommand.GetLanguageFromName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind)), MsgBoxStyle.Exclamation)
                                         l_failed = True
                                     Else
                                         Dim l_builder As ProjectReportBuilder
                                         l_builder = New ProjectReportBuilder
-                                        _printDocument = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, False)
+                                        _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
                                         ApplyPrinterSettings(_printDocument)
 
                                         l_progress = StringTable.ReadString(5107)
@@ -228,7 +228,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
                                         l_builder.BuildProjectReport(l_DTEActive, _printDocument, _nodeLocator)
 
-                                        Logger.CurrentStatus = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                        Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                         l_progress = StringTable.ReadString(5211)
                                         _multiDocument2.AddDocument(_printDocument, False)
 
@@ -307,7 +307,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5877)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5877)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -316,7 +316,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5959), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             ' ActiveSolution is taken from the item's own project
@@ -367,7 +367,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(6265)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(6265)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -375,7 +375,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6274), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6365), FormatCommand.ActiveProjectItem.Name, FormatCommand.CurrentProject.Name))
@@ -402,7 +402,7 @@ Partial Friend Class CodeElementPrinter
                         End If
 
                     Case FormatCommand.PrintTag.SelectedElement
-                        FormatCommand.Logger2.ShowMessage(StringTable.ReadString(6515))
+                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(6515))
                         Dim l_doc As Document = Nothing
                         Try
                             l_doc = FormatCommand.Dte.ActiveDocument
@@ -424,7 +424,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(6658)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(6658)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -432,7 +432,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6274), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -475,7 +475,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(6919)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(6919)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -483,7 +483,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6274), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -557,12 +557,12 @@ Partial Friend Class CodeElementPrinter
                                             ' Extensions is not empty, a file with no extension
                                             ' passes an empty string, for which InStr returns 1,
                                             ' so that file also counts as listed.
-                                            If InStr(FormatCommand.Preferences.CollapseSettings.Extensions, l_extension) = 0 Then
+                                            If InStr(FormatCommand.Options.CollapseSettings.Extensions, l_extension) = 0 Then
                                                 ' Not binds tighter than And, so this reads (not
                                                 ' IncludeGeneratedFiles) and name-contains. Unlike
                                                 ' AndAlso, And evaluates both sides, so l_item.Name
                                                 ' is read even when generated files are included.
-                                                If Not FormatCommand.Preferences.CollapseSettings.IncludeGeneratedFiles And l_item.Name.ToLower().Contains(StringTable.ReadString(7453)) Then
+                                                If Not FormatCommand.Options.CollapseSettings.IncludeGeneratedFiles And l_item.Name.ToLower().Contains(StringTable.ReadString(7453)) Then
                                                     l_skip = True
                                                     l_reason = String.Format(StringTable.ReadString(7474), l_extension)
                                                 Else
@@ -576,7 +576,7 @@ Partial Friend Class CodeElementPrinter
                                                     End If
                                                 End If
                                             Else
-                                                If Not FormatCommand.Preferences.CollapseSettings.IncludeGeneratedFiles And l_item.Name.ToLower().Contains(StringTable.ReadString(7453)) Then
+                                                If Not FormatCommand.Options.CollapseSettings.IncludeGeneratedFiles And l_item.Name.ToLower().Contains(StringTable.ReadString(7453)) Then
                                                     l_reason = String.Format(StringTable.ReadString(7753), l_item.Name)
                                                     l_skip = True
                                                 End If
@@ -602,13 +602,13 @@ Partial Friend Class CodeElementPrinter
                                     If l_reason.Length > 0 Then
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(7872), l_item.Name, l_reason))
                                         l_failed = True
-                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(7949)), l_item.Name, l_reason), MsgBoxStyle.Exclamation)
+                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(7949)), l_item.Name, l_reason), MsgBoxStyle.Exclamation)
                                     Else
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(7958), l_item.Name, l_matchedPattern))
-                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(8067)), l_item.Name, l_matchedPattern), MsgBoxStyle.Exclamation)
+                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8067)), l_item.Name, l_matchedPattern), MsgBoxStyle.Exclamation)
                                         l_failed = True
                                     End If
-                                    Logger.StatusMessage = String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(8076)), l_item.Name)
+                                    Logger.StatusMessage = String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8076)), l_item.Name)
                                 Else
                                     PrintProjectItem(l_item, True)
                                 End If
@@ -673,20 +673,20 @@ Partial Friend Class CodeElementPrinter
                 ' A summary is added only when the layout is Summary, the target is one of the
                 ' Summary kinds, and _renderSource was set while printing. It is added after all
                 ' body documents, so it comes last.
-                If FormatCommand.Preferences.CollapseSettings.ReportLayout = FormatCommand.ContentAlignment2.Summary Then
-                    If FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryProject Or _
-                       FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummarySolution Or _
-                       FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummarySelection Or _
-                       FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryElement Or _
-                       FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryItem Or _
-                       FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryTree Or _
-                       FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryNodes Or _
-                       FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryCode Then
+                If FormatCommand.Options.CollapseSettings.ReportLayout = FormatCommand.ContentAlignment2.Summary Then
+                    If FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryProject Or _
+                       FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummarySolution Or _
+                       FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummarySelection Or _
+                       FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryElement Or _
+                       FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryItem Or _
+                       FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryTree Or _
+                       FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryNodes Or _
+                       FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.SummaryCode Then
 
                         If Not _renderSource Is Nothing Then
                             Dim objPrintDoc As S1PrintDocument
                             ' SummaryOnNewPage decides whether the summary starts on a fresh page.
-                            objPrintDoc = New S1PrintDocument(FormatCommand.Preferences.PrintPreviewSettings, FormatCommand.Preferences.PageLayout2.PageBreaks.SummaryOnNewPage)
+                            objPrintDoc = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.PageBreaks.SummaryOnNewPage)
                             ApplyPrinterSettings(objPrintDoc)
 
                             ' OutputMode tells the shared code which part of the document is being
@@ -694,7 +694,7 @@ Partial Friend Class CodeElementPrinter
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Summary
                             objPrintDoc.Body.Children.Add(_pageState.CreateSummary(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
 
-                            Logger.CurrentStatus = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                            Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                             _multiDocument2.AddDocument(objPrintDoc, False)
 
                         End If
@@ -708,15 +708,15 @@ Partial Friend Class CodeElementPrinter
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
                 Cursor.Current = Cursors.Hand
                 Dim l_report_create As Boolean = False
-                If FormatCommand.Preferences.HeaderText.Enabled Then
+                If FormatCommand.Options.HeaderText.Enabled Then
                     Dim l_report As ReportBuilder
                     l_report = New ReportBuilder
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Cover
                     If (l_report.BuildReport(_headerDocument)) Then
-                        Logger.CurrentStatus = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                        Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
                         ' l_report_create records this so the TOC can be placed after it.
-                        _multiDocument2.AddDocument(_headerDocument, 0, FormatCommand.Preferences.PageLayout2.PageBreaks.StartOnNewPage)
+                        _multiDocument2.AddDocument(_headerDocument, 0, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
                         Logger.CurrentStatus = ""
                         l_report_create = True
                     End If
@@ -726,18 +726,18 @@ Partial Friend Class CodeElementPrinter
                     If Not FormatCommand.IsPreviewing Then
                         ' The NoContents targets skip the TOC entirely. Every other target builds
                         ' it when TocSettings.Enabled is set.
-                        If FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.NoContents Or _
-                           FormatCommand.Preferences.CollapseSettings.PrintTarget = FormatCommand.PrintTag.NoContentsSummary Then
+                        If FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.NoContents Or _
+                           FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.NoContentsSummary Then
 
                         Else
-                            Logger.StartProgress(FormatCommand.BorderSide.Contents, 0, FormatCommand.Localizer.Translate(StringTable.ReadString(8280)))
-                            If FormatCommand.Preferences.TocSettings.Enabled Then
+                            Logger.StartProgress(FormatCommand.BorderSide.Contents, 0, FormatCommand.Messages.Translate(StringTable.ReadString(8280)))
+                            If FormatCommand.Options.TocSettings.Enabled Then
                                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
                                 Dim l_tp As TocBuilder
                                 l_tp = New TocBuilder
                                 Dim l_tree As TreeView = Nothing
 
-                                If FormatCommand.Preferences.TocSettings.UseSolutionView Then
+                                If FormatCommand.Options.TocSettings.UseSolutionView Then
                                     l_tree = _nodeLocator.SolutionView
                                 Else
                                     l_tree = _nodeLocator.CopyTree
@@ -747,16 +747,16 @@ Partial Friend Class CodeElementPrinter
                                 ' created at the start of the run whether or not the TOC is
                                 ' enabled. UseSolutionView selects the live solution tree instead
                                 ' of the copied one.
-                                l_tp.BuildToc(_multiDocument2, _footerDocument, l_tree, Preview, FormatCommand.Preferences.TocSettings.ShowPageNumbers, FormatCommand.Preferences.TocSettings.ShowLeaders)
+                                l_tp.BuildToc(_multiDocument2, _footerDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
 
-                                Logger.CurrentStatus = FormatCommand.Localizer.Translate(StringTable.ReadString(5202))
+                                Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
                                 ' The TOC goes in at index 1 when a cover was inserted at index 0,
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.
                                 If l_report_create Then
-                                    _multiDocument2.AddDocument(_footerDocument, 1, FormatCommand.Preferences.PageLayout2.PageBreaks.StartOnNewPage)
+                                    _multiDocument2.AddDocument(_footerDocument, 1, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
                                 Else
-                                    _multiDocument2.AddDocument(_footerDocument, 0, FormatCommand.Preferences.PageLayout2.PageBreaks.StartOnNewPage)
+                                    _multiDocument2.AddDocument(_footerDocument, 0, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
                                 End If
 
                             End If
@@ -779,15 +779,15 @@ Partial Friend Class CodeElementPrinter
                     ' value.
                     .AllowPrint = FormatCommand.IsPrintSupported
                     .AllowSave = FormatCommand.IsPrintSupported
-                    .ColorMode = FormatCommand.Preferences.PrintPreviewSettings.ColorMode
+                    .ColorMode = FormatCommand.Options.PrintPreviewSettings.ColorMode
                     .ExportFileName = StringTable.ReadString(8289)
                     ' The preview copies orientation, paper size, printer and zoom from the saved
                     ' preferences, so printing from the preview uses the same page setup.
-                    .Landscape = FormatCommand.Preferences.PageLayout2.Orientation = FormatCommand.MeasureUnit.Landscape
-                    .PaperKInd = FormatCommand.Preferences.PageLayout2.PaperKind
-                    .PrinterName = FormatCommand.Preferences.PrinterSetup.PrinterName
-                    .ZoomMode = FormatCommand.Preferences.Current2.ZoomMode
-                    .ZoomFactor = FormatCommand.Preferences.Current2.ZoomFactor
+                    .Landscape = FormatCommand.Options.PageLayout2.Orientation = FormatCommand.MeasureUnit.Landscape
+                    .PaperKInd = FormatCommand.Options.PageLayout2.PaperKind
+                    .PrinterName = FormatCommand.Options.PrinterSetup.PrinterName
+                    .ZoomMode = FormatCommand.Options.Current2.ZoomMode
+                    .ZoomFactor = FormatCommand.Options.Current2.ZoomFactor
                 End With
 
                 _previewControl.ShowDocument(_multiDocument2)

@@ -24,7 +24,7 @@ Partial Friend Class CodeElementPrinter
             Dim nStartingLineNumber As Integer
             Dim nEndingLineNumber As Integer
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10455), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10455), "")
 
             sSourceCode = ""
             PrintSelection = False
@@ -485,7 +485,7 @@ Partial Friend Class CodeElementPrinter
 
         Finally
             ' This runs on every path and closes the scope opened by Enter2 at the start.
-            FormatCommand.Logger2.ExitScope()
+            FormatCommand.Logger.ExitScope()
 
         End Try
 

@@ -83,7 +83,7 @@ Friend Class CodeWindowRtfParser
         Dim nLevel As Integer
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75027), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75027), "")
             nBegin = 0
             nEnd = rtf.Length
             nPos = [next]
@@ -113,7 +113,7 @@ Friend Class CodeWindowRtfParser
             End While
 
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try
         Return nPos - [next]
     End Function
@@ -124,7 +124,7 @@ Friend Class CodeWindowRtfParser
         Dim nEnd As Integer
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75073), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75073), "")
             nEnd = rtf.Length
             nPos = [next]
             ' Starts at level 1 because the caller is already inside one open group. The matching
@@ -141,7 +141,7 @@ Friend Class CodeWindowRtfParser
                 nPos += 1
             End While
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try
         Return nPos - [next]
     End Function
@@ -156,7 +156,7 @@ Friend Class CodeWindowRtfParser
         Dim nEnd As Integer
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75108), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75108), "")
             ' Starts two characters back so the scan includes the "\'" that the base parser
             ' already consumed before calling here.
             nStart = [next] - 2
@@ -199,7 +199,7 @@ Friend Class CodeWindowRtfParser
                 Next
             End If
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try
         ' The count is measured from [next], so it covers every escape in the run. For example,
         ' with "\'41\'42" and [next] on the first "4", nPos ends at [next]+6 and the result is 6.
@@ -419,14 +419,14 @@ Friend Class CodeWindowRtfParser
 
     Friend Function GetLine(ByVal nLine As Integer) As VScodePrint.clsLine
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75661), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75661), "")
             ' Line numbers are 1-based. Out-of-range numbers return Nothing.
             If nLine - 1 >= 0 And nLine - 1 < moTokens.Lines.Count Then
                 Return CType(moTokens.Lines.Item(nLine - 1), VScodePrint.clsLine)
             End If
             Return Nothing
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return Nothing
         End Try
     End Function
@@ -436,7 +436,7 @@ Friend Class CodeWindowRtfParser
         Dim oToken As VScodePrint.clsLineToken
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75676), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75676), "")
             If nLine - 1 >= 0 And nLine - 1 < moTokens.Lines.Count Then
                 oLine = CType(moTokens.Lines.Item(nLine - 1), VScodePrint.clsLine)
                 ' Uses the first token's leading spaces, not the line's own count.
@@ -448,14 +448,14 @@ Friend Class CodeWindowRtfParser
             End If
             Return 0
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return 0
         End Try
     End Function
 
     Friend Function GetLineToken(ByVal oLine As VScodePrint.clsLine, ByVal nIndex As Integer) As VScodePrint.clsLineToken
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75725), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75725), "")
             ' Lines with no content and no leading spaces have no usable tokens. An index past the
             ' end also returns Nothing.
             If oLine.HasContent OrElse oLine.LeadingSpaces > 0 Then
@@ -466,7 +466,7 @@ Friend Class CodeWindowRtfParser
             End If
             Return Nothing
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return Nothing
         End Try
     End Function
@@ -475,7 +475,7 @@ Friend Class CodeWindowRtfParser
         Dim sColor As String
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75750), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75750), "")
             If moStyleTable.Contains(oToken.BackgroundColor) Then
                 sColor = moStyleTable.GetColor(oToken.BackgroundColor).ToString()
                 ' One specific colour string is swapped for another before it is returned. Tokens
@@ -485,20 +485,20 @@ Friend Class CodeWindowRtfParser
             End If
             Return System.Drawing.Color.Transparent.Name
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return System.Drawing.Color.Transparent.Name
         End Try
     End Function
 
     Friend Function GetLineText(ByVal oToken As VScodePrint.clsLineToken) As String
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75839), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75839), "")
             If oToken.HasContent OrElse oToken.LeadingSpaces > 0 Then
                 Return oToken.GetContent(True, Column)
             End If
             Return ""
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return ""
         End Try
     End Function
@@ -508,7 +508,7 @@ Friend Class CodeWindowRtfParser
         Dim sColor As String
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
             sColor = System.Drawing.Color.Black.ToString()
             For Each oToken As VScodePrint.clsLineToken In oLine.LineTokens
                 If oToken.HasContent OrElse oToken.LeadingSpaces > 0 Then
@@ -521,7 +521,7 @@ Friend Class CodeWindowRtfParser
             Next
             Return sColor
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return System.Drawing.Color.Black.Name
         End Try
     End Function
@@ -531,7 +531,7 @@ Friend Class CodeWindowRtfParser
         Dim oLine As VScodePrint.clsLine
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
             oLine = GetLine(nLine)
             sColor = System.Drawing.Color.Black.ToString()
             If oLine IsNot Nothing Then
@@ -539,20 +539,20 @@ Friend Class CodeWindowRtfParser
             End If
             Return sColor
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return System.Drawing.Color.Black.Name
         End Try
     End Function
 
     Friend Function GetForegroundColorName(ByVal oToken As VScodePrint.clsLineToken) As String
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
             If moStyleTable.Contains(oToken.ForegroundColor) Then
                 Return moStyleTable.GetColor(oToken.ForegroundColor).ToString()
             End If
             Return System.Drawing.Color.Black.Name
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return System.Drawing.Color.Black.Name
         End Try
     End Function
@@ -562,7 +562,7 @@ Friend Class CodeWindowRtfParser
         Dim oToken As VScodePrint.clsLineToken
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75933), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75933), "")
             oLine = GetLine(nLine)
             If oLine Is Nothing Then
                 Return False
@@ -578,7 +578,7 @@ Friend Class CodeWindowRtfParser
             bBold = oToken.Bold
             Return True
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return False
         End Try
     End Function
@@ -588,7 +588,7 @@ Friend Class CodeWindowRtfParser
         Dim oLine As VScodePrint.clsLine
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75966), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75966), "")
             ' Walks backward from nLine to the nearest line with content and takes its connection
             ' type. If there is none, the initial value of 1 is returned.
             While True
@@ -604,7 +604,7 @@ Friend Class CodeWindowRtfParser
                 End If
             End While
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try
         Return nType
     End Function
@@ -625,7 +625,7 @@ Friend Class CodeWindowRtfParser
         Dim nPrevIndent As Integer
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76025), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76025), "")
             While True
                 oLine = GetLine(nLine)
                 If oLine Is Nothing Then
@@ -660,7 +660,7 @@ Friend Class CodeWindowRtfParser
                 End If
             Next
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try
         Return nIndent
     End Function
@@ -680,26 +680,26 @@ Friend Class CodeWindowRtfParser
 
         bResult = True
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
             If FormatCommand.GetItemKind(oItem) = StringTable.GetString2(7376) Then
                 If FormatCommand.IsBasicFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.VBTabSize
+                    nTabSize = FormatCommand.Options.VBTabSize
                 ElseIf FormatCommand.IsCSharpFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.CSharpTabSize
+                    nTabSize = FormatCommand.Options.CSharpTabSize
                 ElseIf FormatCommand.IsJSharpFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.JSharpTabSize
+                    nTabSize = FormatCommand.Options.JSharpTabSize
                 ElseIf FormatCommand.IsHtmlFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.HtmlTabSize
+                    nTabSize = FormatCommand.Options.HtmlTabSize
                 ElseIf FormatCommand.IsXmlFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.XmlTabSize
+                    nTabSize = FormatCommand.Options.XmlTabSize
                 ElseIf FormatCommand.IsXamlFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.XamlTabSize
+                    nTabSize = FormatCommand.Options.XamlTabSize
                 ElseIf FormatCommand.IsCssFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.CssTabSize
+                    nTabSize = FormatCommand.Options.CssTabSize
                 ElseIf FormatCommand.IsCppFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.CppTabSize
+                    nTabSize = FormatCommand.Options.CppTabSize
                 ElseIf FormatCommand.IsJavaScriptFile(oItem) Then
-                    nTabSize = FormatCommand.Preferences.JSharpTabSize
+                    nTabSize = FormatCommand.Options.JSharpTabSize
                 End If
 
                 ' Documents that were already open are reused. Otherwise the item is opened here
@@ -751,7 +751,7 @@ Friend Class CodeWindowRtfParser
                     oSelection.Copy()
                     sText = oSelection.Text
                     sRtf = ""
-                    If Not VScodePrint.clsClipboard.GetRtf(sRtf) Then FormatCommand.Logger2.ShowMessage(String.Format(StringTable.GetString2(76142)))
+                    If Not VScodePrint.clsClipboard.GetRtf(sRtf) Then FormatCommand.Logger.ShowMessage(String.Format(StringTable.GetString2(76142)))
                     oSelection.Cancel()
                     If nAttempts > 10 Then
                         Exit While
@@ -776,7 +776,7 @@ Friend Class CodeWindowRtfParser
                 End If
             End If
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             bResult = False
         Finally
             ' Restores the original scroll position, hides a window that was not visible before,
@@ -802,7 +802,7 @@ Friend Class CodeWindowRtfParser
 
     Friend Sub ParseRtfText(ByVal rtf As String)
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
             mnBraceLevel = 0
             moStyleTable = New ColorTable()
             If moPreferences Is Nothing Then
@@ -817,7 +817,7 @@ Friend Class CodeWindowRtfParser
             ' Computed after parsing because it scans the finished lines.
             moTokens.LineIndex = FindDominantIndent()
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try
     End Sub
 
@@ -846,7 +846,7 @@ Friend Class CodeWindowRtfParser
         Dim c As Char
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76171), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76171), "")
 
             Select Case controlWord
                 Case "ansicpg"
@@ -908,7 +908,7 @@ Friend Class CodeWindowRtfParser
 
             Return 0 ' Unknown control word - ignore
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
             Return 0 ' Unknown control word - ignore
         End Try
 
@@ -926,13 +926,13 @@ Friend Class CodeWindowRtfParser
 
     Friend Sub SetLineConnectionType(ByVal nLine As Integer, ByVal nType As STP.LineConnectionType)
         Try
-            FormatCommand.Logger2.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76268), "")
+            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76268), "")
             If nLine - 1 >= 0 And nLine - 1 < moTokens.Lines.Count Then
                 Dim oLine As VScodePrint.clsLine = CType(moTokens.Lines.Item(nLine - 1), VScodePrint.clsLine)
                 oLine.LineConnectionType = nType
             End If
         Catch ex As Exception
-            FormatCommand.LogError(ex, FormatCommand.Logger2.ProcedureName)
+            FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try
     End Sub
 

@@ -42,7 +42,7 @@ Friend Class CppOutlineParser
     Friend Function IsCollapsedOutline(ByVal poOutline As Outline) As Boolean
         Dim bReturn As Boolean = False
         If poOutline IsNot Nothing Then
-            If poOutline.IsCollapsed And Not FormatCommand.Preferences.CollapseSettings.CloneTaggedCommentCollapsed Then
+            If poOutline.IsCollapsed And Not FormatCommand.Options.CollapseSettings.CloneTaggedCommentCollapsed Then
                 bReturn = True
             End If
         End If
@@ -99,7 +99,7 @@ Friend Class CppOutlineParser
         Dim bOnlyLetters As Boolean
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
             sLast = ""
             sPrevious = ""
             bStart = True
@@ -202,7 +202,7 @@ Friend Class CppOutlineParser
                         Loop
                         ' Merging is tried only while the list holds two or three nodes, that is,
                         ' iLast is 1 or 2. With three nodes, iLast is 2, and the titles of nodes 1
-                        ' and 2 are joined with the new token. If TextMatcher accepts the result
+                        ' and 2 are joined with the new token. If Settings accepts the result
                         ' as an operator, both nodes are removed and one combined Operator node
                         ' takes their place.
                         iLast = colItems.Count - 1
@@ -211,15 +211,15 @@ Friend Class CppOutlineParser
                             oPrevious = CType(colItems(iLast - 1), FormatCommand.PrintNode)
                             oCurrent = CType(colItems(iLast), FormatCommand.PrintNode)
                             sCombined = oPrevious.Title & oCurrent.Title & sbToken.ToString()
-                            If FormatCommand.TextMatcher.IsOperator(sCombined, peKind) Then
+                            If FormatCommand.Settings.IsOperator(sCombined, peKind) Then
                                 colItems.RemoveRange(iLast - 1, 2)
                                 colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.[Operator], sCombined, pbIsExpanded, pbIsEnabled))
-                            ElseIf FormatCommand.TextMatcher.IsOperator(sbToken.ToString(), peKind) Then
+                            ElseIf FormatCommand.Settings.IsOperator(sbToken.ToString(), peKind) Then
                                 colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.[Operator], sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                             Else
                                 colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                             End If
-                        ElseIf FormatCommand.TextMatcher.IsOperator(sbToken.ToString(), peKind) Then
+                        ElseIf FormatCommand.Settings.IsOperator(sbToken.ToString(), peKind) Then
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.[Operator], sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                         Else
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
@@ -530,7 +530,7 @@ Friend Class CppOutlineParser
         Dim sVbToken As String
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
             bStart = True
             sChar = ""
             iCount = 0

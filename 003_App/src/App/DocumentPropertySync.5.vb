@@ -17,7 +17,7 @@ Partial Friend Class DocumentPropertySync
         Dim strColor As String
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35337), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35337), "")
             strXPath = StringTable.ReadString(33187)
             ' Any other SortOrder leaves the base path unchanged, so its attributes go on that
             ' element.
@@ -70,7 +70,7 @@ Partial Friend Class DocumentPropertySync
         Dim strXPath As String
 
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35380), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35380), "")
             fontEnumerator = Nothing
 
             With FormatCommand.Options.Fonts
@@ -134,15 +134,15 @@ Partial Friend Class DocumentPropertySync
 
         ReadAttributeValue = ""
         Try
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35453), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35453), "")
             ReadAttributeValue = defaultValue
 
             Try
                 configElement = FormatCommand.PageDocument.SelectSingleNode(nodeName)
             Catch exSelect As Exception
                 strMessage = StringTable.ReadString(35474) & nodeName & StringTable.ReadString(35519)
-                FormatCommand.Logger2.ShowMessage(strMessage)
-                FormatCommand.Logger2.Leave(StringTable.ReadString(29123), StringTable.ReadString(35453), strMessage)
+                FormatCommand.Logger.ShowMessage(strMessage)
+                FormatCommand.Logger.Leave(StringTable.ReadString(29123), StringTable.ReadString(35453), strMessage)
                 configElement = Nothing
             End Try
 
@@ -236,7 +236,7 @@ Partial Friend Class DocumentPropertySync
 
         End Try
 
-        FormatCommand.Logger2.Leave(StringTable.ReadString(29123), StringTable.ReadString(35453),
+        FormatCommand.Logger.Leave(StringTable.ReadString(29123), StringTable.ReadString(35453),
                                     String.Format(StringTable.ReadString(35542),
                                                   nodeName,
                                                   attributeName,

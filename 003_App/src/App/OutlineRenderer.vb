@@ -24,7 +24,7 @@ Friend Class OutlineRenderer
         Me.ContinuationLine = False
 
         ' The preference is copied once, so later changes to it do not reach this renderer.
-        S1RenderSourceCode.OutputCodeInClosedOutlines = FormatCommand.Preferences.CollapseSettings.OutputCodeInClosedOutlines
+        S1RenderSourceCode.OutputCodeInClosedOutlines = FormatCommand.Options.CollapseSettings.OutputCodeInClosedOutlines
 
     End Sub
 
@@ -123,7 +123,7 @@ Friend Class OutlineRenderer
 
             OutlineNotExpanded = False
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72335), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72335), "")
 
             ' A divider is drawn when there is no outline or the outline is expanded, despite the
             ' flag's name.
@@ -150,14 +150,14 @@ Friend Class OutlineRenderer
                     Dim wThickness As Short
                     Dim pLineColor As System.Drawing.Color
 
-                    wThickness = FormatCommand.Preferences.OutlinePrintOption(pLineType).BorderStyle.BorderThickness
+                    wThickness = FormatCommand.Options.OutlinePrintOption(pLineType).BorderStyle.BorderThickness
 
                     ' With colour mode off, the configured border colour is ignored in favour of
                     ' black.
-                    If FormatCommand.Preferences.PrintPreviewSettings.ColorMode = False Then
+                    If FormatCommand.Options.PrintPreviewSettings.ColorMode = False Then
                         pLineColor = System.Drawing.Color.Black
                     Else
-                        pLineColor = FormatCommand.Preferences.OutlinePrintOption(pLineType).BorderStyle.BorderColor
+                        pLineColor = FormatCommand.Options.OutlinePrintOption(pLineType).BorderStyle.BorderColor
                     End If
 
                     S1RenderSourceCode.DrawDividerLine(pLineColor, wThickness)
@@ -190,7 +190,7 @@ Friend Class OutlineRenderer
         Dim PROCEDURE_NAME As String = ""
         Try
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72369), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72369), "")
             ' The index advances before the bounds check, so callers start from one before the
             ' first item.
             pLineIndex = pLineIndex + 1
@@ -207,7 +207,7 @@ Friend Class OutlineRenderer
             FetchNextItem = New FormatCommand.PrintNode(FormatCommand.ItemKind.Tab, "", False, False)
         End Try
 
-        FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(72394), FetchNextItem.Title, FetchNextItem.ItemKind))
+        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(72394), FetchNextItem.Title, FetchNextItem.ItemKind))
 
     End Function
 
@@ -227,7 +227,7 @@ Friend Class OutlineRenderer
         ShouldHideOutline = False
         ' A missing outline is never hidden.
         If Not pOutline Is Nothing Then
-            If pOutline.IsCollapsed And Not (FormatCommand.Preferences.CollapseSettings.OutputCodeInClosedOutlines) Then
+            If pOutline.IsCollapsed And Not (FormatCommand.Options.CollapseSettings.OutputCodeInClosedOutlines) Then
                 ShouldHideOutline = True
             End If
         End If
@@ -241,15 +241,15 @@ Friend Class OutlineRenderer
 
             Dim NewStyle As C1.C1Preview.Style
 
-            FormatCommand.Logger2.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72453), "")
+            FormatCommand.Logger.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72453), "")
 
             ' This guard makes repeated calls for the same line do nothing.
             If Not (S1RenderSourceCode.isLineNumberRendered) Then
 
                 ' A zero width is written back to the shared preferences as 1.
-                If FormatCommand.Preferences.LineNumbering.LineNumberWidth = 0 Then FormatCommand.Preferences.LineNumbering.LineNumberWidth = 1
+                If FormatCommand.Options.LineNumbering.LineNumberWidth = 0 Then FormatCommand.Options.LineNumbering.LineNumberWidth = 1
 
-                If FormatCommand.Preferences.LineNumbering.isLineNumberRendered Then
+                If FormatCommand.Options.LineNumbering.isLineNumberRendered Then
 
                     NewStyle = GetStyle3(BelveNex.PrintPreview.enFonts.line_number)
                     S1RenderSourceCode.LineNumberStyle = NewStyle
@@ -261,7 +261,7 @@ Friend Class OutlineRenderer
 
                 End If
 
-                FormatCommand.Logger2.ShowMessage(String.Format("LineNumber = {0}", FormatCommand.CurrentPage))
+                FormatCommand.Logger.ShowMessage(String.Format("LineNumber = {0}", FormatCommand.CurrentPage))
 
                 ' The counters advance even when numbering is off, so numbering stays in step if
                 ' it is later turned on.

@@ -275,7 +275,7 @@ Namespace App
 #Region "    Form Event Handlers   "
 
 		Private Sub cBinProgress_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-			FormatCommand.Localizer.ApplyCulture(FormatCommand.SymbolKind.Form, Me, True)
+			FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.Form, Me, True)
 			ProductVersionLabel.Text = FormatCommand.StatusMessage
 		End Sub
 

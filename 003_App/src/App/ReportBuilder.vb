@@ -102,7 +102,7 @@ Friend Class ReportBuilder
         RArea = New BelveNex.PrintPreview.S1RenderArea(doc)
 
         Try
-            Call FormatCommand.Logger2.Enter2(m_cFilename, StringTable.ReadString(3836), "")
+            Call FormatCommand.Logger.Enter2(m_cFilename, StringTable.ReadString(3836), "")
             FormatCommand.bNoCheckTyp = True
 
             oPageLayout = New C1Preview.PageLayout
@@ -121,28 +121,28 @@ Friend Class ReportBuilder
             RArea.BreakBefore = C1.C1Preview.BreakEnum.None
             ' With double-sided printing, the page break after this area starts the following
             ' content on a new page.
-            If FormatCommand.Preferences.HeaderText.DoubleSideOption Then RArea.BreakAfter = C1.C1Preview.BreakEnum.Page
+            If FormatCommand.Options.HeaderText.DoubleSideOption Then RArea.BreakAfter = C1.C1Preview.BreakEnum.Page
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Cover
 
-            If FormatCommand.Preferences.HeaderText.PrintTermsAndConditions And Not Trim(FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile) = "" Then
-                If Not FormatCommand.StartsWithIgnoreCase(FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile, StringTable.ReadString(17517)) Then
-                    If FormatCommand.FileExists(FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile) Then
+            If FormatCommand.Options.HeaderText.PrintTermsAndConditions And Not Trim(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile) = "" Then
+                If Not FormatCommand.StartsWithIgnoreCase(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, StringTable.ReadString(17517)) Then
+                    If FormatCommand.FileExists(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile) Then
                         Try
-                            FileOpen(1, FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile, OpenMode.Input)
-                            sText = InputString(1, FileLen(FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile))
+                            FileOpen(1, FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, OpenMode.Input)
+                            sText = InputString(1, FileLen(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile))
                             FileClose(1)
                             sContent = ""
                             ' EndsWith here is case-sensitive, so an extension in other letter
                             ' case falls to the message below.
-                            If FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile.EndsWith(StringTable.ReadString(17528)) Then
-                                rtb.LoadFile(FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile, RichTextBoxStreamType.PlainText)
-                            ElseIf FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile.EndsWith(StringTable.ReadString(17537)) Then
-                                rtb.LoadFile(FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile, RichTextBoxStreamType.RichText)
+                            If FormatCommand.Options.HeaderText.gsTermsAndConditionsFile.EndsWith(StringTable.ReadString(17528)) Then
+                                rtb.LoadFile(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, RichTextBoxStreamType.PlainText)
+                            ElseIf FormatCommand.Options.HeaderText.gsTermsAndConditionsFile.EndsWith(StringTable.ReadString(17537)) Then
+                                rtb.LoadFile(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, RichTextBoxStreamType.RichText)
                             Else
                                 ' rtb stays empty in this case, and the steps below still add a
                                 ' blank page.
-                                FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(17546)), FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
+                                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(17546)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
                             End If
 
                             ' These four need an active solution and project. A failure in any of
@@ -178,11 +178,11 @@ Friend Class ReportBuilder
                             ' stays Cover.
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Body
                         Catch ex As Exception
-                            FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(17851)), FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile, ex.ToString), "", MsgBoxStyle.Exclamation)
+                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(17851)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, ex.ToString), "", MsgBoxStyle.Exclamation)
                             bPrint = False
                         End Try
                     Else
-                        FormatCommand.ShowMessage(String.Format(FormatCommand.Localizer.Translate(StringTable.ReadString(17860)), FormatCommand.Preferences.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
+                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(17860)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
                     End If
                 End If
             End If

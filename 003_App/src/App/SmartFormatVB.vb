@@ -52,7 +52,7 @@ Namespace App
             fileExtensions.Clear()  'clear this for retrieval
             ' Turning CR into LF lets one split handle both CRLF and LF text. The empty entries
             ' left between CR and LF are dropped by the blank check below.
-            Dim settingText As String = Preferences.FormatOptions.Label.Replace(Chr(13), Chr(10)) 'replace [vbcrlf =Chr(13) + Chr(10)] with [Chr(10)] getting rid of Chr13 
+            Dim settingText As String = Options.FormatOptions.Label.Replace(Chr(13), Chr(10)) 'replace [vbcrlf =Chr(13) + Chr(10)] with [Chr(10)] getting rid of Chr13 
             Dim entries() As String = settingText.Split(Chr(10))
             Dim entry As String
             For i As Integer = 0 To entries.Length - 1
@@ -79,7 +79,7 @@ Namespace App
 
                 ' Only Text (one item), Document (one project) and Project (whole solution) do
                 ' work. Any other mode just shows and disposes the progress window.
-                Select Case Preferences.CollapseSettings.CurrentMode 'used by toolbar controls to call this
+                Select Case Options.CollapseSettings.CurrentMode 'used by toolbar controls to call this
                     Case CommandMode.Text
                         Dim selectedItem As EnvDTE.ProjectItem = Nothing
                         If Dte.ActiveDocument Is Nothing Then
@@ -93,7 +93,7 @@ Namespace App
                         End If
 
                         If selectedItem Is Nothing Then
-                            ShowMessage(Localizer.GetResourceString(SymbolKind.SelectItemMessage, "Please select a ProjectItem to run SmartFormat on."), "", MsgBoxStyle.Exclamation)
+                            ShowMessage(Messages.GetResourceString(SymbolKind.SelectItemMessage, "Please select a ProjectItem to run SmartFormat on."), "", MsgBoxStyle.Exclamation)
                         Else
                             ProcessMessages()
                             FormatProjectItem(selectedItem)
@@ -137,7 +137,7 @@ Namespace App
         Private Sub FormatSolution(ByVal solutionProjects As Projects)
             Dim context As String = "SolutionItems"
             Try
-                Logger2.Enter2("clear formatted file list", "solution-level", "")
+                Logger.Enter2("clear formatted file list", "solution-level", "")
 
                 Dim projectTable As New SortedList
                 ' The EnvDTE Projects collection is indexed from 1.
@@ -163,7 +163,7 @@ Namespace App
         Private Sub FormatProjectItem(ByVal item As EnvDTE.ProjectItem)
             Dim context As String = "fmt"
             Try
-                Logger2.Enter2("clear formatted file list", "projectItem", "")
+                Logger.Enter2("clear formatted file list", "projectItem", "")
                 Dte.StatusBar.Text = "fmt File " & item.Name
 
                 If item.Name.Contains(".") Then
@@ -178,7 +178,7 @@ Namespace App
                             Dim itemWindow As EnvDTE.Window = Nothing
                             Dim itemTextDocument As EnvDTE.TextDocument = Nothing
 
-                            Logger2.ShowMessage(String.Format("open projectitem & it's document {0}", item.Name))
+                            Logger.ShowMessage(String.Format("open projectitem & it's document {0}", item.Name))
                             Try
                                 ' wasOpen decides ownership: only a window this method opened is
                                 ' closed afterwards, and a document the user already had open
@@ -201,7 +201,7 @@ Namespace App
                                     If IsCheckedOutInSourceControl(fileName) Then
                                         canFormat = True
                                     Else
-                                        If Preferences.FormatOptions.IsDefault Then
+                                        If Options.FormatOptions.IsDefault Then
                                             canFormat = True
                                         End If
 
@@ -212,7 +212,7 @@ Namespace App
                                 ' A read-only file is formatted either way. Its read-only
                                 ' attribute is cleared only when IsVisible is set.
                                 If IsReadOnlyFile(fileName) Then
-                                    If Preferences.FormatOptions.IsVisible Then
+                                    If Options.FormatOptions.IsVisible Then
                                         ClearReadOnly(fileName)
                                         canFormat = True
                                     Else
@@ -237,7 +237,7 @@ Namespace App
 
                                     End Try
                                 Else
-                                    progressForm.ProjectItemName = String.Format(Localizer.Translate("{0} is excluded item."), item.Name)
+                                    progressForm.ProjectItemName = String.Format(Messages.Translate("{0} is excluded item."), item.Name)
                                 End If
 
                                 ProcessMessages()
@@ -252,7 +252,7 @@ Namespace App
                             End Try
                         End If
                     Else
-                        progressForm.ProjectItemName = String.Format(Localizer.Translate("{0} is excluded item."), item.Name)
+                        progressForm.ProjectItemName = String.Format(Messages.Translate("{0} is excluded item."), item.Name)
                     End If
                 End If
             Catch ex As Exception

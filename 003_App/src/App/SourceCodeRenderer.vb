@@ -142,7 +142,7 @@ Namespace App
 
             Try
 
-                Call FormatCommand.Logger2.Enter2(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
+                Call FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
 
                 Dim SaveintLineNumber As Integer, blnFoundStaticFunction As Boolean
                 Dim intLineNumber As Integer
@@ -238,7 +238,7 @@ Namespace App
                         If IsFunctionBlockLine(m_strTextLine, buf) Then
                             ' buf starts empty and stays so unless text follows the last closer.
                             If buf = "" Then
-                                objRender = RenderText(StrDup(FormatCommand.Preferences.CommentSpacing, StringTable.ReadString(465)), m_fnt)
+                                objRender = RenderText(StrDup(FormatCommand.Options.CommentSpacing, StringTable.ReadString(465)), m_fnt)
                             End If
                             m_strTextLine = ""
                         Else
@@ -317,7 +317,7 @@ Namespace App
 
             Try
 
-                Call FormatCommand.Logger2.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+                Call FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
 
                 colItems = New ArrayList
                 strBanner = ""
@@ -334,7 +334,7 @@ Namespace App
                     ' Only Opening lines take their wrapped text; for every other kind strLine
                     ' stays empty here.
                     If kind = Defaults.MarkupKind.Opening Then
-                        strLine = FormatCommand.WrapText(text, FormatCommand.Preferences.WrapWidth, Defaults.MarkupKind.Text2)
+                        strLine = FormatCommand.WrapText(text, FormatCommand.Options.WrapWidth, Defaults.MarkupKind.Text2)
                     End If
 
                     m_fnt = GetStyle3(CType(3, enFonts))
@@ -468,7 +468,7 @@ Namespace App
                     ' With collapsing disabled, the first item that is not EndOfItems decides.
                     ' EndOfInput ends the call after only the line number and divider have been
                     ' drawn.
-                    If Not FormatCommand.Preferences.CollapseSettings.Enabled Then
+                    If Not FormatCommand.Options.CollapseSettings.Enabled Then
                         intIndex = -1
                         Do While True
                             q = FetchNextItem(colItems, intIndex)
@@ -497,7 +497,7 @@ Namespace App
 
                         ' Foreground, Background and Bold of this item are overwritten for each
                         ' part before its style is built.
-                        objFontItem = FormatCommand.Preferences.PrintPreviewSettings.CurrentFontItems.Font(CType(61, enFonts))
+                        objFontItem = FormatCommand.Options.PrintPreviewSettings.CurrentFontItems.Font(CType(61, enFonts))
 
                         If ShouldHideOutline(mOutLine) Then
                             strPart = strLine.Replace(StringTable.ReadString(3272), "").Trim()
@@ -515,7 +515,7 @@ Namespace App
                                     .Bold = blnBold
                                 End With
 
-                                m_fnt = GetStyle4(objFontItem, FormatCommand.Preferences.PrintPreviewSettings.ColorMode)
+                                m_fnt = GetStyle4(objFontItem, FormatCommand.Options.PrintPreviewSettings.ColorMode)
                                 If m_fnt Is Nothing Then
                                     m_fnt = GetStyle3(CType(3, enFonts))
                                 End If
@@ -527,10 +527,10 @@ Namespace App
                                 If intPart = 0 Then
                                     strIndent = ""
                                     If mLocalRenderSourceCode.CurrentIndentLevel > 0 Then
-                                        If IndentContext.FindDominantIndent() > FormatCommand.Preferences.TabSize Then
+                                        If IndentContext.FindDominantIndent() > FormatCommand.Options.TabSize Then
                                             strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * IndentContext.FindDominantIndent())
                                         Else
-                                            strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * FormatCommand.Preferences.TabSize)
+                                            strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * FormatCommand.Options.TabSize)
                                         End If
                                     End If
 
@@ -714,10 +714,10 @@ Namespace App
 
                                         ' Folder and path are joined with exactly one
                                         ' StringTable.ReadString(1236) between them.
-                                        If FormatCommand.Preferences.PrintOptions.ImageFolder.EndsWith(StringTable.ReadString(1236)) Then
-                                            strImagePath = FormatCommand.Preferences.PrintOptions.ImageFolder & strImagePath
+                                        If FormatCommand.Options.PrintOptions.ImageFolder.EndsWith(StringTable.ReadString(1236)) Then
+                                            strImagePath = FormatCommand.Options.PrintOptions.ImageFolder & strImagePath
                                         Else
-                                            strImagePath = FormatCommand.Preferences.PrintOptions.ImageFolder & StringTable.ReadString(1236) & strImagePath
+                                            strImagePath = FormatCommand.Options.PrintOptions.ImageFolder & StringTable.ReadString(1236) & strImagePath
                                         End If
 
                                         ' Missing files are skipped without notice. Pending code
@@ -726,7 +726,7 @@ Namespace App
                                             mLocalRenderSourceCode.FinaliseSourceCodeLines()
                                             ' Any other setting leaves alignment at its zero
                                             ' default.
-                                            Select Case CInt(FormatCommand.Preferences.PrintOptions.ImageAlignment)
+                                            Select Case CInt(FormatCommand.Options.PrintOptions.ImageAlignment)
                                                 Case 2
                                                     alignment = CType(2, FlowAlignEnum)
                                                 Case 1
@@ -750,7 +750,7 @@ Namespace App
                                     ' A keyword gets style 23 and no index entry unless the
                                     ' current return-value title is one of these two strings.
                                     ' Every other identifier is indexed.
-                                    If FormatCommand.TextMatcher.IsKeyword(q.Title, kind) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(1239) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(71017) Then
+                                    If FormatCommand.Settings.IsKeyword(q.Title, kind) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(1239) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(71017) Then
                                         m_fnt = GetStyle3(CType(23, enFonts))
                                         objRender = RenderText(q.Title, m_fnt)
                                     Else

@@ -184,7 +184,7 @@ Friend Class RenderBasic
     FormatCommand.CurrentPage = firstLine
 
     lineText = ""
-    fontItem = FormatCommand.Preferences.PrintPreviewSettings.CustomFontItems.Font(CType(61, enFonts))
+    fontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(CType(61, enFonts))
 
     ' The progress range is lastLine - firstLine. If lastLine is below firstLine, the For loop
     ' runs no times.
@@ -201,7 +201,7 @@ Friend Class RenderBasic
       ' segment restarts at 0 on every line and counts the pieces the parser returns for it. The
       ' loop ends when TryGetLineInfo returns False.
       Do While parser.TryGetLineInfo(lineNumber, segment, column, lineText, lineInfo, lineComment, isContinued)
-        Me.mStyle = GetStyle4(fontItem, FormatCommand.Preferences.PrintPreviewSettings.ColorMode)
+        Me.mStyle = GetStyle4(fontItem, FormatCommand.Options.PrintPreviewSettings.ColorMode)
         If Me.mStyle Is Nothing Then
           ' Falls back to font 3 when font item 61 has no style in the current color mode.
           Me.mStyle = GetStyle3(CType(3, enFonts))
@@ -248,7 +248,7 @@ Friend Class RenderBasic
 
     Try
 
-      FormatCommand.Logger2.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+      FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
 
       rendered = Nothing
 
@@ -273,7 +273,7 @@ Friend Class RenderBasic
 
       If items Is Nothing Then
 
-        FormatCommand.Logger2.ShowMessage(String.Format(StringTable.ReadString(72888), chars))
+        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(72888), chars))
 
         ' Moving position to the end of the array is what lets a caller's parse-and-render loop,
         ' such as the IfStatement branch, stop when parsing produced no items.

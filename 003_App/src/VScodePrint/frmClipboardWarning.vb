@@ -18,11 +18,11 @@ Public Class frmClipboardWarning
 	End Sub
 	
 	Private Sub frmClipboardWarning_Shown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.Shown
-		FormatCommand.Localizer.ApplyCulture(FormatCommand.SymbolKind.Dialog, Me, True)
+		FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.Dialog, Me, True)
 		LblProductVersion.Text = FormatCommand.StatusMessage
 		
 		' Like treats the table string as a wildcard pattern.
-		If FormatCommand.Culture.Version2 Like StringTable.ReadString(40780) Then
+		If FormatCommand.CultureSettings.Version2 Like StringTable.ReadString(40780) Then
 			Me.Height = 310
 		Else
 			Me.Height = 360
@@ -34,7 +34,7 @@ Public Class frmClipboardWarning
 	''' </summary>
 	Private Sub cmdAbort_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdAbort.Click
 		If ChkSupressWarning.Checked Then
-			FormatCommand.Preferences.CollapseSettings.ClipboardWarning = True
+			FormatCommand.Options.CollapseSettings.ClipboardWarning = True
 		End If
 		' Esc also lands here, since this button is the form's CancelButton.
 		DialogResult = Windows.Forms.DialogResult.Cancel
@@ -42,7 +42,7 @@ Public Class frmClipboardWarning
 	
 	Private Sub cmdContinue_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdContinue.Click
 		If ChkSupressWarning.Checked Then
-			FormatCommand.Preferences.CollapseSettings.ClipboardWarning = True
+			FormatCommand.Options.CollapseSettings.ClipboardWarning = True
 		End If
 		DialogResult = Windows.Forms.DialogResult.OK
 	End Sub
