@@ -8,13 +8,13 @@ Partial Friend Class AboutBox
     Private Sub AboutBox_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         Dim retVal As Boolean
-        retVal = FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.ChildFormName, Me, True)
+        retVal = FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ChildFormName, Me, True)
 
         ' Set after ApplyCulture, so this text is the last one written.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
 
         ' Like with no wildcard characters matches the whole string only.
-        If FormatCommand.CultureSettings.Version2 Like "vbProjectForm" Then
+        If FormatCommand.CultureSettings.LanguageSuffix Like "vbProjectForm" Then
             Me.Height = 310
         Else
             Me.Height = 350

@@ -170,7 +170,7 @@ Friend Class AboutForm
         Dim sName As String
         ' Culture is applied before the texts below are set, so these assignments override
         ' anything it loads for these controls.
-        Dim Way As Boolean = FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.About, Me, True)
+        Dim Way As Boolean = FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.About, Me, True)
         sName = FormatCommand.Options.FormInput.RegName
         Me.ProductVersionLabel.Text = FormatCommand.StatusMessage
 
@@ -182,7 +182,7 @@ Friend Class AboutForm
             Me.RegistrationCode.Text = FormatCommand.Options.FormInput.RegCode
             Me.UpgradeCode.Text = FormatCommand.Options.FormInput.RegUpgradeCode
         Else
-            Me.LicensedTo.Text = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.About, "csUnRegistered")
+            Me.LicensedTo.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.About, "csUnRegistered")
             ' When unregistered, the code box shows the same unregistered text as the name box.
             Me.RegistrationCode.Text = Me.LicensedTo.Text
             Me.UpgradeCode.Text = ""

@@ -363,48 +363,48 @@ Friend Class AddInCommandBars
             Me.cbcCodeWindowVSCodePrintMenus = Me.AddTopMenu(cbcCodeWindowMenu, strCaption, StringTable.ReadString(8289), 1)
 
             'Preview
-            Me.cbcCodeWindowPreviewMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(23347)), StringTable.ReadString(23362), 0, False)
+            Me.cbcCodeWindowPreviewMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(23347)), StringTable.ReadString(23362), 0, False)
             ' Context buttons share their parameters with the matching menu-bar buttons and differ
             ' only in the command prefix.
-            Me._ContextMenuPreviewCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(23446), False, 0)
-            Me._ContextMenuPreviewCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(23493), False, 0)
-            Me._ContextMenuPreviewCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(23538), False, 0)
-            Me._ContextMenuPreviewCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(23591), False, 0)
-            Me._ContextMenuPreviewCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(23640), False, 0)
-            Me._ContextMenuPreviewCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(23681), False, 0)
-            Me._ContextMenuPreviewCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22652)), StringTable.ReadString(23730), False, 0)
+            Me._ContextMenuPreviewCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(23446), False, 0)
+            Me._ContextMenuPreviewCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(23493), False, 0)
+            Me._ContextMenuPreviewCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(23538), False, 0)
+            Me._ContextMenuPreviewCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(23591), False, 0)
+            Me._ContextMenuPreviewCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(23640), False, 0)
+            Me._ContextMenuPreviewCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(23681), False, 0)
+            Me._ContextMenuPreviewCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPreviewMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22652)), StringTable.ReadString(23730), False, 0)
 
             'Print
-            Me.cbcCodeWindowPrintMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(23779)), StringTable.ReadString(23790), 0, False)
-            Me._ContextMenuPrintCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(23847), False, 0)
-            Me._ContextMenuPrintCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(23890), False, 0)
-            Me._ContextMenuPrintCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(23931), False, 0)
-            Me._ContextMenuPrintCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(23980), False, 0)
-            Me._ContextMenuPrintCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(24025), False, 0)
-            Me._ContextMenuPrintCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(24062), False, 0)
-            Me._ContextMenuPrintCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22652)), StringTable.ReadString(24107), False, 0)
+            Me.cbcCodeWindowPrintMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(23779)), StringTable.ReadString(23790), 0, False)
+            Me._ContextMenuPrintCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(23847), False, 0)
+            Me._ContextMenuPrintCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(23890), False, 0)
+            Me._ContextMenuPrintCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(23931), False, 0)
+            Me._ContextMenuPrintCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(23980), False, 0)
+            Me._ContextMenuPrintCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(24025), False, 0)
+            Me._ContextMenuPrintCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(24062), False, 0)
+            Me._ContextMenuPrintCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowPrintMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22652)), StringTable.ReadString(24107), False, 0)
 
             'Export
-            Me.cbcCodeWindowExportMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(24152)), StringTable.ReadString(24165), 0, False)
-            Me._ContextMenuExportCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(24224), False, 0)
-            Me._ContextMenuExportCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(24269), False, 0)
-            Me._ContextMenuExportCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(24312), False, 0)
-            Me._ContextMenuExportCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(24363), False, 0)
-            Me._ContextMenuExportCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(24410), False, 0)
-            Me._ContextMenuExportCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(24449), False, 0)
-            Me._ContextMenuExportCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22652)), StringTable.ReadString(24496), False, 0)
+            Me.cbcCodeWindowExportMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(24152)), StringTable.ReadString(24165), 0, False)
+            Me._ContextMenuExportCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(24224), False, 0)
+            Me._ContextMenuExportCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(24269), False, 0)
+            Me._ContextMenuExportCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(24312), False, 0)
+            Me._ContextMenuExportCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(24363), False, 0)
+            Me._ContextMenuExportCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(24410), False, 0)
+            Me._ContextMenuExportCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(24449), False, 0)
+            Me._ContextMenuExportCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowExportMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22652)), StringTable.ReadString(24496), False, 0)
 
             'Custom selection
-            Me._CustomSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(22957)), StringTable.ReadString(24543), True, 329)
+            Me._CustomSelectionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(22957)), StringTable.ReadString(24543), True, 329)
 
             'Smart format
-            Me.cbcCodeWindowSmartFormatMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(24598)), StringTable.ReadString(24621), 0, True)
-            Me._ContextMenuSmartFormatCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(24690), False, 0)
-            Me._ContextMenuSmartFormatCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(24745), False, 0)
-            Me._ContextMenuSmartFormatCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(24798), False, 0)
-            Me._ContextMenuSmartFormatCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(24859), False, 0)
-            Me._ContextMenuSmartFormatCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(24916), False, 0)
-            Me._ContextMenuSmartFormatCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(24965), False, 0)
+            Me.cbcCodeWindowSmartFormatMenu = Me.AddSubMenu(cbcCodeWindowVSCodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(24598)), StringTable.ReadString(24621), 0, True)
+            Me._ContextMenuSmartFormatCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(24690), False, 0)
+            Me._ContextMenuSmartFormatCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(24745), False, 0)
+            Me._ContextMenuSmartFormatCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(24798), False, 0)
+            Me._ContextMenuSmartFormatCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(24859), False, 0)
+            Me._ContextMenuSmartFormatCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(24916), False, 0)
+            Me._ContextMenuSmartFormatCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(23423), cbcCodeWindowSmartFormatMenu, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(24965), False, 0)
 
             ' Whole-solution and whole-project printing are never available from the code window.
             ' The two items stay listed but disabled, whatever IsPrintSupported says.
@@ -450,68 +450,68 @@ Friend Class AddInCommandBars
             Me.cbcVScodePrintMenus = Me.AddTopMenu(cbcThisMenu, strCaption, StringTable.ReadString(8289), System.Type.Missing)
 
             'Preview
-            Me.cbcMnuPreview = Me.AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(23347)), StringTable.ReadString(25051), 0, False)
-            Me._PreviewCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(23446), False, 0)
-            Me._PreviewCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(23493), False, 0)
-            Me._PreviewCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(23538), False, 0)
-            Me._PreviewCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(23591), False, 0)
-            Me._PreviewCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(23640), False, 0)
-            Me._PreviewCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(23681), False, 0)
-            Me._PreviewCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22652)), StringTable.ReadString(23730), False, 0)
+            Me.cbcMnuPreview = Me.AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(23347)), StringTable.ReadString(25051), 0, False)
+            Me._PreviewCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(23446), False, 0)
+            Me._PreviewCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(23493), False, 0)
+            Me._PreviewCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(23538), False, 0)
+            Me._PreviewCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(23591), False, 0)
+            Me._PreviewCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(23640), False, 0)
+            Me._PreviewCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(23681), False, 0)
+            Me._PreviewCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22652)), StringTable.ReadString(23730), False, 0)
             ' The details variants start a new group below the per-scope items and exist only on
             ' the menu bar.
-            Me._PreviewCurrentSolutionDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22869)), StringTable.ReadString(25107), True, 0)
-            Me._PreviewCurrentProjectDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.Translate(StringTable.ReadString(22914)), StringTable.ReadString(25168), False, 0)
+            Me._PreviewCurrentSolutionDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22869)), StringTable.ReadString(25107), True, 0)
+            Me._PreviewCurrentProjectDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPreview, FormatCommand.Messages.ResolveText(StringTable.ReadString(22914)), StringTable.ReadString(25168), False, 0)
 
             'Print
-            Me.cbcMnuPrint = Me.AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(23779)), StringTable.ReadString(23025), 0, False)
-            Me._PrintCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(23847), False, 0)
-            Me._PrintCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(23890), False, 0)
-            Me._PrintCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(23931), False, 0)
-            Me._PrintCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(23980), False, 0)
-            Me._PrintCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(24025), False, 0)
-            Me._PrintCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(24062), False, 0)
-            Me._PrintCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22652)), StringTable.ReadString(24107), False, 0)
-            Me._PrintCurrentSolutionDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22869)), StringTable.ReadString(25227), True, 0)
-            Me._PrintCurrentProjectDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.Translate(StringTable.ReadString(22914)), StringTable.ReadString(25284), False, 0)
+            Me.cbcMnuPrint = Me.AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(23779)), StringTable.ReadString(23025), 0, False)
+            Me._PrintCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(23847), False, 0)
+            Me._PrintCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(23890), False, 0)
+            Me._PrintCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(23931), False, 0)
+            Me._PrintCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(23980), False, 0)
+            Me._PrintCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(24025), False, 0)
+            Me._PrintCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(24062), False, 0)
+            Me._PrintCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22652)), StringTable.ReadString(24107), False, 0)
+            Me._PrintCurrentSolutionDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22869)), StringTable.ReadString(25227), True, 0)
+            Me._PrintCurrentProjectDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuPrint, FormatCommand.Messages.ResolveText(StringTable.ReadString(22914)), StringTable.ReadString(25284), False, 0)
 
             'Export
-            cbcMnuExport = AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(24152)), StringTable.ReadString(22988), 0, False)
-            Me._ExportCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(24224), False, 0)
-            Me._ExportCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(24269), False, 0)
-            Me._ExportCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(24312), False, 0)
-            Me._ExportCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(24363), False, 0)
-            Me._ExportCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(24410), False, 0)
-            Me._ExportCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(24449), False, 0)
-            Me._ExportCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22652)), StringTable.ReadString(24496), False, 0)
-            Me._ExportCurrentSolutionDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22869)), StringTable.ReadString(25339), True, 0)
-            Me._ExportCurrentProjectDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.Translate(StringTable.ReadString(22914)), StringTable.ReadString(25398), False, 0)
+            cbcMnuExport = AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(24152)), StringTable.ReadString(22988), 0, False)
+            Me._ExportCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(24224), False, 0)
+            Me._ExportCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(24269), False, 0)
+            Me._ExportCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(24312), False, 0)
+            Me._ExportCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(24363), False, 0)
+            Me._ExportCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(24410), False, 0)
+            Me._ExportCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(24449), False, 0)
+            Me._ExportCurrentSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22652)), StringTable.ReadString(24496), False, 0)
+            Me._ExportCurrentSolutionDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22869)), StringTable.ReadString(25339), True, 0)
+            Me._ExportCurrentProjectDetailsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuExport, FormatCommand.Messages.ResolveText(StringTable.ReadString(22914)), StringTable.ReadString(25398), False, 0)
 
             'Custom selection
-            Me._CustomSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(22957)), StringTable.ReadString(25455), True, 329)
+            Me._CustomSelectionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(22957)), StringTable.ReadString(25455), True, 329)
 
             'Smart format
-            Me.cbcMnuSmartFormat = Me.AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(24598)), StringTable.ReadString(25504), 0, True)
-            Me._SmartFormatCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.Translate(StringTable.ReadString(22621)), StringTable.ReadString(24690), False, 0)
-            Me._SmartFormatCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.Translate(StringTable.ReadString(22685)), StringTable.ReadString(24745), False, 0)
-            Me._SmartFormatCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.Translate(StringTable.ReadString(22714)), StringTable.ReadString(24798), False, 0)
-            Me._SmartFormatCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.Translate(StringTable.ReadString(22751)), StringTable.ReadString(24859), False, 0)
-            Me._SmartFormatCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.Translate(StringTable.ReadString(22784)), StringTable.ReadString(24916), False, 0)
-            Me._SmartFormatCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.Translate(StringTable.ReadString(22836)), StringTable.ReadString(24965), False, 0)
+            Me.cbcMnuSmartFormat = Me.AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(24598)), StringTable.ReadString(25504), 0, True)
+            Me._SmartFormatCurrentSolutionButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.ResolveText(StringTable.ReadString(22621)), StringTable.ReadString(24690), False, 0)
+            Me._SmartFormatCurrentProjectButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.ResolveText(StringTable.ReadString(22685)), StringTable.ReadString(24745), False, 0)
+            Me._SmartFormatCurrentProjectItemButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.ResolveText(StringTable.ReadString(22714)), StringTable.ReadString(24798), False, 0)
+            Me._SmartFormatCurrentNamespaceButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.ResolveText(StringTable.ReadString(22751)), StringTable.ReadString(24859), False, 0)
+            Me._SmartFormatCurrentClassButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.ResolveText(StringTable.ReadString(22784)), StringTable.ReadString(24916), False, 0)
+            Me._SmartFormatCurrentProcedureButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcMnuSmartFormat, FormatCommand.Messages.ResolveText(StringTable.ReadString(22836)), StringTable.ReadString(24965), False, 0)
 
             'Options, registration, help and about
-            Me._OptionsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(25551)), StringTable.ReadString(25566), True, 548)
+            Me._OptionsButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(25551)), StringTable.ReadString(25566), True, 548)
 
             ' Register and Buy now are added only while printing is unsupported. After a
             ' registration that enables printing, HandleCommand rebuilds the menus, and this
             ' branch then leaves both buttons out.
             If Not FormatCommand.IsPrintSupported Then
-                Me._RegisterButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(25599)), StringTable.ReadString(25616), False, -1)
-                Me._BuyNowButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(25651)), StringTable.ReadString(25664), True, 0)
+                Me._RegisterButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(25599)), StringTable.ReadString(25616), False, -1)
+                Me._BuyNowButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(25651)), StringTable.ReadString(25664), True, 0)
             End If
 
-            Me._HelpButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(25695)), StringTable.ReadString(25704), True, 983)
-            Me._AboutButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.Translate(StringTable.ReadString(25731)), StringTable.ReadString(25742), True, -1)
+            Me._HelpButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(25695)), StringTable.ReadString(25704), True, 983)
+            Me._AboutButton = Me.AddMenuButton(StringTable.ReadString(25090), cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(25731)), StringTable.ReadString(25742), True, -1)
 
             cbcVScodePrintMenus.Visible = True
 
@@ -694,7 +694,7 @@ Friend Class AddInCommandBars
             FormatCommand.Options2.LoadSettings()
             FormatCommand.ProcessMessages()
 
-            FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.OptionsForm, FormatCommand.Options2, True)
+            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, FormatCommand.Options2, True)
             FormatCommand.ProcessMessages()
 
             FormatCommand.Options2.PopulateControls(False)
@@ -839,7 +839,7 @@ Friend Class AddInCommandBars
 
             ' The configured culture is applied to this thread before any output is produced, so
             ' formatting follows it rather than the host's culture.
-            FormatCommand.CultureSettings.ApplyToThread()
+            FormatCommand.CultureSettings.ApplyUiCulture()
             oCulture = System.Threading.Thread.CurrentThread.CurrentCulture
             FormatCommand.PageHeight = 1
 

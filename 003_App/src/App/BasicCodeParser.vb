@@ -175,7 +175,7 @@ Friend Class BasicCodeParser
         Dim bCommentOnly As Boolean
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(70123), StringTable.ReadString(70150), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(70123), StringTable.ReadString(70150), "")
             bFirstPass = True
             sChar = ""
             nLeading = 0
@@ -297,18 +297,18 @@ Friend Class BasicCodeParser
                                 prevNode = CType(aItems(nLast - 1), FormatCommand.PrintNode)
                                 lastNode = CType(aItems(nLast), FormatCommand.PrintNode)
                                 sCombined = prevNode.Title & lastNode.Title & sb.ToString()
-                                If FormatCommand.Settings.IsMatch(sCombined, Defaults.MarkupKind.Operator) Then
+                                If FormatCommand.Settings.Find(sCombined, Defaults.MarkupKind.Operator) Then
                                     ' On a match, both earlier nodes are replaced by one Operator
                                     ' node. The word on its own never removes earlier nodes.
                                     aItems.RemoveRange(nLast - 1, 2)
                                     aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Operator, sCombined, bIsExpanded, mbLineContinued))
-                                ElseIf FormatCommand.Settings.IsMatch(sb.ToString(), Defaults.MarkupKind.Operator) Then
+                                ElseIf FormatCommand.Settings.Find(sb.ToString(), Defaults.MarkupKind.Operator) Then
                                     aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Operator, sb.ToString(), bIsExpanded, mbLineContinued))
                                 Else
                                     aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, sb.ToString(), bIsExpanded, mbLineContinued))
                                 End If
                             Else
-                                If FormatCommand.Settings.IsMatch(sb.ToString(), Defaults.MarkupKind.Operator) Then
+                                If FormatCommand.Settings.Find(sb.ToString(), Defaults.MarkupKind.Operator) Then
                                     aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Operator, sb.ToString(), bIsExpanded, mbLineContinued))
                                 Else
                                     aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, sb.ToString(), bIsExpanded, mbLineContinued))
@@ -549,7 +549,7 @@ Friend Class BasicCodeParser
         Dim sWord As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(70123), StringTable.ReadString(70150), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(70123), StringTable.ReadString(70150), "")
             bFirstPass = True
             sChar = ""
             nCount = 0

@@ -88,7 +88,7 @@ Friend Class BasicRenderer
         Dim arrAggregations() As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
 
             blnWriteBanner = True
             blnUseBanner = False
@@ -166,7 +166,7 @@ Friend Class BasicRenderer
         Dim strBannerText As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(72617), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(72617), "")
 
             strPrintText = ""
             strBannerText = ""
@@ -293,7 +293,7 @@ Friend Class BasicRenderer
         Dim strImagePath As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
 
             strBannerText = ""
             objRenderOptions = Nothing
@@ -749,7 +749,7 @@ Friend Class BasicRenderer
                             ' not indexed, unless the current title equals 1239 or 71017. In that
                             ' case, and in every other case, it is printed in font 22 and added to
                             ' the index.
-                            If FormatCommand.Settings.IsMatch(recItem.Title, Defaults.MarkupKind.Code) And mrecCurrentCID.Title <> StringTable.ReadString(1239) And mrecCurrentCID.Title <> StringTable.ReadString(71017) Then
+                            If FormatCommand.Settings.Find(recItem.Title, Defaults.MarkupKind.Code) And mrecCurrentCID.Title <> StringTable.ReadString(1239) And mrecCurrentCID.Title <> StringTable.ReadString(71017) Then
                                 mstlRestraintBaseStyles = GetStyle3(CType(23, enFonts))
                                 rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
                             Else

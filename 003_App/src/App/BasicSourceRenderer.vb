@@ -154,7 +154,7 @@ Friend Class BasicSourceRenderer
         Dim parts() As String
         Dim index As Integer
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(74526), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(74526), "")
             '
             isReplay = True
             suppressLineNumber = False
@@ -360,7 +360,7 @@ Friend Class BasicSourceRenderer
         Dim imageText As String
         Dim firstToken As String
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
             '
             tokens = New ArrayList
             bannerText = ""
@@ -888,7 +888,7 @@ Friend Class BasicSourceRenderer
                                     ' A known name gets style 23 and no index entry, except after
                                     ' a token equal to entry 1239 or 71017. Everything else gets
                                     ' style 22 and is indexed.
-                                    If FormatCommand.Settings.IsKnownName(node.Title, kind) _
+                                    If FormatCommand.Settings.Find(node.Title, kind) _
                                        And previousNode.Title <> StringTable.ReadString(1239) _
                                        And previousNode.Title <> StringTable.ReadString(71017) Then
                                         currentStyle = GetStyle3(CType(23, enFonts))

@@ -5,7 +5,7 @@ Partial Friend Class BuyNowDialog
     Dim licenseStatus As ValidationConstants.ResultCode
 
     Private Sub frmBuyNow_Shown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Shown
-        Call FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.ProductType, Me, True)
+        Call FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ProductType, Me, True)
         ' Set after ApplyCulture, so this text is the last one written.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
     End Sub

@@ -15,7 +15,7 @@ Partial Class CodeElementPrinter
         Dim location As String = ""
         Dim props As FormatCommand.ControlProperties = Nothing
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10545), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(10545), "")
             FormatCommand.ActiveProjectItem = Nothing
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Standard
             Me._renderSource = Nothing
@@ -26,14 +26,14 @@ Partial Class CodeElementPrinter
         Finally
             ' The root node's state is reset even when processing throws.
             Me.ResetNodeState(Me._nodeLocator.SolutionView.Nodes(0))
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
     End Sub
 
     Private Sub ProcessProject(ByVal project As Project, ByVal projectIndex As Integer, ByVal projectCount As Integer)
         Dim location As String = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10588), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(10588), "")
             Dim itemCount As Integer = 0
             Dim processItems As Boolean = True
             FormatCommand.CurrentProject = project
@@ -59,7 +59,7 @@ Partial Class CodeElementPrinter
                             Dim reader As StreamReader = New StreamReader(listFile)
                             Dim projectDir As String = FormatCommand.GetProjectDirectory(project)
                             Dim projectName As String = project.Name
-                            FormatCommand.Logger.ShowMessage(StringTable.ReadString(10709) & listFile & StringTable.ReadString(10782))
+                            FormatCommand.Logger.AppendLog(StringTable.ReadString(10709) & listFile & StringTable.ReadString(10782))
                             Dim content As String = reader.ReadToEnd()
                             reader.Close()
                             ' Each character of the separator string splits on its own. Adjacent
@@ -79,14 +79,14 @@ Partial Class CodeElementPrinter
                                     ' unchanged and ignores projectDir.
                                     filePath = Path.Combine(projectDir, filePath)
                                     If System.IO.File.Exists(filePath) Then
-                                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(10788) & filePath & StringTable.ReadString(10782))
+                                        FormatCommand.Logger.AppendLog(StringTable.ReadString(10788) & filePath & StringTable.ReadString(10782))
                                         ' Hashtable.Add throws on a key that is already present,
                                         ' so a path listed twice ends the loop. The general catch
                                         ' then shows a message, and the remaining lines are not
                                         ' read.
                                         Me._documentsByName.Add(filePath, filePath)
                                     Else
-                                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(10827) & filePath & StringTable.ReadString(10782))
+                                        FormatCommand.Logger.AppendLog(StringTable.ReadString(10827) & filePath & StringTable.ReadString(10782))
                                         Me._missingFiles.Add(filePath, filePath)
                                     End If
                                 Next
@@ -94,7 +94,7 @@ Partial Class CodeElementPrinter
                         End If
                     Catch exnotexist As System.IO.FileNotFoundException
                     Catch ex2 As Exception
-                        Dim result As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(10870)), ex2.Message), "", MsgBoxStyle.Exclamation)
+                        Dim result As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(10870)), ex2.Message), "", MsgBoxStyle.Exclamation)
                     End Try
                     ' Counting runs after the list-file errors are caught, so the progress bar is
                     ' set up even when the list could not be read.
@@ -127,7 +127,7 @@ Partial Class CodeElementPrinter
         Catch ex As Exception
             FormatCommand.LogError(ex, location)
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
             Me.Logger.UpdateProgress(FormatCommand.BorderSide.Projects, Me._operationCount, "")
         End Try
     End Sub

@@ -55,7 +55,7 @@ Partial Friend Class CodeElementPrinter
 
             ' It is paired with ExitScope in the Finally block, so the scope closes on every path,
             ' including the early Exit Sub and exceptions.
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10927), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(10927), "")
             strModuleName = ""
             blNoPrinting = False
             strprojectFileName = ""
@@ -75,11 +75,11 @@ Partial Friend Class CodeElementPrinter
                 FormatCommand.PrintPass = 1
                 ' The counter is reported before the increment, so progress shows the number of
                 ' items handled before this one.
-                Logger.ReportProgress(FormatCommand.BorderSide.Items, FormatCommand.ItemCounter, "")
+                Logger.UpdateProgress(FormatCommand.BorderSide.Items, FormatCommand.ItemCounter, "")
                 FormatCommand.ItemCounter += 1
                 blNoPrinting = False
 
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(10962), prjItem Is Nothing))
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(10962), prjItem Is Nothing))
                 ' The outline index is per file. Clearing it here stops outlines from the previous
                 ' item from matching line numbers in this one; LoadOutlines refills it before
                 ' printing.
@@ -145,7 +145,7 @@ Partial Friend Class CodeElementPrinter
 
                 If blNoPrinting = True Then
                     ' A skipped item only updates the status text; no document is created.
-                    Logger.StatusText = String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8076)), prjItem.Name)
+                    Logger.StatusMessage = String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8076)), prjItem.Name)
                 Else
                     If FormatCommand.GetItemKind(prjItem) = StringTable.ReadString(7376) Then
                         strExtension = System.IO.Path.GetExtension(FormatCommand.GetProjectItemFileName(prjItem)).ToUpper
@@ -158,7 +158,7 @@ Partial Friend Class CodeElementPrinter
                                 wndDocument = FormatCommand.OpenDocumentWindow(prjItem, blWindowWasOpen)
                             End If
                         Catch exOpen As Exception
-                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11617), FormatCommand.GetProjectItemFileName(prjItem), StringTable.ReadString(3822), exOpen.ToString))
+                            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(11617), FormatCommand.GetProjectItemFileName(prjItem), StringTable.ReadString(3822), exOpen.ToString))
                             Me.WriteLog(String.Format(StringTable.ReadString(11617), FormatCommand.GetProjectItemFileName(prjItem), StringTable.ReadString(3822), exOpen.ToString))
                             ' A failure to open the window skips this item entirely, including its
                             ' child items, instead of printing from an unopened document.
@@ -178,7 +178,7 @@ Partial Friend Class CodeElementPrinter
                             ' With no containing project the user is warned and nothing is printed
                             ' for this item or its children.
                             If FormatCommand.CurrentProject Is Nothing Then
-                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                 blError = True
                             Else
                                 FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -256,19 +256,19 @@ Partial Friend Class CodeElementPrinter
                                         End If
                                     End If
 
-                                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11676), prjItem.Name, FormatCommand.GetItemKind(prjItem)))
+                                    FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(11676), prjItem.Name, FormatCommand.GetItemKind(prjItem)))
 
                                     If FormatCommand.IsTextFile(prjItem) = True Then
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
-                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11857), prjItem.Name))
+                                            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(11857), prjItem.Name))
                                             ' This is the one-argument overload, not a recursive
                                             ' call to this method.
                                             PrintProjectItem(prjItem)
@@ -280,7 +280,7 @@ Partial Friend Class CodeElementPrinter
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             ' DirectCast needs S1PrintDocument to derive from
                                             ' C1PrintDocument; otherwise it throws
                                             ' InvalidCastException, which the outer handler logs.
@@ -290,7 +290,7 @@ Partial Friend Class CodeElementPrinter
                                             ' The reference is dropped once the document is added,
                                             ' so the next item must build a new one.
                                             _printDocument = Nothing
-                                            Logger.PrintingCaption = ""
+                                            Logger.CurrentStatus = ""
                                             WriteLog(StringTable.ReadString(10067))
                                         End If
 
@@ -298,13 +298,13 @@ Partial Friend Class CodeElementPrinter
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
-                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11924), prjItem.Name))
+                                            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(11924), prjItem.Name))
                                             ' The anchor is added before any content so that it
                                             ' marks the start of the file. The plain-text branch
                                             ' adds none.
@@ -314,11 +314,11 @@ Partial Friend Class CodeElementPrinter
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
-                                            Logger.PrintingCaption = ""
+                                            Logger.CurrentStatus = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
                                         End If
 
@@ -326,7 +326,7 @@ Partial Friend Class CodeElementPrinter
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
@@ -336,14 +336,14 @@ Partial Friend Class CodeElementPrinter
                                             ' list before printing; the text and CSS branches do
                                             ' not.
                                             _projectItemMembers.Build(prjItem, _nodeLocator, Logger)
-                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(11979), prjItem.Name))
+                                            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(11979), prjItem.Name))
                                             AddProjectItemAnchor(_printDocument, prjItem)
                                             PrintCodeFile(prjItem)
                                             FormatCommand.PrintItemLines = False
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             ' C++ files pass False, so they ignore the
                                             ' StartOnNewPage preference that the other branches
@@ -351,41 +351,41 @@ Partial Friend Class CodeElementPrinter
                                             AddDocument(_printDocument, False)
                                             _printDocument = Nothing
                                             Me.WriteLog(StringTable.ReadString(10067))
-                                            Logger.PrintingCaption = ""
+                                            Logger.CurrentStatus = ""
                                         End If
 
                                     ElseIf FormatCommand.IsJavaScriptFile(prjItem) = True Then
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
                                             _projectItemMembers.Build(prjItem, _nodeLocator, Logger)
-                                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(12034), prjItem.Name))
+                                            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(12034), prjItem.Name))
                                             AddProjectItemAnchor(_printDocument, prjItem)
                                             PrintProjectItem2(prjItem)
                                             FormatCommand.PrintItemLines = False
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
-                                            Logger.PrintingCaption = ""
+                                            Logger.CurrentStatus = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
                                         End If
 
                                     ElseIf FormatCommand.IsSupportedLanguage(prjItem) = True Then
-                                        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(12097), prjItem.Name))
+                                        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(12097), prjItem.Name))
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                             blError = True
                                         Else
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
@@ -397,24 +397,24 @@ Partial Friend Class CodeElementPrinter
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
-                                            Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Me.WriteLog(StringTable.ReadString(10067))
-                                            Logger.PrintingCaption = ""
+                                            Logger.CurrentStatus = ""
                                         End If
 
                                     Else
                                         strFilePath = FormatCommand.GetProjectItemFileName(prjItem)
                                         If System.IO.File.Exists(strFilePath) = True Then
                                             Try
-                                                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(12184), prjItem.Name))
+                                                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(12184), prjItem.Name))
                                                 ' With no code model, or with no code elements, no
                                                 ' document is added for the file. Only a zero count
                                                 ' leaves no log entry.
                                                 If prjItem.FileCodeModel Is Nothing Then
-                                                    Logger.StatusText = String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(12261)), prjItem.Name)
+                                                    Logger.StatusMessage = String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12261)), prjItem.Name)
                                                     Me.WriteLog(String.Format(StringTable.ReadString(12270), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), strError)
                                                 Else
                                                     objCodeElements = prjItem.FileCodeModel.CodeElements
@@ -425,13 +425,13 @@ Partial Friend Class CodeElementPrinter
                                                             FormatCommand.ActiveProjectItem = prjItem
                                                             FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                                             If FormatCommand.CurrentProject Is Nothing Then
-                                                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                                                Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                                                 blError = True
                                                             Else
                                                                 FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                                                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
                                                                 AddProjectItemAnchor(_printDocument, prjItem)
-                                                                Logger.CurrentItemName = FormatCommand.ActiveProjectItem.Name
+                                                                Logger.ProjectItemText = FormatCommand.ActiveProjectItem.Name
 
                                                                 If FormatCommand.Options.CollapseSettings.PrintReadme = False And prjItem.Name.ToLower.Contains(StringTable.ReadString(7453)) = True Then
                                                                     ' Returning here skips everything after it: the line
@@ -447,7 +447,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' print.
                                                                 If prjItem.SubProject IsNot Nothing Then
                                                                     Try
-                                                                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(12563))
+                                                                        FormatCommand.Logger.AppendLog(StringTable.ReadString(12563))
                                                                         Me.ProcessProject(prjItem.SubProject, 1, 1)
                                                                     Catch exProject As Exception
                                                                     End Try
@@ -527,11 +527,11 @@ Partial Friend Class CodeElementPrinter
                                                                 AddWatermark(_printDocument)
                                                                 AddReservedNotice(_printDocument)
                                                                 DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                                                Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                                                Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                                                 AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
                                                                 _printDocument = Nothing
-                                                                Logger.PrintingCaption = ""
-                                                                Logger.EndProgress(FormatCommand.BorderSide.Lines)
+                                                                Logger.CurrentStatus = ""
+                                                                Logger.HideProgressBars(FormatCommand.BorderSide.Lines)
                                                                 FormatCommand.PrintItemLines = False
 
                                                                 ' A preview started during the loop also suppresses
@@ -548,9 +548,9 @@ Partial Friend Class CodeElementPrinter
                                                                         AddProjectItemAnchor(objSummaryDocument, prjItem)
                                                                         ApplyPrinterSettings(objSummaryDocument)
                                                                         Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_pageState.CreateSummary(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
-                                                                        Logger.PrintingCaption = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                                                        Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                                                         _multiDocument2.AddDocument(objSummaryDocument, False)
-                                                                        Logger.PrintingCaption = ""
+                                                                        Logger.CurrentStatus = ""
                                                                     End If
                                                                 End If
                                                             End If
@@ -564,7 +564,7 @@ Partial Friend Class CodeElementPrinter
                                             ' When the file is missing on disk, a heading and the
                                             ' missing path are rendered in place of the code.
                                             LoadFontStyle(BelveNex.PrintPreview.enFonts.Heading1)
-                                            Dim roTitle As RenderObject = Me.CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
+                                            Dim roTitle As RenderObject = Me.CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                                             UpdateClosedOutline()
                                             Dim roFile As RenderObject = Me.CreateRenderObject(String.Format(StringTable.ReadString(12721), strFilePath), _previewStyle)
                                             UpdateClosedOutline()
@@ -589,7 +589,7 @@ Partial Friend Class CodeElementPrinter
                                     Else
                                         prjOrg = FormatCommand.GetContainingProject(prjItem)
                                         If prjOrg Is Nothing Then
-                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                            Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                         Else
                                             If prjItem.ProjectItems IsNot Nothing Then
                                                 If prjItem.ProjectItems.Count > 0 Then
@@ -613,7 +613,7 @@ Partial Friend Class CodeElementPrinter
                             Else
                                 prjParent = FormatCommand.GetContainingProject(prjItem)
                                 If prjParent Is Nothing Then
-                                    Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                                    Dim vsMsgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                                 Else
                                     If prjItem.ProjectItems IsNot Nothing Then
                                         If prjItem.ProjectItems.Count > 0 Then
@@ -637,7 +637,7 @@ Partial Friend Class CodeElementPrinter
             ' item.
             FormatCommand.LogError(ex, strError)
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
     End Sub
 #End Region

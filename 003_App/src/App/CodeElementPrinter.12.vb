@@ -33,14 +33,14 @@ Partial Class CodeElementPrinter
             Dim projectDefaults As Defaults
             Dim result As String
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
 
             Dim CodeFilePath As String = ""
             Dim CodeText As String = "" '原始代码
             Dim projItemsMembers As New ArrayList()
             Dim s1RenderSource As String = ""
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Standard
             FormatCommand.AutoFreeMemoryStage = 1
@@ -57,7 +57,7 @@ Partial Class CodeElementPrinter
             ' A Nothing item only shows a message. The Finally block still closes the logger
             ' scope.
             If SelectedProjectItem Is Nothing Then
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(12777))
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(12777))
             Else
                 result = ""
                 Dim hasProccessedSuccess As Boolean = True
@@ -66,7 +66,7 @@ Partial Class CodeElementPrinter
                 FormatCommand.ActiveProjectItem = SelectedProjectItem
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                 If FormatCommand.CurrentProject Is Nothing Then
-                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                 Else
 
                     FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -132,7 +132,7 @@ Partial Class CodeElementPrinter
                                     vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _pageCursor, collapseRegions, _lineTokens)
 
                             If i Mod 10 = 0 Then
-                                Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8455)), i, sourceLines.Length))
+                                Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8455)), i, sourceLines.Length))
                                 Logger.UpdateProgress(FormatCommand.BorderSide.RenderSourceCodeInfo, i, "")
                             End If
 
@@ -149,7 +149,7 @@ Partial Class CodeElementPrinter
                         Call LoadFontStyle(CType(1, enFonts))
                         ' Each render object is followed by UpdateClosedOutline, and this order is
                         ' kept for both the title and the path entry.
-                        CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
+                        CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                         UpdateClosedOutline()
                         ' The file path is inserted into the format string so the output names the
                         ' missing file.
@@ -167,7 +167,7 @@ Partial Class CodeElementPrinter
             ' failed.
             FormatCommand.LogError(ex, METHOD_NAME)
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
 
 
@@ -196,14 +196,14 @@ Partial Class CodeElementPrinter
             Dim projectDefaults As Defaults
             Dim result As String
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
 
             Dim CodeFilePath As String = ""
             Dim CodeText As String = "" '原始代码
             Dim projItemsMembers As New ArrayList()
             Dim s1RenderSource As String = ""
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Standard
             FormatCommand.AutoFreeMemoryStage = 1
@@ -216,7 +216,7 @@ Partial Class CodeElementPrinter
             _renderSource.ProcessingMarkupLanguage = True
 
             If SelectedProjectItem Is Nothing Then
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(12777))
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(12777))
             Else
                 result = ""
                 Dim hasProccessedSuccess As Boolean = True
@@ -225,7 +225,7 @@ Partial Class CodeElementPrinter
                 FormatCommand.ActiveProjectItem = SelectedProjectItem
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                 If FormatCommand.CurrentProject Is Nothing Then
-                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                    Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                 Else
 
                     FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -294,7 +294,7 @@ Partial Class CodeElementPrinter
                                 ' call. If charIndex moves by more than one per call, updates can
                                 ' be sparse.
                                 If charIndex Mod 10 = 0 Then
-                                    Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(12863)), charIndex, mLen))
+                                    Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12863)), charIndex, mLen))
                                     Logger.UpdateProgress(FormatCommand.BorderSide.RenderSourceCodeInfo, charIndex, "")
                                 End If
 
@@ -306,7 +306,7 @@ Partial Class CodeElementPrinter
                         Else
 
                             Call LoadFontStyle(CType(1, enFonts))
-                            Dim titleObj As C1.C1Preview.RenderObject = CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
+                            Dim titleObj As C1.C1Preview.RenderObject = CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                             UpdateClosedOutline()
                             ' The file path is inserted into the format string so the output names
                             ' the missing file.
@@ -323,7 +323,7 @@ Partial Class CodeElementPrinter
         Catch ex As Exception
             FormatCommand.LogError(ex, METHOD_NAME)
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
 
 

@@ -12,14 +12,14 @@ Partial Friend Class CodeElementPrinter
         Dim strProc As String = ""
         Try
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
 
             Dim bChecked As Boolean, oDefaults As Defaults, strFileName As String = "", strAllText As String = ""
             Dim list As ArrayList = New ArrayList, n As Integer
             Dim sr As System.IO.StreamReader
             Dim strPrompt As String = ""
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12728), "")
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Program
             FormatCommand.LanguageMode = 1
@@ -30,7 +30,7 @@ Partial Friend Class CodeElementPrinter
             _renderSource.ProcessingMarkupLanguage = False
 
             If (itm Is Nothing) Then
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(12777))
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(12777))
             Else
 
                 Dim strType As String = "", BLANK As Boolean = True
@@ -40,7 +40,7 @@ Partial Friend Class CodeElementPrinter
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
 
                 If (FormatCommand.CurrentProject Is Nothing) Then
-                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString, FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                 Else
 
                     FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -122,7 +122,7 @@ Partial Friend Class CodeElementPrinter
                                     _anchorMap.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.PageHeight, arySubLine(y) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _pageCursor, bMenu, _lineTokens)
 
                                     If (y Mod 10 = 0) Then
-                                        Logger.UpdateProgress(FormatCommand.BorderSide.CurrentFunction, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(12890)), strFunction.Length, y, arySubLine.Length))
+                                        Logger.UpdateProgress(FormatCommand.BorderSide.CurrentFunction, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12890)), strFunction.Length, y, arySubLine.Length))
                                     End If
 
                                     FormatCommand.Options.LineNumbering.OutInnerText = False
@@ -143,7 +143,7 @@ Partial Friend Class CodeElementPrinter
                                 ' Progress is refreshed only every tenth line (n = 0, 10, 20, ...)
                                 ' to limit UI updates on large files.
                                 If (n Mod 10 = 0) Then
-                                    Logger.UpdateProgress(FormatCommand.BorderSide.CurrentFunction, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8455)), n, aryCode.Length))
+                                    Logger.UpdateProgress(FormatCommand.BorderSide.CurrentFunction, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8455)), n, aryCode.Length))
                                     Logger.UpdateProgress(FormatCommand.BorderSide.Output, n, "")
                                 End If
                             End If
@@ -169,7 +169,7 @@ Partial Friend Class CodeElementPrinter
 
                         Dim ro As C1.C1Preview.RenderObject
 
-                        ro = CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
+                        ro = CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
 
                         UpdateClosedOutline()
 
@@ -187,7 +187,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.LogError(ex, strProc)
 
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
     End Sub
 

@@ -29,7 +29,7 @@ Namespace App
 
             Dim lsErrorInfo As String = ""
             Try
-                Call FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12899), "")
+                Call FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12899), "")
 
                 Dim lShowPreview As Boolean = False
                 Dim lsTempfile As String = ""
@@ -39,7 +39,7 @@ Namespace App
                 Dim lsTitle As String = ""
                 Dim lsUserDocName As String = ""
 
-                Call FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12899), "")
+                Call FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12899), "")
 
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Template
                 FormatCommand.NumberOfPreviewPages = 1
@@ -50,7 +50,7 @@ Namespace App
                 FormatCommand.ProgressCounter = FormatCommand.ProgressCounter + 1
 
                 If pProjectItem Is Nothing Then
-                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(12777))
+                    FormatCommand.Logger.AppendLog(StringTable.ReadString(12777))
 
                     Exit Sub
                 End If
@@ -62,7 +62,7 @@ Namespace App
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
 
                 If FormatCommand.CurrentProject Is Nothing Then
-                    Call FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                    Call FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                     Exit Sub
                 End If
 
@@ -183,7 +183,7 @@ Namespace App
                                 ' lLineStart is a character offset, not a line count, so this
                                 ' update runs only when a step happens to land exactly on a
                                 ' multiple of 50.
-                                Logger.UpdateProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(12863)), lLineStart, lRowCount))
+                                Logger.UpdateProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12863)), lLineStart, lRowCount))
                                 Logger.UpdateProgress(FormatCommand.BorderSide.Detail, lLineStart, "")
                             End If
 
@@ -202,7 +202,7 @@ Namespace App
                 Else
                     ' -- Load file error --
                     Call LoadFontStyle(enFonts.cgFontName)
-                    CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
+                    CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                     Call UpdateClosedOutline()
 
                     ' lsTempfile holds the path that was looked up, so the message names the file
@@ -216,7 +216,7 @@ Namespace App
                 ' scope on every path, including each Exit Sub.
                 Call FormatCommand.LogError(ex, lsErrorInfo)
             Finally
-                Call FormatCommand.Logger.ExitScope()
+                Call FormatCommand.Logger.Reset()
             End Try
         End Sub
 
@@ -228,12 +228,12 @@ Namespace App
             Dim lsErrorInfo As String = ""
 
             Try
-                Call FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
+                Call FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
 
                 Dim lsTempfile As String = ""
                 Dim lsString As String = ""
 
-                Call FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
+                Call FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
 
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Template
                 FormatCommand.NumberOfPreviewPages = 1
@@ -242,7 +242,7 @@ Namespace App
                 FormatCommand.ProgressCounter = FormatCommand.ProgressCounter + 1
 
                 If pProjectItem Is Nothing Then
-                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(12777))
+                    FormatCommand.Logger.AppendLog(StringTable.ReadString(12777))
 
                     Exit Sub
                 End If
@@ -253,7 +253,7 @@ Namespace App
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
 
                 If FormatCommand.CurrentProject Is Nothing Then
-                    Call FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
+                    Call FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)), MsgBoxStyle.Exclamation)
                     Exit Sub
                 End If
 
@@ -313,7 +313,7 @@ Namespace App
                             ' Show progress
                             FormatCommand.PageHeight = FormatCommand.PageHeight + 1
                             If lIntCount Mod 10 = 0 Then ' mỗi 10 dòng mới show thông tin progess ra để tăng hiệu suất.
-                                Logger.UpdateProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(12863)), lIntCount, lLines.Length))
+                                Logger.UpdateProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12863)), lIntCount, lLines.Length))
                                 Logger.UpdateProgress(FormatCommand.BorderSide.Detail, lIntCount, "")
                             End If
 
@@ -326,7 +326,7 @@ Namespace App
                         Logger.ShowProgressBars(FormatCommand.BorderSide.Detail)
                     Else
                         Call LoadFontStyle(enFonts.cgFontName)
-                        CreateRenderObject(FormatCommand.Messages.Translate(StringTable.ReadString(12712)), _previewStyle)
+                        CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                         Call UpdateClosedOutline()
 
                         CreateRenderObject(String.Format(StringTable.ReadString(12721), lsTempfile), _previewStyle)
@@ -339,7 +339,7 @@ Namespace App
                 ' Errors are logged and not rethrown, so the caller always sees a normal return.
                 Call FormatCommand.LogError(ex, lsErrorInfo)
             Finally
-                Call FormatCommand.Logger.ExitScope()
+                Call FormatCommand.Logger.Reset()
             End Try
         End Sub
 

@@ -24,7 +24,7 @@ Partial Friend Class CodeElementPrinter
         Dim fp As FormatCommand.ControlProperties = node.Tag
         Try
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(12962), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12962), "")
 
             Dim tier As Tier = _nodeLocator.SolutionView.GetNodeTier(node)
 
@@ -71,7 +71,7 @@ Partial Friend Class CodeElementPrinter
 
                             AddReservedNotice(print_doc)
 
-                            Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
                             _multiDocument2.AddDocument(print_doc, False)
 
@@ -138,7 +138,7 @@ Partial Friend Class CodeElementPrinter
                         ' With no containing project only a message is shown; the children stay
                         ' unmarked and are visited by the recursion at the end.
                         If FormatCommand.CurrentProject Is Nothing Then
-                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
 
                         Else
                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -167,7 +167,7 @@ Partial Friend Class CodeElementPrinter
                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
 
                         If FormatCommand.CurrentProject Is Nothing Then
-                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                         Else
                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
 
@@ -232,7 +232,7 @@ Partial Friend Class CodeElementPrinter
 
                             AddReservedNotice(_printDocument)
 
-                            Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
                             _multiDocument2.AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Grouping.GroupDocuments)
 
@@ -252,7 +252,7 @@ Partial Friend Class CodeElementPrinter
 
         Finally
             ' Runs on every exit path, so each Enter2 is always paired with ExitScope.
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
 
 
@@ -268,7 +268,7 @@ Partial Friend Class CodeElementPrinter
         Dim node As TreeNode
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13230), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13230), "")
             node = _nodeLocator.GetRootNode()
 
             ' With no root node nothing is printed; only a warning is shown.
@@ -286,7 +286,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.LogError(ex, methodName)
 
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
     End Sub
 
@@ -296,7 +296,7 @@ Partial Friend Class CodeElementPrinter
         Dim builder As ProjectReportBuilder
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13413), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13413), "")
 
             builder = New ProjectReportBuilder()
 
@@ -333,7 +333,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.LogError(ex, methodName)
 
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
     End Sub
 

@@ -15,7 +15,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
     Private Sub AddReservedNotice(ByVal objPageSetup As S1PrintDocument)
         Dim strParam As String = ""
         Dim ra As New RenderArea()
-        FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13456), "")
+        FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13456), "")
 
         Try
 
@@ -47,9 +47,9 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                 tbl.Width = StringTable.ReadString(13570)
 
                 tbl.Cells(0, 0).RenderObject =
-                    New RenderText(FormatCommand.Messages.Translate(StringTable.ReadString(13579)), stTitle)
+                    New RenderText(FormatCommand.Messages.ResolveText(StringTable.ReadString(13579)), stTitle)
                 tbl.Cells(1, 0).RenderObject =
-                    New RenderText(FormatCommand.Messages.Translate(StringTable.ReadString(13588)), stFullname)
+                    New RenderText(FormatCommand.Messages.ResolveText(StringTable.ReadString(13588)), stFullname)
                 ' Row 2 is left blank as a spacer between the text rows.
                 tbl.Cells(2, 0).RenderObject = New RenderText("", stFullname)
                 tbl.Cells(3, 0).RenderObject = New RenderText(StringTable.ReadString(13597), stFullname)
@@ -75,7 +75,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         Catch ex As Exception
 
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
 
 
@@ -86,7 +86,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         Dim strParam As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13654), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13654), "")
             Dim ra As New RenderArea()
             Dim WaterImg As New RenderImage
 
@@ -114,7 +114,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         Catch ex As Exception
             FormatCommand.LogError(ex, strParam)
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
     End Sub
 
@@ -156,7 +156,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         Dim objNodeInfo As FormatCommand.ControlProperties
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13827), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13827), "")
             objNodeInfo = objNode.Tag
             'Clear the node's anchor and selection
             objNodeInfo.objAnchor = Nothing
@@ -176,7 +176,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
             FormatCommand.LogError(ex, strParam)
 
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
 
         End Try
 
@@ -231,7 +231,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         Dim strParam As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13862), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13862), "")
             Dim objItemNode As TreeNode = Nothing
             Dim objNodeInfo As FormatCommand.ControlProperties = Nothing
             Dim bOpened As Boolean = False
@@ -272,10 +272,10 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                         Dim objCopyNode As TreeNode = _nodeLocator.FindNodeByName(_nodeLocator.CopyTree.Nodes(0), strName)
                         objCopyNode.Tag = objNodeInfo
                     Else
-                        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(13917), strName))
+                        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(13917), strName))
                     End If
                 Else
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(13917), strName))
+                    FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(13917), strName))
                 End If
             End If
         Catch ex As Exception
@@ -288,7 +288,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         Dim strParam As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13862), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13862), "")
             Dim objItemNode As TreeNode = Nothing
             Dim objNodeInfo As FormatCommand.ControlProperties = Nothing
             Dim bOpened As Boolean = False
@@ -322,10 +322,10 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                         Dim objCopyNode As TreeNode = _nodeLocator.FindNodeByName(_nodeLocator.CopyTree.Nodes(0), strName)
                         objCopyNode.Tag = objNodeInfo
                     Else
-                        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(13917), strName))
+                        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(13917), strName))
                     End If
                 Else
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(13917), strName))
+                    FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(13917), strName))
                 End If
             End If
         Catch ex As Exception

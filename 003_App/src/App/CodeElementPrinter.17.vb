@@ -14,7 +14,7 @@ Partial Friend Class CodeElementPrinter
         ' Every exception is caught and dropped, so a failure keeps any changes made up to that
         ' point and the caller is never told.
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(13970), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13970), "")
 
             Dim i_node As TreeNode = Nothing
 
@@ -56,7 +56,7 @@ Partial Friend Class CodeElementPrinter
             Else
                 ' When no node is found, only a message is shown and the document is left as it
                 ' is.
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(14031), ProjName))
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(14031), ProjName))
             End If
 
         Catch exc As Exception
@@ -67,7 +67,7 @@ Partial Friend Class CodeElementPrinter
         Dim Strtmp As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(14098), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(14098), "")
 
             Dim i_node As TreeNode = Nothing
 
@@ -97,7 +97,7 @@ Partial Friend Class CodeElementPrinter
                 Dim i_node1 As TreeNode = _nodeLocator.FindNodeByProject(_nodeLocator.CopyTree.Nodes(0), cprj)
                 i_node1.Tag = rStyleName         ' Tree1
             Else
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(14151), ProjName))
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(14151), ProjName))
             End If
 
         Catch exc As Exception
@@ -108,7 +108,7 @@ Partial Friend Class CodeElementPrinter
         Dim Strtmp As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(14210), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(14210), "")
 
             Dim anch As C1Anchor = Nothing
             Dim i_node As TreeNode = Nothing
@@ -137,7 +137,7 @@ Partial Friend Class CodeElementPrinter
                 Dim i_node1 As TreeNode = _nodeLocator.FindNodeBySolution(_nodeLocator.CopyTree.Nodes(0), CSolution)
                 i_node1.Tag = rStyleName         ' Tree1
             Else
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(14261), ItemName))
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(14261), ItemName))
             End If
 
         Catch exc As Exception

@@ -18,11 +18,11 @@ Partial Friend Class CodeElementPrinter
         sMsg = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(1524), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(1524), "")
             With document
 
                 'Cerco di assegnare la stampante
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(1559) & Trim(FormatCommand.Options.Printer.SystemPrinter), True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(1559) & Trim(FormatCommand.Options.Printer.SystemPrinter), True)
                 Try
                     .Printer = Trim(FormatCommand.Options.Printer.SystemPrinter)
                 Catch ex As Exception
@@ -56,15 +56,15 @@ Partial Friend Class CodeElementPrinter
                             .PageLayout.PageSettings.Height = New C1.C1Preview.Unit(P.Height / 100, C1.C1Preview.UnitTypeEnum.Inch)
                             .PageLayout.PageSettings.Width = New C1.C1Preview.Unit(P.Width / 100, C1.C1Preview.UnitTypeEnum.Inch)
 
-                            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(1595), P.Height, P.Width), True)
+                            FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1595), P.Height, P.Width), True)
                         Else
                             Try
-                                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(1714), P.PaperName), True)
+                                FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1714), P.PaperName), True)
                                 .PaperKind = FormatCommand.Options.PageLayout2.PaperKind
-                                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(1753), .PaperKind.ToString), True)
+                                FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1753), .PaperKind.ToString), True)
                             Catch ex As Exception
 
-                                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(1820), ex.ToString))
+                                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(1820), ex.ToString))
 
                                 ' If the saved paper kind cannot be assigned, Letter is used
                                 ' instead.
@@ -78,21 +78,21 @@ Partial Friend Class CodeElementPrinter
                 Next
 
                 If Not f Then
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.PageLayout2.PaperKind, .Printer), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.PageLayout2.PaperKind, .Printer), True)
                 End If
 
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(2036), .PaperKind.ToString, _
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(2036), .PaperKind.ToString, _
                                         .PageLayout.PageSettings.Height, .PageLayout.PageSettings.Width), True)
 
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(2135) & CInt(FormatCommand.Options.PageLayout2.Orientation), True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2135) & CInt(FormatCommand.Options.PageLayout2.Orientation), True)
 
                 ' Any orientation other than Landscape gives portrait.
                 .Landscape = (FormatCommand.Options.PageLayout2.Orientation = FormatCommand.MeasureUnit.Landscape)
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(2164), .Landscape), True)
+                FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2164), .Landscape), True)
 
                 ControlPaper = FormatCommand.Options.PageLayout2.Margins.Unit
 
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(2189) & FormatCommand.Options.PageLayout2.Margins.Top & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2189) & FormatCommand.Options.PageLayout2.Margins.Top & ControlPaper, True)
 
                 Try
 
@@ -105,11 +105,11 @@ Partial Friend Class CodeElementPrinter
                         document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Top), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.PageLayout2.Margins.Top & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.PageLayout2.Margins.Top & ControlPaper, ex.ToString), True)
                     document.MarginTop = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(2314) & FormatCommand.Options.PageLayout2.Margins.Bottom & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2314) & FormatCommand.Options.PageLayout2.Margins.Bottom & ControlPaper, True)
 
                 Try
 
@@ -119,11 +119,11 @@ Partial Friend Class CodeElementPrinter
                         document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Bottom), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.PageLayout2.Margins.Bottom & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.PageLayout2.Margins.Bottom & ControlPaper, ex.ToString), True)
                     document.MarginBottom = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(2446) & FormatCommand.Options.PageLayout2.Margins.Left & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2446) & FormatCommand.Options.PageLayout2.Margins.Left & ControlPaper, True)
                 Try
 
                     If ControlPaper = StringTable.ReadString(2214) Then
@@ -133,11 +133,11 @@ Partial Friend Class CodeElementPrinter
                         document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Left), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.PageLayout2.Margins.Left & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.PageLayout2.Margins.Left & ControlPaper, ex.ToString), True)
                     document.MarginLeft = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(2570) & FormatCommand.Options.PageLayout2.Margins.Right & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2570) & FormatCommand.Options.PageLayout2.Margins.Right & ControlPaper, True)
 
                 Try
 
@@ -148,7 +148,7 @@ Partial Friend Class CodeElementPrinter
                     End If
                 Catch ex As Exception
                     document.MarginRight = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.PageLayout2.Margins.Right & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.PageLayout2.Margins.Right & ControlPaper, ex.ToString), True)
                 End Try
 
                 ' This must run before Reserved is set, because the next line reads
@@ -158,7 +158,7 @@ Partial Friend Class CodeElementPrinter
                 ' Reserved is True exactly when printing is not supported.
                 document.Reserved = Not FormatCommand.IsPrintSupported
 
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(2698))
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(2698))
             End With
 
         Catch ex As ArithmeticException
@@ -246,7 +246,7 @@ Partial Friend Class CodeElementPrinter
     Private Sub CountEnabledNodes(parentNode As TreeNode, ByRef enabledCount As Integer) 'Controllo gestione della TreeView
         Dim c = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(2760), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(2760), "")
             ' A Tag that is not ControlProperties, or is Nothing, throws. The exception is logged
             ' and that node's children are not counted.
             Dim Node As FormatCommand.ControlProperties = CType(parentNode.Tag, FormatCommand.ControlProperties)

@@ -18,8 +18,8 @@ Partial Friend Class CodeElementPrinter
         Dim ErrorMsg As String = ""
         Dim columnStyle As Style
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(1077), "")
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3314), ""))
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(1077), "")
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3314), ""))
 
             _printDocument = doc
             _renderSource = sourceCode
@@ -50,31 +50,31 @@ Partial Friend Class CodeElementPrinter
                 End If
             End With
 
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3359), ""))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3359), ""))
 
             _bookmarkMap = New BasicRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3416), ""))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3416), ""))
 
             _bodyWriter = New BasicSourceRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3473), ""))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3473), ""))
 
             _anchorMap = New SourceCodeRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3534), ""))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3534), ""))
 
             _configurationStore = New PreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3587), ""))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3587), ""))
 
             _appendixWriter = New RenderBasic(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3664), ""))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3664), ""))
 
             _chunkRenderer = New CssPreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(3717), ""))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3717), ""))
 
             _closingWriter = New RenderTextBuilder(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
 
@@ -178,7 +178,7 @@ Partial Friend Class CodeElementPrinter
         Dim ErrorMsg As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3777), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(3777), "")
             '-------------------------------------------------------------------------------------------------------------
             If searchNode IsNot Nothing Then
                 With searchNode
@@ -209,11 +209,11 @@ Partial Friend Class CodeElementPrinter
         Return rvalue
     End Function
     Friend Sub GeneratePages(ByVal scope As FormatCommand.ScopeKind, ByVal loader As SolutionTreeLoader)
-        _progressTextFormat = FormatCommand.Messages.Translate(StringTable.ReadString(3827))
+        _progressTextFormat = FormatCommand.Messages.ResolveText(StringTable.ReadString(3827))
 
         Dim ErrorMsg As String = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
             FormatCommand.Options.CollapseSettings.Mode = FormatCommand.PrintTag.Print
             RunPrintPreview(scope, loader, True)
 

@@ -20,7 +20,7 @@ Partial Friend Class CodeElementPrinter
     ''' </summary>
     Friend Sub RunPrintPreview(ByVal scope As FormatCommand.ScopeKind, treeLoader As SolutionTreeLoader, ByVal keepOpen As Boolean)
 
-        _progressTextFormat = FormatCommand.Messages.Translate(StringTable.ReadString(3827))
+        _progressTextFormat = FormatCommand.Messages.ResolveText(StringTable.ReadString(3827))
 
         Dim l_tpPrintObj As FormatCommand.PrintTag
         Dim l_DTEActive As Project
@@ -37,8 +37,8 @@ Partial Friend Class CodeElementPrinter
         ' shared FormatCommand flags, clears _isPrinting, releases _lineTokens and closes the
         ' windows in _documentCollection, even when nothing was printed.
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(3849))
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.AppendLog(StringTable.ReadString(3849))
 
             ' An Unsupported target stops the run before any form or document is created.
             If FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.Unsupported Then
@@ -56,7 +56,7 @@ Partial Friend Class CodeElementPrinter
             ' to NoAction.
             If (FormatCommand.IsPreviewing) Then
                 FormatCommand.ProjectSettings = FormatCommand.Corner.NoAction
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(4149))
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(4149))
                 Cursor.Current = Cursors.Default
                 WriteLog(StringTable.ReadString(3836), StringTable.ReadString(4228))
                 Exit Sub
@@ -86,7 +86,7 @@ Partial Friend Class CodeElementPrinter
 
             l_failed = False
 
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(4540))
+            FormatCommand.Logger.AppendLog(StringTable.ReadString(4540))
 
             ' Create objects for preview forms
             Logger = New ProgressForm
@@ -111,7 +111,7 @@ Partial Friend Class CodeElementPrinter
             _footerDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
             ApplyPrinterSettings(_footerDocument)
 
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(4567))
+            FormatCommand.Logger.AppendLog(StringTable.ReadString(4567))
             FormatCommand.IsPrinting = False
             ' Page, line and column counters start at 1 for each run. Language and project are
             ' reset so the first printed item sets them.
@@ -162,7 +162,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' A fresh parser is created per run and released in Finally.
                 _lineTokens = New CodeWindowRtfParser
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(4672))
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(4672))
 
                 Select Case l_tpPrintObj
                     Case FormatCommand.PrintTag.ActiveProject
@@ -215,7 +215,7 @@ Partial Friend Class CodeElementPrinter
                                     l_DTEActive = FormatCommand.GetContainingProject(FormatCommand.Dte.ActiveDocument.ProjectItem)
 
                                     If (l_DTEActive Is Nothing) Then
-                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.Dte.ActiveDocument.ProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind).ToString(), FormatCommand.GetLanguageFromName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind)), MsgBoxStyle.Exclamation)
+                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.Dte.ActiveDocument.ProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind).ToString(), FormatCommand.GetLanguageFromName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind)), MsgBoxStyle.Exclamation)
                                         l_failed = True
                                     Else
                                         Dim l_builder As ProjectReportBuilder
@@ -228,7 +228,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
                                         l_builder.BuildProjectReport(l_DTEActive, _printDocument, _nodeLocator)
 
-                                        Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                        Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                         l_progress = StringTable.ReadString(5211)
                                         _multiDocument2.AddDocument(_printDocument, False)
 
@@ -307,7 +307,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5877)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5877)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -316,7 +316,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5959), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             ' ActiveSolution is taken from the item's own project
@@ -367,7 +367,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(6265)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(6265)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -375,7 +375,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6274), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6365), FormatCommand.ActiveProjectItem.Name, FormatCommand.CurrentProject.Name))
@@ -402,7 +402,7 @@ Partial Friend Class CodeElementPrinter
                         End If
 
                     Case FormatCommand.PrintTag.SelectedElement
-                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(6515))
+                        FormatCommand.Logger.AppendLog(StringTable.ReadString(6515))
                         Dim l_doc As Document = Nothing
                         Try
                             l_doc = FormatCommand.Dte.ActiveDocument
@@ -424,7 +424,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(6658)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(6658)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -432,7 +432,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6274), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind).ToString(), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -475,7 +475,7 @@ Partial Friend Class CodeElementPrinter
                                         Dim l_pattern As String = ""
                                         If FormatCommand.MatchesExcludePattern(l_fileName, l_pattern) Then
                                             WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(5695), FormatCommand.ActiveProjectItem.Name, l_pattern))
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(6919)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(6919)), FormatCommand.ActiveProjectItem.Name, l_pattern), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         End If
                                     End If
@@ -483,7 +483,7 @@ Partial Friend Class CodeElementPrinter
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(6274), FormatCommand.ActiveProjectItem.Name))
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                                         If FormatCommand.CurrentProject Is Nothing Then
-                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
+                                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString()), MsgBoxStyle.Exclamation)
                                             l_failed = True
                                         Else
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
@@ -602,13 +602,13 @@ Partial Friend Class CodeElementPrinter
                                     If l_reason.Length > 0 Then
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(7872), l_item.Name, l_reason))
                                         l_failed = True
-                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(7949)), l_item.Name, l_reason), MsgBoxStyle.Exclamation)
+                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(7949)), l_item.Name, l_reason), MsgBoxStyle.Exclamation)
                                     Else
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(7958), l_item.Name, l_matchedPattern))
-                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8067)), l_item.Name, l_matchedPattern), MsgBoxStyle.Exclamation)
+                                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8067)), l_item.Name, l_matchedPattern), MsgBoxStyle.Exclamation)
                                         l_failed = True
                                     End If
-                                    Logger.StatusMessage = String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8076)), l_item.Name)
+                                    Logger.StatusMessage = String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8076)), l_item.Name)
                                 Else
                                     PrintProjectItem(l_item, True)
                                 End If
@@ -694,7 +694,7 @@ Partial Friend Class CodeElementPrinter
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Summary
                             objPrintDoc.Body.Children.Add(_pageState.CreateSummary(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
 
-                            Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                            Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                             _multiDocument2.AddDocument(objPrintDoc, False)
 
                         End If
@@ -713,7 +713,7 @@ Partial Friend Class CodeElementPrinter
                     l_report = New ReportBuilder
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Cover
                     If (l_report.BuildReport(_headerDocument)) Then
-                        Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                        Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
                         ' l_report_create records this so the TOC can be placed after it.
                         _multiDocument2.AddDocument(_headerDocument, 0, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
@@ -730,7 +730,7 @@ Partial Friend Class CodeElementPrinter
                            FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.NoContentsSummary Then
 
                         Else
-                            Logger.StartProgress(FormatCommand.BorderSide.Contents, 0, FormatCommand.Messages.Translate(StringTable.ReadString(8280)))
+                            Logger.StartProgress(FormatCommand.BorderSide.Contents, 0, FormatCommand.Messages.ResolveText(StringTable.ReadString(8280)))
                             If FormatCommand.Options.TocSettings.Enabled Then
                                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
                                 Dim l_tp As TocBuilder
@@ -749,7 +749,7 @@ Partial Friend Class CodeElementPrinter
                                 ' of the copied one.
                                 l_tp.BuildToc(_multiDocument2, _footerDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
 
-                                Logger.CurrentStatus = FormatCommand.Messages.Translate(StringTable.ReadString(5202))
+                                Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                 ' The TOC goes in at index 1 when a cover was inserted at index 0,
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.

@@ -51,7 +51,7 @@ Partial Friend Class CodeElementPrinter
         Dim CurrentElement As EnvDTE.CodeElement
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
             ThisLine = ""
             StartRowIndex = 0
             EndRowIndex = 0
@@ -64,7 +64,7 @@ Partial Friend Class CodeElementPrinter
                 FormatCommand.ActiveProjectItem = SelectedCodeElement.ProjectItem
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                 If FormatCommand.CurrentProject Is Nothing Then
-                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString), MsgBoxStyle.Exclamation)
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.ActiveProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.ActiveProjectItem.Kind), FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem).ToString), MsgBoxStyle.Exclamation)
                     ' Without a containing project nothing is printed; the message is the only
                     ' result.
                     ProjectMissing = True
@@ -86,7 +86,7 @@ Partial Friend Class CodeElementPrinter
                 ElseIf FormatCommand.ActiveProjectItem IsNot Nothing Then
                     ' An unrecognised language leaves FileLanguage at its default, so no printer
                     ' below matches and lines are walked but not written.
-                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8347)), FormatCommand.GetProjectItemFileName(FormatCommand.ActiveProjectItem)), "", MsgBoxStyle.Critical)
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8347)), FormatCommand.GetProjectItemFileName(FormatCommand.ActiveProjectItem)), "", MsgBoxStyle.Critical)
                 End If
 
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Source
@@ -128,7 +128,7 @@ Partial Friend Class CodeElementPrinter
                         End If
                     End If
                 Catch ex As Exception
-                    FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(8404), ex.ToString))
+                    FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(8404), ex.ToString))
                 End Try
 
                 FormatCommand.PageHeight = StartLine
@@ -177,7 +177,7 @@ Partial Friend Class CodeElementPrinter
                     ' Progress is reported every tenth line; LineOffset starts at 1, so the first
                     ' report comes on the tenth pass.
                     If LineOffset Mod 10 = 0 Then
-                        Logger.ReportProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(8455)), LineOffset, SelectedCodeElementLine))
+                        Logger.UpdateProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8455)), LineOffset, SelectedCodeElementLine))
                     End If
                     LineOffset = LineOffset + 1
                     ' An outline applies only to the line it is keyed by; every other line gets
@@ -261,7 +261,7 @@ Partial Friend Class CodeElementPrinter
                                     End If
                                     If PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty Then
                                         FormatCommand.MemberLevel = 1
-                                        Logger.BeginBlock(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, SelectedCodeElementFontColor.Name)
+                                        Logger.StartProgress(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, SelectedCodeElementFontColor.Name)
                                         Me.WriteLog(String.Format(StringTable.ReadString(8469), SelectedCodeElementFontColor.Name))
                                     End If
                             End Select
@@ -355,7 +355,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' Closes the logger's member block for function and property elements.
                 If TypeOf SelectedCodeElement Is EnvDTE.CodeFunction Or TypeOf SelectedCodeElement Is EnvDTE.CodeProperty Then
-                    Logger.EndBlock(FormatCommand.BorderSide.Member)
+                    Logger.HideProgressBars(FormatCommand.BorderSide.Member)
                 End If
             End If
 

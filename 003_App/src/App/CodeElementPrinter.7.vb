@@ -18,7 +18,7 @@ Partial Friend Class CodeElementPrinter
 		Dim sErrorSource As String = ""
 
 		Try
-			FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
+			FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
 
 			Dim iBufferId As Integer = -1
 			Dim iSelectionLine As Integer = 0
@@ -147,7 +147,7 @@ Partial Friend Class CodeElementPrinter
 
 		Dim bHasErrorOrAlert As Boolean = False
 		Try
-			FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(8680), "")
+			FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(8680), "")
 
 			Dim pCodeElement As CodeElement = Nothing
 			If pTextSelection Is Nothing = True Then
@@ -174,14 +174,14 @@ Partial Friend Class CodeElementPrinter
 			ElseIf pProjectItem.FileCodeModel Is Nothing Then
 
 				FormatCommand.ShowMessage(String.Format( _
-					FormatCommand.Messages.Translate(StringTable.ReadString(9503)), _
+					FormatCommand.Messages.ResolveText(StringTable.ReadString(9503)), _
 						pProjectItem.Name, FormatCommand.GetLanguageDisplayName(pProjectItem.Kind), _
 						FormatCommand.GetItemLanguage(pProjectItem).ToString()), _
 				  MsgBoxStyle.Exclamation)
 				bHasErrorOrAlert = True
 
 			Else
-				FormatCommand.Logger.ShowMessage(StringTable.ReadString(9512))
+				FormatCommand.Logger.AppendLog(StringTable.ReadString(9512))
 
 				Dim pCodeElements As Collection = CollectElementsAtSelection()
 				Try
@@ -227,7 +227,7 @@ Partial Friend Class CodeElementPrinter
 					bHasErrorOrAlert = True
 
 				Else
-					FormatCommand.Logger.ShowMessage(StringTable.ReadString(9607))
+					FormatCommand.Logger.AppendLog(StringTable.ReadString(9607))
 					PrintCodeElement(pCodeElement, True)
 				End If
 			End If
@@ -236,7 +236,7 @@ Partial Friend Class CodeElementPrinter
 
 		Finally
 			' Runs on every path so each Enter2 call is matched by an exit.
-			Call FormatCommand.Logger.ExitScope()
+			Call FormatCommand.Logger.Reset()
 
 		End Try
 		' Assigned after the Try block, so an exception returns the value held when it was thrown.
@@ -255,7 +255,7 @@ Partial Friend Class CodeElementPrinter
 		Dim sCodeElementText As String = ""
 		Dim bHasErrorOrAlert As Boolean = False
 		Try
-			FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(9634), "")
+			FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(9634), "")
 
 			If pTextSelection Is Nothing = True Then
 				If Logger IsNot Nothing Then
@@ -282,7 +282,7 @@ Partial Friend Class CodeElementPrinter
 
 				ElseIf pProjectItem.FileCodeModel Is Nothing Then
 					FormatCommand.ShowMessage(String.Format( _
-					FormatCommand.Messages.Translate(StringTable.ReadString(9972)), _
+					FormatCommand.Messages.ResolveText(StringTable.ReadString(9972)), _
 						 pProjectItem.Name, _
 					  FormatCommand.GetLanguageDisplayName(pProjectItem.Kind), _
 					  FormatCommand.GetItemLanguage(pProjectItem).ToString()), MsgBoxStyle.Exclamation)
@@ -324,7 +324,7 @@ Partial Friend Class CodeElementPrinter
 			FormatCommand.LogError(oException, sErrorSource)
 
 		Finally
-			Call FormatCommand.Logger.ExitScope()
+			Call FormatCommand.Logger.Reset()
 
 		End Try
 

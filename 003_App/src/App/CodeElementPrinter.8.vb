@@ -20,7 +20,7 @@ Partial Friend Class CodeElementPrinter
 
       ' ExitScope in the Finally block matches this call, so the scope closes on every path,
       ' including exceptions.
-      FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10076), "")
+      FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(10076), "")
 
       Dim element As EnvDTE.CodeElement = Nothing
       result = False
@@ -49,7 +49,7 @@ Partial Friend Class CodeElementPrinter
 
       ElseIf item.FileCodeModel Is Nothing Then
 
-        Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(10273)), item.Name, FormatCommand.GetLanguageDisplayName(item.Kind), FormatCommand.GetItemLanguage(item).ToString()), MsgBoxStyle.Exclamation)
+        Dim answer As MsgBoxResult = FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(10273)), item.Name, FormatCommand.GetLanguageDisplayName(item.Kind), FormatCommand.GetItemLanguage(item).ToString()), MsgBoxStyle.Exclamation)
 
         result = True
 
@@ -123,7 +123,7 @@ Partial Friend Class CodeElementPrinter
     Catch ex As Exception
       FormatCommand.LogError(ex, errorContext)
     Finally
-      FormatCommand.Logger.ExitScope()
+      FormatCommand.Logger.Reset()
     End Try
 
     Return result

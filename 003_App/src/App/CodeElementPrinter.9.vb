@@ -24,7 +24,7 @@ Partial Friend Class CodeElementPrinter
             Dim nStartingLineNumber As Integer
             Dim nEndingLineNumber As Integer
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(10455), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(10455), "")
 
             sSourceCode = ""
             PrintSelection = False
@@ -473,7 +473,7 @@ Partial Friend Class CodeElementPrinter
                 ' Otherwise nothing is rendered and the function returns False.
                 _multiDocument2.AddDocument(_printDocument, False)
 
-                Logger.EndProgress(FormatCommand.BorderSide.Main)
+                Logger.HideProgressBars(FormatCommand.BorderSide.Main)
 
             End If
 
@@ -485,7 +485,7 @@ Partial Friend Class CodeElementPrinter
 
         Finally
             ' This runs on every path and closes the scope opened by Enter2 at the start.
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
 
         End Try
 

@@ -187,7 +187,7 @@ Partial Friend Class CodeElementPrinter
         retObject = New C1.C1Preview.RenderEmpty
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(1275), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(1275), "")
             If Not FormatCommand.IsPreviewing Then
                 retObject = Me._renderSource.AppendText(sText, Me._previewStyle)
             End If
@@ -211,7 +211,7 @@ Partial Friend Class CodeElementPrinter
         retObject = New C1.C1Preview.RenderEmpty
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(1242), StringTable.ReadString(1275), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(1275), "")
             ' Under Option Compare Text, a Nothing string also equals "", so Nothing takes this
             ' branch too.
             If sText = "" Then

@@ -83,7 +83,7 @@ Friend Class CodeWindowRtfParser
         Dim nLevel As Integer
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75027), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75027), "")
             nBegin = 0
             nEnd = rtf.Length
             nPos = [next]
@@ -124,7 +124,7 @@ Friend Class CodeWindowRtfParser
         Dim nEnd As Integer
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75073), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75073), "")
             nEnd = rtf.Length
             nPos = [next]
             ' Starts at level 1 because the caller is already inside one open group. The matching
@@ -156,7 +156,7 @@ Friend Class CodeWindowRtfParser
         Dim nEnd As Integer
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75108), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75108), "")
             ' Starts two characters back so the scan includes the "\'" that the base parser
             ' already consumed before calling here.
             nStart = [next] - 2
@@ -419,7 +419,7 @@ Friend Class CodeWindowRtfParser
 
     Friend Function GetLine(ByVal nLine As Integer) As VScodePrint.clsLine
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75661), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75661), "")
             ' Line numbers are 1-based. Out-of-range numbers return Nothing.
             If nLine - 1 >= 0 And nLine - 1 < moTokens.Lines.Count Then
                 Return CType(moTokens.Lines.Item(nLine - 1), VScodePrint.clsLine)
@@ -436,7 +436,7 @@ Friend Class CodeWindowRtfParser
         Dim oToken As VScodePrint.clsLineToken
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75676), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75676), "")
             If nLine - 1 >= 0 And nLine - 1 < moTokens.Lines.Count Then
                 oLine = CType(moTokens.Lines.Item(nLine - 1), VScodePrint.clsLine)
                 ' Uses the first token's leading spaces, not the line's own count.
@@ -455,7 +455,7 @@ Friend Class CodeWindowRtfParser
 
     Friend Function GetLineToken(ByVal oLine As VScodePrint.clsLine, ByVal nIndex As Integer) As VScodePrint.clsLineToken
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75725), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75725), "")
             ' Lines with no content and no leading spaces have no usable tokens. An index past the
             ' end also returns Nothing.
             If oLine.HasContent OrElse oLine.LeadingSpaces > 0 Then
@@ -475,7 +475,7 @@ Friend Class CodeWindowRtfParser
         Dim sColor As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75750), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75750), "")
             If moStyleTable.Contains(oToken.BackgroundColor) Then
                 sColor = moStyleTable.GetColor(oToken.BackgroundColor).ToString()
                 ' One specific colour string is swapped for another before it is returned. Tokens
@@ -492,7 +492,7 @@ Friend Class CodeWindowRtfParser
 
     Friend Function GetLineText(ByVal oToken As VScodePrint.clsLineToken) As String
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75839), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75839), "")
             If oToken.HasContent OrElse oToken.LeadingSpaces > 0 Then
                 Return oToken.GetContent(True, Column)
             End If
@@ -508,7 +508,7 @@ Friend Class CodeWindowRtfParser
         Dim sColor As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
             sColor = System.Drawing.Color.Black.ToString()
             For Each oToken As VScodePrint.clsLineToken In oLine.LineTokens
                 If oToken.HasContent OrElse oToken.LeadingSpaces > 0 Then
@@ -531,7 +531,7 @@ Friend Class CodeWindowRtfParser
         Dim oLine As VScodePrint.clsLine
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
             oLine = GetLine(nLine)
             sColor = System.Drawing.Color.Black.ToString()
             If oLine IsNot Nothing Then
@@ -546,7 +546,7 @@ Friend Class CodeWindowRtfParser
 
     Friend Function GetForegroundColorName(ByVal oToken As VScodePrint.clsLineToken) As String
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
             If moStyleTable.Contains(oToken.ForegroundColor) Then
                 Return moStyleTable.GetColor(oToken.ForegroundColor).ToString()
             End If
@@ -562,7 +562,7 @@ Friend Class CodeWindowRtfParser
         Dim oToken As VScodePrint.clsLineToken
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75933), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75933), "")
             oLine = GetLine(nLine)
             If oLine Is Nothing Then
                 Return False
@@ -588,7 +588,7 @@ Friend Class CodeWindowRtfParser
         Dim oLine As VScodePrint.clsLine
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(75966), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75966), "")
             ' Walks backward from nLine to the nearest line with content and takes its connection
             ' type. If there is none, the initial value of 1 is returned.
             While True
@@ -625,7 +625,7 @@ Friend Class CodeWindowRtfParser
         Dim nPrevIndent As Integer
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76025), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(76025), "")
             While True
                 oLine = GetLine(nLine)
                 If oLine Is Nothing Then
@@ -680,7 +680,7 @@ Friend Class CodeWindowRtfParser
 
         bResult = True
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
             If FormatCommand.GetItemKind(oItem) = StringTable.GetString2(7376) Then
                 If FormatCommand.IsBasicFile(oItem) Then
                     nTabSize = FormatCommand.Options.VBTabSize
@@ -751,7 +751,7 @@ Friend Class CodeWindowRtfParser
                     oSelection.Copy()
                     sText = oSelection.Text
                     sRtf = ""
-                    If Not VScodePrint.clsClipboard.GetRtf(sRtf) Then FormatCommand.Logger.ShowMessage(String.Format(StringTable.GetString2(76142)))
+                    If Not VScodePrint.clsClipboard.GetRtf(sRtf) Then FormatCommand.Logger.AppendLog(String.Format(StringTable.GetString2(76142)))
                     oSelection.Cancel()
                     If nAttempts > 10 Then
                         Exit While
@@ -802,7 +802,7 @@ Friend Class CodeWindowRtfParser
 
     Friend Sub ParseRtfText(ByVal rtf As String)
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
             mnBraceLevel = 0
             moStyleTable = New ColorTable()
             If moPreferences Is Nothing Then
@@ -846,7 +846,7 @@ Friend Class CodeWindowRtfParser
         Dim c As Char
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76171), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(76171), "")
 
             Select Case controlWord
                 Case "ansicpg"
@@ -926,7 +926,7 @@ Friend Class CodeWindowRtfParser
 
     Friend Sub SetLineConnectionType(ByVal nLine As Integer, ByVal nType As STP.LineConnectionType)
         Try
-            FormatCommand.Logger.Enter2(StringTable.GetString2(74988), StringTable.GetString2(76268), "")
+            FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(76268), "")
             If nLine - 1 >= 0 And nLine - 1 < moTokens.Lines.Count Then
                 Dim oLine As VScodePrint.clsLine = CType(moTokens.Lines.Item(nLine - 1), VScodePrint.clsLine)
                 oLine.LineConnectionType = nType

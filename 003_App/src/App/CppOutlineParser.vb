@@ -99,7 +99,7 @@ Friend Class CppOutlineParser
         Dim bOnlyLetters As Boolean
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
             sLast = ""
             sPrevious = ""
             bStart = True
@@ -211,15 +211,15 @@ Friend Class CppOutlineParser
                             oPrevious = CType(colItems(iLast - 1), FormatCommand.PrintNode)
                             oCurrent = CType(colItems(iLast), FormatCommand.PrintNode)
                             sCombined = oPrevious.Title & oCurrent.Title & sbToken.ToString()
-                            If FormatCommand.Settings.IsOperator(sCombined, peKind) Then
+                            If FormatCommand.Settings.Find(sCombined, peKind) Then
                                 colItems.RemoveRange(iLast - 1, 2)
                                 colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.[Operator], sCombined, pbIsExpanded, pbIsEnabled))
-                            ElseIf FormatCommand.Settings.IsOperator(sbToken.ToString(), peKind) Then
+                            ElseIf FormatCommand.Settings.Find(sbToken.ToString(), peKind) Then
                                 colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.[Operator], sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                             Else
                                 colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                             End If
-                        ElseIf FormatCommand.Settings.IsOperator(sbToken.ToString(), peKind) Then
+                        ElseIf FormatCommand.Settings.Find(sbToken.ToString(), peKind) Then
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.[Operator], sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                         Else
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
@@ -530,7 +530,7 @@ Friend Class CppOutlineParser
         Dim sVbToken As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(70857), StringTable.ReadString(70150), "")
             bStart = True
             sChar = ""
             iCount = 0

@@ -182,7 +182,7 @@ Namespace App
             Dim ex As System.Exception
 
             Try
-                FormatCommand.Logger.Enter2(StringTable.ReadString(72863), StringTable.ReadString(3836), "")
+                FormatCommand.Logger.BeginAction(StringTable.ReadString(72863), StringTable.ReadString(3836), "")
 
                 newRenderObject = Nothing
                 objSourceCodeHelper.Tokenize(GetText, StartIndex, ResCollection)

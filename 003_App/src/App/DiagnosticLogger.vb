@@ -27,7 +27,7 @@ Friend Class DiagnosticLogger
         ts = New TraceSwitch(StringTable.ReadString(38754), StringTable.ReadString(38779))
         ' The per-run file name includes the current tick count, so each construction starts a new
         ' file in the temporary folder instead of appending to an earlier run's file.
-        FormatCommand.EmptyText = Path.Combine(Path.GetTempPath(), Application2.AssemblyHost.Info.AssemblyName &
+        FormatCommand.EmptyText = Path.Combine(Path.GetTempPath(), My.Application.Info.AssemblyName &
             String.Format(StringTable.ReadString(39099), Now.Ticks))
     End Sub
 
@@ -100,6 +100,26 @@ Friend Class DiagnosticLogger
     End Sub
 
     ''' <summary>
+    ''' Closes a traced block: the names become the context and the text is written as its end line.
+    ''' </summary>
+    Friend Sub Leave(ByVal NModuleNameShort As String, ByVal NModuleNameLong As String, ByVal NLastString As String)
+        sModuleName2 = NModuleNameShort
+        sModuleName3 = NModuleNameLong
+        LogEnd(NLastString)
+    End Sub
+
+    ''' <summary>
+    ''' The procedure named by the last BeginAction, for error reports.
+    ''' </summary>
+    Friend ReadOnly Property ProcedureName() As String
+        Get
+            Return sModuleName3
+        End Get
+    End Property
+
+    Friend Silent As Boolean
+
+    ''' <summary>
     ''' пишем в файл отстуцп + строка
     ''' </summary>
     ''' <param name="NLastString">Строка записи</param>
@@ -144,7 +164,7 @@ Friend Class DiagnosticLogger
         If bSwitch.Enabled Then
             Try
                 ' This file name has no tick count, so every run appends to the same file.
-                sw = File.AppendText(Path.Combine(Path.GetTempPath(), Application2.AssemblyHost.Info.AssemblyName & StringTable.ReadString(28528)))
+                sw = File.AppendText(Path.Combine(Path.GetTempPath(), My.Application.Info.AssemblyName & StringTable.ReadString(28528)))
                 sw.WriteLine(Now & StringTable.ReadString(465) & sModuleName2 & StringTable.ReadString(39089) & sModuleName3 & StringTable.ReadString(39094) & NLastString)
                 sw.Flush()
 
@@ -172,7 +192,7 @@ Friend Class DiagnosticLogger
 
             ' This is written regardless of the switch, to a third fixed-name file, and errors are
             ' dropped.
-            sw = File.AppendText(Path.Combine(Path.GetTempPath(), Application2.AssemblyHost.Info.AssemblyName & StringTable.ReadString(17528)))
+            sw = File.AppendText(Path.Combine(Path.GetTempPath(), My.Application.Info.AssemblyName & StringTable.ReadString(17528)))
             sw.WriteLine(NLastString)
             sw.Flush()
 

@@ -47,7 +47,7 @@ Partial Friend Class DocumentPropertySync
         Dim bFoundPrinter As Boolean
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(29424), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(29424), "")
 
             ' Replaces the entry array on every load with 16 fresh slots (indexes 0 to 15), so
             ' entries from an earlier load do not survive.
@@ -59,7 +59,7 @@ Partial Friend Class DocumentPropertySync
             ' Restore the settings file from the default copy
             '-----------------------------------
             If Not File.Exists(strSettingsFile) Then
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(29181), strSettingsFile))
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(29181), strSettingsFile))
                 FormatCommand.Logger.WriteEntry(StringTable.ReadString(29123), StringTable.ReadString(29424), String.Format(StringTable.ReadString(29447), strSettingsFile))
                 ' The read-only flag is cleared on both the default copy and the target so that
                 ' the copy can overwrite an existing file.
@@ -260,9 +260,9 @@ Partial Friend Class DocumentPropertySync
                 ' resources and any stored value is ignored. Otherwise the stored value is used,
                 ' with the resource caption as its fallback.
                 If .Alignment.HeaderRow.Left.Key = strDefaultValue Then
-                    .Alignment.HeaderRow.Left.Value = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                    .Alignment.HeaderRow.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.HeaderRow.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.HeaderRow.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31399)
@@ -271,9 +271,9 @@ Partial Friend Class DocumentPropertySync
                 ' Same rule as the left cell: the default key takes the resource caption, and any
                 ' other key takes the stored value.
                 If .Alignment.HeaderRow.Center.Key = strDefaultValue Then
-                    .Alignment.HeaderRow.Center.Value = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                    .Alignment.HeaderRow.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.HeaderRow.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.HeaderRow.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31515)
@@ -281,9 +281,9 @@ Partial Friend Class DocumentPropertySync
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left cell, applied to the right cell.
                 If .Alignment.HeaderRow.Right.Key = strDefaultValue Then
-                    .Alignment.HeaderRow.Right.Value = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                    .Alignment.HeaderRow.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.HeaderRow.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.HeaderRow.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
             End With
 
@@ -297,9 +297,9 @@ Partial Friend Class DocumentPropertySync
                 ' Footer cells follow the header-cell rule: the default key takes the resource
                 ' caption, and any other key takes the stored value.
                 If .Alignment.FooterRow.Left.Key = strDefaultValue Then
-                    .Alignment.FooterRow.Left.Value = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                    .Alignment.FooterRow.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.FooterRow.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.FooterRow.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31777)
@@ -307,9 +307,9 @@ Partial Friend Class DocumentPropertySync
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left footer cell.
                 If .Alignment.FooterRow.Center.Key = strDefaultValue Then
-                    .Alignment.FooterRow.Center.Value = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                    .Alignment.FooterRow.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.FooterRow.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.FooterRow.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31905)
@@ -317,9 +317,9 @@ Partial Friend Class DocumentPropertySync
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left footer cell.
                 If .Alignment.FooterRow.Right.Key = strDefaultValue Then
-                    .Alignment.FooterRow.Right.Value = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                    .Alignment.FooterRow.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.FooterRow.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.FooterRow.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
             End With
 

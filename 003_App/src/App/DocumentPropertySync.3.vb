@@ -19,14 +19,14 @@ Partial Friend Class DocumentPropertySync
 
             Dim SetCodePath As String
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(32880), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(32880), "")
 
 
             SetCodePath = FormatCommand.GetAssemblyDirectory() & StringTable.ReadString(32917)
 
             If File.Exists(SetCodePath) = False Then
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(32986) & SetCodePath & StringTable.ReadString(32999))
-                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(33030)), SetCodePath), "", MsgBoxStyle.Critical)
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(32986) & SetCodePath & StringTable.ReadString(32999))
+                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(33030)), SetCodePath), "", MsgBoxStyle.Critical)
                 Return False
             End If
 
@@ -60,7 +60,7 @@ Partial Friend Class DocumentPropertySync
                     ' A malformed entry only shows a message and is skipped; the loop and the True
                     ' result go on.
                     If UBound(SetTmp) < 3 Then
-                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(33080)), SetCodePath, .Name), "", MsgBoxStyle.Critical)
+                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(33080)), SetCodePath, .Name), "", MsgBoxStyle.Critical)
                     Else
                         ' A non-numeric field throws to the outer handler. Loading stops and False
                         ' is returned, but entries already added stay in Resources.
@@ -100,7 +100,7 @@ Partial Friend Class DocumentPropertySync
         Dim RegKey, Font As String
         Dim FontArr As String()
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(33164), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(33164), "")
             RegKey = StringTable.ReadString(33187)
             ' Values outside 1 to 4 add no sub-key, so the base key is read.
             Select Case CInt(Item_t)
@@ -195,7 +195,7 @@ Partial Friend Class DocumentPropertySync
         Dim ErrRoutine As String = ""
         Dim ItemName As String
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(33449), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(33449), "")
             If Not FormatCommand.Dte Is Nothing Then
                 Props = FormatCommand.Dte.Properties(StringTable.ReadString(33344), StringTable.ReadString(15408))
                 If Props Is Nothing Then
@@ -210,13 +210,13 @@ Partial Friend Class DocumentPropertySync
                             FormatCommand.ShowMessage(StringTable.ReadString(33728), StringTable.ReadString(33737), MsgBoxStyle.Exclamation)
                         Else
                             Try
-                                FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(33449), "")
-                                FormatCommand.Logger.CurrentStep = StringTable.ReadString(33844)
+                                FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(33449), "")
+                                FormatCommand.Logger.LastMessage = StringTable.ReadString(33844)
                                 ItemsProp = Props.Item(StringTable.ReadString(33931))
                                 If ItemsProp Is Nothing Then
                                     FormatCommand.ShowMessage(StringTable.ReadString(33970), StringTable.ReadString(33979), MsgBoxStyle.Exclamation)
                                 Else
-                                    FormatCommand.Logger.CurrentStep = StringTable.ReadString(34109)
+                                    FormatCommand.Logger.LastMessage = StringTable.ReadString(34109)
                                     Items = CType(ItemsProp.Object, FontsAndColorsItems)
                                     If Items Is Nothing Then
                                         FormatCommand.ShowMessage(StringTable.ReadString(34184), StringTable.ReadString(34193), MsgBoxStyle.Exclamation)
@@ -238,7 +238,7 @@ Partial Friend Class DocumentPropertySync
                                                 If FontItem Is Nothing Then
                                                 Else
                                                     If ItemName.Equals(FontItem.FontFor) Then
-                                                        FormatCommand.Logger.CurrentStep = StringTable.ReadString(34322) & ItemName & StringTable.ReadString(10782)
+                                                        FormatCommand.Logger.LastMessage = StringTable.ReadString(34322) & ItemName & StringTable.ReadString(10782)
                                                         With FontItem
                                                             ' Name and size come from the same IDE-wide
                                                             ' properties for every item; only the colours and

@@ -215,13 +215,13 @@ Namespace App
                     ' key is rewritten.
                     Select Case strFontFor
                         Case StringTable.ReadString(35206)
-                            strDisplayName = FormatCommand.Messages.Translate(strFontFor)
+                            strDisplayName = FormatCommand.Messages.ResolveText(strFontFor)
                         Case StringTable.ReadString(35229)
-                            strDisplayName = FormatCommand.Messages.Translate(strFontFor)
+                            strDisplayName = FormatCommand.Messages.ResolveText(strFontFor)
                         Case StringTable.ReadString(35268)
-                            strDisplayName = FormatCommand.Messages.Translate(strFontFor)
+                            strDisplayName = FormatCommand.Messages.ResolveText(strFontFor)
                         Case StringTable.ReadString(35303)
-                            strDisplayName = FormatCommand.Messages.Translate(strFontFor)
+                            strDisplayName = FormatCommand.Messages.ResolveText(strFontFor)
                     End Select
 
                     ' This must stay identical to the chain in ApplyFontColors. Custom items are

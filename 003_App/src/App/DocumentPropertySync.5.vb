@@ -17,7 +17,7 @@ Partial Friend Class DocumentPropertySync
         Dim strColor As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35337), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(35337), "")
             strXPath = StringTable.ReadString(33187)
             ' Any other SortOrder leaves the base path unchanged, so its attributes go on that
             ' element.
@@ -70,7 +70,7 @@ Partial Friend Class DocumentPropertySync
         Dim strXPath As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35380), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(35380), "")
             fontEnumerator = Nothing
 
             With FormatCommand.Options.Fonts
@@ -134,14 +134,14 @@ Partial Friend Class DocumentPropertySync
 
         ReadAttributeValue = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35453), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(35453), "")
             ReadAttributeValue = defaultValue
 
             Try
                 configElement = FormatCommand.PageDocument.SelectSingleNode(nodeName)
             Catch exSelect As Exception
                 strMessage = StringTable.ReadString(35474) & nodeName & StringTable.ReadString(35519)
-                FormatCommand.Logger.ShowMessage(strMessage)
+                FormatCommand.Logger.AppendLog(strMessage)
                 FormatCommand.Logger.Leave(StringTable.ReadString(29123), StringTable.ReadString(35453), strMessage)
                 configElement = Nothing
             End Try

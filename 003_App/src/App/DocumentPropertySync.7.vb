@@ -13,7 +13,7 @@ Partial Friend Class DocumentPropertySync
         Dim strCustomColor As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(29123), StringTable.ReadString(35940), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(35940), "")
 
             ' The input path is the context in the error log. A failure before this line, such as
             ' in the entry log call, is logged with an empty context.

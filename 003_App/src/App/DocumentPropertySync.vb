@@ -119,7 +119,7 @@ Partial Friend Class DocumentPropertySync
         Try
             PageDocument.Load(fileName)
         Catch ex As Exception
-            ShowMessage(String.Format(Messages.Translate(My.Resources.ceb79bd0cafa10838a6dc299380cfd71e), fileName, ex.Message.ToString), "", vbOKOnly)
+            ShowMessage(String.Format(Messages.ResolveText(My.Resources.ceb79bd0cafa10838a6dc299380cfd71e), fileName, ex.Message.ToString), "", vbOKOnly)
             failed = True
         End Try
         If failed = False Then
@@ -145,7 +145,7 @@ Partial Friend Class DocumentPropertySync
         Const methodName As String = ""
         Dim success As Boolean = True
         Try
-            Logger.Enter2(My.Resources.c8cf9f5157ad5c6dc3f2feb852f8d0dca, My.Resources.cc01065eb7314b9876eb5a69b8d69ab5c, "")
+            Logger.BeginAction(My.Resources.c8cf9f5157ad5c6dc3f2feb852f8d0dca, My.Resources.cc01065eb7314b9876eb5a69b8d69ab5c, "")
             Dim productName, section, productVersion, configFile, caption As String
             productName = Nothing
             productVersion = ""
@@ -158,7 +158,7 @@ Partial Friend Class DocumentPropertySync
             configFile = GetAppDataFolder()
             ' A missing user file is first seeded from the default file next to the assembly.
             If Not IO.File.Exists(configFile) Then
-                Logger.ShowMessage(String.Format(My.Resources.c172aedf1cfc627ba49518c780da81b43, configFile))
+                Logger.AppendLog(String.Format(My.Resources.c172aedf1cfc627ba49518c780da81b43, configFile))
                 ClearReadOnly(GetAssemblyRelativePath())
                 ClearReadOnly(configFile)
                 CopyFile(GetAssemblyRelativePath, configFile)

@@ -134,7 +134,7 @@ Partial Module FormatCommand
     Friend CommandState As StyleFlags
 
     Friend PrintCommand As EnvDTE.Command
-    Friend Settings As New SettingsReader
+    Friend Settings As New KeywordTable
     Friend Logger As New DiagnosticLogger
 
     Friend ExportOptions As Defaults.MarkupKind

@@ -94,7 +94,7 @@ Namespace App
             Dim lastChar As String
             Dim onlyLetters As Boolean
             Try
-                FormatCommand.Logger.Enter2(StringTable.ReadString(71389), StringTable.ReadString(70150), "")
+                FormatCommand.Logger.BeginAction(StringTable.ReadString(71389), StringTable.ReadString(70150), "")
                 assignText = ""
                 ' A new scanner is made each call, so no read position carries over. Only
                 ' cb_InBlockComment does.
@@ -238,18 +238,18 @@ Namespace App
                                 combined = previousNode.Title & lastNode.Title & buffer.ToString()
                                 ' IsOperator depends on markupKind, so the same characters may
                                 ' merge in one kind and not in another.
-                                If FormatCommand.Settings.IsOperator(combined, markupKind) Then
+                                If FormatCommand.Settings.Find(combined, markupKind) Then
                                     items.RemoveRange(lastIndex - 1, 2)
                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Operator, combined, isExpanded, isEnabled))
                                 Else
-                                    If FormatCommand.Settings.IsOperator(buffer.ToString(), markupKind) Then
+                                    If FormatCommand.Settings.Find(buffer.ToString(), markupKind) Then
                                         items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Operator, buffer.ToString(), isExpanded, isEnabled))
                                     Else
                                         items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, buffer.ToString(), isExpanded, isEnabled))
                                     End If
                                 End If
                             Else
-                                If FormatCommand.Settings.IsOperator(buffer.ToString(), markupKind) Then
+                                If FormatCommand.Settings.Find(buffer.ToString(), markupKind) Then
                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Operator, buffer.ToString(), isExpanded, isEnabled))
                                 Else
                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, buffer.ToString(), isExpanded, isEnabled))
@@ -579,7 +579,7 @@ Namespace App
             Dim token As String
             Dim expanded As Boolean
             Try
-                FormatCommand.Logger.Enter2(StringTable.ReadString(71389), StringTable.ReadString(70150), "")
+                FormatCommand.Logger.BeginAction(StringTable.ReadString(71389), StringTable.ReadString(70150), "")
                 token = ""
                 expanded = False
                 co_Parse = New TextScanner(chars, position)

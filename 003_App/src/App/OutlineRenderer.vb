@@ -123,7 +123,7 @@ Friend Class OutlineRenderer
 
             OutlineNotExpanded = False
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72335), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72308), StringTable.ReadString(72335), "")
 
             ' A divider is drawn when there is no outline or the outline is expanded, despite the
             ' flag's name.
@@ -190,7 +190,7 @@ Friend Class OutlineRenderer
         Dim PROCEDURE_NAME As String = ""
         Try
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72369), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72308), StringTable.ReadString(72369), "")
             ' The index advances before the bounds check, so callers start from one before the
             ' first item.
             pLineIndex = pLineIndex + 1
@@ -207,7 +207,7 @@ Friend Class OutlineRenderer
             FetchNextItem = New FormatCommand.PrintNode(FormatCommand.ItemKind.Tab, "", False, False)
         End Try
 
-        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(72394), FetchNextItem.Title, FetchNextItem.ItemKind))
+        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(72394), FetchNextItem.Title, FetchNextItem.ItemKind))
 
     End Function
 
@@ -241,7 +241,7 @@ Friend Class OutlineRenderer
 
             Dim NewStyle As C1.C1Preview.Style
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72308), StringTable.ReadString(72453), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72308), StringTable.ReadString(72453), "")
 
             ' This guard makes repeated calls for the same line do nothing.
             If Not (S1RenderSourceCode.isLineNumberRendered) Then
@@ -261,7 +261,7 @@ Friend Class OutlineRenderer
 
                 End If
 
-                FormatCommand.Logger.ShowMessage(String.Format("LineNumber = {0}", FormatCommand.CurrentPage))
+                FormatCommand.Logger.AppendLog(String.Format("LineNumber = {0}", FormatCommand.CurrentPage))
 
                 ' The counters advance even when numbering is off, so numbering stays in step if
                 ' it is later turned on.

@@ -8,7 +8,7 @@ Friend Class PerformanceLogger
     Shared boolSw As BooleanSwitch
     Shared traceSw As TraceSwitch
     Private tlEx As New TextWriterTraceListener(IO.Path.Combine(
-    IO.Path.GetTempPath, Application2.AssemblyHost.Info.AssemblyName & ".TimerSwitch.external.log"))
+    IO.Path.GetTempPath, My.Application.Info.AssemblyName & ".TimerSwitch.external.log"))
 
     ''' <summary>
     ''' The switches are Shared, so every new instance replaces them for all instances. Their
@@ -30,7 +30,7 @@ Friend Class PerformanceLogger
                 ' The file is created if missing and opened and closed on every call, so each
                 ' entry is on disk before the call returns.
                 stream = IO.File.AppendText(IO.Path.Combine(
-                IO.Path.GetTempPath, Application2.AssemblyHost.Info.AssemblyName & ".TimerSwitch.external.log"))
+                IO.Path.GetTempPath, My.Application.Info.AssemblyName & ".TimerSwitch.external.log"))
                 stream.WriteLine(Now() & "," & str)
                 stream.Flush()
             Catch ex As Exception

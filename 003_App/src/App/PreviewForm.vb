@@ -28,7 +28,7 @@ Partial Class PreviewForm
         Dim context As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27951), StringTable.ReadString(61082), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27951), StringTable.ReadString(61082), "")
 
             Me.Text = FormatCommand.StatusPrefix
 

@@ -144,7 +144,7 @@ Friend Class PreviewRenderer
         Dim I As Integer
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72833), StringTable.ReadString(72582), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72833), StringTable.ReadString(72582), "")
             bGenerateHyperlink = True
             bCleanUpCode = False
             bInHTMLBlock = False
@@ -328,7 +328,7 @@ Friend Class PreviewRenderer
         Dim strCompactComment As String
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(72833), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(72833), StringTable.ReadString(3836), "")
             colNodes = New ArrayList
             strBannerText = ""
             oRenderOptions = Nothing
@@ -785,7 +785,7 @@ Friend Class PreviewRenderer
                                     ' An identifier is drawn as a keyword unless the previous
                                     ' node's title is entry 1239 or entry 71017. Only non-keywords
                                     ' are indexed.
-                                    If FormatCommand.Settings.IsKeyword(oNode.Title, oItemType) And moPreviousNode.Title <> StringTable.ReadString(1239) And moPreviousNode.Title <> StringTable.ReadString(71017) Then
+                                    If FormatCommand.Settings.Find(oNode.Title, oItemType) And moPreviousNode.Title <> StringTable.ReadString(1239) And moPreviousNode.Title <> StringTable.ReadString(71017) Then
                                         moSyntaxStyle = GetStyle3(CType(23, enFonts))
                                         oPC = RenderText(oNode.Title, moSyntaxStyle)
                                     Else

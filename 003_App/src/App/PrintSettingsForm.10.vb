@@ -91,10 +91,10 @@ Partial Class PrintSettingsForm
             RightMarginInput.Value += 0.1D : RightMarginInput.Value -= 0.1D
             BottomMarginUpDown.Value += 0.1D : BottomMarginUpDown.Value -= 0.1D
             ' Each line logs the control's value next to the stored margin it was loaded from.
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(51147), BottomMarginInput.Value, FormatCommand.Options.PageLayout2.Margins.Top))
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(51250), PointSizeNumeric.Value, FormatCommand.Options.PageLayout2.Margins.Bottom))
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(51353), RightMarginInput.Value, FormatCommand.Options.PageLayout2.Margins.Left))
-            FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(51456), BottomMarginUpDown.Value, FormatCommand.Options.PageLayout2.Margins.Right))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51147), BottomMarginInput.Value, FormatCommand.Options.PageLayout2.Margins.Top))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51250), PointSizeNumeric.Value, FormatCommand.Options.PageLayout2.Margins.Bottom))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51353), RightMarginInput.Value, FormatCommand.Options.PageLayout2.Margins.Left))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51456), BottomMarginUpDown.Value, FormatCommand.Options.PageLayout2.Margins.Right))
 
             FormatCommand.ProcessMessages()
             ' Only 1 selects actual size. Zero and any other value select fit to width.

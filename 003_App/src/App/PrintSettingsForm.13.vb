@@ -83,7 +83,7 @@ Namespace App
                             If Not (r.Background = StringTable.ReadString(61039) Or r.Background = StringTable.ReadString(61062)) Then UiniqueBackItems += 1
                             FormatCommand.ProcessMessages()
                         End While
-                        If UiniqueBackItems > 1 Then FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(61073)), UiniqueBackItems), "", MsgBoxStyle.Information)
+                        If UiniqueBackItems > 1 Then FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(61073)), UiniqueBackItems), "", MsgBoxStyle.Information)
                         Exit Select
 
                     Case BelveNex.PrintPreview.enColorUsing.GrayScale

@@ -17,7 +17,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub ApplyFontSize(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim ErrLoc As String = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27930), StringTable.ReadString(48632), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(48632), "")
 
             ' Every handler here does nothing while IsAddInLoaded2 is True. Several set it around
             ' their own updates so that events raised in the meantime are ignored.
@@ -236,7 +236,7 @@ Partial Friend Class PrintSettingsForm
             ' Both the saved option and the running logger are set, so debug logging switches at
             ' once.
             FormatCommand.Options.Logging.DebugEnabled = GrayscaleCheckBox.Checked
-            FormatCommand.Logger.IsDebugLogging = GrayscaleCheckBox.Checked
+            FormatCommand.Logger.Enabled = GrayscaleCheckBox.Checked
         End If
     End Sub
 

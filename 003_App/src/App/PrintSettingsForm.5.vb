@@ -140,7 +140,7 @@ Partial Friend Class PrintSettingsForm
         Dim selectedPath As String = ""
 
         With FolderDialog
-            .Description = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.General, StringTable.ReadString(48695))
+            .Description = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.General, StringTable.ReadString(48695))
             .ShowNewFolderButton = False
             .SelectedPath = FormatCommand.Options.PrintOptions.OutputFolder
             If FolderDialog.ShowDialog() = DialogResult.OK Then
@@ -157,8 +157,8 @@ Partial Friend Class PrintSettingsForm
     Private Sub BrowseTemplate(ByVal sender As Object, ByVal e As System.EventArgs)
         With SourceFileDialog
             .ReadOnlyChecked = True
-            .Filter = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.General, StringTable.ReadString(48744))
-            .Title = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.General, StringTable.ReadString(48787))
+            .Filter = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.General, StringTable.ReadString(48744))
+            .Title = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.General, StringTable.ReadString(48787))
             ' FilterIndex counts from 1, so this preselects the second filter entry.
             .FilterIndex = 2
             .RestoreDirectory = True
@@ -175,7 +175,7 @@ Partial Friend Class PrintSettingsForm
         Dim errorText As String = ""
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27930), StringTable.ReadString(48840), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(48840), "")
 
             ' Both buttons are disabled while exporting so the settings are not saved twice.
             ApplyButton.Enabled = False
@@ -195,10 +195,10 @@ Partial Friend Class PrintSettingsForm
     Private Sub BrowseDataFile(ByVal sender As Object, ByVal e As System.EventArgs)
         With SourceFileDialog
             .ReadOnlyChecked = True
-            .Filter = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.General, StringTable.ReadString(48906))
+            .Filter = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.General, StringTable.ReadString(48906))
             ' FilterIndex counts from 1, so this preselects the second filter entry.
             .FilterIndex = 2
-            .Title = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.General, StringTable.ReadString(48947))
+            .Title = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.General, StringTable.ReadString(48947))
             .FileName = ""
             .RestoreDirectory = True
             If .ShowDialog() = DialogResult.OK Then
@@ -251,7 +251,7 @@ Partial Friend Class PrintSettingsForm
         Dim s1Doc As New S1MultiDocument
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27930), StringTable.ReadString(48998), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(48998), "")
 
             ' The printer list is filled only once, while the combo box is still empty. Later
             ' calls leave it unchanged.

@@ -11,7 +11,7 @@ Partial Friend Class PrintSettingsForm
 		Dim sPrev As String = ""
 
 		Try
-			FormatCommand.Logger.Enter2(StringTable.ReadString(27930), StringTable.ReadString(49074), "")
+			FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(49074), "")
 
 			Dim culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
 
@@ -47,68 +47,68 @@ Partial Friend Class PrintSettingsForm
 			Me.NavigationTree.Nodes.Clear()
 			Dim node As TreeNode
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49103)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49103)))
 			With node
 				' Every node uses image 3 when not selected and image 2 when selected.
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Lettertype
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49138)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49138)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.MemoKleur
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49185)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49185)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.PageNumberInHeaderOrFooter
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49236)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49236)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Titels
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49305)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49305)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kantjes
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49362)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49362)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop1
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49411)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49411)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop2
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49452)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49452)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop3
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49491)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49491)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop4
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49536)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49536)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop5
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49579)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49579)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop6
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49646)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49646)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop7
 			End With
 
-			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49677)))
+			node = Me.NavigationTree.Nodes.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49677)))
 			With node
 				.ImageIndex = 3 : .SelectedImageIndex = 2 : .Tag = FormatCommand.FontSizeOption.Kop8
 			End With
@@ -208,21 +208,21 @@ Partial Friend Class PrintSettingsForm
 				.Items.Clear()
 				.DisplayMember = StringTable.ReadString(26984)
 
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(31317)), StringTable.ReadString(31317)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(31582)), StringTable.ReadString(31582)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49716)), StringTable.ReadString(49716)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49795)), StringTable.ReadString(49876)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(49959)), StringTable.ReadString(49959)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(31708)), StringTable.ReadString(31708)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50038)), StringTable.ReadString(50038)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50125)), StringTable.ReadString(50214)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50305)), StringTable.ReadString(50305)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(31972)), StringTable.ReadString(31972)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50392)), StringTable.ReadString(50392)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50437)), StringTable.ReadString(50437)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(31846)), StringTable.ReadString(31846)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50490)), StringTable.ReadString(50490)))
-				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(31468)), StringTable.ReadString(31468)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(31317)), StringTable.ReadString(31317)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(31582)), StringTable.ReadString(31582)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49716)), StringTable.ReadString(49716)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49795)), StringTable.ReadString(49876)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(49959)), StringTable.ReadString(49959)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(31708)), StringTable.ReadString(31708)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50038)), StringTable.ReadString(50038)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50125)), StringTable.ReadString(50214)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50305)), StringTable.ReadString(50305)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(31972)), StringTable.ReadString(31972)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50392)), StringTable.ReadString(50392)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50437)), StringTable.ReadString(50437)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(31846)), StringTable.ReadString(31846)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50490)), StringTable.ReadString(50490)))
+				.Items.Add(New VScodePrint.clsListItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(31468)), StringTable.ReadString(31468)))
 
 				' The other five combos get the same clsListItem instances as this one, not new
 				' objects. Changing one item changes it in all six lists.
@@ -290,10 +290,10 @@ Partial Friend Class PrintSettingsForm
 			' LoadElementStyles.
 			With Me.ElementList
 				.Items.Clear()
-				.Items.Add(New ColorItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50559)), CStr(4)))
-				.Items.Add(New ColorItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50590)), CStr(3)))
-				.Items.Add(New ColorItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50613)), CStr(1)))
-				.Items.Add(New ColorItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50638)), CStr(2)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50559)), CStr(4)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50590)), CStr(3)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50613)), CStr(1)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50638)), CStr(2)))
 				.SelectedIndex = 0
 			End With
 
@@ -302,8 +302,8 @@ Partial Friend Class PrintSettingsForm
 			With Me.ColorNameCombo
 				.Items.Clear()
 				FormatCommand.ProcessMessages()
-				.Items.Add(New ColorItem(FormatCommand.Messages.Translate(StringTable.ReadString(50667)), StringTable.ReadString(2214)))
-				.Items.Add(New ColorItem(FormatCommand.Messages.Translate(StringTable.ReadString(50680)), StringTable.ReadString(32393)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.ResolveText(StringTable.ReadString(50667)), StringTable.ReadString(2214)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.ResolveText(StringTable.ReadString(50680)), StringTable.ReadString(32393)))
 				.SelectedIndex = 0
 			End With
 
@@ -311,9 +311,9 @@ Partial Friend Class PrintSettingsForm
 			With Me.ColorUsingCombo
 				.Items.Clear()
 				FormatCommand.ProcessMessages()
-				.Items.Add(New ColorItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(15408)), CStr(1)))
-				.Items.Add(New ColorItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(33434)), CStr(0)))
-				.Items.Add(New ColorItem(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Label, StringTable.ReadString(50703)), CStr(2)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(15408)), CStr(1)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(33434)), CStr(0)))
+				.Items.Add(New ColorItem(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Label, StringTable.ReadString(50703)), CStr(2)))
 				.SelectedIndex = 2
 			End With
 

@@ -256,7 +256,7 @@ Partial Friend Class PrintSettingsForm
         Const source As String = ""
 
         Try
-            FormatCommand.Logger.Enter(StringTable.ReadString(27930), StringTable.ReadString(50912), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(50912), "")
             ' Each Maximum is changed before its value is converted. NumericUpDown clamps Value to
             ' a new Maximum, so when the limit drops to 5, a 12.7 is first clamped to 5 and then
             ' becomes 5 * 0.394 = 1.97.

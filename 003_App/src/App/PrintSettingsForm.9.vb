@@ -14,7 +14,7 @@ Partial Friend Class PrintSettingsForm
         Dim errorInfo As String = ""
         Dim fileName As String = ""
         Try
-            FormatCommand.Logger.Enter(StringTable.ReadString(27930), StringTable.ReadString(35940), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(35940), "")
             With SaveDialog
                 .Filter = StringTable.ReadString(50949)
                 ' FilterIndex is 1-based, so this preselects the second entry of the filter
@@ -81,7 +81,7 @@ Partial Friend Class PrintSettingsForm
         Dim format As FormatCommand.ElementFormat
         Dim errorInfo As String = ""
         Try
-            FormatCommand.Logger.Enter(StringTable.ReadString(27930), StringTable.ReadString(51093), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(51093), "")
             ' Raised while the controls are filled from the stored format and lowered only after
             ' the last of them is set.
             _suppressRefresh = True
@@ -119,7 +119,7 @@ Partial Friend Class PrintSettingsForm
         Dim fontItem As clsFontItem
         Dim errorInfo As String = ""
         Try
-            FormatCommand.Logger.Enter(StringTable.ReadString(27930), StringTable.ReadString(51122), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(51122), "")
             ' If an update is already running, the call does nothing, so the controls are not
             ' reloaded and no preview or print follows.
             If Not FormatCommand.IsUpdating Then

@@ -76,7 +76,7 @@ Namespace App
 			End With
 
 			' The log entry uses the full date and time, while the list shows only the short time.
-			FormatCommand.Logger.WriteEntry(String.Format("{0} - {1}", VB.Now.ToString, command))
+			FormatCommand.Logger.WriteToFile(String.Format("{0} - {1}", VB.Now.ToString, command))
 
 			FormatCommand.ProcessMessages()
 		End Sub ' AddProgressMessage
@@ -275,7 +275,7 @@ Namespace App
 #Region "    Form Event Handlers   "
 
 		Private Sub cBinProgress_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-			FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.Form, Me, True)
+			FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Form, Me, True)
 			ProductVersionLabel.Text = FormatCommand.StatusMessage
 		End Sub
 

@@ -95,7 +95,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     Private Sub ResetSelection(ByVal node As System.Windows.Forms.TreeNode)
         Dim context As String = ""
         Try
-            FormatCommand.Logger.Enter2(FormName, StringTable.ReadString(2760), "")
+            FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(2760), "")
 
             'Structure-Data of node
             Dim treeNodeTag As FormatCommand.ControlProperties = node.Tag
@@ -147,7 +147,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     Private Sub AddProjectDetails(ByVal targetProject As Project)
         Dim context As String = ""
         Try
-            FormatCommand.Logger.Enter2(FormName, StringTable.ReadString(73179), "")
+            FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(73179), "")
 
             Dim subRootNode As CheckableTreeView = TreeNodes.SolutionView
             Dim node As TreeNode = TreeNodes.FindNodeByProject(subRootNode.Nodes(0), targetProject)
@@ -201,7 +201,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     Private Sub AddTreeRows(ByRef solutionView As CheckableTreeView, ByVal node As System.Windows.Forms.TreeNode, ByVal isChecked As Boolean, ByRef level As Integer, ByVal countOnly As Boolean)
         Dim context As String = ""
         Try
-            FormatCommand.Logger.Enter2(FormName, StringTable.ReadString(73337), "")
+            FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(73337), "")
 
             Dim treeNodeTag As FormatCommand.ControlProperties
             Dim content As New System.Text.StringBuilder
@@ -320,7 +320,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     Private Sub AddProjectProperties(ByVal targetProject As Project)
         Dim context As String = ""
         Try
-            FormatCommand.Logger.Enter2(FormName, StringTable.ReadString(73725), "")
+            FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(73725), "")
 
             Dim UniqueProjName As String = ""
             Dim grid As New BelveNex.PrintPreview.S1RenderGrid(reportArea)
@@ -368,7 +368,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     Private Sub AddProjectReferences(ByVal targetProject As Project)
         Dim context As String = ""
         Try
-            FormatCommand.Logger.Enter2(FormName, StringTable.ReadString(73872), "")
+            FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(73872), "")
 
             Dim UniqueProjName As String = ""
             Dim grid As New BelveNex.PrintPreview.S1RenderGrid(reportArea)
@@ -435,7 +435,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     Friend Sub BuildProjectReport(ByVal targetProject As Project, ByVal document As BelveNex.PrintPreview.S1PrintDocument, ByVal treeLoader As SolutionTreeLoader)
         Dim context As String = ""
         Try
-            FormatCommand.Logger.Enter2(FormName, StringTable.ReadString(74199), "")
+            FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(74199), "")
             TreeNodes = treeLoader
             Dim statusForm = New TitleBarForm
             ' ProcessMessages lets the status window paint before the long work below blocks the

@@ -227,7 +227,7 @@ Namespace App
 		End Sub
 		
 		Private Sub RegistrationForm_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-			Call FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.Register, Me, True)
+			Call FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Register, Me, True)
 			ProductVersionLabel.Text = FormatCommand.StatusMessage
 			
 			' The click handlers are attached here, and Shown fires once per form, so each is

@@ -145,7 +145,7 @@ Friend Class RenderTextBuilder
     Friend Sub RenderPage(ByVal text As String, ByVal noLineNumber As Boolean, ByVal parser As CodeWindowRtfParser)
         Dim CTR As String = ""
         Try
-            FormatCommand.Logger.Enter(StringTable.ReadString(74569), StringTable.ReadString(3836), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(74569), StringTable.ReadString(3836), "")
             Dim FgColor As String = ""
             Dim firsLine As Boolean = True
             Dim LastWord As C1.C1Preview.RenderObject = Nothing

@@ -102,7 +102,7 @@ Friend Class ReportBuilder
         RArea = New BelveNex.PrintPreview.S1RenderArea(doc)
 
         Try
-            Call FormatCommand.Logger.Enter2(m_cFilename, StringTable.ReadString(3836), "")
+            Call FormatCommand.Logger.BeginAction(m_cFilename, StringTable.ReadString(3836), "")
             FormatCommand.bNoCheckTyp = True
 
             oPageLayout = New C1Preview.PageLayout
@@ -142,7 +142,7 @@ Friend Class ReportBuilder
                             Else
                                 ' rtb stays empty in this case, and the steps below still add a
                                 ' blank page.
-                                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(17546)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
+                                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17546)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
                             End If
 
                             ' These four need an active solution and project. A failure in any of
@@ -178,11 +178,11 @@ Friend Class ReportBuilder
                             ' stays Cover.
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Body
                         Catch ex As Exception
-                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(17851)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, ex.ToString), "", MsgBoxStyle.Exclamation)
+                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17851)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, ex.ToString), "", MsgBoxStyle.Exclamation)
                             bPrint = False
                         End Try
                     Else
-                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(17860)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
+                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17860)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
                     End If
                 End If
             End If

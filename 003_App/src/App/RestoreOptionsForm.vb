@@ -58,7 +58,7 @@ Partial Class RestoreOptionsForm
 
             With OpenFileDialog
 
-                .Filter = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.resourceCatalog, "OptionsBackupFileFilter")
+                .Filter = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.resourceCatalog, "OptionsBackupFileFilter")
                 ' FilterIndex is one-based, so this selects the second filter in the localized
                 ' filter string.
                 .FilterIndex = 2
@@ -130,7 +130,7 @@ Partial Class RestoreOptionsForm
             Try
 
                 'Display the wait dialog
-                lblWait.Text = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.resourceCatalog, "ApplyingOptionsFromFile")
+                lblWait.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.resourceCatalog, "ApplyingOptionsFromFile")
                 WaitPicture.Visible = True
 
                 FormatCommand.ProcessMessages()
@@ -161,7 +161,7 @@ Partial Class RestoreOptionsForm
                 WaitPicture.Visible = False
 
                 ' ToString puts the exception type, message and stack trace into the message.
-                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.resourceCatalog, "ErrorRestoringOptionsFile"), txtFilename.Text, _objException.ToString), "", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground)
+                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.resourceCatalog, "ErrorRestoringOptionsFile"), txtFilename.Text, _objException.ToString), "", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground)
 
                 'Put the focus on the file name control
                 txtFilename.Focus()
@@ -175,7 +175,7 @@ Partial Class RestoreOptionsForm
             WaitPicture.Visible = False
 
             'The file does not exist
-            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.resourceCatalog, "BackupFileDoesNotExist"), txtFilename.Text), "", MsgBoxStyle.Critical)
+            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.resourceCatalog, "BackupFileDoesNotExist"), txtFilename.Text), "", MsgBoxStyle.Critical)
             'Put the focus on the file name control
             txtFilename.Focus()
             ' Reached when the path is blank, whitespace only, or names no existing file.
@@ -202,10 +202,10 @@ Partial Class RestoreOptionsForm
     ''' </summary>
     Private Sub ApplicationOptionsRestoreForm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
-        Dim _blnIsVisible As Boolean = FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.resourceCatalog, Me, True)
+        Dim _blnIsVisible As Boolean = FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.resourceCatalog, Me, True)
 
         ' Assigned after ApplyCulture so that any caption it puts on the form is replaced.
-        Me.Text = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.resourceCatalog, "APO")
+        Me.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.resourceCatalog, "APO")
 
 
         'Set fixed options backup file

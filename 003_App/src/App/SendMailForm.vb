@@ -25,7 +25,7 @@ Partial Friend Class SendMailForm
             body = "mailto:" & UrlEncode(ToTextBox.Text) & "?Subject=" & UrlEncode(SubjectTextBox.Text) & "&Body=" & UrlEncode(BodyTextBox.Text)
             result = FormatCommand.ShellExecute(Me.Handle.ToInt32, "open", body, Nothing, "", 1)
         Catch ex As Exception
-            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.ErrorReport, StringTable.ReadString(42632)), ex.Message), "", MsgBoxStyle.Critical)
+            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.ErrorReport, StringTable.ReadString(42632)), ex.Message), "", MsgBoxStyle.Critical)
         End Try
         ' This runs whether or not the launch failed. While IsPreviewing stays True,
         ' ShowErrorReport does nothing.
@@ -80,7 +80,7 @@ Partial Friend Class SendMailForm
 
         If FormatCommand.IsPreviewing = False Then
             If FormatCommand.Messages IsNot Nothing Then
-                FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.ErrorReport, Me, True)
+                FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ErrorReport, Me, True)
             End If
             Me.Text = FormatCommand.StatusPrefix
             If methodName Is Nothing Then
@@ -92,7 +92,7 @@ Partial Friend Class SendMailForm
             Else
                 tmpText = System.IO.Path.GetFileNameWithoutExtension(assemblyInfo.AssemblyName)
             End If
-            Me.Text = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.ErrorReport, "Error")
+            Me.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.ErrorReport, "Error")
             FormatCommand.ProductName = assemblyInfo.AssemblyName
             FormatCommand.StatusMessage = String.Format("Ver. {0}.{1}.{2}.{3}", assemblyInfo.Version.Major, assemblyInfo.Version.Minor, assemblyInfo.Version.Build, assemblyInfo.Version.Revision)
             SubjectTextBox.Text = StringTable.ReadString(42647) & FormatCommand.ProductName & StringTable.ReadString(42698) & FormatCommand.StatusMessage

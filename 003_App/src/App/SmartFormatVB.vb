@@ -93,7 +93,7 @@ Namespace App
                         End If
 
                         If selectedItem Is Nothing Then
-                            ShowMessage(Messages.GetResourceString(SymbolKind.SelectItemMessage, "Please select a ProjectItem to run SmartFormat on."), "", MsgBoxStyle.Exclamation)
+                            ShowMessage(Messages.GetTextByEnum(SymbolKind.SelectItemMessage, "Please select a ProjectItem to run SmartFormat on."), "", MsgBoxStyle.Exclamation)
                         Else
                             ProcessMessages()
                             FormatProjectItem(selectedItem)
@@ -137,7 +137,7 @@ Namespace App
         Private Sub FormatSolution(ByVal solutionProjects As Projects)
             Dim context As String = "SolutionItems"
             Try
-                Logger.Enter2("clear formatted file list", "solution-level", "")
+                Logger.BeginAction("clear formatted file list", "solution-level", "")
 
                 Dim projectTable As New SortedList
                 ' The EnvDTE Projects collection is indexed from 1.
@@ -163,7 +163,7 @@ Namespace App
         Private Sub FormatProjectItem(ByVal item As EnvDTE.ProjectItem)
             Dim context As String = "fmt"
             Try
-                Logger.Enter2("clear formatted file list", "projectItem", "")
+                Logger.BeginAction("clear formatted file list", "projectItem", "")
                 Dte.StatusBar.Text = "fmt File " & item.Name
 
                 If item.Name.Contains(".") Then
@@ -178,7 +178,7 @@ Namespace App
                             Dim itemWindow As EnvDTE.Window = Nothing
                             Dim itemTextDocument As EnvDTE.TextDocument = Nothing
 
-                            Logger.ShowMessage(String.Format("open projectitem & it's document {0}", item.Name))
+                            Logger.AppendLog(String.Format("open projectitem & it's document {0}", item.Name))
                             Try
                                 ' wasOpen decides ownership: only a window this method opened is
                                 ' closed afterwards, and a document the user already had open
@@ -237,7 +237,7 @@ Namespace App
 
                                     End Try
                                 Else
-                                    progressForm.ProjectItemName = String.Format(Messages.Translate("{0} is excluded item."), item.Name)
+                                    progressForm.ProjectItemName = String.Format(Messages.ResolveText("{0} is excluded item."), item.Name)
                                 End If
 
                                 ProcessMessages()
@@ -252,7 +252,7 @@ Namespace App
                             End Try
                         End If
                     Else
-                        progressForm.ProjectItemName = String.Format(Messages.Translate("{0} is excluded item."), item.Name)
+                        progressForm.ProjectItemName = String.Format(Messages.ResolveText("{0} is excluded item."), item.Name)
                     End If
                 End If
             Catch ex As Exception

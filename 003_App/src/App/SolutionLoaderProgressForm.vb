@@ -35,9 +35,9 @@ Partial Class SolutionLoaderProgressForm
     Friend Sub SetStatusText(ByVal statusText As String)
         Dim errorInfo As String = ""
         Try
-            FormatCommand.Logger.Enter2(FormName, StringTable.ReadString(63003), "")
+            FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(63003), "")
             Me.TssMain.Text = statusText
-            Call FormatCommand.Logger.ShowMessage(statusText)
+            Call FormatCommand.Logger.AppendLog(statusText)
             Call FormatCommand.ProcessMessages()
         Catch ex As System.Exception
             ' Errors are logged and not rethrown, so a failed status update never reaches the
@@ -60,7 +60,7 @@ Partial Class SolutionLoaderProgressForm
 
 #Region " On Show Event Handling"
     Private Sub Form_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-        Dim applied As Boolean = FormatCommand.Messages.ApplyCulture( _
+        Dim applied As Boolean = FormatCommand.Messages.ApplyTranslation( _
                 FormatCommand.SymbolKind.SolutionLoaderProgress, Me, True)
     End Sub
     Private Sub PicFormTitle_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PicFormTitle.Click

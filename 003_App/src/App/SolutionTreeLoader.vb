@@ -98,7 +98,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
     Friend Sub PrintTree(tvNode As TreeNode, intLevel As Integer)
         Dim objItem As FormatCommand.ControlProperties = CType(tvNode.Tag, FormatCommand.ControlProperties)
         ' Indents three spaces per level. For example, a node at level 2 is preceded by 6 spaces.
-        FormatCommand.Logger.WriteLine(String.Format(StringTable.ReadString(37345), New String(" "c, intLevel * 3), tvNode.Text, SolutionView.GetNodeCheckState(tvNode)))
+        FormatCommand.Logger.WriteRawLine(String.Format(StringTable.ReadString(37345), New String(" "c, intLevel * 3), tvNode.Text, SolutionView.GetNodeCheckState(tvNode)))
         Dim tvChild As TreeNode
         If tvNode.Nodes.Count > 0 Then
             ' intLevel is passed ByVal, so each recursive call gets its own depth and the caller's
@@ -121,7 +121,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         Dim objProjectItem As ProjectItem
         Dim tvDummyNode As TreeNode
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27709), StringTable.ReadString(37372), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27709), StringTable.ReadString(37372), "")
             objItem = CType(tvNode.Tag, FormatCommand.ControlProperties)
             If Not objItem.SolutionLoading Then
                 If TypeOf objItem.Element Is ProjectItem Then
@@ -164,7 +164,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         Dim objWindow As Window
         Dim objTag As FormatCommand.ControlProperties
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27709), StringTable.ReadString(37393), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27709), StringTable.ReadString(37393), "")
             blnWasOpen = False
             objWindow = Nothing
             ' The yellow back color and changed text act as a busy marker while members load. The
@@ -184,7 +184,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                     End If
                     ' Files without a code model only produce a message and get no member nodes.
                     If objProjectItem.FileCodeModel Is Nothing Then
-                        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(37531), FormatCommand.GetProjectItemFileName(objProjectItem)))
+                        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(37531), FormatCommand.GetProjectItemFileName(objProjectItem)))
                     Else
                         objTag = CType(tvNode.Tag, FormatCommand.ControlProperties)
                         ' The flag is set before the members are walked, so a failure partway
@@ -200,7 +200,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                     End If
                 Else
                     ' A missing file is reported, and no members are loaded for it.
-                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(37646)), FormatCommand.GetProjectItemFileName(objProjectItem)), "", MsgBoxStyle.MsgBoxSetForeground)
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(37646)), FormatCommand.GetProjectItemFileName(objProjectItem)), "", MsgBoxStyle.MsgBoxSetForeground)
                 End If
                 ' Closes only a window this method opened, and discards any changes made in it.
                 If Not blnWasOpen Then
@@ -235,7 +235,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         Dim strExtension As String
         Dim strFile As String
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27709), StringTable.ReadString(37655), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27709), StringTable.ReadString(37655), "")
             If m_trwSolution.Nodes.Count > 0 Then
                 strName = StringTable.ReadString(37704)
                 ' Takes a snapshot so that nodes can be removed inside the loop. The root itself
@@ -291,14 +291,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
     Friend Sub LoadSolution(tvSolution As CheckableTreeView, blnExpand As Boolean, blnFilter As Boolean)
         m_trwSolution = tvSolution
         intNodeCount = 1
-        RaiseEvent ProgressChanged(intNodeCount, FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Status, StringTable.ReadString(37921)))
+        RaiseEvent ProgressChanged(intNodeCount, FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Status, StringTable.ReadString(37921)))
         ' Both trees are emptied before enumeration, so a reload never mixes in nodes from an
         ' earlier solution.
         m_trwSolution.Nodes.Clear()
         _frmProgress.Show()
         _frmProgress.BringToFront()
         m_tvView.Nodes.Clear()
-        _frmProgress.SetWarningText(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Warning, StringTable.ReadString(37934)))
+        _frmProgress.SetWarningText(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Warning, StringTable.ReadString(37934)))
         ' The enumerator's Changed events build the nodes through m_SolutionHierarchy_NodeAdded.
         m_SolutionHierarchy.LoadSolution(blnExpand, False)
         RemoveExcludedNodes(blnFilter)
@@ -341,7 +341,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         CopyNodesToCopyTree()
         FormatCommand.IsReady = False
         _frmProgress.Hide()
-        RaiseEvent ProgressChanged(intNodeCount, FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Status, StringTable.ReadString(37955)))
+        RaiseEvent ProgressChanged(intNodeCount, FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Status, StringTable.ReadString(37955)))
     End Sub
 
     Private Sub RemoveCollapsedNodes(tvView As TreeNode)
@@ -389,7 +389,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
     Friend Sub ResetNodeTags()
         Dim strName As String = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27709), StringTable.ReadString(37968), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27709), StringTable.ReadString(37968), "")
             If Not m_trwSolution Is Nothing Then
                 If m_trwSolution.Nodes.Count > 0 Then
                     ClearNodeTags(m_trwSolution.Nodes.Item(0))
@@ -427,7 +427,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         Dim ctlChildNode As TreeNode
 
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27709), StringTable.ReadString(37995), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27709), StringTable.ReadString(37995), "")
 
             ' Nothing is added while previewing.
             If FormatCommand.IsPreviewing Then
@@ -749,7 +749,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
             ' this branch, so a multiple of 100 reached by another kind of node is skipped.
             If intNodeCount Mod 100 = 0 Then
                 'Only report progress every 100 nodes that pass through this subroutine (approximately)
-                _frmProgress.SetStatusText(String.Format(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Status, StringTable.ReadString(38222)), objProjectItem.Name, objProjectItem.ContainingProject.Name))
+                _frmProgress.SetStatusText(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Status, StringTable.ReadString(38222)), objProjectItem.Name, objProjectItem.ContainingProject.Name))
             End If
         Else
             objItem.Element = element

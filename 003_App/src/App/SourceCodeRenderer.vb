@@ -142,7 +142,7 @@ Namespace App
 
             Try
 
-                Call FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
+                Call FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
 
                 Dim SaveintLineNumber As Integer, blnFoundStaticFunction As Boolean
                 Dim intLineNumber As Integer
@@ -317,7 +317,7 @@ Namespace App
 
             Try
 
-                Call FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+                Call FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
 
                 colItems = New ArrayList
                 strBanner = ""
@@ -750,7 +750,7 @@ Namespace App
                                     ' A keyword gets style 23 and no index entry unless the
                                     ' current return-value title is one of these two strings.
                                     ' Every other identifier is indexed.
-                                    If FormatCommand.Settings.IsKeyword(q.Title, kind) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(1239) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(71017) Then
+                                    If FormatCommand.Settings.Find(q.Title, kind) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(1239) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(71017) Then
                                         m_fnt = GetStyle3(CType(23, enFonts))
                                         objRender = RenderText(q.Title, m_fnt)
                                     Else

@@ -4,7 +4,7 @@ Namespace App
 ''' </summary>
 Friend Class TitleBarForm
     Private Sub TitleBarForm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.AppHandle, Me, True)
+        FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.AppHandle, Me, True)
     End Sub
 
     Private Sub OnFormTitleMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitlePicture.MouseDown

@@ -28,7 +28,7 @@ Friend Class TocBuilder
                                               ByVal blChk As Boolean, ByVal blMustToc As Boolean, ByVal blSkipfunction As Boolean)
         Const cFncNm As String = ""
         Try
-            FormatCommand.Logger.Enter2(_Rpt, StringTable.ReadString(38840), "")
+            FormatCommand.Logger.BeginAction(_Rpt, StringTable.ReadString(38840), "")
             Dim sbDspNm As New Text.StringBuilder, i As Integer = 1
             Dim sCurItmId As String = "", curElement As EnvDTE.CodeElement = Nothing
             Dim ciParent As TreeNode = Nothing
@@ -57,7 +57,7 @@ Friend Class TocBuilder
             ' With no anchor anywhere below, only a message is shown. The children are still
             ' visited afterwards.
             If otcur.Anchor Is Nothing Then
-                FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(38861), _tvPnode.FullPath))
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(38861), _tvPnode.FullPath))
             Else
                 With _docPrint
                     sbDspNm.Append(otcur.DisplayName)
@@ -87,7 +87,7 @@ Friend Class TocBuilder
                         ' The totals bookmark exists only when a TotalAnchor was set, and it nests
                         ' under the solution node.
                         If Not otcur.TotalAnchor Is Nothing Then
-                            Dim sDspTotal As String = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
                             _lvlLastPage = _nitmPart.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
                                                                               New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
                         End If
@@ -99,7 +99,7 @@ Friend Class TocBuilder
                         _tvPnode.Tag = otcur
 
                         If Not otcur.TotalAnchor Is Nothing Then
-                            Dim sDspTotal As String = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
                             ' A project's totals bookmark is added as a sibling after the
                             ' project's own entry, not as its child.
                             _ns.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
@@ -127,7 +127,7 @@ Friend Class TocBuilder
                         _tvPnode.Tag = otcur
 
                         If Not otcur.TotalAnchor Is Nothing Then
-                            Dim sDspTotal As String = FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
                             _ns.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
                                                                           New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
                         End If
@@ -210,20 +210,20 @@ Friend Class TocBuilder
                               ByVal blSkipnonMustToc As Boolean, ByVal blSkipfunction As Boolean)
         Const cFncNm As String = ""
         Try
-            FormatCommand.Logger.Enter2(_Rpt, StringTable.ReadString(3836), "")
+            FormatCommand.Logger.BeginAction(_Rpt, StringTable.ReadString(3836), "")
             Dim _strTxt As String = "", _nodeParentOutline As New C1.C1Preview.OutlineNode()
             _tvView = _ts
             _docPrint = _cu
             ' This empty element is inserted at index 0 so its anchor marks the very start of the
             ' body. The solution bookmark links back to it.
             Dim reBegin As New C1.C1Preview.RenderEmpty()
-            _C1Anchor = New C1.C1Preview.C1Anchor(FormatCommand.Messages.Translate(StringTable.ReadString(35268)))
+            _C1Anchor = New C1.C1Preview.C1Anchor(FormatCommand.Messages.ResolveText(StringTable.ReadString(35268)))
 
             Dim ci As Integer = reBegin.Anchors.Add(_C1Anchor)
             With _docPrint
                 .Body.Children.Insert(0, reBegin)
                 .SetPageHeaderFooter(String.Format(StringTable.ReadString(39000),
-                    FormatCommand.Messages.Translate(StringTable.ReadString(35268))), FormatCommand.BuildHeader(), 0, False, True)
+                    FormatCommand.Messages.ResolveText(StringTable.ReadString(35268))), FormatCommand.BuildHeader(), 0, False, True)
                 ' Only the first root node is walked, and any further roots are ignored.
                 If _tvView.Nodes.Count > 0 Then
                     Dim _stvRoot As TreeNode = _tvView.Nodes(0)

@@ -36,7 +36,7 @@ Namespace App
             Dim errorMessage As String = ""
             Try
 
-                FormatCommand.Logger.Enter2(ModuleName, StringTable.ReadString(36583), "")
+                FormatCommand.Logger.BeginAction(ModuleName, StringTable.ReadString(36583), "")
 
                 If node Is Nothing Then
                     Console.WriteLine(String.Format(StringTable.ReadString(36618), StringTable.ReadString(36583), nodePath))
@@ -112,7 +112,7 @@ Namespace App
             Dim bGet As Boolean = False
             Try
 
-                FormatCommand.Logger.Enter2(ModuleName, StringTable.ReadString(37053), "")
+                FormatCommand.Logger.BeginAction(ModuleName, StringTable.ReadString(37053), "")
 
                 If Not sourceDocument Is Nothing And Not compareDocument Is Nothing Then
                     '遍历sourceNodes
@@ -242,7 +242,7 @@ Namespace App
 
             Dim errorMessage As String = ""
             Try
-                FormatCommand.Logger.Enter2(ModuleName, StringTable.ReadString(37242), "")
+                FormatCommand.Logger.BeginAction(ModuleName, StringTable.ReadString(37242), "")
 
                 ' A load failure sets the field to Nothing and is reported by message box instead
                 ' of being thrown.
@@ -252,7 +252,7 @@ Namespace App
                     masterDocument = Nothing
                 End Try
                 If masterDocument Is Nothing Then
-                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(37271)), FormatCommand.GetAssemblyRelativePath()), "", MsgBoxStyle.Critical)
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(37271)), FormatCommand.GetAssemblyRelativePath()), "", MsgBoxStyle.Critical)
                 Else
 
                     Try
@@ -262,7 +262,7 @@ Namespace App
                     End Try
 
                     If targetDocument Is Nothing Then
-                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(37271)), targetFile), "", MsgBoxStyle.Critical)
+                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(37271)), targetFile), "", MsgBoxStyle.Critical)
                     Else
                         Dim sourceNodes As XmlNodeList = masterDocument.SelectNodes(StringTable.ReadString(37280))
                         Dim compareNodes As XmlNodeList = targetDocument.SelectNodes(StringTable.ReadString(37280))
@@ -295,7 +295,7 @@ Namespace App
                     Return element.Attributes(StringTable.ReadString(29108)).Value.ToString.Trim
                 End If
             Catch ex As Exception
-                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(37271)), fileName, ex.ToString), "", MsgBoxStyle.Critical)
+                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(37271)), fileName, ex.ToString), "", MsgBoxStyle.Critical)
             End Try
             ' Returned when the attribute is missing or reading failed. A value that is found is
             ' returned trimmed.

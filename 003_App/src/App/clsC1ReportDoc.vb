@@ -174,7 +174,7 @@ Namespace App
             Dim _msgLog As String = ""
             Dim _xmlDoc As New Xml.XmlDocument
             Try
-                FormatCommand.Logger.Enter2(StringTable.ReadString(20050), StringTable.ReadString(20067), "")
+                FormatCommand.Logger.BeginAction(StringTable.ReadString(20050), StringTable.ReadString(20067), "")
                 Dim _qryNode As Xml.XmlNode
                 Dim _nodesV3 As Xml.XmlNodeList
 
@@ -308,7 +308,7 @@ Namespace App
                     Return True
                 Else
                     '--- ficheiro não existe 
-                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.Translate(StringTable.ReadString(20468)), _xmlFName), "", MsgBoxStyle.Critical)
+                    FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(20468)), _xmlFName), "", MsgBoxStyle.Critical)
                     Return False
                 End If
             Catch ex As SystemException

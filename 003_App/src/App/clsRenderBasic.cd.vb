@@ -248,7 +248,7 @@ Friend Class RenderBasic
 
     Try
 
-      FormatCommand.Logger.Enter2(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
+      FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(3836), "")
 
       rendered = Nothing
 
@@ -273,7 +273,7 @@ Friend Class RenderBasic
 
       If items Is Nothing Then
 
-        FormatCommand.Logger.ShowMessage(String.Format(StringTable.ReadString(72888), chars))
+        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(72888), chars))
 
         ' Moving position to the end of the array is what lets a caller's parse-and-render loop,
         ' such as the IfStatement branch, stop when parsing produced no items.

@@ -300,8 +300,8 @@ Public Class Connect
 
         Try
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(14350), StringTable.ReadString(14371), "")
-            FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(14350), StringTable.ReadString(14371), "")
+            FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                         StringTable.ReadString(14371), _
                         StringTable.ReadString(10500))
             Cursor.Current = Cursors.WaitCursor
@@ -319,12 +319,12 @@ Public Class Connect
             FormatCommand.HostApplication = FormatCommand.ApplicationObject
             FormatCommand.SelectedItem = addInInst
             FormatCommand.IsStarted = True
-            FormatCommand.Logger.IsDebugLogging = True
+            FormatCommand.Logger.Enabled = True
 
             ' If an event source fails to hook up, the failure is only logged and startup goes on.
             ' The handlers for that source then never fire.
             Try
-                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                             StringTable.ReadString(14371), _
                             StringTable.ReadString(14396))
 
@@ -344,11 +344,11 @@ Public Class Connect
 
             Catch ex As Exception
                 strMsg = String.Format(StringTable.ReadString(14780), strException, ex.ToString)
-                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                 StringTable.ReadString(14371), strMsg)
             End Try
 
-            FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+            FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                             StringTable.ReadString(14371), _
                             StringTable.ReadString(10067))
 
@@ -361,29 +361,29 @@ Public Class Connect
                            FormatCommand.Dte.Version.StartsWith(StringTable.ReadString(2737)) Or _
                            FormatCommand.Dte.Version.StartsWith(StringTable.ReadString(14347))
 
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(14871), True)
+            FormatCommand.Logger.LogMessage(StringTable.ReadString(14871), True)
             ' Options, Messages and CultureSettings are created before InitializeConfig and
             ' ApplyUiCulture run. LoadDocument below uses the culture's LanguageSuffix, so the
             ' culture must be applied first.
             FormatCommand.Options = New DocumentPropertySync()
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(14906), True)
+            FormatCommand.Logger.LogMessage(StringTable.ReadString(14906), True)
             FormatCommand.Messages = New clsMessages()
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(14943), True)
+            FormatCommand.Logger.LogMessage(StringTable.ReadString(14943), True)
             FormatCommand.CultureSettings = New clsCulture()
 
-            FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+            FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                             StringTable.ReadString(14371), _
                             StringTable.ReadString(14978))
 
             Dim bConfigInitialized As Boolean = FormatCommand.Options.InitializeConfig()
 
-            FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+            FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                             StringTable.ReadString(14371), _
                             StringTable.ReadString(10067))
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(15013), True)
+            FormatCommand.Logger.LogMessage(StringTable.ReadString(15013), True)
             FormatCommand.CultureSettings.ApplyUiCulture()
-            FormatCommand.Logger.ShowMessage(StringTable.ReadString(15058), True)
-            FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+            FormatCommand.Logger.LogMessage(StringTable.ReadString(15058), True)
+            FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                             StringTable.ReadString(14371), _
                             StringTable.ReadString(15083))
 
@@ -391,7 +391,7 @@ Public Class Connect
             ' suffix and stays unstarted. Menus, settings and the colour key are then skipped.
             If FormatCommand.Messages.LoadDocument(FormatCommand.CultureSettings.LanguageSuffix, False) Then
 
-                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                 StringTable.ReadString(14371), _
                                 StringTable.ReadString(10067))
 
@@ -420,25 +420,25 @@ Public Class Connect
                                     strDefaultVersion = xmlSync.ReadVersion(FormatCommand.GetAssemblyRelativePath())
 
                                     If Not strLocalVersion = strDefaultVersion Then
-                                        FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                        FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                         StringTable.ReadString(14371), _
                                                         StringTable.ReadString(15120))
                                         Dim bSynced As Boolean = xmlSync.SyncFiles(FormatCommand.GetAppDataFolder(), FormatCommand.GetAppDataFolder())
-                                        FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                        FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                         StringTable.ReadString(14371), _
                                                         StringTable.ReadString(10067))
                                     End If
                                 Else
-                                    FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                    FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                     StringTable.ReadString(14371), _
                                                     StringTable.ReadString(15167))
                                     System.IO.File.Copy(FormatCommand.GetAssemblyRelativePath(), FormatCommand.GetAppDataFolder())
-                                    FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                    FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                     StringTable.ReadString(14371), _
                                                     StringTable.ReadString(10067))
                                 End If
 
-                                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                 StringTable.ReadString(14371), _
                                                 StringTable.ReadString(15230))
 
@@ -448,7 +448,7 @@ Public Class Connect
                                 m_frmCustomSelection.Actions = m_fleCodeModel
                                 m_fleCodeModel.ProjectMembers = m_fleProjectItemMembers
 
-                                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                 StringTable.ReadString(14371), _
                                                 StringTable.ReadString(10067))
 
@@ -466,15 +466,15 @@ Public Class Connect
                                 FormatCommand.DocumentState.HasEditorPage7 = False
 
                                 FormatCommand.Extensions = New clsFleExtensions()
-                                FormatCommand.Logger.ShowMessage(StringTable.ReadString(15269))
+                                FormatCommand.Logger.AppendLog(StringTable.ReadString(15269))
                                 FormatCommand.Extensions.LoadExtensionsFromRegistry()
 
                                 strSettingsFile = StringTable.ReadString(15320)
 
                                 FormatCommand.IsBusy2 = True
 
-                                FormatCommand.Logger.Enter2(StringTable.ReadString(14350), StringTable.ReadString(14371), "")
-                                FormatCommand.Logger.ShowMessage(StringTable.ReadString(15347))
+                                FormatCommand.Logger.BeginAction(StringTable.ReadString(14350), StringTable.ReadString(14371), "")
+                                FormatCommand.Logger.AppendLog(StringTable.ReadString(15347))
 
                                 ' Each editor option is read in its own Try, so a missing option
                                 ' page only logs a message and does not stop startup.
@@ -482,63 +482,63 @@ Public Class Connect
                                     iPage1Value = CInt(FormatCommand.Dte.Properties(StringTable.ReadString(15408), StringTable.ReadString(15429)).Item(StringTable.ReadString(15438)).Value)
                                     FormatCommand.DocumentState.HasEditorPage1 = True
                                 Catch ex As Exception
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15453))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15453))
                                 End Try
 
                                 Try
                                     iPage2Value = CInt(FormatCommand.Dte.Properties(StringTable.ReadString(15408), StringTable.ReadString(15496)).Item(StringTable.ReadString(15438)).Value)
                                     FormatCommand.DocumentState.HasEditorPage2 = True
                                 Catch ex As Exception
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15503))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15503))
                                 End Try
 
                                 Try
                                     iPage3Value = CInt(FormatCommand.Dte.Properties(StringTable.ReadString(15408), StringTable.ReadString(15544)).Item(StringTable.ReadString(15438)).Value)
                                     FormatCommand.DocumentState.HasEditorPage3 = True
                                 Catch ex As Exception
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15553))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15553))
                                 End Try
 
                                 Try
                                     iPage4Value = CInt(FormatCommand.Dte.Properties(StringTable.ReadString(15408), StringTable.ReadString(15596)).Item(StringTable.ReadString(15607)).Value)
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15628))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15628))
                                     FormatCommand.DocumentState.HasEditorPage4 = True
                                 Catch ex As Exception
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15665))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15665))
                                 End Try
 
                                 Try
                                     iPage5Value = CInt(FormatCommand.Dte.Properties(StringTable.ReadString(15408), StringTable.ReadString(15710)).Item(StringTable.ReadString(15607)).Value)
                                     FormatCommand.DocumentState.HasEditorPage5 = True
                                 Catch ex As Exception
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15723))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15723))
                                 End Try
 
                                 Try
                                     iPage6Value = CInt(FormatCommand.Dte.Properties(StringTable.ReadString(15408), StringTable.ReadString(15762)).Item(StringTable.ReadString(15607)).Value)
                                     FormatCommand.DocumentState.HasEditorPage6 = True
                                 Catch ex As Exception
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15789))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15789))
                                 End Try
 
                                 Try
                                     iPage7Value = CInt(FormatCommand.Dte.Properties(StringTable.ReadString(15408), StringTable.ReadString(15828)).Item(StringTable.ReadString(15607)).Value)
                                     FormatCommand.DocumentState.HasEditorPage7 = True
                                 Catch ex As Exception
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(15789))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(15789))
                                 End Try
 
-                                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                 StringTable.ReadString(14371), _
                                                 StringTable.ReadString(15839))
 
                                 If FormatCommand.Options.LoadPrintSettings() Then
-                                    FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                    FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                     StringTable.ReadString(14371), _
                                                     StringTable.ReadString(10067))
 
                                     If FormatCommand.Options.ReadAttributeValue(strSettingsFile, StringTable.ReadString(15864), 0, -1L, -1L).Equals(StringTable.ReadString(15875)) Then
-                                        FormatCommand.Logger.IsDebugLogging = True
+                                        FormatCommand.Logger.Enabled = True
                                     End If
 
                                     strException = StringTable.ReadString(15878)
@@ -560,7 +560,7 @@ Public Class Connect
                                                                                 info.Version.Build, _
                                                                                 info.Version.Revision)
 
-                                    FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                    FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                     StringTable.ReadString(14371), _
                                                     FormatCommand.StatusMessage)
 
@@ -571,23 +571,23 @@ Public Class Connect
 
                                     FormatCommand.StatusPrefix = StringTable.ReadString(8289)
 
-                                    FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                                    FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                     StringTable.ReadString(14371), _
                                                     StringTable.ReadString(15982))
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(16007))
+                                    FormatCommand.Logger.AppendLog(StringTable.ReadString(16007))
 
                                     displayAddinMenu = New AddInCommandBars()
 
                                     ' If InitializeAddIn fails, IsStarted is set to False, and
                                     ' OnDisconnection then skips its cleanup.
                                     If displayAddinMenu.InitializeAddIn() Then
-                                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(16042), True)
+                                        FormatCommand.Logger.LogMessage(StringTable.ReadString(16042), True)
                                     Else
-                                        FormatCommand.Logger.ShowMessage(StringTable.ReadString(16089), True)
+                                        FormatCommand.Logger.LogMessage(StringTable.ReadString(16089), True)
                                         FormatCommand.IsStarted = False
                                     End If
                                 Else
-                                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(16144), True)
+                                    FormatCommand.Logger.LogMessage(StringTable.ReadString(16144), True)
                                     Dim SettingsMsgResult As MsgBoxResult = MsgBox(StringTable.ReadString(16189), MsgBoxStyle.Critical)
                                     FormatCommand.IsStarted = False
                                 End If
@@ -598,7 +598,7 @@ Public Class Connect
                         End If
                 End Select
 
-                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                 StringTable.ReadString(14371), _
                                 StringTable.ReadString(16508))
 
@@ -606,15 +606,15 @@ Public Class Connect
                 ' above. SysColorChange compares against the value it stores.
                 FormatCommand.Options.ConfigPath = ReadRegistryKey()
 
-                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                 StringTable.ReadString(14371), _
                                 String.Format(StringTable.ReadString(16531), FormatCommand.Options.ConfigPath))
-                FormatCommand.Logger.ShowMessage(StringTable.ReadString(16554) & FormatCommand.IsStarted.ToString())
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(16554) & FormatCommand.IsStarted.ToString())
 
                 FormatCommand.IsBusy2 = False
                 Cursor.Current = Cursors.Default
 
-                FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+                FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                 StringTable.ReadString(14371), _
                                 StringTable.ReadString(16621))
             Else
@@ -624,7 +624,7 @@ Public Class Connect
 
         Catch ex As Exception
             strErrorMsg = String.Format(StringTable.ReadString(16753), strException, ex.ToString)
-            FormatCommand.Logger.WriteTrace(StringTable.ReadString(14350), _
+            FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                         StringTable.ReadString(14371), strErrorMsg)
             Dim MsgResult As MsgBoxResult = MsgBox(strErrorMsg, MsgBoxStyle.OkOnly)
             FormatCommand.IsStarted = False
@@ -633,7 +633,7 @@ Public Class Connect
             ' matched.
             Return
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
 
     End Sub
@@ -643,14 +643,14 @@ Public Class Connect
         Dim strException As String = ""
 
         Try
-            FormatCommand.Logger.BeginTrace(StringTable.ReadString(16866))
-            FormatCommand.Logger.Enter2(StringTable.ReadString(14350), StringTable.ReadString(16866), "")
+            FormatCommand.Logger.LogStep(StringTable.ReadString(16866))
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(14350), StringTable.ReadString(16866), "")
 
             ' Cleanup runs only if startup finished with IsStarted True. After a failed start
             ' these objects stay as they were.
             If FormatCommand.IsStarted Then
                 If Not (displayAddinMenu Is Nothing) Then
-                    FormatCommand.Logger.ShowMessage(StringTable.ReadString(16897), True)
+                    FormatCommand.Logger.LogMessage(StringTable.ReadString(16897), True)
 
                     ' The menu is shut down before the settings are saved. Options is cleared only
                     ' after SaveSettingsFile has used it.
@@ -713,7 +713,7 @@ Public Class Connect
         Catch exp As Exception
 
         Finally
-            FormatCommand.Logger.ExitScope()
+            FormatCommand.Logger.Reset()
         End Try
 
     End Sub
@@ -722,7 +722,7 @@ Public Class Connect
         Dim strException As String = ""
         Try
 
-            FormatCommand.Logger.Enter2(StringTable.ReadString(14350), StringTable.ReadString(16977), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(14350), StringTable.ReadString(16977), "")
 
         Catch ex As Exception
         End Try
@@ -812,7 +812,7 @@ Public Class Connect
 
             Try
 
-                FormatCommand.Logger.Enter2(StringTable.ReadString(14350), StringTable.ReadString(17453), "")
+                FormatCommand.Logger.BeginAction(StringTable.ReadString(14350), StringTable.ReadString(17453), "")
 
                 ccb = CType(FormatCommand.HostApplicationCopy.CommandBars, CommandBars)
                 cb = ccb.Item(StringTable.ReadString(17474))

@@ -194,7 +194,7 @@ Namespace App
             Dim anchorIndexEntry As C1Anchor
 
             Try
-                FormatCommand.Logger.Enter2(_pub_procname, "cclVSCodeIndexEntries", "")
+                FormatCommand.Logger.BeginAction(_pub_procname, "cclVSCodeIndexEntries", "")
 
                 If Not (FormatCommand.Options.CollapseSettings.ExcludeHelpIndexes = FormatCommand.ContentAlignment2.Yes) Then
 
@@ -215,7 +215,7 @@ Namespace App
                         If Not String.IsNullOrEmpty(strTempIndexEntry) And Not FormatCommand.IsNumeric(strTempIndexEntry) And Not strTempIndexEntry = "_" And Not strTempIndexEntry.StartsWith("0") Then
                             anchorIndexEntry = Nothing
                             If Not Me._pvtIndexEntryColl.ContainsKey(strTempIndexEntry) Then
-                                FormatCommand.Logger.ShowMessage(String.Format("  Adding index Entry: {0}", strTempIndexEntry))
+                                FormatCommand.Logger.AppendLog(String.Format("  Adding index Entry: {0}", strTempIndexEntry))
                                 Me._pvtIndexEntryColl.Add(strTempIndexEntry, New IndexEntry(strTempIndexEntry))
                             End If
                             anchorIndexEntry = New C1Anchor(String.Format("VSCodeIE{0}_{1}_", InVSCodeIndexEntryRenderObject.GetHashCode(), strTempIndexEntry))
@@ -245,7 +245,7 @@ Namespace App
             Dim rdareaIndexEntry As New S1RenderArea(InDoc)
 
             Try
-                FormatCommand.Logger.Enter2(_pub_procname, "GetIndexEntryRenderArea", "")
+                FormatCommand.Logger.BeginAction(_pub_procname, "GetIndexEntryRenderArea", "")
                 'Added portion of code to toggle use of Color vs Black ink for Index Header
 
                 rdareaIndexEntry.SetPageHeaderFooter("Help Index (VScodePrint)", FormatCommand.BuildHeader(), 3, False, False)

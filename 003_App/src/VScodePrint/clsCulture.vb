@@ -17,16 +17,16 @@ Public Class clsCulture
     Const cSubName As String = "Sub New()"
 
     Try
-      Call FormatCommand.Logger.Enter2(cModName, cSubName, "")
+      Call FormatCommand.Logger.BeginAction(cModName, cSubName, "")
 
       '--- set culture infos
       cCultureDefault = Thread.CurrentThread.CurrentCulture
       cCultureUIUsed = Thread.CurrentThread.CurrentUICulture
 
       '--- write some logging
-      FormatCommand.Logger.ShowMessage(String.Format("Actual CultureInfo(DefaultThread) = [{0}] ... which is set/determined during Sub New ", _
+      FormatCommand.Logger.AppendLog(String.Format("Actual CultureInfo(DefaultThread) = [{0}] ... which is set/determined during Sub New ", _
                                      cCultureDefault))
-      FormatCommand.Logger.ShowMessage(String.Format("Actual CultureInfo(UI) = [{0}] ... which is set/determined during Sub New ", _
+      FormatCommand.Logger.AppendLog(String.Format("Actual CultureInfo(UI) = [{0}] ... which is set/determined during Sub New ", _
                                                             cCultureUIUsed))
 
     Catch ex As Exception
@@ -48,11 +48,11 @@ Public Class clsCulture
 
     Dim mCultureRequest as CultureInfo , mActCultureName As String
     Try
-      Call FormatCommand.Logger.Enter2(cModName, cSubName, "")
+      Call FormatCommand.Logger.BeginAction(cModName, cSubName, "")
 
       '━━━ to get actual used culture (not the "Invariant")
       mCultureRequest = Threading.Thread.CurrentThread.CurrentUICulture
-      FormatCommand.Logger.ShowMessage(String.Format("Actual Thread.CurrentThread.CurrentUICulture = [{0}]; cultureInfo calculated", mCultureRequest.Name))
+      FormatCommand.Logger.AppendLog(String.Format("Actual Thread.CurrentThread.CurrentUICulture = [{0}]; cultureInfo calculated", mCultureRequest.Name))
 
       '━━━ make some tests regarding culture
       mActCultureName = mCultureRequest.Name
@@ -66,7 +66,7 @@ Public Class clsCulture
           cCultureNameOfThreadToOverwrite = "de-DE"
       End If
 
-      FormatCommand.Logger.ShowMessage(String.Format("CultureInfo for thread to overwrite = [{0}]", cCultureNameOfThreadToOverwrite))
+      FormatCommand.Logger.AppendLog(String.Format("CultureInfo for thread to overwrite = [{0}]", cCultureNameOfThreadToOverwrite))
 
       cCultureNameOfThreadToOverwrite = "en-US"
 

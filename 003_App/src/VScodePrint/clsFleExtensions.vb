@@ -204,7 +204,7 @@ Public Class clsFleExtensions
         End Select
         ' Every string-based addition is logged, including those from the registry pass and the
         ' fallback list.
-        FormatCommand.Logger.ShowMessage(String.Format("Extension {0} added for {1}", strExtension.ToUpper, strLanguage))
+        FormatCommand.Logger.AppendLog(String.Format("Extension {0} added for {1}", strExtension.ToUpper, strLanguage))
         ' This throws if the upper-cased extension is already present, for example ".XML" after
         ' ".xml".
         Dictionary.Add(strExtension.ToUpper, New NameStylePair(strExtension, L))

@@ -178,7 +178,7 @@ Public Class clsMessages
         blSkip = False
         Dim strError As String = ""
         Try
-            FormatCommand.Logger.Enter2(strClassName, StringTable.ReadString(27035), "")
+            FormatCommand.Logger.BeginAction(strClassName, StringTable.ReadString(27035), "")
             For Each objControl In ctrlParent.Controls
                 strName = objControl.Name
                 blSkip = False
@@ -581,7 +581,7 @@ Public Class clsMessages
         blResult = True
         strError = ""
         Try
-            FormatCommand.Logger.Enter2(strClassName, StringTable.ReadString(21340), "")
+            FormatCommand.Logger.BeginAction(strClassName, StringTable.ReadString(21340), "")
             If FormatCommand.IsPreviewing Then Return False
             For Each objControl In ctrlParent.Controls
                 strName = objControl.Name

@@ -27,7 +27,7 @@ Public Class clsProjectItemMembers
     Friend Sub FindElementLineRange(ByVal objCodeElement As CodeElement, ByRef intStartPos As Integer, ByRef intEndPos As Integer)
         Dim strWork As String = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27744), StringTable.ReadString(36124), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27744), StringTable.ReadString(36124), "")
             Dim objCodeType As EnvDTE.CodeType
             Dim objCodeFunc As EnvDTE.CodeFunction = Nothing
             Dim objCodeProp As EnvDTE.CodeProperty = Nothing
@@ -112,7 +112,7 @@ Public Class clsProjectItemMembers
     Private Sub ResolveMemberData(ByVal objCodeElement As CodeElement, ByVal objProjectItem As ProjectItem)
         Dim strWork As String = ""
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27744), StringTable.ReadString(36306), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27744), StringTable.ReadString(36306), "")
             Dim objMembers As CodeElements = Nothing
             Dim objCodeElem As CodeElement
             ' create row object
@@ -472,7 +472,7 @@ Public Class clsProjectItemMembers
     ''' </summary>
     Private Sub GetCodeElement4RowObjFindBorder(ByRef cf As FormatCommand.CodeElementInfo)
         Dim strWork As String = ""
-        FormatCommand.Logger.Enter2(StringTable.ReadString(27744), StringTable.ReadString(36376), "")
+        FormatCommand.Logger.BeginAction(StringTable.ReadString(27744), StringTable.ReadString(36376), "")
         Dim objCodeElements As CodeElements
         Dim objCodeElem As CodeElement
         Dim objRealPt As EditPoint
@@ -541,7 +541,7 @@ Public Class clsProjectItemMembers
         ' m_ProjectItemName keeps the old name, so the next call tries again.
         m_ProgressForm = objProgressForm
         Try
-            FormatCommand.Logger.Enter2(StringTable.ReadString(27744), StringTable.ReadString(36459), "")
+            FormatCommand.Logger.BeginAction(StringTable.ReadString(27744), StringTable.ReadString(36459), "")
             Dim blnValueChanged As Boolean = False
             If objProjectItem Is Nothing Then
                 Exit Sub

@@ -18,11 +18,11 @@ Public Class frmClipboardWarning
 	End Sub
 	
 	Private Sub frmClipboardWarning_Shown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.Shown
-		FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.Dialog, Me, True)
+		FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Dialog, Me, True)
 		LblProductVersion.Text = FormatCommand.StatusMessage
 		
 		' Like treats the table string as a wildcard pattern.
-		If FormatCommand.CultureSettings.Version2 Like StringTable.ReadString(40780) Then
+		If FormatCommand.CultureSettings.LanguageSuffix Like StringTable.ReadString(40780) Then
 			Me.Height = 310
 		Else
 			Me.Height = 360

@@ -69,7 +69,7 @@ Partial Public Class frmCustomSelection
         App.FormatCommand.IsReady = True
 
         WaitPanel.Visible = True
-        WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+        WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
     Private Sub OnSolutionOpened(ByVal sender As EnvDTE.Project, ByVal projectItem As String)
@@ -102,21 +102,21 @@ Partial Public Class frmCustomSelection
     Private Sub OnProjectItemAdded(ByVal projectItem As EnvDTE.ProjectItem)
         App.FormatCommand.IsReady = True
         WaitPanel.Visible = True
-        WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+        WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
 
     Private Sub OnProjectItemRenamed(ByVal projectItem As EnvDTE.ProjectItem, ByVal oldName As String)
         App.FormatCommand.IsReady = True
         WaitPanel.Visible = True
-        WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+        WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
 
     Private Sub OnProjectItemOpened(ByVal projectItem As EnvDTE.ProjectItem)
         App.FormatCommand.IsReady = True
         WaitPanel.Visible = True
-        WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+        WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
 
@@ -124,7 +124,7 @@ Partial Public Class frmCustomSelection
         App.FormatCommand.IsReady = True
         If fblnAllowedToLoad Then
             WaitPanel.Visible = True
-            WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+            WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
             WaitLabel.Refresh()
         End If
     End Sub
@@ -139,7 +139,7 @@ Partial Public Class frmCustomSelection
         App.FormatCommand.IsReady = True
 
         WaitPanel.Visible = True
-        WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+        WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
 
@@ -147,7 +147,7 @@ Partial Public Class frmCustomSelection
         App.FormatCommand.IsReady = True
 
         WaitPanel.Visible = True
-        WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+        WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
 
@@ -155,7 +155,7 @@ Partial Public Class frmCustomSelection
         App.FormatCommand.IsReady = True
 
         WaitPanel.Visible = True
-        WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "loading")
+        WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
 
@@ -168,11 +168,11 @@ Partial Public Class frmCustomSelection
         Dim phaseID As String = ""
         Dim filename As String = ""
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "Export", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "Export", "")
             With FileSaveDialog
                 ' FilterIndex is 1-based, so 2 selects the second filter pair in the localized
                 ' filter string.
-                .Filter = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "vsTXTfiles")
+                .Filter = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "vsTXTfiles")
                 .FilterIndex = 2
                 .DefaultExt = "txt"
                 .CheckPathExists = True
@@ -203,7 +203,7 @@ Partial Public Class frmCustomSelection
         Dim objParent As System.Windows.Forms.TreeNode
         Dim enuState As App.Tier
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "Export", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "Export", "")
             enuState = fthvTreeView.GetNodeCheckState(objNode)
             ' Writes one line per node, parent before its children: the node's FullPath, a tab,
             ' then the Tier state as an integer. For example, "Solution\Project\Form1.vb" is
@@ -231,9 +231,9 @@ Partial Public Class frmCustomSelection
 
         Dim state As App.Tier
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "Import", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "Import", "")
             With FileOpenDialog
-                .Filter = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "vsTXTfiles")
+                .Filter = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "vsTXTfiles")
                 .FilterIndex = 2
                 .DefaultExt = "txt"
                 .CheckFileExists = True
@@ -311,7 +311,7 @@ Partial Public Class frmCustomSelection
         Dim objParent As System.Windows.Forms.TreeNode
         Dim enuState As App.Tier
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "Import", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "Import", "")
             If nodeSates.ContainsKey(objNode.FullPath) Then
                 enuState = CType(CInt(nodeSates(objNode.FullPath)), App.Tier)
                 m_SolutionLoader.SolutionView.SetNodeCheckState(objNode, enuState)
@@ -340,7 +340,7 @@ Partial Public Class frmCustomSelection
 
         Dim enuState As App.Tier
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "UpdatSelections", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "UpdatSelections", "")
             If Not objNode Is Nothing Then
                 enuState = m_SolutionLoader.SolutionView.GetNodeCheckState(objNode)
                 If enuState = App.Tier.Tertiary Then
@@ -381,7 +381,7 @@ Partial Public Class frmCustomSelection
         Dim codProperty As EnvDTE.CodeProperty
         Dim projItem As EnvDTE.ProjectItem
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "GetItemCodeDefinition", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "GetItemCodeDefinition", "")
             ptyElement = CType(If(objNode.Tag Is Nothing, New App.FormatCommand.ControlProperties, objNode.Tag), App.FormatCommand.ControlProperties)
             If TypeOf ptyElement.elementType Is EnvDTE.CodeElement Then
                 Dim codElement As EnvDTE.CodeElement = CType(ptyElement.elementType, EnvDTE.CodeElement)
@@ -416,11 +416,11 @@ Partial Public Class frmCustomSelection
     Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         ' Buttons are looked up by the Name keys set in the designer, and the text is localized
         ' again on every activation. A rename there must be matched here.
-        BottomToolBar.Buttons.Item("btnRefresh").Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "btnRefresh")
-        BottomToolBar.Buttons.Item("btnSave").Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "btnSave")
-        BottomToolBar.Buttons.Item("btnRestore").Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "btnRestore")
+        BottomToolBar.Buttons.Item("btnRefresh").Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "btnRefresh")
+        BottomToolBar.Buttons.Item("btnSave").Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "btnSave")
+        BottomToolBar.Buttons.Item("btnRestore").Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "btnRestore")
 
-        fstrNewImageList = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "NewImageList")
+        fstrNewImageList = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "NewImageList")
     End Sub
     Private Sub Form1_Closing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' Every close is cancelled and the form is only hidden, so the loaded tree and the loader
@@ -437,7 +437,7 @@ Partial Public Class frmCustomSelection
     End Sub
 
     Private Sub frmCustomSelection_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-        Dim blnApplied As Boolean = App.FormatCommand.Messages.ApplyCulture(App.FormatCommand.SymbolKind.Current, Me, True)
+        Dim blnApplied As Boolean = App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.Current, Me, True)
         Me.Text = App.FormatCommand.StatusPrefix & App.StringTable.ReadString(465) & App.FormatCommand.StatusMessage
         RefreshTree(False, False)
     End Sub
@@ -451,7 +451,7 @@ Partial Public Class frmCustomSelection
     Friend Sub RefreshTree(ByVal reload As Boolean, ByVal checkVisibleState As Boolean)
         Dim strPhaseID As String = ""
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "LoadTreeView", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "LoadTreeView", "")
             If Not fblnInitialized Then
                 InitializeActions()
             End If
@@ -472,7 +472,7 @@ Partial Public Class frmCustomSelection
                 ' Disabled while loading so no check state changes mid-load; it is enabled again
                 ' once the new tree is hosted.
                 fthvTreeView.Enabled = False
-                WaitLabel.Text = App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, "updating")
+                WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "updating")
                 WaitLabel.Refresh()
                 WaitPanel.Visible = True
 
@@ -527,7 +527,7 @@ Partial Public Class frmCustomSelection
     Private Sub tbrBottom_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles BottomToolBar.ButtonClick
         Dim strPhaseID As String = ""
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "ButtonClick", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "ButtonClick", "")
             ' The Tag strings are set in the designer; a button whose Tag matches no case does
             ' nothing.
             Select Case e.Button.Tag.ToString
@@ -566,7 +566,7 @@ Partial Public Class frmCustomSelection
     Private Sub BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
         Dim strPhaseID As String = "functionReset"
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, strPhaseID, "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, strPhaseID, "")
             ' Errors from PruneItemNode are logged and swallowed, so the expansion itself still
             ' goes ahead.
             m_SolutionLoader.PruneItemNode(e.Node)
@@ -647,7 +647,7 @@ Partial Public Class frmCustomSelection
         Dim objFolderOption As App.FormatCommand.ScopeKind
         Dim strPhaseID As String = ""
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "ToolStrip1_ItemClicked", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "ToolStrip1_ItemClicked", "")
             StatusLabel.Text = ""
             ' Print uses the SelectedProject scope; preview uses ActiveDocument and export uses
             ' None, all through GeneratePages with the same loader.
@@ -665,7 +665,7 @@ Partial Public Class frmCustomSelection
         Dim objFolderOption As App.FormatCommand.ScopeKind
         Dim strPhaseID As String = ""
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "ToolStrip1_ItemClicked", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "ToolStrip1_ItemClicked", "")
             StatusLabel.Text = ""
             objFolderOption = App.FormatCommand.ScopeKind.ActiveDocument
             If Not (m_SolutionLoader.SolutionView.Nodes.Count < 1) Then
@@ -680,13 +680,13 @@ Partial Public Class frmCustomSelection
         Dim objFolderOption As App.FormatCommand.ScopeKind
         Dim strPhaseID As String = ""
         Try
-            App.FormatCommand.Logger.Enter2(kFileDescription, "ToolStrip1_ItemClicked", "")
+            App.FormatCommand.Logger.BeginAction(kFileDescription, "ToolStrip1_ItemClicked", "")
             StatusLabel.Text = ""
             objFolderOption = App.FormatCommand.ScopeKind.None
             ' With ScopeKind.None this reduces to the IsPrintSupported check: without print
             ' support a message is shown and nothing is exported.
             If objFolderOption = App.FormatCommand.ScopeKind.None And Not App.FormatCommand.IsPrintSupported Then
-                App.FormatCommand.ShowMessage(String.Format(App.FormatCommand.Messages.GetResourceString(App.FormatCommand.SymbolKind.Current, App.StringTable.ReadString(40129)), App.StringTable.ReadString(24152)), "", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground)
+                App.FormatCommand.ShowMessage(String.Format(App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, App.StringTable.ReadString(40129)), App.StringTable.ReadString(24152)), "", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground)
             ElseIf m_SolutionLoader.SolutionView.Nodes.Count >= 1 Then
                 fActions.GeneratePages(objFolderOption, m_SolutionLoader)
             End If

@@ -37,7 +37,7 @@ Public Class frmGenerateProgress
 
         Dim bClosable As Boolean
 
-        bClosable = App.FormatCommand.Messages.ApplyCulture(App.FormatCommand.SymbolKind.ClosableProgressForm, Me, True)
+        bClosable = App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.ClosableProgressForm, Me, True)
 
         ProductVersionLabel.Text = App.FormatCommand.StatusMessage
         ' Clears a Cancel left from an earlier showing so Cancelled starts False.

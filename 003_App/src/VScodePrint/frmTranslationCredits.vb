@@ -30,7 +30,7 @@ Public Class frmTranslationCredits
     Private Sub frmNewInfo_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         ' Applies the current culture to the form and its controls
-        FormatCommand.Messages.ApplyCulture(FormatCommand.SymbolKind.Normal, Me, True)
+        FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Normal, Me, True)
 
         ' Set after ApplyCulture so the status text replaces the designer's version placeholder.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
@@ -68,12 +68,12 @@ Public Class frmTranslationCredits
             ' both sets.
             .Columns.Clear()
 
-            .Columns.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Term"), -1, Windows.Forms.HorizontalAlignment.Left)
+            .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Term"), -1, Windows.Forms.HorizontalAlignment.Left)
 
 
-            .Columns.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Usage"), -1, Windows.Forms.HorizontalAlignment.Left)
+            .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Usage"), -1, Windows.Forms.HorizontalAlignment.Left)
             Dim itm As Windows.Forms.ColumnHeader
-            itm = .Columns.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Names"), -1, Windows.Forms.HorizontalAlignment.Left)
+            itm = .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Names"), -1, Windows.Forms.HorizontalAlignment.Left)
 
             .Items.Clear()
             oItem = .Items.Add("Selection")
@@ -82,16 +82,16 @@ Public Class frmTranslationCredits
 
             oItem = .Items.Add("Original Selection")
 
-            oItem.SubItems.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Start, End and Submit Locations"))
-            oItem.SubItems.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Locations (code-indentation-exclusive)"))
+            oItem.SubItems.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Start, End and Submit Locations"))
+            oItem.SubItems.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Locations (code-indentation-exclusive)"))
 
             oItem = .Items.Add("Submit Gap")
-            oItem.SubItems.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Start, End and Submit Locations"))
-            oItem.SubItems.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Locations (code-indentation-exclusive)"))
+            oItem.SubItems.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Start, End and Submit Locations"))
+            oItem.SubItems.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Locations (code-indentation-exclusive)"))
 
             oItem = .Items.Add("Origin")
-            oItem.SubItems.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Start, End and Submit Locations"))
-            oItem.SubItems.Add(FormatCommand.Messages.GetResourceString(FormatCommand.SymbolKind.Normal, "Locations (code-indentation-exclusive)"))
+            oItem.SubItems.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Start, End and Submit Locations"))
+            oItem.SubItems.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Locations (code-indentation-exclusive)"))
             ' Header-size widths replace the -1 content widths from Add, so long cell values may
             ' be clipped in the first two columns.
             .AutoResizeColumns(ColumnHeaderAutoResizeStyle.HeaderSize)
