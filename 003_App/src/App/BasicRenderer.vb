@@ -487,7 +487,7 @@ Friend Class BasicRenderer
             intItemIndex = -1
             mrecCurrentCID = New FormatCommand.PrintNode
 
-            If FormatCommand.UseEditorColours Then
+            If FormatCommand.UseEditorColors Then
 
                 intLineIndex = 0
                 strForeground = ""

@@ -1256,6 +1256,17 @@ Friend Class Defaults
         Public Text2 As Boolean
     End Structure
 
+    ''' <summary>
+    ''' The add-in's state flags: which editor option pages start-up could read, and which page
+    ''' measures were set (DocumentPropertySync returns its defaults while a flag is False).
+    ''' </summary>
+    Friend Structure AddInState
+        Public HasEditorPage1, HasEditorPage2, HasEditorPage3, HasEditorPage4 As Boolean
+        Public HasEditorPage5, HasEditorPage6, HasEditorPage7 As Boolean
+        Public HasDefaultPage1, HasDefaultPage2 As Boolean
+        Public IsQualitySet, IsDepthSet, IsWidthSet, IsHeightSet, IsOffsetSet As Boolean
+    End Structure
+
 End Class
 
 End Namespace

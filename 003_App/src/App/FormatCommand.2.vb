@@ -8,11 +8,6 @@ Namespace App
 
     Partial Module FormatCommand
 
-        ''' <summary>
-        ''' System-menu command ID of the Close entry (SC_CLOSE), used with EnableMenuItem in
-        ''' SetCloseButtonEnabled.
-        ''' </summary>
-        Private Const ScClose As Integer = &HF060
 
 #Region " T y p e  F u n c t i o n "
 

@@ -198,6 +198,26 @@ Partial Module FormatCommand
     Friend IsReady As Boolean
     Friend ReadyState As Integer
 
+    ' Flags and counters of the print, preview and smart-format runs
+    Friend IsChangingColor, IsFirstHeadingPara, IsOutlineView, IsSkipped, ClassVariables As Boolean
+    Friend IncludeKindPending, PrintAborted, TrimIndent, FontMode, SuppressPreview, bNoCheckTyp As Boolean
+    Friend UseRichText, UseEditorColors, UseCodeWindowColors As Boolean
+    Friend ItemPrintable, PrintCurrentItem, PrintItemLines, UseOutlining As Boolean
+    Friend AutoFreeMemoryCount, AutoFreeMemoryStage, ItemCounter, MainProgressMax, TotalItemCount As Integer
+    Friend ProgressCounter, ProgressPosition, ProjectCount, PrintedItemCount, PrintPass As Integer
+    Friend NumberOfPreviewPages, PageNumber, CurrentLine, CurrentColumn, MemberLevel, NestingLevel As Integer
+    Friend LanguageMode, CodeSegmentLineNumber, CurrentlyDimmedColumn As Integer
+
+    Friend Const LanguageCSharp As String = EnvDTE.CodeModelLanguageConstants.vsCMLanguageCSharp
+
+    ' The licence check's salt and IV strings (an IV is 16 ASCII characters). Their real values are
+    ' not part of this tree, so no licence key decrypts with them.
+    Friend Const CryptoKey As String = ""
+    Friend Const CryptoVector As String = "0000000000000000"
+    Friend Const CipherPassword As String = ""
+    Friend Const CipherSalt As String = "0000000000000000"
+    Friend Const CipherVector As String = "0000000000000000"
+
     ' Used to control the flow of the OnCloseDocument class
     Friend IsClosingDocument As Boolean
 

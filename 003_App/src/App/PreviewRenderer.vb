@@ -525,7 +525,7 @@ Friend Class PreviewRenderer
                         End If
                     End If
 
-                    If FormatCommand.UseCodeWindowColours Then
+                    If FormatCommand.UseCodeWindowColors Then
                         iSegment = 0
                         strForeground = ""
                         strBackground = ""

@@ -173,7 +173,7 @@ Namespace App
                     Dim extension As String = item.Name.Substring(item.Name.LastIndexOf(".")).ToLower()
                     If fileExtensions.Contains(extension) Then
                         'process it if vb, possibly just does all like resx, etc
-                        If GetItemKind(item) = ProjectItemKinds.PhysicalFile Then
+                        If GetItemKind(item) = ProjectItemKindPhysicalFile Then
                             Dim wasOpen As Boolean = False
                             Dim itemWindow As EnvDTE.Window = Nothing
                             Dim itemTextDocument As EnvDTE.TextDocument = Nothing
