@@ -446,6 +446,8 @@ Partial Module FormatCommand
         XAML = 10
         XML = 11
         UNKNOWN = 12
+        TSQL = 13
+        MULTI_LANGUAGE = 14
     End Enum
     Friend Enum PrintMode
         Normal = 0

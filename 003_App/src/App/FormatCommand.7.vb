@@ -31,6 +31,11 @@ Partial Module FormatCommand
         Level7 = 7
         Level8 = 8
         Level9 = 9
+        ' The file's language (CodeElementPrinter.PrintCodeElement)
+        Basic = 10
+        CSharp = 11
+        JSharp = 12
+        Cpp = 13
     End Enum
 
     ''' <summary>
@@ -44,6 +49,20 @@ Partial Module FormatCommand
         Style4 = 4
         Cover = 5
         Style6 = 6
+        ' The part of the output being rendered (FormatCommand.OutputMode)
+        None = 0
+        Standard = 7
+        Printing = 8
+        Program = 9
+        Template = 10
+        NoLineNumbers = 11
+        Body = 12
+        Summary = 13
+        Contents = 14
+        Source = 15
+        Solution_A_Parte = 16
+        Only_Project = 17
+        Preview = 18
     End Enum
 
     ''' <summary>
@@ -69,6 +88,34 @@ Partial Module FormatCommand
         Size15 = 15
         Size16 = 16
         Size17 = 17
+        ' The options-tree pages: each node's tag (PrintSettingsForm.7) is the page it selects
+        ' (PrintSettingsForm.8), in the order both lists give them.
+        Positioning = 0
+        Display = 1
+        LineNumbers = 2
+        Colors = 3
+        IO = 4
+        Numbers = 5
+        Prefixes = 6
+        Style = 7
+        Options = 8
+        Highlights = 9
+        SpecificWords = 10
+        CharClasses = 11
+        CharClassDefinitions = 12
+        Lettertype = Positioning
+        MemoKleur = Display
+        PageNumberInHeaderOrFooter = LineNumbers
+        Titels = Colors
+        Kantjes = IO
+        Kop1 = Numbers
+        Kop2 = Prefixes
+        Kop3 = Style
+        Kop4 = Options
+        Kop5 = Highlights
+        Kop6 = SpecificWords
+        Kop7 = CharClasses
+        Kop8 = CharClassDefinitions
     End Enum
 
     Friend Enum ContentAlignment2
@@ -80,6 +127,21 @@ Partial Module FormatCommand
         BottomCenter = 5
         BottomRight = 6
         Custom = 7
+        Appended = 8
+        Solution = 9
+        Project = 10
+        Summary = 11
+        ActualSize = 12
+        Fit = 13
+        ThirdOption = 14
+        Landscape = 15
+        Portrait = 16
+        Yes = 17
+        Left = 18
+        Center = 19
+        Right = 20
+        Top = 21
+        Bottom = 22
     End Enum
 
     Friend Enum AnchorMode
@@ -88,6 +150,7 @@ Partial Module FormatCommand
         Middle = 2
         Last = 3
         Only = 4
+        Member = 5
     End Enum
 
     Friend Enum PrintTag
@@ -106,6 +169,45 @@ Partial Module FormatCommand
         Tag12 = 12
         Tag13 = 13
         Custom = 14
+        ' A menu button's scope (AddInCommandBars.SetPrintWhat) is the scope the run reads
+        ' (CodeElementPrinter.PrintDocuments): each Current... tag is its run's value.
+        Solution = 1
+        Selection = 2
+        ActiveProject = 3
+        ProjectItem = 4
+        CurrentElement = 5
+        SelectedElement = 6
+        CodeElement = 7
+        SummarySolution = 8
+        SummaryProject = 9
+        SelectedNodes = 10
+        SelectedProject = 11
+        SolutionTree = 12
+        Unsupported = 13
+        CurrentSolution = Solution
+        CurrentSelection = Selection
+        CurrentProject = ActiveProject
+        CurrentProjectItem = ProjectItem
+        CurrentNamespace = CurrentElement
+        CurrentClass = SelectedElement
+        CurrentMember = CodeElement
+        CurrentProcedure = CodeElement
+        CurrentSolutionDetails = SummarySolution
+        CurrentProjectDetails = SummaryProject
+        CustomSelection = SelectedNodes
+        SummarySelection = 15
+        SummaryElement = 16
+        SummaryItem = 17
+        SummaryTree = 18
+        SummaryNodes = 19
+        SummaryCode = 20
+        NoContents = 21
+        NoContentsSummary = 22
+        Outline = 23
+        Summary = 24
+        Print = 25
+        MultiLanguage = 26
+        Cpp = 27
     End Enum
 
     Friend Enum SortOrder
@@ -116,6 +218,23 @@ Partial Module FormatCommand
         ByLine = 4
         ByType = 5
         Custom = 6
+        NamespaceLevel = 7
+        TypeLevel = 8
+        MethodLevel = 9
+        PropertyLevel = 10
+        Primary = 11
+        Secondary = 12
+        Tertiary = 13
+        Quaternary = 14
+        Editor = 15
+        Text_Editor = 16
+        Basic_Text_Editor = 17
+        C_C_Plus_Plus_Text_Editor = 18
+        ByDate = 19
+        BySize = 20
+        Member = 21
+        Import = 22
+        Region = 23
     End Enum
 
     ''' <summary>
@@ -126,6 +245,8 @@ Partial Module FormatCommand
         Dash = 2
         Dot = 3
         DashDot = 4
+        Plain = 5
+        Source = 6
     End Enum
 
     Friend Enum ImageSizeMode
@@ -133,6 +254,7 @@ Partial Module FormatCommand
         Stretch = 1
         Zoom = 2
         Clip = 3
+        Code = 4
     End Enum
 
     Friend Enum FillType
@@ -167,6 +289,29 @@ Partial Module FormatCommand
         Right = 3
         Bottom = 4
         All = 5
+        ' The progress bars of ProgressForm: the project bar (projectItem), the project-item bar
+        ' (Member) and the member bar (references); ReplaceStatus writes the status line.
+        projectItem = Top
+        Member = Left
+        references = Right
+        ReplaceStatus = Bottom
+        Items = projectItem
+        Projects = projectItem
+        Overall = projectItem
+        Main = projectItem
+        Total = projectItem
+        Primary = projectItem
+        Contents = projectItem
+        Detail = Member
+        Output = Member
+        Secondary = Member
+        CurrentFunction = Member
+        RenderSourceCodeInfo = Member
+        Lines = references
+        RenderCode = references
+        AutoFreeMemory = references
+        Both = All
+        Status = ReplaceStatus
     End Enum
 
     Friend Enum ReferenceKind
@@ -175,6 +320,10 @@ Partial Module FormatCommand
         Assembly = 2
         Com = 3
         Custom = 4
+        [Default] = None
+        Left = 5
+        Center = 6
+        Right = 7
     End Enum
 
     Friend Enum SymbolKind
@@ -201,6 +350,56 @@ Partial Module FormatCommand
         Symbol20 = 20
         Symbol21 = 21
         Symbol22 = 22
+        Kind0 = Symbol0
+        Kind1 = Symbol1
+        Kind2 = Symbol2
+        Kind3 = Symbol3
+        Kind4 = Symbol4
+        Kind5 = Symbol5
+        Kind6 = Symbol6
+        Kind7 = Symbol7
+        Kind8 = Symbol8
+        Kind9 = Symbol9
+        Kind10 = Symbol10
+        Kind11 = Symbol11
+        Kind12 = Symbol12
+        Kind13 = resourceCatalog
+        Kind14 = Symbol14
+        Kind15 = Symbol15
+        Kind16 = Symbol16
+        Kind17 = Symbol17
+        Kind18 = Symbol18
+        Kind19 = Symbol19
+        Kind20 = Symbol20
+        Kind21 = Symbol21
+        Kind22 = Symbol22
+        ' A form's section is the one whose name its code also logs under (the same
+        ' StringTable entry): PrintSettingsForm Kind8, FormatCommand Kind21, SolutionTreeLoader
+        ' Kind1, TocBuilder Kind0. The other forms each take a section of their own.
+        General = Kind8
+        Label = Kind8
+        OptionsForm = Kind8
+        Errors = Kind21
+        Token = Kind21
+        FileMessages = Kind21
+        Status = Kind1
+        Warning = Kind1
+        TotalQuantity = Kind0
+        ChildFormName = Kind3
+        About = Kind4
+        ProductType = Kind5
+        Caption = Kind6
+        Form = Kind7
+        Register = Kind10
+        ErrorReport = Kind11
+        SelectItemMessage = Kind12
+        SolutionLoaderProgress = Kind14
+        AppHandle = Kind15
+        Dialog = Kind16
+        Current = Kind17
+        ParentForm = Kind18
+        ClosableProgressForm = Kind19
+        Normal = Kind20
     End Enum
 
 
@@ -209,6 +408,11 @@ Partial Module FormatCommand
         TopRight = 1
         BottomLeft = 2
         BottomRight = 3
+        ' What a run does with its document (FormatCommand.ProjectSettings)
+        NoAction = TopLeft
+        Preview = 4
+        Print = 5
+        Export = 6
     End Enum
 
     Friend Enum Toggle
@@ -230,6 +434,11 @@ Partial Module FormatCommand
     Friend Enum MeasureUnit
         Inches = 0
         Millimeters = 1
+        Inch = Inches
+        Millimeter = Millimeters
+        Landscape = 2
+        FitToWidth = 3
+        ActualSize = 4
     End Enum
 
     Friend Enum ViewMode
@@ -245,6 +454,13 @@ Partial Module FormatCommand
         Right = 3
         Justify = 4
         Custom = 5
+        PerItem = 6
+        PerFile = 7
+        PerMember = 8
+        Restart = 9
+        Normal = 10
+        CurrentPage = 11
+        AllPages = 12
     End Enum
 
     Friend Enum DateFormat2
@@ -344,6 +560,13 @@ Partial Module FormatCommand
         Token65 = 65
         Token66 = 66
         Token67 = 67
+        LineComment = 68
+        CommentMarker = 69
+        StringLiteral = 70
+        NumberLiteral = 71
+        Identifier = 72
+        Symbol = 73
+        CommentText = 74
     End Enum
 
     Friend Structure ColumnFormat
