@@ -1241,6 +1241,57 @@ Friend Class Defaults
         Verbatim
         Other
         Text2
+        ' The eight layouts of the Options preview: each carries its PrinterComboBox value
+        ' (PrintSettingsForm.LoadOptions). The hidden names and the layout names stand in the same
+        ' order in PrintReport, in that list and in BuildPrintDocument.
+        Pretty = 0
+        Classy = 1
+        CB_ColorsBar = 5
+        Cb_End2EndBar = 8
+        RB_BlackBar = 3
+        CB_Rectangular = 7
+        CB_Compact = 6
+        cbTraditional = 2
+        c404032685f5b94ab0f358cd5ca22497a = Pretty
+        c2eb632101e67dcce6bcb20218f463122 = Classy
+        c7274d03c697838e7e5e7abe454ae31a5 = CB_ColorsBar
+        ca4b3f511f47b7723d96e913ba4b50bf2 = Cb_End2EndBar
+        c18e27b9a948f8c0e2b7b0ac5fe0be1a2 = RB_BlackBar
+        cede0e4c0a2665db20c2844f698257da9 = CB_Rectangular
+        caa751027f059562a17adb63900fcdf07 = CB_Compact
+        c0d302594096825f75808915aa2e4364b = cbTraditional
+        ' Scan states
+        [Operator] = 10
+        Markup = 11
+        Closing = 12
+        Directive = 13
+        Standard = 14
+        Normal = 15
+        None = 16
+        ' Languages
+        Basic = 20
+        CSharp = 21
+        JSharp = 22
+        Cpp = 23
+        FSharp = 24
+        JavaScript = 25
+        Html = 26
+        Css = 27
+        Xml = 28
+        Xaml = 29
+        ' Screen fonts
+        Fonte8x8 = 30
+        Fonte8x13 = 31
+        Fonte8x13_Num_zero = 32
+        Fonte8x16 = 33
+        Fonte9x16 = 34
+        Fonte16x16 = 35
+        Fonte16x32 = 36
+        ' Keyword tables (KeywordTable)
+        Reports = 40
+        Sequences = 41
+        Views = 42
+        Schedules = 43
     End Enum
 
     Friend Structure MarkupFlags
