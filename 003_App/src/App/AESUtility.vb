@@ -44,6 +44,13 @@ Module ValidationConstants
         Code8896 = 8896
         Code8897 = 8897
         Code9999 = 9999
+        ' The licence results by what they enable (Connect.IsPrintSupported): a licence for the
+        ' listed host versions, one for a section, and the refusals.
+        None = 0
+        Valid = Code8896
+        ValidSection = Code8897
+        Licensed = Code8897
+        Unlicensed = Code9999
 
     End Enum
 End Module

@@ -1203,6 +1203,31 @@ Friend Class Defaults
         TagClose
         Text
         Whitespace
+        ClassName = 34
+        ClassEnd = 35
+        MethodName = 36
+        MethodEnd = 37
+        PropertyName = 38
+        EventName = 39
+        FieldName = 40
+        Declaration = 41
+        Statement = 42
+        SimpleStatement = 43
+        IfStatement = 44
+        IfEnd = 45
+        CaseStatement = 46
+        Region = 47
+        Attribute = 48
+        Label = 49
+        Separator = 50
+        Terminator = 51
+        StringLiteral = 52
+        CommentDelimiter = 53
+        BlockComment = 54
+        RepeatedCompleteComment = 55
+        Blank = 56
+        ColorLegend = 57
+        Other = 58
     End Enum
 
     ''' <summary>

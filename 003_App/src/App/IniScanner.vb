@@ -421,6 +421,13 @@ Friend Class IniScanner
         Marker = 6
         [Error] = 7
         Trailing = 8
+        ' The same tokens as CssPreviewRenderer reads them
+        BracketOpen = Section
+        Usings = KeyName
+        Enums = KeyValue
+        [Class] = Marker
+        CodeHide = [Error]
+        WhiteSpaceLine = Trailing
     End Enum
 
 

@@ -11,6 +11,7 @@ Public Module BasPrintPreviewMain
         Close
         OpenClose
         Continuous
+        Solid = Continuous
     End Enum
 
     Public Enum enOutlineKind
