@@ -183,7 +183,7 @@ Namespace C1.C1Preview
 
     Public Class MultiDocumentItem
         Public ReadOnly Property Document As C1PrintDocument
-        Friend Sub New(d As C1PrintDocument)
+        Public Sub New(d As C1PrintDocument)
             Document = d
         End Sub
     End Class

@@ -550,9 +550,9 @@ Public Class S1RenderSourceCode
             .Width = Unit.Empty
             .Height = Unit.Empty
 
-            ' Consumers read the thickness and color from this "CONNECTINGLINE;thickness;color"
-            ' text.
-            .UserData = String.Format("CONNECTINGLINE;{0};{1}", ConnectingLinesThickness, newColor)
+            ' S1RenderConnectionLine.DrawShape reads the thickness and color from this
+            ' "thickness color" text.
+            .UserData = String.Format("{0} {1}", ConnectingLinesThickness, newColor)
 
             .SplitVertBehavior = SplitBehaviorEnum.SplitIfNeeded
         End With
