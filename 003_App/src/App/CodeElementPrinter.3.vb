@@ -265,22 +265,22 @@ Partial Friend Class CodeElementPrinter
         End Try
     End Sub
 
-    Private Sub SetPrinterName(ByRef value As String) Handles Registration.NameReceived
+    Private Sub SetPrinterName(ByRef value As String) Handles Registration.UserChanged
         _lastSolutionName = value
     End Sub
 
-    Private Sub SetPageUnit(ByRef value As ValidationConstants.ResultCode) Handles Registration.StatusReceived
+    Private Sub SetPageUnit(ByRef value As ValidationConstants.ResultCode) Handles Registration.ProductCodeChanged
         _licenseState = value
     End Sub
 
-    Private Sub SetSettingsKey(ByRef value As String) Handles Registration.CodeReceived
+    Private Sub SetSettingsKey(ByRef value As String) Handles Registration.KeyChanged
         _lastProjectName = value
     End Sub
 
     ''' <summary>
     ''' The Int16 scale widens to Double without loss.
     ''' </summary>
-    Private Sub SetScale(ByRef value As System.Int16) Handles Registration.ScaleReceived
+    Private Sub SetScale(ByRef value As System.Int16) Handles Registration.VersionChanged
         _scale = value
     End Sub
 

@@ -18,12 +18,10 @@ Partial Friend Class PrintSettingsForm
     Friend WithEvents _toolTips As System.Windows.Forms.ToolTip
     Friend WithEvents _previewLanguageComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents _deviceComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _okButton As System.Windows.Forms.Button
     Friend WithEvents _browseFolderDialog As System.Windows.Forms.FolderBrowserDialog
     Friend WithEvents _openFileDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents _optionsImageList As System.Windows.Forms.ImageList
     Friend WithEvents _toolbarImageList As System.Windows.Forms.ImageList
-    Friend WithEvents _printerLabel As System.Windows.Forms.Label
     ''' <summary>
     ''' A StatusBarPanel is drawn only when the owning StatusBar has ShowPanels set to True.
     ''' Otherwise the bar shows its own Text.
@@ -31,7 +29,6 @@ Partial Friend Class PrintSettingsForm
     Friend WithEvents _progressPanel As System.Windows.Forms.StatusBarPanel
     Friend WithEvents _mainStatusBar As System.Windows.Forms.StatusBar
     Friend WithEvents _optionsTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents _generalTabPage As System.Windows.Forms.TabPage
     Friend WithEvents _generalGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents _closedOutlinesCodeCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents _produceIndexGroupBox As System.Windows.Forms.GroupBox
@@ -60,7 +57,6 @@ Partial Friend Class PrintSettingsForm
     ''' Presses arrive through the toolbar's ButtonClick event, where e.Button identifies the
     ''' button.
     ''' </summary>
-    Friend WithEvents _alignmentToolBar As System.Windows.Forms.ToolBar
     Friend WithEvents _leftAlignBitmapButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _centerAlignBitmapButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _rightAlignBitmapButton As System.Windows.Forms.ToolBarButton
@@ -127,7 +123,6 @@ Partial Friend Class PrintSettingsForm
     Friend WithEvents _fontSizeLabel As System.Windows.Forms.Label
     Friend WithEvents _fontsForLabel As System.Windows.Forms.Label
     Friend WithEvents _fontNameLabel As System.Windows.Forms.Label
-    Friend WithEvents _mainTabControl As System.Windows.Forms.TabControl
     Friend WithEvents _outputCommentLinesCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents _outputTraceGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents _traceNoticeLabel As System.Windows.Forms.Label
@@ -140,7 +135,6 @@ Partial Friend Class PrintSettingsForm
     Friend WithEvents _optionsForLabel As System.Windows.Forms.Label
     Friend WithEvents _measureInLabel As System.Windows.Forms.Label
     Friend WithEvents _measuringSystemComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _orientationGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents _portraitRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents _landscapeRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents _portraitPictureBox As System.Windows.Forms.PictureBox

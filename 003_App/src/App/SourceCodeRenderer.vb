@@ -34,7 +34,7 @@ Namespace App
         Dim m_strTextLine As String
 
         Dim RenderHelper As IndexBuilder
-        Dim LineWriter As JScriptTokenParser
+        Dim LineWriter As OutlineParser
 
         Dim mLocalRenderSourceCode As S1RenderSourceCode
         Dim mColApisOutline1 As SortedList
@@ -72,7 +72,7 @@ Namespace App
             mblnCurrentAreaIsCode = False
             mblnCurrentAreaIsComment = False
 
-            LineWriter = New JScriptTokenParser
+            LineWriter = New OutlineParser
 
             clsSEHComments = New ConnectionAnalyser
 
@@ -297,7 +297,7 @@ Namespace App
             Dim q As FormatCommand.PrintNode
             Dim colItems As ArrayList
             Dim strCheck As String
-            Dim objParser As JScriptTokenParser
+            Dim objParser As OutlineParser
             Dim chrWork() As Char
             Dim intWorkPos As Integer
             Dim strParts() As String
@@ -357,14 +357,14 @@ Namespace App
 
                             chrWork = strWork.ToCharArray()
                             intWorkPos = 0
-                            objParser = New JScriptTokenParser
+                            objParser = New OutlineParser
                             ' mOutLine still holds the outline of the last line that reached the
                             ' lookup below, because buffered lines exit before it is refreshed. A
                             ' fresh parser reads the whole joined block from its start and leaves
                             ' LineWriter untouched; only InCommentBlock is kept and colItems is
                             ' thrown away.
-                            objParser.ParseTokens(kind, chrWork, intWorkPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
-                            mblnCurrentAreaIsComment = objParser.InCommentBlock
+                            objParser.Parse(kind, chrWork, intWorkPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                            mblnCurrentAreaIsComment = objParser.InBlockComment
                             Exit Sub
                         End If
 
@@ -431,7 +431,7 @@ Namespace App
                             strLine = strLine & StringTable.ReadString(72696)
                             chrBanner = strLine.ToCharArray()
                             intBannerPos = 0
-                            LineWriter.ParseTokens(kind, chrBanner, intBannerPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                            LineWriter.Parse(kind, chrBanner, intBannerPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
                         Else
                             If mintLineNumber > 1 Then
                                 ' Example: code starting in column 5 puts four spaces before the
@@ -462,7 +462,7 @@ Namespace App
                     Else
                         chrLine = strLine.ToCharArray()
                         intLinePos = 0
-                        LineWriter.ParseTokens(kind, chrLine, intLinePos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                        LineWriter.Parse(kind, chrLine, intLinePos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
                     End If
 
                     ' With collapsing disabled, the first item that is not EndOfItems decides.
@@ -554,7 +554,7 @@ Namespace App
                                 chrPart = strPart.ToCharArray()
                                 intPartPos = 0
                                 colParts = New ArrayList
-                                LineWriter.ParseTokensSimple(chrPart, intPartPos, colParts)
+                                LineWriter.Parse(chrPart, intPartPos, colParts)
 
                                 intIndex = -1
                                 q = FetchNextItem(colParts, intIndex)
