@@ -8,6 +8,8 @@ Friend Class AboutForm
     Dim pendingRegistrationCode As String
     Dim pendingUpgradeCode As String
     Private Const FormName As String = "frmAbout"
+    ' Prefix that makes CLng read the serial number's first part as hexadecimal.
+    Private Const g_cstrPreFix As String = "&H"
     Private WithEvents Registration As LicenseValidator2
 #End Region
 

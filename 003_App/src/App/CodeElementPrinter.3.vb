@@ -81,7 +81,7 @@ Partial Friend Class CodeElementPrinter
                     FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.PageLayout2.PaperKind, .Printer), True)
                 End If
 
-                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(2036), .PaperKind.ToString, _
+                FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2036), .PaperKind.ToString, _
                                         .PageLayout.PageSettings.Height, .PageLayout.PageSettings.Width), True)
 
                 FormatCommand.Logger.LogMessage(StringTable.ReadString(2135) & CInt(FormatCommand.Options.PageLayout2.Orientation), True)
