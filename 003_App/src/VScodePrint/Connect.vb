@@ -249,15 +249,15 @@ Public Class Connect
         FormatCommand.IsReady = True
     End Sub
 
-    Private Sub DeletingCodeElement(ByVal element As CodeElement)
+    Private Sub DeletingCodeElement(ByVal element As CodeElement) Handles m_CodeModelEvents.ElementAdded
         FormatCommand.IsReady = True
     End Sub
 
-    Private Sub CodeElementChanged(ByVal element As CodeElement, ByVal change As vsCMChangeKind)
+    Private Sub CodeElementChanged(ByVal element As CodeElement, ByVal change As vsCMChangeKind) Handles m_CodeModelEvents.ElementChanged
         FormatCommand.IsReady = True
     End Sub
 
-    Private Sub DeletedCodeElement(ByVal parent As Object, ByVal element As CodeElement)
+    Private Sub DeletedCodeElement(ByVal parent As Object, ByVal element As CodeElement) Handles m_CodeModelEvents.ElementDeleted
         FormatCommand.IsReady = True
     End Sub
 
@@ -329,6 +329,9 @@ Public Class Connect
                             StringTable.ReadString(14396))
 
                 strException = StringTable.ReadString(14467)
+
+                m_VBProjectItemsEvents = CType(FormatCommand.Dte.Events.GetObject("VBProjectItemsEvents"), ProjectItemsEvents)
+                m_CodeModelEvents = CType(FormatCommand.Dte.Events, EnvDTE80.Events2).CodeModelEvents
 
                 strException = StringTable.ReadString(14520)
 
