@@ -1,5 +1,3 @@
-Imports VScodePrint
-
 ' The copy-as-HTML helpers of VScodePrint.Tools.
 Public Class ToolsTests
 

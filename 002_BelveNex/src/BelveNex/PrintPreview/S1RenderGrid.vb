@@ -240,6 +240,7 @@ Namespace BelveNex.PrintPreview
                 ' decides the column count.
                 s = Me.Cols(n).Style
                 colwidth = ""
+                s.TextAlignVert = AlignVertEnum.Top
 
                 ' Codes may come in any order, and every other character is kept as part of the
                 ' width: "<2.5" means left-aligned and 2.5cm wide.
@@ -272,7 +273,6 @@ Namespace BelveNex.PrintPreview
                             colwidth = colwidth & c
                     End Select
                 Next c
-                s.TextAlignVert = AlignVertEnum.Top
                 ' Bare numbers are taken as centimetres: ".5" becomes ".5cm", while "4cm" is kept
                 ' as it is.
                 If Not (colwidth.EndsWith("cm")) Then

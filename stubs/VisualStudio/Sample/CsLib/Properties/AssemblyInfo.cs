@@ -1,0 +1,4 @@
+using System.Reflection;
+
+[assembly: AssemblyTitle("CsLib")]
+[assembly: AssemblyVersion("1.0.0.0")]

@@ -1,0 +1,143 @@
+' The BelveNex.PrintPreview jobs: source code rendered into a document, the grid, the string helpers.
+Public Class PrintPreviewTests
+
+    ' The code reports its errors in modal dialogs; a timer closes any that open and names them.
+    Private Shared Function DialogsShownBy(job As Action) As List(Of String)
+        Dim shown As New List(Of String)
+        Using closer As New Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                            shown.Add(f.GetType().Name) : f.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            job()
+        End Using
+        Return shown
+    End Function
+
+    Private Shared Function FontItem(key As String, size As Integer, colour As String) As clsFontItem
+        Return New clsFontItem(key, 0, key, "DejaVu Sans Mono", size, colour, "Transparent", False, False, False, True, False, False)
+    End Function
+
+    <Fact>
+    Public Sub SourceCodeGetsLineNumbersOutlineMarkersAndADrawnConnectingLine()
+        Dim fonts As New clsFonts With {.ColorMode = True}
+        ' No TOKEN_Source_Code item: getStyle falls back to TOKEN_RESERVED.
+        fonts.CurrentFontItems.Add(FontItem("TOKEN_RESERVED", 10, "Blue"))
+        fonts.CurrentFontItems.Add(FontItem("Column", 8, "Green"))
+        Dim doc As New S1PrintDocument(fonts, False)
+        Dim codeStyle As Style = Nothing
+
+        Dim dialogs = DialogsShownBy(
+            Sub()
+                codeStyle = doc.getStyle(enFonts.TOKEN_Source_Code)
+                Dim src As New S1RenderSourceCode(doc)
+                With src ' as CodeElementPrinter.BuildDocument sets it up
+                    .LineNumberStyle.Parent = doc.getStyle(enFonts.Column)
+                    .LineNumberStyle.AmbientParent = .LineNumberStyle.Parent
+                    .LineNumberIncrement = 2
+                    .DrawConnectingLines = True
+                    .ConnectingLinesColor = Color.Red
+                    .ConnectingLinesThickness = 2
+                    .AlternativeLineColor = Color.White
+                    .OutlinesByStartLineNumber = New SortedList From {{1, New Outline With {.StartLine = 1, .EndLine = 4, .IsExpanded = True}}}
+                End With
+                Dim lines = {"Sub A()", "If x Then", "x = 1", "End Sub"}, levels = {0, 1, 1, 0}
+                For i = 0 To 3
+                    src.CurrentLineNumber = i + 1
+                    src.CurrentIndentLevel = levels(i)
+                    src.AppendText(lines(i), codeStyle)
+                    src.NewLine()
+                Next
+                src.Generate(doc)
+                doc.Generate()
+            End Sub)
+
+        Assert.Empty(dialogs)
+        Assert.Equal(Color.Blue, codeStyle.TextColor)
+        Assert.Equal(1, doc.Pages.Count)
+        ' One table: column 1 line numbers, 2 outline icons, 3 connecting lines; each line owns rows 3, 5, 7, 9.
+        Dim table = Assert.IsType(Of RenderTable)(Assert.Single(doc.Body.Children))
+
+        ' Every second line is numbered, in the format of the hidden string 1071.
+        Assert.IsType(Of RenderEmpty)(table.Cells(3, 1).RenderObject)
+        Assert.Equal(2.ToString(App.StringTable.ReadString(1071)), Assert.IsType(Of RenderText)(table.Cells(5, 1).RenderObject).Text)
+        Assert.IsType(Of RenderEmpty)(table.Cells(7, 1).RenderObject)
+        Assert.Equal(4.ToString(App.StringTable.ReadString(1071)), Assert.IsType(Of RenderText)(table.Cells(9, 1).RenderObject).Text)
+
+        ' Outline markers: open at its start line (7 points), connection inside (2), end at its end line (3).
+        Dim markerPoints = {3, 5, 7, 9}.Select(Function(r) CType(table.Cells(r, 2).RenderObject, RenderPolygon).Line.Points.Length)
+        Assert.Equal({7, 2, 2, 3}, markerPoints)
+
+        ' Back from level 1 at line 4: the line runs from below line 1 down to line 4, in the level-1 column.
+        Dim lineCell = table.Cells(4, 3)
+        Dim line = Assert.IsType(Of S1RenderConnectionLine)(lineCell.RenderObject)
+        Assert.Equal(6, lineCell.SpanRows)
+        ' The colour is cut out of Color.ToString between two hidden strings whose markers are not
+        ' there: it comes out empty, and DrawShape's pen is Color.FromName(""), all components zero.
+        Assert.Equal("2 ", line.UserData)
+        Assert.Equal(1, line.Fragments.Count)
+
+        ' Drawn with SourceCopy, that pen leaves see-through pixels on the white page: a tall bracket.
+        Dim page = doc.Pages(0)
+        Dim clear As New List(Of Point)
+        Using bmp As New Bitmap(CInt(page.Width / 15), CInt(page.Height / 15)), g = Graphics.FromImage(bmp)
+            g.CompositingMode = Drawing2D.CompositingMode.SourceCopy
+            g.ScaleTransform(1 / 15.0F, 1 / 15.0F)
+            page.Draw(g)
+            For y = 0 To bmp.Height - 1
+                For x = 0 To bmp.Width - 1
+                    If bmp.GetPixel(x, y).A = 0 Then clear.Add(New Point(x, y))
+                Next
+            Next
+        End Using
+        Assert.NotEmpty(clear)
+        Dim wide = clear.Max(Function(p) p.X) - clear.Min(Function(p) p.X)
+        Dim tall = clear.Max(Function(p) p.Y) - clear.Min(Function(p) p.Y)
+        Assert.True(tall > 3 * wide, $"bracket {wide} x {tall} px")
+    End Sub
+
+    <Fact>
+    Public Sub GridColumnFormatsSetWidthAndAlignmentAndFillCellsFillsRowsBelowTheHeadings()
+        Dim area As New S1RenderArea(New S1PrintDocument())
+        Dim grid As New S1RenderGrid(area)
+        grid.ColumnFormats("<2|>1.5cm", ":~.5")
+        grid.ColumnHeadings("Name|Size|!Kind")
+        grid.FillCells("a", "b", "c")
+        grid.CurrentRowIndex += 1 ' as ProjectReportBuilder moves on to the next row
+        grid.CurrentColumnIndex = 0
+        grid.FillCells("d|e|f")
+
+        Assert.Equal({2.0, 1.5, 0.5}, {0, 1, 2}.Select(Function(c) Math.Round(grid.Cols(c).Width.ConvertUnit(UnitTypeEnum.Cm), 6)))
+        Assert.Equal({"Left", "Right", "Center"}, {0, 1, 2}.Select(Function(c) grid.Cols(c).Style.TextAlignHorz.ToString()))
+        Assert.Equal(90, grid.Cols(2).Style.TextAngle)
+        Assert.False(grid.Cols(2).Style.WordWrap)
+
+        ' Row 0 is the heading row ColumnFormats inserted; "!" turns a heading and is dropped.
+        Assert.Same(grid.HeaderStyle, grid.RowGroups(0, 1).Style.Parent)
+        Dim kind = Assert.IsType(Of RenderText)(grid.Cells(0, 2).RenderObject)
+        Assert.Equal("Kind", kind.Text)
+        Assert.Equal(90, kind.Style.TextAngle)
+
+        Assert.Equal(3, grid.Rows.Count)
+        Dim cell = Function(r As Integer, c As Integer) CType(grid.Cells(r, c).RenderObject, RenderText)
+        Assert.Equal({"a", "b", "c", "d", "e", "f"}, From r In {1, 2} From c In {0, 1, 2} Select cell(r, c).Text)
+        Assert.Same(grid.TextStyle, cell(1, 0).Style.Parent)
+        ' 1 mm of padding on the aligned side of left- and right-aligned columns.
+        Assert.Equal(0.1, cell(2, 0).Style.Padding.Left.ConvertUnit(UnitTypeEnum.Cm), 6)
+        Assert.Equal(0.1, cell(2, 1).Style.Padding.Right.ConvertUnit(UnitTypeEnum.Cm), 6)
+    End Sub
+
+    <Fact>
+    Public Sub StringHelpersSubstringIgnoresCaseAndGivesEmptyForAMissingNeedleReverseStringReverses()
+        Assert.Equal("value", BasPrintPreviewMain.SubstringAfter("key::value", "::"))
+        Assert.Equal("b", BasPrintPreviewMain.SubstringAfter("aXb", "x"))
+        Assert.Equal("", BasPrintPreviewMain.SubstringAfter("key=value", ";"))
+        Assert.Equal("key", BasPrintPreviewMain.SubstringBefore("key=value", "="))
+        Assert.Equal("", BasPrintPreviewMain.SubstringBefore("key=value", ";"))
+        Assert.Equal("cba", BasPrintPreviewMain.ReverseString("abc"))
+        Assert.Equal("a", BasPrintPreviewMain.ReverseString("a"))
+    End Sub
+
+End Class
