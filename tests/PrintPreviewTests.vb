@@ -107,7 +107,7 @@ Public Class PrintPreviewTests
         grid.FillCells("a", "b", "c")
         grid.CurrentRowIndex += 1 ' as ProjectReportBuilder moves on to the next row
         grid.CurrentColumnIndex = 0
-        grid.FillCells("d|e|f")
+        grid.FillCells("d|e|f" & vbLf & "g|h|i") ' one row per RowSeparator piece
 
         Assert.Equal({2.0, 1.5, 0.5}, {0, 1, 2}.Select(Function(c) Math.Round(grid.Cols(c).Width.ConvertUnit(UnitTypeEnum.Cm), 6)))
         Assert.Equal({"Left", "Right", "Center"}, {0, 1, 2}.Select(Function(c) grid.Cols(c).Style.TextAlignHorz.ToString()))
@@ -120,9 +120,9 @@ Public Class PrintPreviewTests
         Assert.Equal("Kind", kind.Text)
         Assert.Equal(90, kind.Style.TextAngle)
 
-        Assert.Equal(3, grid.Rows.Count)
+        Assert.Equal(4, grid.Rows.Count)
         Dim cell = Function(r As Integer, c As Integer) CType(grid.Cells(r, c).RenderObject, RenderText)
-        Assert.Equal({"a", "b", "c", "d", "e", "f"}, From r In {1, 2} From c In {0, 1, 2} Select cell(r, c).Text)
+        Assert.Equal({"a", "b", "c", "d", "e", "f", "g", "h", "i"}, From r In {1, 2, 3} From c In {0, 1, 2} Select cell(r, c).Text)
         Assert.Same(grid.TextStyle, cell(1, 0).Style.Parent)
         ' 1 mm of padding on the aligned side of left- and right-aligned columns.
         Assert.Equal(0.1, cell(2, 0).Style.Padding.Left.ConvertUnit(UnitTypeEnum.Cm), 6)

@@ -383,12 +383,13 @@ Namespace BelveNex.PrintPreview
 
             ' New rows start after the last existing row, not at CurrentRowIndex.
             Dim cntrow As Integer = Me.Rows.Count
+            Dim firstCol As Integer = CurrentColumnIndex
             For row As Integer = cntrow To cntrow + s1Grsort.Length - 1
 
-                Dim s1Gcols As String() = Data.Split("|"c)
+                Dim s1Gcols As String() = s1Grsort(row - cntrow).Split("|"c)
 
-                ' Columns before CurrentColumnIndex are left empty in every added row.
-                For col = CurrentColumnIndex To s1Gcols.Length - 1
+                ' Columns before the starting CurrentColumnIndex are left empty in every added row.
+                For col = firstCol To s1Gcols.Length - 1
                     Dim celltxt As New RenderText(s1Gcols(col), Me.TextStyle)
 
                     If Me.Cells(row, col).Style.TextAlignHorz = AlignHorzEnum.Left Then
