@@ -37,9 +37,9 @@ Friend Class AboutForm
         Dim sCode As String = ""
         ' Printing starts disabled, so any path below that doesn't set it to True leaves it off.
         FormatCommand.IsPrintSupported = False
-        sName = Trim(FormatCommand.Options.FormInput.RegName)
-        sCode = Trim(FormatCommand.Options.FormInput.RegCode)
-        Dim sUpgradeCode As String = Trim(FormatCommand.Options.FormInput.RegUpgradeCode)
+        sName = Trim(FormatCommand.Options.Shading.User)
+        sCode = Trim(FormatCommand.Options.Shading.Key)
+        Dim sUpgradeCode As String = Trim(FormatCommand.Options.Shading.UpgradeCode)
 
         Dim g As ValidationConstants.ResultCode
         If sCode <> "" Then
@@ -173,7 +173,7 @@ Friend Class AboutForm
         ' Culture is applied before the texts below are set, so these assignments override
         ' anything it loads for these controls.
         Dim Way As Boolean = FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.About, Me, True)
-        sName = FormatCommand.Options.FormInput.RegName
+        sName = FormatCommand.Options.Shading.User
         Me.ProductVersionLabel.Text = FormatCommand.StatusMessage
 
 
@@ -181,8 +181,8 @@ Friend Class AboutForm
 
         If FormatCommand.IsPrintSupported Then
             Me.LicensedTo.Text = sName
-            Me.RegistrationCode.Text = FormatCommand.Options.FormInput.RegCode
-            Me.UpgradeCode.Text = FormatCommand.Options.FormInput.RegUpgradeCode
+            Me.RegistrationCode.Text = FormatCommand.Options.Shading.Key
+            Me.UpgradeCode.Text = FormatCommand.Options.Shading.UpgradeCode
         Else
             Me.LicensedTo.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.About, "csUnRegistered")
             ' When unregistered, the code box shows the same unregistered text as the name box.

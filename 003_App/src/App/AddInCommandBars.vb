@@ -691,7 +691,7 @@ Friend Class AddInCommandBars
             FormatCommand.ProcessMessages()
 
             FormatCommand.Options2 = New PrintSettingsForm()
-            FormatCommand.Options2.LoadSettings()
+            FormatCommand.Options2.LoadOptions()
             FormatCommand.ProcessMessages()
 
             FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, FormatCommand.Options2, True)

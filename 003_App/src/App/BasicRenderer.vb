@@ -360,7 +360,7 @@ Friend Class BasicRenderer
             ' Sort-order item kind 2 draws an outline divider and kind 3 starts a new page.
             ' eSortOrder is reset just below, so only the first line rendered after a change
             ' triggers either.
-            Select Case CInt(FormatCommand.Options.SortOrderSettings(CInt(eSortOrder)).ItemKind)
+            Select Case CInt(FormatCommand.Options.Entries(CInt(eSortOrder)).Alignment)
                 Case 2
                     DrawOutlineDivider(eSortOrder, mintIndentLevel, mOutline)
                 Case 3
@@ -494,7 +494,7 @@ Friend Class BasicRenderer
                 strBackground = ""
                 intIndentLen = 0
                 strLineText = ""
-                objFontStyle = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(CType(61, enFonts))
+                objFontStyle = FormatCommand.Options.Fonts.CustomFontItems.Font(CType(61, enFonts))
 
                 If ShouldHideOutline(mOutline) And Not FormatCommand.Options.CollapseSettings.PrintCollapsed Then
                     strLineText = strLine.Replace(StringTable.ReadString(3272), "").Trim
@@ -512,7 +512,7 @@ Friend Class BasicRenderer
                             .Bold = blnBold
                         End With
 
-                        mstlRestraintBaseStyles = GetStyle4(objFontStyle, FormatCommand.Options.PrintPreviewSettings.ColorMode)
+                        mstlRestraintBaseStyles = GetStyle4(objFontStyle, FormatCommand.Options.Fonts.ColorMode)
                         ' Falls back to font 3 when no style can be built from the editor colours.
                         If mstlRestraintBaseStyles Is Nothing Then
                             mstlRestraintBaseStyles = GetStyle3(CType(3, enFonts))

@@ -462,7 +462,7 @@ Friend Class BasicSourceRenderer
                 End If
                 ' The pending state is applied once: ItemKind 2 draws a divider and 3 starts a new
                 ' page. The reset below keeps it from repeating on the next line.
-                Select Case FormatCommand.Options.LineStates(lineState).ItemKind
+                Select Case FormatCommand.Options.Entries(lineState).Alignment
                     Case 2
                         DrawOutlineDivider(lineState, leadingSpaces, currentOutline)
                     Case 3
@@ -535,7 +535,7 @@ Friend Class BasicSourceRenderer
                     '
                 End If
                 '
-                If Not FormatCommand.Options.Collapse.Enabled Then
+                If Not FormatCommand.Options.CollapseSettings.Enabled Then
                     ' This scan only decides whether to exit early. EndOfInput ahead of any real
                     ' token means there is nothing to draw. tokenIndex is reset again before
                     ' rendering starts.
@@ -609,7 +609,7 @@ Friend Class BasicSourceRenderer
                         background = ""
                         startColumn = 0
                         segmentText = ""
-                        rtfFont = FormatCommand.Options.FontItems.CurrentFontItems.Font(CType(61, enFonts))
+                        rtfFont = FormatCommand.Options.Fonts.CurrentFontItems.Font(CType(61, enFonts))
                         If ShouldHideOutline(currentOutline) Then
                             ' A hidden outline is drawn as its banner in style 4, with the
                             ' separator removed.
@@ -626,7 +626,7 @@ Friend Class BasicSourceRenderer
                                     .Bold = isBold
                                 End With
                                 Me.currentStyle = Me.GetStyle4(rtfFont, _
-                                    FormatCommand.Options.FontItems.ColorMode)
+                                    FormatCommand.Options.Fonts.ColorMode)
                                 If Me.currentStyle Is Nothing Then
                                     Me.currentStyle = _
                                         Me.GetStyle3(CType(3, enFonts))
@@ -849,12 +849,12 @@ Friend Class BasicSourceRenderer
                                         If FormatCommand.EndsWithText(imagePath, StringTable.ReadString(67715)) Then
                                             imagePath = FormatCommand.GetTextBefore(imagePath, StringTable.ReadString(67715))
                                         End If
-                                        If FormatCommand.Options.PrintSettings.ImageFolder.EndsWith(StringTable.ReadString(1236)) Then
+                                        If FormatCommand.Options.PrintOptions.ImageFolder.EndsWith(StringTable.ReadString(1236)) Then
                                             imagePath = _
-                                                FormatCommand.Options.PrintSettings.ImageFolder & imagePath
+                                                FormatCommand.Options.PrintOptions.ImageFolder & imagePath
                                         Else
                                             imagePath = _
-                                                FormatCommand.Options.PrintSettings.ImageFolder & StringTable.ReadString(1236) & imagePath
+                                                FormatCommand.Options.PrintOptions.ImageFolder & StringTable.ReadString(1236) & imagePath
                                         End If
                                         If System.IO.File.Exists(imagePath) Then
                                             ' Pending source lines are finalised before the image
@@ -862,7 +862,7 @@ Friend Class BasicSourceRenderer
                                             renderSource.FinaliseSourceCodeLines()
                                             ' Alignment values other than 1 to 3 leave imageAlign
                                             ' at its default of 0.
-                                            Select Case FormatCommand.Options.PrintSettings.ImageAlignment
+                                            Select Case FormatCommand.Options.PrintOptions.ImageAlignment
                                                 Case 2
                                                     imageAlign = CType(2, C1.C1Preview.FlowAlignEnum)
                                                 Case 1

@@ -114,8 +114,8 @@ Partial Class CodeElementPrinter
                         ' in its Tag.
                         Dim tag As FormatCommand.ControlProperties = CType(childNode.Tag, FormatCommand.ControlProperties)
                         If childNode.Text = StringTable.ReadString(10914) Then Continue For
-                        If TypeOf tag.Item Is EnvDTE.ProjectItem Then
-                            Dim projItem As EnvDTE.ProjectItem = CType(tag.Item, EnvDTE.ProjectItem)
+                        If TypeOf tag.Owner Is EnvDTE.ProjectItem Then
+                            Dim projItem As EnvDTE.ProjectItem = CType(tag.Owner, EnvDTE.ProjectItem)
                             Select Case FormatCommand.GetItemKind(projItem)
                                 Case StringTable.ReadString(7376)
                                     Me.PrintProjectItem(projItem, True)

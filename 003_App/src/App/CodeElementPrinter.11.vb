@@ -186,7 +186,7 @@ Partial Friend Class CodeElementPrinter
                                 ' Each printable item gets a new print document. The render source
                                 ' is built on it next, so the printer settings are applied first
                                 ' and the render source must be created after the document.
-                                _printDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.FontItems, False)
+                                _printDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, False)
                                 ApplyPrinterSettings(_printDocument)
 
                                 'Create the VSCode render class
@@ -194,7 +194,7 @@ Partial Friend Class CodeElementPrinter
                                 'Initialize some parameters for the VSCode render class
                                 ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
                                 _renderSource.ProcessingMarkupLanguage = False
-                                _renderSource.Trace = FormatCommand.Options.DebugOptions.TraceRendering
+                                _renderSource.Trace = FormatCommand.Options.Diagnostics.HasEnd
 
                                 FormatCommand.CurrentLanguage = FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)
 
@@ -236,10 +236,10 @@ Partial Friend Class CodeElementPrinter
                                     Me.LoadOutlines(prjItem.Document, _nodeIndex)
                                     BuildDocument(_printDocument, _renderSource)
 
-                                    _bookmarkMap.OutlineIndex = _nodeIndex
-                                    _configurationStore.OutlineIndex = _nodeIndex
-                                    _anchorMap.OutlineIndex = _nodeIndex
-                                    _bodyWriter.OutlineIndex = _nodeIndex
+                                    _bookmarkMap.OutlinesByEndLine = _nodeIndex
+                                    _configurationStore.OutlinesByEndLine = _nodeIndex
+                                    _anchorMap.OutlinesByEndLine = _nodeIndex
+                                    _bodyWriter.OutlinesByEndLine = _nodeIndex
 
                                     ' PrintItemLines is recomputed only when bAllLines is True;
                                     ' otherwise it keeps its current value. Every printing branch
@@ -286,7 +286,7 @@ Partial Friend Class CodeElementPrinter
                                             ' InvalidCastException, which the outer handler logs.
                                             ' UserData carries the file path with the document.
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
                                             ' The reference is dropped once the document is added,
                                             ' so the next item must build a new one.
                                             _printDocument = Nothing
@@ -316,7 +316,7 @@ Partial Friend Class CodeElementPrinter
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
@@ -335,7 +335,7 @@ Partial Friend Class CodeElementPrinter
                                             ' The C++ and JavaScript branches build the member
                                             ' list before printing; the text and CSS branches do
                                             ' not.
-                                            _projectItemMembers.Build(prjItem, _nodeLocator, Logger)
+                                            _projectItemMembers.RebuildCache(prjItem, _nodeLocator, Logger)
                                             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(11979), prjItem.Name))
                                             AddProjectItemAnchor(_printDocument, prjItem)
                                             PrintCodeFile(prjItem)
@@ -364,7 +364,7 @@ Partial Friend Class CodeElementPrinter
                                             Me.WriteLog(String.Format(StringTable.ReadString(11808), prjItem.Name))
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
-                                            _projectItemMembers.Build(prjItem, _nodeLocator, Logger)
+                                            _projectItemMembers.RebuildCache(prjItem, _nodeLocator, Logger)
                                             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(12034), prjItem.Name))
                                             AddProjectItemAnchor(_printDocument, prjItem)
                                             PrintProjectItem2(prjItem)
@@ -374,7 +374,7 @@ Partial Friend Class CodeElementPrinter
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
@@ -399,7 +399,7 @@ Partial Friend Class CodeElementPrinter
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Me.WriteLog(StringTable.ReadString(10067))
                                             Logger.CurrentStatus = ""
@@ -479,7 +479,7 @@ Partial Friend Class CodeElementPrinter
                                                                 objEditPoint = objTextDocument.StartPoint.CreateEditPoint
 
                                                                 Logger.StartProgress(FormatCommand.BorderSide.Lines, intEndLine, prjItem.Name)
-                                                                _projectItemMembers.Build(prjItem, _nodeLocator, Logger)
+                                                                _projectItemMembers.RebuildCache(prjItem, _nodeLocator, Logger)
 
                                                                 ' The loop never changes intLine itself. It ends
                                                                 ' only when PrintCodeElement advances intLine
@@ -528,7 +528,7 @@ Partial Friend Class CodeElementPrinter
                                                                 AddReservedNotice(_printDocument)
                                                                 DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                                                AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Sheet.StartOnNewPage)
+                                                                AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
                                                                 _printDocument = Nothing
                                                                 Logger.CurrentStatus = ""
                                                                 Logger.HideProgressBars(FormatCommand.BorderSide.Lines)
@@ -544,10 +544,10 @@ Partial Friend Class CodeElementPrinter
                                                                         ' created with False. It goes straight to
                                                                         ' _multiDocument2 with False rather than through
                                                                         ' AddDocument.
-                                                                        objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.FontItems, FormatCommand.Options.PageLayout2.Sheet.Landscape)
+                                                                        objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Sheet.Landscape)
                                                                         AddProjectItemAnchor(objSummaryDocument, prjItem)
                                                                         ApplyPrinterSettings(objSummaryDocument)
-                                                                        Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_pageState.CreateSummary(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
+                                                                        Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_pageState.CreateRenderArea(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
                                                                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                                                         _multiDocument2.AddDocument(objSummaryDocument, False)
                                                                         Logger.CurrentStatus = ""
@@ -594,7 +594,7 @@ Partial Friend Class CodeElementPrinter
                                             If prjItem.ProjectItems IsNot Nothing Then
                                                 If prjItem.ProjectItems.Count > 0 Then
                                                     For Each subItem As EnvDTE.ProjectItem In prjItem.ProjectItems
-                                                        Dim subNode As System.Windows.Forms.TreeNode = _nodeLocator.FindNode(subItem)
+                                                        Dim subNode As System.Windows.Forms.TreeNode = _nodeLocator.FindProjectItemNode(subItem)
                                                         If subNode IsNot Nothing Then
                                                             ProcessNode(subNode, True)
                                                         End If
@@ -618,7 +618,7 @@ Partial Friend Class CodeElementPrinter
                                     If prjItem.ProjectItems IsNot Nothing Then
                                         If prjItem.ProjectItems.Count > 0 Then
                                             For Each subItem As EnvDTE.ProjectItem In prjItem.ProjectItems
-                                                Dim subNode As System.Windows.Forms.TreeNode = _nodeLocator.FindNode(subItem)
+                                                Dim subNode As System.Windows.Forms.TreeNode = _nodeLocator.FindProjectItemNode(subItem)
                                                 If subNode IsNot Nothing Then
                                                     ProcessNode(subNode, True)
                                                 End If

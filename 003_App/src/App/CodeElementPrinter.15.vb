@@ -26,7 +26,7 @@ Partial Friend Class CodeElementPrinter
 
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12962), "")
 
-            Dim tier As Tier = _nodeLocator.SolutionView.GetNodeTier(node)
+            Dim tier As Tier = _nodeLocator.SolutionView.GetNodeCheckState(node)
 
             ' Including children forces the full handling below, whatever tier the node sits at.
             If includeChildren Then
@@ -34,7 +34,7 @@ Partial Friend Class CodeElementPrinter
             End If
 
             ' A node already flagged Printed is skipped along with its whole subtree.
-            If Not (fp.Printed) Then
+            If Not (fp.IsSelected) Then
                 If tier = Tier.Tertiary Then
                     If TypeOf fp.DTE2Object Is EnvDTE.Solution Then
 
@@ -53,7 +53,7 @@ Partial Friend Class CodeElementPrinter
 
                         If FormatCommand.Options.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Solution Then
 
-                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.Grouping.GroupDocuments)
+                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
 
                             Me.AddSolutionAnchor(print_doc, FormatCommand.Dte.Solution)
 
@@ -94,7 +94,7 @@ Partial Friend Class CodeElementPrinter
                         If FormatCommand.Options.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Project Then
 
                             ' Print the project to the print document
-                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.Grouping.GroupDocuments)
+                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
 
                             AddProjectAnchor(print_doc, FormatCommand.CurrentProject)
 
@@ -124,7 +124,7 @@ Partial Friend Class CodeElementPrinter
                                 Dim fpChild As FormatCommand.ControlProperties = n.Tag
                                 ' Flagging the child after its own pass makes the recursion at the
                                 ' end of this method skip it, so it is not handled twice.
-                                fpChild.Printed = True
+                                fpChild.IsSelected = True
                                 n.Tag = fpChild
                             End If
                         Next
@@ -154,12 +154,12 @@ Partial Friend Class CodeElementPrinter
 
                         ' Marked before the project check, so this node counts as printed even
                         ' when no document is produced.
-                        fp.Printed = True
+                        fp.IsSelected = True
                         node.Tag = fp
 
                         ' A new document per code element; grouping is off here and is applied
                         ' when the document is added to the preview instead.
-                        _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+                        _printDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
 
                         ApplyPrinterSettings(_printDocument)
 
@@ -190,7 +190,7 @@ Partial Friend Class CodeElementPrinter
                             _bodyWriter.OutlinesByEndLine = _nodeIndex
 
                             _renderSource.ProcessingMarkupLanguage = False
-                            _renderSource.Trace = FormatCommand.Options.DebugSettings.TraceRendering
+                            _renderSource.Trace = FormatCommand.Options.Diagnostics.HasEnd
 
                             Dim nodesByLine As SortedList = New SortedList()
                             ' Every node indexed under the parent goes into this one document; the
@@ -199,8 +199,8 @@ Partial Friend Class CodeElementPrinter
 
                             ' Alignment is forced to Left only while the elements are printed and
                             ' put back once the loop completes.
-                            Dim savedAlignment As FormatCommand.PageAlignment = FormatCommand.Options.ElementFormats(1).Alignment
-                            FormatCommand.Options.ElementFormats(1).Alignment = FormatCommand.PageAlignment.Left
+                            Dim savedAlignment As FormatCommand.PageAlignment = FormatCommand.Options.Entries(1).Alignment
+                            FormatCommand.Options.Entries(1).Alignment = FormatCommand.PageAlignment.Left
 
                             Dim index As Integer
                             Dim n As TreeNode
@@ -214,7 +214,7 @@ Partial Friend Class CodeElementPrinter
                                 fp2 = n.Tag
                                 ' Flagging each sibling here makes its own later visit skip it, so
                                 ' it is not printed a second time.
-                                fp2.Printed = True
+                                fp2.IsSelected = True
                                 n.Tag = fp2
 
                                 ce = DirectCast(fp2.DTE2Object, CodeElement)
@@ -222,7 +222,7 @@ Partial Friend Class CodeElementPrinter
 
                             Next index
 
-                            FormatCommand.Options.ElementFormats(1).Alignment = savedAlignment
+                            FormatCommand.Options.Entries(1).Alignment = savedAlignment
 
                             ' Finalised after every element is rendered and before the watermark
                             ' and notice are added.
@@ -234,7 +234,7 @@ Partial Friend Class CodeElementPrinter
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
-                            _multiDocument2.AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Grouping.GroupDocuments)
+                            _multiDocument2.AddDocument(_printDocument, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
 
                         End If
                     End If
@@ -311,7 +311,7 @@ Partial Friend Class CodeElementPrinter
                 ' preview document.
                 builder = New ProjectReportBuilder()
 
-                _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+                _printDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
 
                 ApplyPrinterSettings(_printDocument)
 

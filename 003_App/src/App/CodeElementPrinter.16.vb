@@ -122,8 +122,8 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         Dim objNd As TreeNode
         Dim objtv As Tier
         Dim objCtrl As FormatCommand.ControlProperties = objNode.Tag
-        objtv = _nodeLocator.SolutionView.GetNodeType(objNode)
-        objCtrl.bSelected = False
+        objtv = _nodeLocator.SolutionView.GetNodeCheckState(objNode)
+        objCtrl.IsSelected = False
         ' Only Tertiary nodes get the changed info written back to Tag; the recursion below still
         ' visits every child.
         If objtv = Tier.Tertiary Then
@@ -141,7 +141,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
             'Get the Node's info
             Dim objNodeInfo As FormatCommand.ControlProperties = Node.Tag
             'Clear the node's anchor
-            objNodeInfo.objAnchor = Nothing
+            objNodeInfo.StartAnchor = Nothing
             'Store the node's info in the node
             Node.Tag = objNodeInfo
             ' The root's anchor was just cleared. This call clears it again together with
@@ -159,9 +159,9 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13827), "")
             objNodeInfo = objNode.Tag
             'Clear the node's anchor and selection
-            objNodeInfo.objAnchor = Nothing
-            objNodeInfo.bDidItBefore = False
-            objNodeInfo.bSelected = False
+            objNodeInfo.StartAnchor = Nothing
+            objNodeInfo.IsSelected = False
+            objNodeInfo.IsSelected = False
             'Store the node's info in the node
             objNode.Tag = objNodeInfo
 
@@ -197,16 +197,16 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
         ' An empty ParamArr leaves the collection empty, since UBound is then below LBound.
         For l = LBound(ParamArr) To UBound(ParamArr)
             Dim p_cso As New FormatCommand.CodeElementInfo
-            p_cso.strMemberName = ""
-            p_cso.iStartLine = ParamArr(l)
+            p_cso.Name = ""
+            p_cso.StartLine = ParamArr(l)
             ' Each entry is a placeholder covering the ten lines after its start, e.g. start 42
             ' gives 42 to 52, with no code element and empty names. A start within 10 of
             ' Integer.MaxValue makes this addition throw OverflowException.
-            p_cso.iEndLine = ParamArr(l) + 10
-            p_cso.eElementKind = vsCMElement.vsCMElementFunction
+            p_cso.EndLine = ParamArr(l) + 10
+            p_cso.ElementKind = vsCMElement.vsCMElementFunction
             p_cso.objCodeElement = Nothing
-            p_cso.strTypeName = ""
-            p_cso.strFullName = ""
+            p_cso.Signature = ""
+            p_cso.FullName = ""
             ' Entries are keyed by the start line.
             _projectItemMembers.Entries.Add(ParamArr(l), p_cso)
         Next
@@ -264,8 +264,8 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                         ' The anchor is attached to the given render object, so it points at that
                         ' object's place in the preview.
                         objRender.Anchors.Add(objNewAnchor)
-                        objNodeInfo.objAnchor = objNewAnchor
-                        objNodeInfo.strFullPath = objMemberNode.FullPath
+                        objNodeInfo.StartAnchor = objNewAnchor
+                        objNodeInfo.ItemPath = objMemberNode.FullPath
                         objMemberNode.Tag = objNodeInfo
                         ' The same info is also stored on the matching node of CopyTree, so both
                         ' trees carry the anchor and full path.
@@ -316,8 +316,8 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                         ' the document rather than the place where the member's code is rendered.
                         CType(objDoc, C1PrintDocument).Body.Children.Insert(0, objEmpty)
                         objNodeInfo = objMemberNode.Tag
-                        objNodeInfo.objAnchor = objAnchor
-                        objNodeInfo.strFullPath = objMemberNode.FullPath
+                        objNodeInfo.StartAnchor = objAnchor
+                        objNodeInfo.ItemPath = objMemberNode.FullPath
                         objMemberNode.Tag = objNodeInfo
                         Dim objCopyNode As TreeNode = _nodeLocator.FindNodeByName(_nodeLocator.CopyTree.Nodes(0), strName)
                         objCopyNode.Tag = objNodeInfo

@@ -27,7 +27,7 @@ Partial Friend Class CodeElementPrinter
             ' otherwise no anchor is added.
             i_node = _nodeLocator.FindNodeByProjectItem(_nodeLocator.SolutionView.Nodes(0), projitem)
             If Not i_node Is Nothing Then
-                If rStyleName.ItemAnchor Is Nothing Then
+                If rStyleName.StartAnchor Is Nothing Then
 
                     '--- 创建一个目录
                     rndEmpty = New RenderEmpty
@@ -39,8 +39,8 @@ Partial Friend Class CodeElementPrinter
                     '--- 插入到前面位置
                     sender.Body.Children.Insert(0, rndEmpty)
                     rStyleName = CType(i_node.Tag, FormatCommand.ControlProperties)
-                    rStyleName.ItemAnchor = anch
-                    rStyleName.ProjectPath = i_node.FullPath
+                    rStyleName.StartAnchor = anch
+                    rStyleName.ItemPath = i_node.FullPath
                     ' Tag is assigned back so the node keeps the updated properties whatever kind
                     ' of type ControlProperties is.
                     i_node.Tag = rStyleName
@@ -89,8 +89,8 @@ Partial Friend Class CodeElementPrinter
                 '--- 插入到前面位置
                 sender.Body.Children.Insert(0, rndEmpty)
                 rStyleName = CType(i_node.Tag, FormatCommand.ControlProperties)
-                rStyleName.ProjectAnchor = anch
-                rStyleName.ProjectPath = i_node.FullPath
+                rStyleName.StartAnchor = anch
+                rStyleName.ItemPath = i_node.FullPath
                 i_node.Tag = rStyleName
 
                 '--- 修改标签 Tree1
@@ -129,8 +129,8 @@ Partial Friend Class CodeElementPrinter
 
                 rStyleName = CType(i_node.Tag, FormatCommand.ControlProperties)
                 ' A solution's anchor goes in ProjectAnchor, the same field a project uses.
-                rStyleName.ProjectAnchor = anch
-                rStyleName.ProjectPath = i_node.FullPath
+                rStyleName.StartAnchor = anch
+                rStyleName.ItemPath = i_node.FullPath
                 i_node.Tag = rStyleName
 
                 '--- 修改标签 Tree1

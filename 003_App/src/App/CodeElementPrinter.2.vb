@@ -14,7 +14,7 @@ Namespace App
             Dim errorContext As String = ""
             Dim projectItemDetails = New IndexBuilder
             Dim oMultiDocument As New S1MultiDocument()
-            Dim oPrintDocument As New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+            Dim oPrintDocument As New S1PrintDocument(FormatCommand.Options.Fonts, False)
 
 
             Try
@@ -94,7 +94,7 @@ Namespace App
                             If rawSourecLine.IndexOf(StringTable.ReadString(1465)) >= 0 Then
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementNamespace
-                                Select Case FormatCommand.Options.VSHotKeys(4).commandOptions
+                                Select Case FormatCommand.Options.Entries(4).Alignment
                                     Case FormatCommand.PageAlignment.Left
                                         orderKind = FormatCommand.SortOrder.Region
                                     Case Else
@@ -102,7 +102,7 @@ Namespace App
                             ElseIf rawSourecLine.IndexOf(StringTable.ReadString(1488)) >= 0 Then
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass
-                                Select Case FormatCommand.Options.VSHotKeys(3).commandOptions
+                                Select Case FormatCommand.Options.Entries(3).Alignment
                                     Case FormatCommand.PageAlignment.Left
                                         orderKind = FormatCommand.SortOrder.Member
                                     Case Else
@@ -113,7 +113,7 @@ Namespace App
                                 If FormatCommand.Options.LineNumbering.Enabled And FormatCommand.Options.LineNumbering.Mode = FormatCommand.TextAlignment.Restart Then FormatCommand.CurrentPage = 1
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementFunction
-                                Select Case FormatCommand.Options.VSHotKeys(1).commandOptions
+                                Select Case FormatCommand.Options.Entries(1).Alignment
                                     Case FormatCommand.PageAlignment.Left
                                         orderKind = FormatCommand.SortOrder.Import
                                     Case Else

@@ -22,9 +22,9 @@ Partial Friend Class CodeElementPrinter
             With document
 
                 'Cerco di assegnare la stampante
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(1559) & Trim(FormatCommand.Options.Printer.SystemPrinter), True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(1559) & Trim(FormatCommand.Options.Printer.Path), True)
                 Try
-                    .Printer = Trim(FormatCommand.Options.Printer.SystemPrinter)
+                    .Printer = Trim(FormatCommand.Options.Printer.Path)
                 Catch ex As Exception
 
                     ' If the saved printer name is rejected, the document falls back to this fixed
@@ -45,7 +45,7 @@ Partial Friend Class CodeElementPrinter
                 For Each P In _paperSizes
                     ' The match is on RawKind, and the first match wins. If nothing matches,
                     ' PaperKind keeps its previous value and only a message is logged.
-                    If P.RawKind = FormatCommand.Options.PageLayout2.PaperKind Then
+                    If P.RawKind = FormatCommand.Options.Watermark.PaperSize Then
                         f = True
                         If P.Kind = System.Drawing.Printing.PaperKind.Custom Then
 
@@ -60,7 +60,7 @@ Partial Friend Class CodeElementPrinter
                         Else
                             Try
                                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1714), P.PaperName), True)
-                                .PaperKind = FormatCommand.Options.PageLayout2.PaperKind
+                                .PaperKind = FormatCommand.Options.Watermark.PaperSize
                                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1753), .PaperKind.ToString), True)
                             Catch ex As Exception
 
@@ -78,21 +78,21 @@ Partial Friend Class CodeElementPrinter
                 Next
 
                 If Not f Then
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.PageLayout2.PaperKind, .Printer), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.Watermark.PaperSize, .Printer), True)
                 End If
 
                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2036), .PaperKind.ToString, _
                                         .PageLayout.PageSettings.Height, .PageLayout.PageSettings.Width), True)
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2135) & CInt(FormatCommand.Options.PageLayout2.Orientation), True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2135) & CInt(FormatCommand.Options.Watermark.Orientation), True)
 
                 ' Any orientation other than Landscape gives portrait.
-                .Landscape = (FormatCommand.Options.PageLayout2.Orientation = FormatCommand.MeasureUnit.Landscape)
+                .Landscape = (FormatCommand.Options.Watermark.Orientation = FormatCommand.MeasureUnit.Landscape)
                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2164), .Landscape), True)
 
-                ControlPaper = FormatCommand.Options.PageLayout2.Margins.Unit
+                ControlPaper = FormatCommand.Options.Watermark.PageMargins.Unit
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2189) & FormatCommand.Options.PageLayout2.Margins.Top & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2189) & FormatCommand.Options.Watermark.PageMargins.Top & ControlPaper, True)
 
                 Try
 
@@ -100,55 +100,55 @@ Partial Friend Class CodeElementPrinter
                     ' including an empty one, is read as centimetres. Option Compare Text makes
                     ' the match case-insensitive.
                     If ControlPaper = StringTable.ReadString(2214) Then
-                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Top), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Top), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.PageLayout2.Margins.Top & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.Watermark.PageMargins.Top & ControlPaper, ex.ToString), True)
                     document.MarginTop = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2314) & FormatCommand.Options.PageLayout2.Margins.Bottom & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2314) & FormatCommand.Options.Watermark.PageMargins.Bottom & ControlPaper, True)
 
                 Try
 
                     If ControlPaper = StringTable.ReadString(2214) Then
-                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Bottom), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Bottom), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.PageLayout2.Margins.Bottom & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.Watermark.PageMargins.Bottom & ControlPaper, ex.ToString), True)
                     document.MarginBottom = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2446) & FormatCommand.Options.PageLayout2.Margins.Left & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2446) & FormatCommand.Options.Watermark.PageMargins.Left & ControlPaper, True)
                 Try
 
                     If ControlPaper = StringTable.ReadString(2214) Then
 
-                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Left), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Left), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.PageLayout2.Margins.Left & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.Watermark.PageMargins.Left & ControlPaper, ex.ToString), True)
                     document.MarginLeft = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2570) & FormatCommand.Options.PageLayout2.Margins.Right & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2570) & FormatCommand.Options.Watermark.PageMargins.Right & ControlPaper, True)
 
                 Try
 
                     If ControlPaper = StringTable.ReadString(2214) Then
-                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Right), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageLayout2.Margins.Right), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As Exception
                     document.MarginRight = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.PageLayout2.Margins.Right & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.Watermark.PageMargins.Right & ControlPaper, ex.ToString), True)
                 End Try
 
                 ' This must run before Reserved is set, because the next line reads
@@ -195,9 +195,9 @@ Partial Friend Class CodeElementPrinter
         sField = ""
         sGetInfoDefault = ""
 
-        sField = Trim(FormatCommand.Options.FormInput.UserName)
-        sGetInfoDefault = Trim(FormatCommand.Options.FormInput.SerialNumber)
-        sCategoriaStampante = Trim(FormatCommand.Options.FormInput.Section)
+        sField = Trim(FormatCommand.Options.Shading.User)
+        sGetInfoDefault = Trim(FormatCommand.Options.Shading.Key)
+        sCategoriaStampante = Trim(FormatCommand.Options.Shading.UpgradeCode)
 
         Dim Errore As ValidationConstants.ResultCode
 
@@ -253,7 +253,7 @@ Partial Friend Class CodeElementPrinter
 
             ' The name test is case-insensitive under Option Compare Text, and both conditions are
             ' always evaluated.
-            If Node.Enabled And Node.Name <> StringTable.ReadString(2787) Then
+            If Node.Enabled And Node.Caption <> StringTable.ReadString(2787) Then
                 enabledCount += 1
             End If
             For Each Node1 As TreeNode In parentNode.Nodes

@@ -32,21 +32,21 @@ Partial Friend Class CodeElementPrinter
                 .LineNumberStyle.Parent = columnStyle
                 .LineNumberStyle.AmbientParent = columnStyle
 
-                .DrawConnectingLines = FormatCommand.Options.ConnectingLines.Enabled
-                .LabelConnectingLines = FormatCommand.Options.ConnectingLines.LabelLines
-                .ConnectingLinesColor = IIf(FormatCommand.Options.PrintPreviewSettings.ColorMode, FormatCommand.Options.ConnectingLines.Pen.Color, Color.Black)
-                .ConnectingLinesThickness = FormatCommand.Options.ConnectingLines.Pen.Thickness
+                .DrawConnectingLines = FormatCommand.Options.Margins.Enabled
+                .LabelConnectingLines = FormatCommand.Options.Margins.PrintAll
+                .ConnectingLinesColor = IIf(FormatCommand.Options.Fonts.ColorMode, FormatCommand.Options.Margins.Pen.Color, Color.Black)
+                .ConnectingLinesThickness = FormatCommand.Options.Margins.Pen.Width
 
                 .CurrentIndentLevel = 0
 
                 .ResetLineNumber = True
 
-                If FormatCommand.Options.AlternateLines.Active Then
-                    .AlternativeLineColor = FormatCommand.Options.AlternateLines.Color
-                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.AlternateLines.AlphaBlend
+                If FormatCommand.Options.PageLayout.IsEnabled Then
+                    .AlternativeLineColor = FormatCommand.Options.PageLayout.Color
+                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.PageLayout.Intensity
                 Else
                     .AlternativeLineColor = Color.White
-                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.AlternateLines.AlphaBlend
+                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.PageLayout.Intensity
                 End If
             End With
 
@@ -183,7 +183,7 @@ Partial Friend Class CodeElementPrinter
             If searchNode IsNot Nothing Then
                 With searchNode
                     treenodetag = CType(.Tag, FormatCommand.ControlProperties)
-                    treenodetag.Selected = True
+                    treenodetag.IsSelected = True
                     .Tag = treenodetag
                 End With
             End If

@@ -97,18 +97,18 @@ Partial Friend Class CodeElementPrinter
 
             ' Set the report printer name
             _previewControl = Preview.PreviewControl
-            _previewControl.PrinterName = FormatCommand.Options.PrinterSetup.PrinterName
+            _previewControl.PrinterName = FormatCommand.Options.Borders.Caption
 
             ' The cover document exists only when HeaderText is enabled. It is filled and inserted
             ' later under the same test.
             If FormatCommand.Options.HeaderText.Enabled Then
-                _headerDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+                _headerDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
                 ApplyPrinterSettings(_headerDocument)
             End If
 
             ' Always created, because it is the target for the table of contents. StartOnNewPage
             ' controls its page break.
-            _footerDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
+            _footerDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
             ApplyPrinterSettings(_footerDocument)
 
             FormatCommand.Logger.AppendLog(StringTable.ReadString(4567))
@@ -129,7 +129,7 @@ Partial Friend Class CodeElementPrinter
             ' Only windows added during this run are closed in Finally.
             _documentCollection.Clear()
 
-            _pageState.ClearTrees()
+            _pageState.Reset()
 
             ' Maps the scope to an output action: None exports, SelectedProject prints,
             ' ActiveDocument previews. Any other scope leaves ProjectSettings as it was, and the
@@ -189,7 +189,7 @@ Partial Friend Class CodeElementPrinter
                             Else
                                 Dim l_builder As ProjectReportBuilder
                                 l_builder = New ProjectReportBuilder
-                                _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+                                _printDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
                                 ApplyPrinterSettings(_printDocument)
 
                                 WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
@@ -220,7 +220,7 @@ Partial Friend Class CodeElementPrinter
                                     Else
                                         Dim l_builder As ProjectReportBuilder
                                         l_builder = New ProjectReportBuilder
-                                        _printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+                                        _printDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
                                         ApplyPrinterSettings(_printDocument)
 
                                         l_progress = StringTable.ReadString(5107)
@@ -686,13 +686,13 @@ Partial Friend Class CodeElementPrinter
                         If Not _renderSource Is Nothing Then
                             Dim objPrintDoc As S1PrintDocument
                             ' SummaryOnNewPage decides whether the summary starts on a fresh page.
-                            objPrintDoc = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, FormatCommand.Options.PageLayout2.PageBreaks.SummaryOnNewPage)
+                            objPrintDoc = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.SummaryOnNewPage)
                             ApplyPrinterSettings(objPrintDoc)
 
                             ' OutputMode tells the shared code which part of the document is being
                             ' produced: summary, cover, contents or body.
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Summary
-                            objPrintDoc.Body.Children.Add(_pageState.CreateSummary(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
+                            objPrintDoc.Body.Children.Add(_pageState.CreateRenderArea(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                             _multiDocument2.AddDocument(objPrintDoc, False)
@@ -716,7 +716,7 @@ Partial Friend Class CodeElementPrinter
                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
                         ' l_report_create records this so the TOC can be placed after it.
-                        _multiDocument2.AddDocument(_headerDocument, 0, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
+                        _multiDocument2.AddDocument(_headerDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                         Logger.CurrentStatus = ""
                         l_report_create = True
                     End If
@@ -754,9 +754,9 @@ Partial Friend Class CodeElementPrinter
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.
                                 If l_report_create Then
-                                    _multiDocument2.AddDocument(_footerDocument, 1, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
+                                    _multiDocument2.AddDocument(_footerDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 Else
-                                    _multiDocument2.AddDocument(_footerDocument, 0, FormatCommand.Options.PageLayout2.PageBreaks.StartOnNewPage)
+                                    _multiDocument2.AddDocument(_footerDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 End If
 
                             End If
@@ -779,15 +779,15 @@ Partial Friend Class CodeElementPrinter
                     ' value.
                     .AllowPrint = FormatCommand.IsPrintSupported
                     .AllowSave = FormatCommand.IsPrintSupported
-                    .ColorMode = FormatCommand.Options.PrintPreviewSettings.ColorMode
+                    .ColorMode = FormatCommand.Options.Fonts.ColorMode
                     .ExportFileName = StringTable.ReadString(8289)
                     ' The preview copies orientation, paper size, printer and zoom from the saved
                     ' preferences, so printing from the preview uses the same page setup.
-                    .Landscape = FormatCommand.Options.PageLayout2.Orientation = FormatCommand.MeasureUnit.Landscape
-                    .PaperKInd = FormatCommand.Options.PageLayout2.PaperKind
-                    .PrinterName = FormatCommand.Options.PrinterSetup.PrinterName
-                    .ZoomMode = FormatCommand.Options.Current2.ZoomMode
-                    .ZoomFactor = FormatCommand.Options.Current2.ZoomFactor
+                    .Landscape = FormatCommand.Options.Watermark.Orientation = FormatCommand.MeasureUnit.Landscape
+                    .PaperKInd = FormatCommand.Options.Watermark.PaperSize
+                    .PrinterName = FormatCommand.Options.Borders.Caption
+                    .ZoomMode = FormatCommand.Options.Preview.ZoomMode
+                    .ZoomFactor = FormatCommand.Options.Preview.Scale
                 End With
 
                 _previewControl.ShowDocument(_multiDocument2)

@@ -210,11 +210,11 @@ Partial Friend Class CodeElementPrinter
                     ' Reset every pass, so only a line where a member entry is found sets a start
                     ' line.
                     ElementStartLine = -1
-                    If _projectItemMembers.Items.ContainsKey(FormatCommand.PageHeight) Then
-                        SelectedCodeElementFontColor = CType(_projectItemMembers.Items.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
-                        PrintCodeElType = SelectedCodeElementFontColor.Kind
+                    If _projectItemMembers.Entries.ContainsKey(FormatCommand.PageHeight) Then
+                        SelectedCodeElementFontColor = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+                        PrintCodeElType = SelectedCodeElementFontColor.ElementKind
 
-                        Select Case SelectedCodeElementFontColor.Kind
+                        Select Case SelectedCodeElementFontColor.ElementKind
                             Case vsCMElement.vsCMElementClass, vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementModule, _
                                  vsCMElement.vsCMElementNamespace, vsCMElement.vsCMElementDelegate, vsCMElement.vsCMElementProperty
                                 InElement = True
@@ -223,7 +223,7 @@ Partial Friend Class CodeElementPrinter
                                 ' The starting row of a function or property is kept so that all
                                 ' of its rows can be grouped when its last line is printed.
                                 If FormatCommand.Options.CollapseSettings.KeepMembersTogether Then
-                                    Select Case SelectedCodeElementFontColor.Kind
+                                    Select Case SelectedCodeElementFontColor.ElementKind
                                         Case vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty
                                             StartRowIndex = _renderSource.CurrentRowIndex
                                     End Select
@@ -276,7 +276,7 @@ Partial Friend Class CodeElementPrinter
                     End If
 
                     s2 = ThisLine.Trim(FormatCommand.Separators).ToLower
-                    SelectedCodeElementFontColor = CType(_projectItemMembers.Items.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+                    SelectedCodeElementFontColor = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
 
                     ' When regions are not expanded, a line starting with either marker collapses
                     ' the outline attached to that line.
@@ -292,9 +292,9 @@ Partial Friend Class CodeElementPrinter
                     ' Bookmarks are made only for lines whose member entry has a declaration,
                     ' anchoring the member's signature to the current render position.
                     If FormatCommand.Options.CollapseSettings.CreateBookmarks Then
-                        If Not SelectedCodeElementFontColor.Declaration Is Nothing Then
+                        If Not SelectedCodeElementFontColor.Element Is Nothing Then
                             AddProjectItemAnchor(_printDocument, FormatCommand.ActiveProjectItem)
-                            Me.AttachAnchorToNode(FormatCommand.ActiveProjectItem, FormatCommand.BuildMethodSignature(FormatCommand.CurrentProject, SelectedCodeElementFontColor.CodeElement), _renderSource.RenderAnchor())
+                            Me.AttachAnchorToNode(FormatCommand.ActiveProjectItem, FormatCommand.BuildMethodSignature(FormatCommand.CurrentProject, SelectedCodeElementFontColor.Element), _renderSource.RenderAnchor())
                         End If
                     End If
 

@@ -29,11 +29,11 @@ Partial Friend Class CodeElementPrinter
 			FormatCommand.CurrentLanguage = FormatCommand.GetItemLanguage(pProjectItem)
 			FormatCommand.PageNumber = 1
 			If bDisplay = True Then
-				_printDocument = New S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+				_printDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
 				ApplyPrinterSettings(_printDocument)
 				_renderSource = New S1RenderSourceCode(_printDocument)
 				_renderSource.ProcessingMarkupLanguage = False
-				_renderSource.Trace = FormatCommand.Options.DebugSettings.TraceEnabled
+				_renderSource.Trace = FormatCommand.Options.Diagnostics.HasEnd
 				ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), _
 					0, False, False)
 
@@ -115,7 +115,7 @@ Partial Friend Class CodeElementPrinter
 				Call AddWatermark(_printDocument)
 				Call AddReservedNotice(_printDocument)
 
-				_multiDocument2.AddDocument(_printDocument, FormatCommand.Options.PageLayout2.Document.PageSize)
+				_multiDocument2.AddDocument(_printDocument, FormatCommand.Options.Watermark.Document.PageSize)
 
 			End If
 

@@ -69,7 +69,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' A new print document is created for every call and replaces the one held in the
                 ' field.
-                _printDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.PrintPreviewSettings, False)
+                _printDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, False)
 
 
                 ' Set the attributes of the Print Document, so that the Report will be printed, and various
@@ -83,7 +83,7 @@ Partial Friend Class CodeElementPrinter
                 ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
 
                 _renderSource.ProcessingMarkupLanguage = False
-                _renderSource.Trace = FormatCommand.Options.Diagnostics.TraceRendering
+                _renderSource.Trace = FormatCommand.Options.Diagnostics.HasEnd
 
                 FormatCommand.CurrentLanguage = FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)
                 ' The indent width is chosen from the file type. Files matching none of these
@@ -160,7 +160,7 @@ Partial Friend Class CodeElementPrinter
                 Dim pchSourceArray() As Char = sSourceCode.ToCharArray
                 Dim nSourceLength As Integer = pchSourceArray.Length
 
-                _projectItemMembers.BuildOutline(FormatCommand.ActiveProjectItem, _nodeLocator, Logger)
+                _projectItemMembers.RebuildCache(FormatCommand.ActiveProjectItem, _nodeLocator, Logger)
 
                 Dim aSubNodes As List(Of Defaults.PrintItem) = Nothing
 

@@ -126,7 +126,7 @@ Namespace App
             Dim oProgress As ProgressForm = Nothing
             If objProjektCode.ConvertProjectItem(ProjectItem, oProgress) Then
 
-                aFPointer = FormatCommand.Options.PrintPreviewSettings.CurrentFontItems.Font(S1.enFonts.RepToolMailSignature)
+                aFPointer = FormatCommand.Options.Fonts.CurrentFontItems.Font(S1.enFonts.RepToolMailSignature)
                 ' Once conversion succeeds, this range total replaces the LineCount total set
                 ' above.
                 aProjectObject.StartProgress(FormatCommand.BorderSide.Primary, aCurrentLine - aLastLine, ProjectItem.Name)
@@ -149,7 +149,7 @@ Namespace App
                             .Bold = bReadBold
                         End With
 
-                        mStyle = GetStyle4(aFPointer, FormatCommand.Options.PrintPreviewSettings.ColorMode)
+                        mStyle = GetStyle4(aFPointer, FormatCommand.Options.Fonts.ColorMode)
                         ' Falls back to the CodeVars style when no style matches the run's colours
                         ' in the current colour mode.
                         If mStyle Is Nothing Then mStyle = GetStyle3(S1.enFonts.CodeVars)

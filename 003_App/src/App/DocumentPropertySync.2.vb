@@ -91,10 +91,10 @@ Partial Friend Class DocumentPropertySync
             objLicense = New LicenseValidator()
             ' The licence values in the file are read only when the values already held fail the
             ' check, so a licence that already validates is never overwritten.
-            If Not objLicense.CheckLicense(ReportDefaults.LicenseName, ReportDefaults.LicenseKey) Then
-                ReportDefaults.LicenseName = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29599), "", -1, -1))
-                ReportDefaults.LicenseCompany = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29632), "", -1, -1))
-                ReportDefaults.LicenseKey = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29679), StringTable.ReadString(29696), -1, -1))
+            If Not objLicense.CheckLicense(FormatCommand.Options.Shading.User, FormatCommand.Options.Shading.Key) Then
+                FormatCommand.Options.Shading.User = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29599), "", -1, -1))
+                FormatCommand.Options.Shading.UpgradeCode = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29632), "", -1, -1))
+                FormatCommand.Options.Shading.Key = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29679), StringTable.ReadString(29696), -1, -1))
             End If
 
             '-----------------------------------
@@ -103,8 +103,8 @@ Partial Friend Class DocumentPropertySync
             strSection = StringTable.ReadString(29349)
             ' Any stored number above zero enables the flag; zero, negative numbers and the
             ' missing default leave it off.
-            FormatCommand.Options.Diagnostics.LogEnabled = ReadAttributeValue(strSection, StringTable.ReadString(29396), 0, -1, -1) > 0
-            FormatCommand.Options.Diagnostics.TraceEnabled = ReadAttributeValue(strSection, StringTable.ReadString(29407), 0, -1, -1) > 0
+            FormatCommand.Options.Diagnostics.HasStart = ReadAttributeValue(strSection, StringTable.ReadString(29396), 0, -1, -1) > 0
+            FormatCommand.Options.Diagnostics.HasEnd = ReadAttributeValue(strSection, StringTable.ReadString(29407), 0, -1, -1) > 0
 
             '-----------------------------------
             ' Page layout colour
@@ -131,7 +131,7 @@ Partial Friend Class DocumentPropertySync
                     .PageLayout.Color = Color.FromName(strColor)
                 End If
                 .PageLayout.Intensity = CDec(ReadAttributeValue(strSection, StringTable.ReadString(29827), 30D, -1, -1))
-                .PageLayout.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(29848), True, -1, -1))
+                .PageLayout.IsEnabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(29848), True, -1, -1))
             End With
 
             '-----------------------------------
@@ -142,7 +142,7 @@ Partial Friend Class DocumentPropertySync
                 ' CType to an enum does not range-check, so any stored integer is accepted as a
                 ' ReferenceKind.
                 .Printer.Kind = CType(ReadAttributeValue(strSection, StringTable.ReadString(29928), FormatCommand.ReferenceKind.Default, -1, -1), FormatCommand.ReferenceKind)
-                .Printer.Target = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29947), "", -1, -1))
+                .Printer.Path = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29947), "", -1, -1))
             End With
 
             '-----------------------------------
@@ -161,7 +161,7 @@ Partial Friend Class DocumentPropertySync
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(30104)
-                .Margins.IsVisible = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), True, -1, -1))
+                .Margins.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), True, -1, -1))
                 .Margins.PrintAll = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30164), True, -1, -1))
                 strSection = StringTable.ReadString(30175)
                 .Margins.Pen.Width = CShort(ReadAttributeValue(strSection, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
@@ -186,7 +186,7 @@ Partial Friend Class DocumentPropertySync
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(30278)
-                .Header.IsVisible = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), False, -1, -1))
+                .Header.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), False, -1, -1))
                 .Header.Text = CStr(ReadAttributeValue(strSection, StringTable.ReadString(30315), "", -1, -1))
             End With
 
@@ -254,36 +254,36 @@ Partial Friend Class DocumentPropertySync
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(31252)
-                .Alignment.HeaderRow.Left.Key = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31317), -1, -1))
+                .Alignment.Header.Left.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31317), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' When the stored key equals the section's default key, the caption comes from the
                 ' resources and any stored value is ignored. Otherwise the stored value is used,
                 ' with the resource caption as its fallback.
-                If .Alignment.HeaderRow.Left.Key = strDefaultValue Then
-                    .Alignment.HeaderRow.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .Alignment.Header.Left.Caption = strDefaultValue Then
+                    .Alignment.Header.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.HeaderRow.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.Header.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31399)
-                .Alignment.HeaderRow.Center.Key = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31468), -1, -1))
+                .Alignment.Header.Center.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31468), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left cell: the default key takes the resource caption, and any
                 ' other key takes the stored value.
-                If .Alignment.HeaderRow.Center.Key = strDefaultValue Then
-                    .Alignment.HeaderRow.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .Alignment.Header.Center.Caption = strDefaultValue Then
+                    .Alignment.Header.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.HeaderRow.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.Header.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31515)
-                .Alignment.HeaderRow.Right.Key = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31582), -1, -1))
+                .Alignment.Header.Right.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31582), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left cell, applied to the right cell.
-                If .Alignment.HeaderRow.Right.Key = strDefaultValue Then
-                    .Alignment.HeaderRow.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .Alignment.Header.Right.Caption = strDefaultValue Then
+                    .Alignment.Header.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.HeaderRow.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.Header.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
             End With
 
@@ -292,34 +292,34 @@ Partial Friend Class DocumentPropertySync
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(31643)
-                .Alignment.FooterRow.Left.Key = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31708), -1, -1))
+                .Alignment.Footer.Left.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31708), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Footer cells follow the header-cell rule: the default key takes the resource
                 ' caption, and any other key takes the stored value.
-                If .Alignment.FooterRow.Left.Key = strDefaultValue Then
-                    .Alignment.FooterRow.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .Alignment.Footer.Left.Caption = strDefaultValue Then
+                    .Alignment.Footer.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.FooterRow.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.Footer.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31777)
-                .Alignment.FooterRow.Center.Key = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31846), -1, -1))
+                .Alignment.Footer.Center.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31846), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left footer cell.
-                If .Alignment.FooterRow.Center.Key = strDefaultValue Then
-                    .Alignment.FooterRow.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .Alignment.Footer.Center.Caption = strDefaultValue Then
+                    .Alignment.Footer.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.FooterRow.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.Footer.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31905)
-                .Alignment.FooterRow.Right.Key = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31972), -1, -1))
+                .Alignment.Footer.Right.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31972), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left footer cell.
-                If .Alignment.FooterRow.Right.Key = strDefaultValue Then
-                    .Alignment.FooterRow.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .Alignment.Footer.Right.Caption = strDefaultValue Then
+                    .Alignment.Footer.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.FooterRow.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .Alignment.Footer.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
             End With
 
@@ -347,12 +347,12 @@ Partial Friend Class DocumentPropertySync
                 ' value is stored, it is used as read.
                 If strPaperSize = "" Then
                     If objCulture.EnglishName = StringTable.ReadString(32155) Then
-                        .Watermark.Paper = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A3, -1, -1), PaperKind)
+                        .Watermark.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A3, -1, -1), PaperKind)
                     Else
-                        .Watermark.Paper = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
+                        .Watermark.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
                     End If
                 Else
-                    .Watermark.Paper = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
+                    .Watermark.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
                 End If
 
                 intUnit = CInt(ReadAttributeValue(strSection, StringTable.ReadString(32166), FormatCommand.MeasureUnit.Inch, 0, 1))
@@ -428,7 +428,7 @@ Partial Friend Class DocumentPropertySync
                     For Each strInstalledPrinter In PrinterSettings.InstalledPrinters
                         ' The name must match an installed printer exactly; the first match wins.
                         If strInstalledPrinter = strPrinterName Then
-                            .Borders.PrinterName = strPrinterName
+                            .Borders.Caption = strPrinterName
                             bFoundPrinter = True
                             Exit For
                         End If
@@ -438,7 +438,7 @@ Partial Friend Class DocumentPropertySync
 
                 ' The printer name is always set: to the stored printer when it is installed, and
                 ' otherwise to the system default.
-                If Not bFoundPrinter Then .Borders.PrinterName = strDefaultPrinter
+                If Not bFoundPrinter Then .Borders.Caption = strDefaultPrinter
             End With
 
             '-----------------------------------
@@ -446,7 +446,7 @@ Partial Friend Class DocumentPropertySync
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(32671)
-                .Spacing.IsVisible = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), StringTable.ReadString(15875), -1, -1))
+                .Spacing.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), StringTable.ReadString(15875), -1, -1))
                 .Spacing.AutoAdjust = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32694), StringTable.ReadString(15875), -1, -1))
                 .Spacing.AllowShrink = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32723), StringTable.ReadString(15875), -1, -1))
                 .Spacing.AllowGrow = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32758), StringTable.ReadString(19892), -1, -1))

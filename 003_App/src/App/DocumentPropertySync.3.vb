@@ -137,7 +137,7 @@ Partial Friend Class DocumentPropertySync
                     .Pen.Color = Color.FromName(Font)
                 End If
 
-                .Pen.Style = CShort(ReadAttributeValue(RegKey, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
+                .Pen.Width = CShort(ReadAttributeValue(RegKey, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
             End With
         Catch ex As Exception
             FormatCommand.LogError(ex, ErrRoutine)

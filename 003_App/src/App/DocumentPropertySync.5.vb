@@ -41,17 +41,17 @@ Partial Friend Class DocumentPropertySync
                 ' This keeps only the part of the colour's ToString text between the two markers.
                 ' When that part starts with the marker checked below, the colour is stored as its
                 ' A, R, G and B values joined by a separator.
-                strColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(.Format.Color.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
+                strColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(.Pen.Color.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
                 If strColor.StartsWith(StringTable.ReadString(35375)) Then
                     WriteAttribute(strXPath, StringTable.ReadString(29784), _
-                        .Format.Color.A.ToString & StringTable.ReadString(29824) & _
-                        .Format.Color.R.ToString & StringTable.ReadString(29824) & _
-                        .Format.Color.G.ToString & StringTable.ReadString(29824) & _
-                        .Format.Color.B.ToString)
+                        .Pen.Color.A.ToString & StringTable.ReadString(29824) & _
+                        .Pen.Color.R.ToString & StringTable.ReadString(29824) & _
+                        .Pen.Color.G.ToString & StringTable.ReadString(29824) & _
+                        .Pen.Color.B.ToString)
                 Else
                     WriteAttribute(strXPath, StringTable.ReadString(29784), strColor)
                 End If
-                WriteAttribute(strXPath, StringTable.ReadString(30232), .Format.Width)
+                WriteAttribute(strXPath, StringTable.ReadString(30232), .Pen.Width)
             End With
 
         Catch ex As Exception

@@ -26,19 +26,19 @@ Partial Friend Class DocumentPropertySync
                     ' Color.ToString gives the colour's name inside brackets for named colours and
                     ' a channel list for unnamed ones. Only the text between the two markers is
                     ' kept.
-                    sColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(.PageLayout.BackColor.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
+                    sColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(.PageLayout.Color.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
                     ' Unnamed colours are stored as four numbers in A, R, G, B order, joined by
                     ' the same separator. For example, alpha 255, red 10, green 20 and blue 30 are
                     ' written as 255, 10, 20 and 30 in that order, so a reader must split them
                     ' back in that order.
                     If sColor.StartsWith(StringTable.ReadString(35375)) Then
-                        WriteAttribute(sSection, StringTable.ReadString(29784), .PageLayout.BackColor.A.ToString & StringTable.ReadString(29824) & .PageLayout.BackColor.R.ToString & StringTable.ReadString(29824) & .PageLayout.BackColor.G.ToString & StringTable.ReadString(29824) & .PageLayout.BackColor.B.ToString)
+                        WriteAttribute(sSection, StringTable.ReadString(29784), .PageLayout.Color.A.ToString & StringTable.ReadString(29824) & .PageLayout.Color.R.ToString & StringTable.ReadString(29824) & .PageLayout.Color.G.ToString & StringTable.ReadString(29824) & .PageLayout.Color.B.ToString)
                     Else
                         ' Named colours are stored by name alone.
                         WriteAttribute(sSection, StringTable.ReadString(29784), sColor)
                     End If
-                    WriteAttribute(sSection, StringTable.ReadString(29827), .PageLayout.Transparency)
-                    WriteAttribute(sSection, StringTable.ReadString(29848), .PageLayout.ShowBackground)
+                    WriteAttribute(sSection, StringTable.ReadString(29827), .PageLayout.Intensity)
+                    WriteAttribute(sSection, StringTable.ReadString(29848), .PageLayout.IsEnabled)
                 End With
 
                 sSection = StringTable.ReadString(25551)
@@ -75,8 +75,8 @@ Partial Friend Class DocumentPropertySync
                 sSection = StringTable.ReadString(29349)
                 sSection = StringTable.ReadString(29897)
                 With FormatCommand.Options
-                    WriteAttribute(sSection, StringTable.ReadString(29928), .Printer.Reference)
-                    WriteAttribute(sSection, StringTable.ReadString(29947), .Printer.PrinterName)
+                    WriteAttribute(sSection, StringTable.ReadString(29928), .Printer.Kind)
+                    WriteAttribute(sSection, StringTable.ReadString(29947), .Printer.Path)
                 End With
 
                 With FormatCommand.Options
@@ -85,10 +85,10 @@ Partial Friend Class DocumentPropertySync
                     ' be set before each group or the flags overwrite each other.
                     WriteAttribute(sSection, StringTable.ReadString(30151), .Margins.Enabled)
                     sSection = StringTable.ReadString(30104)
-                    WriteAttribute(sSection, StringTable.ReadString(30164), .Margins.Mirror)
+                    WriteAttribute(sSection, StringTable.ReadString(30164), .Margins.PrintAll)
                     sSection = StringTable.ReadString(30175)
-                    WriteAttribute(sSection, StringTable.ReadString(30232), .Margins.Border.Width)
-                    clrColor = .Margins.Border.BackColor
+                    WriteAttribute(sSection, StringTable.ReadString(30232), .Margins.Pen.Width)
+                    clrColor = .Margins.Pen.Color
                     ' The border colour uses the same name-or-channels encoding as the page
                     ' background.
                     strCustomColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(clrColor.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
@@ -123,111 +123,111 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(30451)
-                    WriteAttribute(sSection, StringTable.ReadString(30528), .Palette.UseColor)
-                    WriteAttribute(sSection, StringTable.ReadString(30620), .Palette.UseBold)
-                    WriteAttribute(sSection, StringTable.ReadString(30581), .Palette.UseItalic)
+                    WriteAttribute(sSection, StringTable.ReadString(30528), .Palette.ShowHidden)
+                    WriteAttribute(sSection, StringTable.ReadString(30620), .Palette.ShowTitle)
+                    WriteAttribute(sSection, StringTable.ReadString(30581), .Palette.ShowBlank)
                     WriteAttribute(sSection, StringTable.ReadString(35996), .Palette.Tag)
-                    WriteAttribute(sSection, StringTable.ReadString(30482), .Palette.TextAlign)
-                    WriteAttribute(sSection, StringTable.ReadString(30649), .Palette.ShowLineNumbers)
-                    WriteAttribute(sSection, StringTable.ReadString(30702), .Palette.WordWrap)
+                    WriteAttribute(sSection, StringTable.ReadString(30482), .Palette.Alignment)
+                    WriteAttribute(sSection, StringTable.ReadString(30649), .Palette.ShowDate)
+                    WriteAttribute(sSection, StringTable.ReadString(30702), .Palette.ShowTime)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(31252)
                     ' Left, centre and right each get their own section, with the same content and
                     ' font-name keys repeated in each.
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.HeaderParts.Left.Content)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.HeaderParts.Left.FontName)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Header.Left.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Header.Left.Value)
                     sSection = StringTable.ReadString(31399)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.HeaderParts.Center.Content)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.HeaderParts.Center.FontName)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Header.Center.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Header.Center.Value)
                     sSection = StringTable.ReadString(31515)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.HeaderParts.Right.Content)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.HeaderParts.Right.FontName)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Header.Right.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Header.Right.Value)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(31643)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.FooterParts.Left.Content)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.FooterParts.Left.FontName)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Footer.Left.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Footer.Left.Value)
                     sSection = StringTable.ReadString(31777)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.FooterParts.Center.Content)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.FooterParts.Center.FontName)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Footer.Center.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Footer.Center.Value)
                     sSection = StringTable.ReadString(31905)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.FooterParts.Right.Content)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.FooterParts.Right.FontName)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Footer.Right.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Footer.Right.Value)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32017)
-                    WriteAttribute(sSection, StringTable.ReadString(32056), .Scaling.Factor)
+                    WriteAttribute(sSection, StringTable.ReadString(32056), .Scaling.Width)
                     ' This Enabled flag lands under the scaling section only because sSection was
                     ' just reassigned.
-                    WriteAttribute(sSection, StringTable.ReadString(30151), .Scaling.Enabled)
-                    WriteAttribute(sSection, StringTable.ReadString(32073), .Scaling.FitToPage)
-                    WriteAttribute(sSection, StringTable.ReadString(32084), .Scaling.Align)
+                    WriteAttribute(sSection, StringTable.ReadString(30151), .Scaling.IsVisible)
+                    WriteAttribute(sSection, StringTable.ReadString(32073), .Scaling.IsLocked)
+                    WriteAttribute(sSection, StringTable.ReadString(32084), .Scaling.Style)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32099)
                     WriteAttribute(sSection, StringTable.ReadString(32166), .Watermark.Unit)
-                    WriteAttribute(sSection, StringTable.ReadString(32136), .Watermark.PaperKind)
+                    WriteAttribute(sSection, StringTable.ReadString(32136), .Watermark.PaperSize)
                     sSection = StringTable.ReadString(32189)
-                    WriteAttribute(sSection, StringTable.ReadString(32258), .Watermark.Booklet.Booklet)
-                    WriteAttribute(sSection, StringTable.ReadString(36015), .Watermark.Booklet.FoldLeft)
-                    WriteAttribute(sSection, StringTable.ReadString(32289), .Watermark.Booklet.Reverse)
-                    WriteAttribute(sSection, StringTable.ReadString(36050), .Watermark.Booklet.Stapled)
+                    WriteAttribute(sSection, StringTable.ReadString(32258), .Watermark.Flags.Enabled)
+                    WriteAttribute(sSection, StringTable.ReadString(36015), .Watermark.Flags.FoldLeft)
+                    WriteAttribute(sSection, StringTable.ReadString(32289), .Watermark.Flags.Inverted)
+                    WriteAttribute(sSection, StringTable.ReadString(36050), .Watermark.Flags.Stapled)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32340)
-                    WriteAttribute(sSection, StringTable.ReadString(32398), .Watermark.Frame.Caption)
-                    WriteAttribute(sSection, StringTable.ReadString(32429), .Watermark.Frame.Top)
-                    WriteAttribute(sSection, StringTable.ReadString(32442), .Watermark.Frame.Left)
-                    WriteAttribute(sSection, StringTable.ReadString(32458), .Watermark.Frame.Right)
-                    WriteAttribute(sSection, StringTable.ReadString(32451), .Watermark.Frame.Bottom)
+                    WriteAttribute(sSection, StringTable.ReadString(32398), .Watermark.PageMargins.Unit)
+                    WriteAttribute(sSection, StringTable.ReadString(32429), .Watermark.PageMargins.Top)
+                    WriteAttribute(sSection, StringTable.ReadString(32442), .Watermark.PageMargins.Left)
+                    WriteAttribute(sSection, StringTable.ReadString(32458), .Watermark.PageMargins.Right)
+                    WriteAttribute(sSection, StringTable.ReadString(32451), .Watermark.PageMargins.Bottom)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32469)
-                    WriteAttribute(sSection, StringTable.ReadString(32500), .Preview.LastFolder)
+                    WriteAttribute(sSection, StringTable.ReadString(32500), .Preview.FontName)
                     WriteAttribute(sSection, StringTable.ReadString(32558), .Preview.ZoomMode)
-                    WriteAttribute(sSection, StringTable.ReadString(32575), .Preview.Zoom)
+                    WriteAttribute(sSection, StringTable.ReadString(32575), .Preview.Scale)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(29966)
-                    WriteAttribute(sSection, StringTable.ReadString(29995), .Footer.ShowPageNumbers)
-                    WriteAttribute(sSection, StringTable.ReadString(15607), .Footer.StartNumber)
-                    WriteAttribute(sSection, StringTable.ReadString(30067), .Footer.ShowDate)
-                    WriteAttribute(sSection, StringTable.ReadString(30028), .Footer.ShowFileName)
-                    sCleanText = .Footer.Format.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
-                    WriteAttribute(sSection, StringTable.ReadString(36089), .Footer.Format)
+                    WriteAttribute(sSection, StringTable.ReadString(29995), .Footer.IsLocked)
+                    WriteAttribute(sSection, StringTable.ReadString(15607), .Footer.Order)
+                    WriteAttribute(sSection, StringTable.ReadString(30067), .Footer.IsVisible)
+                    WriteAttribute(sSection, StringTable.ReadString(30028), .Footer.IsDefault)
+                    sCleanText = .Footer.Label.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
+                    WriteAttribute(sSection, StringTable.ReadString(36089), .Footer.Label)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32627)
-                    WriteAttribute(sSection, StringTable.ReadString(32658), .Borders.Style)
+                    WriteAttribute(sSection, StringTable.ReadString(32658), .Borders.Caption)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(29558)
-                    WriteAttribute(sSection, StringTable.ReadString(29599), .Shading.FillColor)
-                    WriteAttribute(sSection, StringTable.ReadString(29632), .Shading.LineColor)
-                    WriteAttribute(sSection, StringTable.ReadString(29679), .Shading.TextColor)
+                    WriteAttribute(sSection, StringTable.ReadString(29599), .Shading.User)
+                    WriteAttribute(sSection, StringTable.ReadString(29632), .Shading.UpgradeCode)
+                    WriteAttribute(sSection, StringTable.ReadString(29679), .Shading.Key)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32671)
                     WriteAttribute(sSection, StringTable.ReadString(30151), .Spacing.Enabled)
-                    WriteAttribute(sSection, StringTable.ReadString(32694), .Spacing.BeforeSection)
-                    WriteAttribute(sSection, StringTable.ReadString(32723), .Spacing.AfterSection)
-                    WriteAttribute(sSection, StringTable.ReadString(32758), .Spacing.BetweenLines)
+                    WriteAttribute(sSection, StringTable.ReadString(32694), .Spacing.AutoAdjust)
+                    WriteAttribute(sSection, StringTable.ReadString(32723), .Spacing.AllowShrink)
+                    WriteAttribute(sSection, StringTable.ReadString(32758), .Spacing.AllowGrow)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32807)
-                    WriteAttribute(sSection, StringTable.ReadString(30151), .Tabs.Enabled)
+                    WriteAttribute(sSection, StringTable.ReadString(30151), .Tabs.IsKeyword)
                     WriteAttribute(sSection, StringTable.ReadString(30315), .Tabs.Text)
                 End With
 

@@ -53,11 +53,30 @@ Partial Friend Class DocumentPropertySync
     Friend Spacing As FormatCommand.StateFlags
     Friend Tabs As FormatCommand.TokenInfo
     Friend Diagnostics As FormatCommand.PairFlags
+    Friend CollapseSettings As FormatCommand.CollapseOptions
+    Friend LineNumbering As FormatCommand.LineNumberOptions
+    Friend HeaderText As FormatCommand.TitleText
+    Friend FooterText As FormatCommand.TitleText
+    Friend TocSettings As FormatCommand.TocOptions
+    Friend PrintOptions As FormatCommand.ImageOptions
+    Friend Theme As FormatCommand.ThemeInfo
+    Friend PaperSizes As New ArrayList
+    Friend DocumentTitle As String
+    Friend TabSize, SecondTabSize, ThirdTabSize, IndentSize, INDENT_SIZE, BlockIndentSize, MarkupIndentSize As Integer
+    Friend CommentIndent, CommentSpacing, MaxLineLength, WrapColumn, WrapWidth As Integer
+    Friend BasicIndentSize, CSharpIndentSize, CppIndentSize, JSharpIndentSize, CssIndentSize, HtmlIndentSize, XmlIndentSize, XamlIndentSize, JavaIndentSize, JavaScriptIndentSize As Integer
+    Friend BasicIndent, CSharpIndent, CppIndent, CssIndent, XmlIndent, XamlIndent, JavaScriptIndent, DefaultIndent As Integer
+    Friend VBTabSize, CSharpTabSize, JSharpTabSize, HtmlTabSize, XmlTabSize, XamlTabSize, CssTabSize, CppTabSize As Integer
+    Friend cboPrettyIndentSize, cboClassyIndentSize, cb_ColorsBarIndentSize, Cb_End2EndBarIndentSize, cb_5BlocksIndentSize, cb_RectangularIndentSize, cb_CompactIndentSize, cbTraditionalIndentSize As Integer
 
     Friend Cache As New Hashtable
     Friend IsDirty As Boolean = False
     Public sub New()
         IsDirty = False
+    End Sub
+
+    Friend Sub SaveSetting(ByVal name As String, ByVal value As String)
+        WriteAttribute(OptionsKey, name, value)
     End Sub
 
     Friend Function GetOrientationName(ByVal landscape As Boolean) As String
@@ -181,8 +200,8 @@ Partial Friend Class DocumentPropertySync
 
             section = My.Resources.c11364a8ccd9521712cefd9a251984a5f
             ' Any value above 0 turns the flag on. A missing attribute reads as 0, which is off.
-            Options.Diagnostics.FirstFlag = ReadAttributeValue(section, My.Resources.cba09076e813e469a52bec7e7564a5b46, 0, -1, -1) > 0
-            Options.Diagnostics.SecondFlag = ReadAttributeValue(section, My.Resources.c0e8cf3ef606fd07ad5266153939dcea3, 0, -1, -1) > 0
+            Options.Diagnostics.HasStart = ReadAttributeValue(section, My.Resources.cba09076e813e469a52bec7e7564a5b46, 0, -1, -1) > 0
+            Options.Diagnostics.HasEnd = ReadAttributeValue(section, My.Resources.c0e8cf3ef606fd07ad5266153939dcea3, 0, -1, -1) > 0
 
         Catch ex As Exception
             ' Any failure in the steps above is logged and makes the function return False.

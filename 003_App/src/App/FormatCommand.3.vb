@@ -22,9 +22,9 @@ Partial Module FormatCommand
 
             headerLayout = Options.Alignment.Header
 
-            leftText = ExpandTokens(headerLayout.Left.Text, headerLayout.Left.Style)
-            centerText = ExpandTokens(headerLayout.Center.Text, headerLayout.Center.Style)
-            rightText = ExpandTokens(headerLayout.Right.Text, headerLayout.Center.Style)
+            leftText = ExpandTokens(headerLayout.Left.Value, headerLayout.Left.Caption)
+            centerText = ExpandTokens(headerLayout.Center.Value, headerLayout.Center.Caption)
+            rightText = ExpandTokens(headerLayout.Right.Value, headerLayout.Center.Caption)
 
             ' The result is always left, center and right joined by two backslashes; a backslash
             ' inside an expanded section adds to these.
@@ -51,9 +51,9 @@ Partial Module FormatCommand
 
             footerLayout = Options.Alignment.Footer
 
-            leftText = ExpandTokens(footerLayout.Left.Text, footerLayout.Left.Style)
-            centerText = ExpandTokens(footerLayout.Center.Text, footerLayout.Center.Style)
-            rightText = ExpandTokens(footerLayout.Right.Text, footerLayout.Right.Style)
+            leftText = ExpandTokens(footerLayout.Left.Value, footerLayout.Left.Caption)
+            centerText = ExpandTokens(footerLayout.Center.Value, footerLayout.Center.Caption)
+            rightText = ExpandTokens(footerLayout.Right.Value, footerLayout.Right.Caption)
 
             result = leftText & "\" & centerText & "\" & rightText
 

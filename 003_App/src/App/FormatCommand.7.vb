@@ -589,6 +589,7 @@ Partial Module FormatCommand
         Friend Width As Decimal
         Friend Color As System.Drawing.Color
         Friend IsEnabled As Boolean
+        Friend Intensity As Decimal
     End Structure
 
     Friend Structure FontEntry
@@ -603,6 +604,9 @@ Partial Module FormatCommand
         Friend ShortName As String
         Friend FullName As String
         Friend DisplayName As String
+        Friend User As String
+        Friend UpgradeCode As String
+        Friend Key As String
     End Structure
 
     Friend Structure ReferenceBinding
@@ -617,6 +621,9 @@ Partial Module FormatCommand
         Friend IsDirty As Boolean
         Friend Enabled As Boolean
         Friend IsReadOnly As Boolean
+        Friend AutoAdjust As Boolean
+        Friend AllowShrink As Boolean
+        Friend AllowGrow As Boolean
     End Structure
 
 
@@ -653,6 +660,7 @@ Partial Module FormatCommand
         Friend IsSet As Boolean
         Friend Pen As FormatCommand.BorderPen
         Friend Enabled As Boolean
+        Friend PrintAll As Boolean
     End Structure
 
     Friend Structure BorderPen
@@ -666,6 +674,110 @@ Partial Module FormatCommand
     Friend Structure PairFlags
         Friend HasStart As Boolean
         Friend HasEnd As Boolean
+    End Structure
+
+    Friend Structure CollapseOptions
+        Friend PrintWhat As FormatCommand.PrintTag
+        Friend PrintTarget As FormatCommand.PrintTag
+        Friend PrintMode As FormatCommand.PrintTag
+        Friend Mode As FormatCommand.PrintTag
+        Friend CurrentMode As FormatCommand.CommandMode
+        Friend SummaryMode As FormatCommand.ContentAlignment2
+        Friend ReportLayout As FormatCommand.ContentAlignment2
+        Friend RootMarker As FormatCommand.ContentAlignment2
+        Friend ExcludeHelpIndexes As FormatCommand.ContentAlignment2
+        Friend PrintFileTypes As String
+        Friend Extensions As String
+        Friend Enabled As Boolean
+        Friend IsEnabled As Boolean
+        Friend CollapseEnabled As Boolean
+        Friend CollapseRegions As Boolean
+        Friend ExpandRegions As Boolean
+        Friend ExpandCollapsed As Boolean
+        Friend PrintCollapsed As Boolean
+        Friend IsCollapsed As Boolean
+        Friend ShowCollapsedBodies As Boolean
+        Friend OutputCodeInClosedOutlines As Boolean
+        Friend CloneTaggedCommentCollapsed As Boolean
+        Friend HeadersOnly As Boolean
+        Friend PrintImplementation As Boolean
+        Friend KeepMembersTogether As Boolean
+        Friend PrintComments As Boolean
+        Friend ProcessComments As Boolean
+        Friend PrintReadme As Boolean
+        Friend IncludeGeneratedFiles As Boolean
+        Friend CreateBookmarks As Boolean
+        Friend ClipboardWarning As Boolean
+        Friend CodeMenuNo As Boolean
+        Friend ShowHeader As Boolean
+        Friend ShowFooter As Boolean
+        Friend ShowPreview As Boolean
+        Friend PrintBackground As Boolean
+    End Structure
+
+    Friend Structure LineNumberOptions
+        Friend Enabled As Boolean
+        Friend Increment As Integer
+        Friend Interval As Decimal
+        Friend Position As FormatCommand.TextAlignment
+        Friend RestartMode As FormatCommand.TextAlignment
+        Friend Mode As FormatCommand.TextAlignment
+        Friend LineNumberWidth As Integer
+        Friend isLineNumberRendered As Boolean
+        Friend OutInnerText As Boolean
+    End Structure
+
+    Friend Structure TitleText
+        Friend Enabled As Boolean
+        Friend Title As String
+        Friend DoubleSideOption As Boolean
+        Friend PrintTermsAndConditions As Boolean
+    End Structure
+
+    Friend Structure TocOptions
+        Friend Enabled As Boolean
+        Friend ShowLeaders As Boolean
+        Friend ShowPageNumbers As Boolean
+        Friend UseSolutionView As Boolean
+    End Structure
+
+    Friend Structure ImageOptions
+        Friend ImageFolder As String
+        Friend ImageAlignment As Integer
+        Friend Alignment As FormatCommand.ReferenceKind
+        Friend FilePath As String
+        Friend OutputFolder As String
+    End Structure
+
+    Friend Structure ThemeInfo
+        Friend Name As String
+    End Structure
+
+    Friend Structure PageFlags
+        Friend Enabled As Boolean
+        Friend Inverted As Boolean
+        Friend OddPages As Boolean
+        Friend EvenPages As Boolean
+        Friend FoldLeft As Boolean
+        Friend Stapled As Boolean
+    End Structure
+
+    Friend Structure SheetOptions
+        Friend StartOnNewPage As Boolean
+        Friend Landscape As Boolean
+    End Structure
+
+    Friend Structure PageBreakOptions
+        Friend StartOnNewPage As Boolean
+        Friend SummaryOnNewPage As Boolean
+    End Structure
+
+    Friend Structure GroupingOptions
+        Friend GroupDocuments As Boolean
+    End Structure
+
+    Friend Structure DocumentOptions
+        Friend PageSize As Boolean
     End Structure
 
     ''' <summary>
@@ -683,6 +795,50 @@ Partial Module FormatCommand
         Public Access As String
         Public Signature As String
         Public Index As Integer
+        Public intRealStartLine As Integer
+        Public intStartTextBodyPos As Integer
+        Public strProjectItemName As String
+        Public strDocumentName As String
+        Public Property intStartLine As Integer
+            Get
+                Return StartLine
+            End Get
+            Set(value As Integer)
+                StartLine = value
+            End Set
+        End Property
+        Public Property intEndLine As Integer
+            Get
+                Return EndLine
+            End Get
+            Set(value As Integer)
+                EndLine = value
+            End Set
+        End Property
+        Public Property intCodeElementKind As EnvDTE.vsCMElement
+            Get
+                Return ElementKind
+            End Get
+            Set(value As EnvDTE.vsCMElement)
+                ElementKind = value
+            End Set
+        End Property
+        Public Property objCodeElement As EnvDTE.CodeElement
+            Get
+                Return Element
+            End Get
+            Set(value As EnvDTE.CodeElement)
+                Element = value
+            End Set
+        End Property
+        Public Property strItemName As String
+            Get
+                Return Name
+            End Get
+            Set(value As String)
+                Name = value
+            End Set
+        End Property
     End Structure
 
     Friend Structure VisibilityFlags
@@ -698,6 +854,13 @@ Partial Module FormatCommand
         Friend PageMargins As FormatCommand.Margins
         Friend Unit As FormatCommand.MeasureUnit
         Friend PaperSize As System.Drawing.Printing.PaperKind
+        Friend Orientation As FormatCommand.MeasureUnit
+        Friend SizeMode As FormatCommand.MeasureUnit
+        Friend Flags As FormatCommand.PageFlags
+        Friend Sheet As FormatCommand.SheetOptions
+        Friend PageBreaks As FormatCommand.PageBreakOptions
+        Friend Grouping As FormatCommand.GroupingOptions
+        Friend Document As FormatCommand.DocumentOptions
     End Structure
 
 
@@ -713,6 +876,14 @@ Partial Module FormatCommand
         Friend UseCustom As Boolean
         Friend CustomText As String
         Friend IsBold As Boolean
+        Friend ShowNumbers As Boolean
+        Friend ShowHidden As Boolean
+        Friend ShowBlank As Boolean
+        Friend TitleFormat As String
+        Friend SubtitleFormat As String
+        Friend Extensions As String
+        Friend ColorUsing As Integer
+        Friend Language As FormatCommand.PrintTag
     End Structure
 
     ''' <summary>
@@ -740,6 +911,51 @@ Partial Module FormatCommand
         Public Owner As Object
         Public HasChildren As Boolean
         Public LineNumber As Integer
+        Public ItemPath As String
+        Public Suffix As String
+        Public Enabled As Boolean
+        Public SolutionLoading As Boolean
+        Public ElementGroup As Integer
+        Public IsCodeElement As Boolean
+        Public IsServerItem As Boolean
+        Public TreeNode As System.Windows.Forms.TreeNode
+        Public ParentNode As System.Windows.Forms.TreeNode
+        Public Property Element As Object
+            Get
+                Return Owner
+            End Get
+            Set(value As Object)
+                Owner = value
+            End Set
+        End Property
+        Public ReadOnly Property DteObject As Object
+            Get
+                Return Owner
+            End Get
+        End Property
+        Public ReadOnly Property DTE2Object As Object
+            Get
+                Return Owner
+            End Get
+        End Property
+        Public ReadOnly Property elementType As Object
+            Get
+                Return Owner
+            End Get
+        End Property
+        Public Property Anchor As C1.C1Preview.C1Anchor
+            Get
+                Return StartAnchor
+            End Get
+            Set(value As C1.C1Preview.C1Anchor)
+                StartAnchor = value
+            End Set
+        End Property
+        Public ReadOnly Property TotalAnchor As C1.C1Preview.C1Anchor
+            Get
+                Return EndAnchor
+            End Get
+        End Property
     End Structure
 
     Friend Structure FontNames
@@ -759,6 +975,8 @@ Partial Module FormatCommand
         Public Buffer As System.Text.StringBuilder
         Public Markup As Defaults.MarkupKind
         Public ImageMode As FormatCommand.ImageSizeMode
+        Public IsCollecting As Boolean
+        Public IsRepeatPage As Boolean
     End Structure
 
     Friend Structure PageDimensions

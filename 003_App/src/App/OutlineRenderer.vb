@@ -150,14 +150,14 @@ Friend Class OutlineRenderer
                     Dim wThickness As Short
                     Dim pLineColor As System.Drawing.Color
 
-                    wThickness = FormatCommand.Options.OutlinePrintOption(pLineType).BorderStyle.BorderThickness
+                    wThickness = FormatCommand.Options.Entries(pLineType).Pen.Width
 
                     ' With colour mode off, the configured border colour is ignored in favour of
                     ' black.
-                    If FormatCommand.Options.PrintPreviewSettings.ColorMode = False Then
+                    If FormatCommand.Options.Fonts.ColorMode = False Then
                         pLineColor = System.Drawing.Color.Black
                     Else
-                        pLineColor = FormatCommand.Options.OutlinePrintOption(pLineType).BorderStyle.BorderColor
+                        pLineColor = FormatCommand.Options.Entries(pLineType).Pen.Color
                     End If
 
                     S1RenderSourceCode.DrawDividerLine(pLineColor, wThickness)

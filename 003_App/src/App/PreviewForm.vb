@@ -39,7 +39,7 @@ Partial Class PreviewForm
             ' Appending the separator before splitting means an empty setting still yields
             ' elements, so restoring needs at least four parsed values. A non-numeric part makes
             ' Integer.Parse throw, which is logged, and the form keeps its designer bounds.
-            Dim bounds() As String = Split(FormatCommand.Options.Current2.FontName & StringTable.ReadString(29824), StringTable.ReadString(29824))
+            Dim bounds() As String = Split(FormatCommand.Options.Preview.FontName & StringTable.ReadString(29824), StringTable.ReadString(29824))
             If bounds.Length > 3 Then
                 With Me
                     .Left = Integer.Parse(bounds(0))
@@ -67,7 +67,7 @@ Partial Class PreviewForm
         ' stays open.
         If FormatCommand.IsBusy Then
             'save window position and zoom
-            With FormatCommand.Options.Current2
+            With FormatCommand.Options.Preview
                 ' Order must stay Left, Top, Height, Width to match the parse in PreviewForm_Load.
                 .FontName = CStr(Me.Left) & StringTable.ReadString(29824) & CStr(Me.Top) & StringTable.ReadString(29824) & CStr(Me.Height) & StringTable.ReadString(29824) & CStr(Me.Width)
 
@@ -78,7 +78,7 @@ Partial Class PreviewForm
                 'control so that each report is processed by itself.
                 PreviewControl.Document = Nothing
 
-                FormatCommand.Options.Save(StringTable.ReadString(61113), "")
+                FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(61113), "")
             End With
         Else
             Beep()
@@ -95,10 +95,10 @@ Partial Class PreviewForm
     Private Sub PreviewForm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Try
             PreviewControl.AvailablePreviewActions = CType(1920466722, C1.Win.C1Preview.C1PreviewActionFlags)
-            PreviewControl.ZoomMode = FormatCommand.Options.Current2.ZoomMode
+            PreviewControl.ZoomMode = FormatCommand.Options.Preview.ZoomMode
             ' Only Custom zoom uses the stored factor; other modes compute their own.
             If PreviewControl.ZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom Then
-                PreviewControl.ZoomFactor = FormatCommand.Options.Current2.Scale
+                PreviewControl.ZoomFactor = FormatCommand.Options.Preview.Scale
             End If
         Catch
         End Try

@@ -531,7 +531,7 @@ Friend Class PreviewRenderer
                         strBackground = ""
                         iColumn = 0
                         strSegment = ""
-                        oFontItem = FormatCommand.Options.PrintPreviewSettings.CurrentFontItems.Font(CType(61, enFonts))
+                        oFontItem = FormatCommand.Options.Fonts.CurrentFontItems.Font(CType(61, enFonts))
 
                         If ShouldHideOutline(moOutline) Then
                             strSegment = strLine.Replace(StringTable.ReadString(3272), "").Trim()
@@ -547,7 +547,7 @@ Friend Class PreviewRenderer
                                     .Background = strBackground
                                     .Bold = bBold
                                 End With
-                                moSyntaxStyle = GetStyle4(oFontItem, FormatCommand.Options.PrintPreviewSettings.ColorMode)
+                                moSyntaxStyle = GetStyle4(oFontItem, FormatCommand.Options.Fonts.ColorMode)
                                 ' Falls back to the default code style when the colour combination
                                 ' gives no style.
                                 If moSyntaxStyle Is Nothing Then

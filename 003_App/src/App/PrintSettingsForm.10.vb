@@ -25,7 +25,7 @@ Partial Class PrintSettingsForm
             _isLoaded = False
             FormatCommand.ProcessMessages()
             ' Any alignment not listed falls back to the same radio button as Right.
-            Select Case FormatCommand.Options.CollapseSettings.Alignment
+            Select Case FormatCommand.Options.Palette.Alignment
                 Case FormatCommand.ContentAlignment2.Left : ActualSizeRadio.Checked = True
 
                 Case FormatCommand.ContentAlignment2.Center : FitRadio.Checked = True
@@ -39,7 +39,7 @@ Partial Class PrintSettingsForm
                 Case Else : RadioOptionThird.Checked = True
             End Select
             ' An unknown alignment selects the same radio button as Left.
-            Select Case FormatCommand.Options.LineNumbering.Alignment
+            Select Case FormatCommand.Options.Scaling.Style
                 Case FormatCommand.TextAlignment.Left : CustomRangeRadioButton.Checked = True
 
                 Case FormatCommand.TextAlignment.Center : CurrentPageRadioButton.Checked = True
@@ -52,36 +52,36 @@ Partial Class PrintSettingsForm
             LoadPrintSettings()
             ' Surrounding spaces are trimmed from the stored theme name before it is matched.
             SelectThemeItem(Trim(FormatCommand.Options.Theme.Name))
-            SelectPaperSize(FormatCommand.Options.PageLayout2.PaperKind)
-            SelectColorName(FormatCommand.Options.PageLayout2.Margins.ColorName)
+            SelectPaperSize(FormatCommand.Options.Watermark.PaperSize)
+            SelectColorName(FormatCommand.Options.Watermark.PageMargins.Unit)
 
             ' NumericUpDown throws when Value is set outside Minimum..Maximum, so each margin is
             ' checked against its own control first. An out-of-range margin is overwritten in
             ' Options with that control's Minimum. For example, with a range of 0 to 10, a stored
             ' 15 becomes 0.
-            If FormatCommand.Options.PageLayout2.Margins.Top >= BottomMarginInput.Minimum And FormatCommand.Options.PageLayout2.Margins.Top <= BottomMarginInput.Maximum Then
-                BottomMarginInput.Value = FormatCommand.Options.PageLayout2.Margins.Top
+            If FormatCommand.Options.Watermark.PageMargins.Top >= BottomMarginInput.Minimum And FormatCommand.Options.Watermark.PageMargins.Top <= BottomMarginInput.Maximum Then
+                BottomMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Top
             Else
-                FormatCommand.Options.PageLayout2.Margins.Top = BottomMarginInput.Minimum
-                BottomMarginInput.Value = FormatCommand.Options.PageLayout2.Margins.Top
+                FormatCommand.Options.Watermark.PageMargins.Top = BottomMarginInput.Minimum
+                BottomMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Top
             End If
-            If FormatCommand.Options.PageLayout2.Margins.Bottom >= PointSizeNumeric.Minimum And FormatCommand.Options.PageLayout2.Margins.Bottom <= PointSizeNumeric.Maximum Then
-                PointSizeNumeric.Value = FormatCommand.Options.PageLayout2.Margins.Bottom
+            If FormatCommand.Options.Watermark.PageMargins.Bottom >= PointSizeNumeric.Minimum And FormatCommand.Options.Watermark.PageMargins.Bottom <= PointSizeNumeric.Maximum Then
+                PointSizeNumeric.Value = FormatCommand.Options.Watermark.PageMargins.Bottom
             Else
-                FormatCommand.Options.PageLayout2.Margins.Bottom = PointSizeNumeric.Minimum
-                PointSizeNumeric.Value = FormatCommand.Options.PageLayout2.Margins.Bottom
+                FormatCommand.Options.Watermark.PageMargins.Bottom = PointSizeNumeric.Minimum
+                PointSizeNumeric.Value = FormatCommand.Options.Watermark.PageMargins.Bottom
             End If
-            If FormatCommand.Options.PageLayout2.Margins.Left >= RightMarginInput.Minimum And FormatCommand.Options.PageLayout2.Margins.Left <= RightMarginInput.Maximum Then
-                RightMarginInput.Value = FormatCommand.Options.PageLayout2.Margins.Left
+            If FormatCommand.Options.Watermark.PageMargins.Left >= RightMarginInput.Minimum And FormatCommand.Options.Watermark.PageMargins.Left <= RightMarginInput.Maximum Then
+                RightMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Left
             Else
-                FormatCommand.Options.PageLayout2.Margins.Left = RightMarginInput.Minimum
-                RightMarginInput.Value = FormatCommand.Options.PageLayout2.Margins.Left
+                FormatCommand.Options.Watermark.PageMargins.Left = RightMarginInput.Minimum
+                RightMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Left
             End If
-            If FormatCommand.Options.PageLayout2.Margins.Right >= BottomMarginUpDown.Minimum And FormatCommand.Options.PageLayout2.Margins.Right <= BottomMarginUpDown.Maximum Then
-                BottomMarginUpDown.Value = FormatCommand.Options.PageLayout2.Margins.Right
+            If FormatCommand.Options.Watermark.PageMargins.Right >= BottomMarginUpDown.Minimum And FormatCommand.Options.Watermark.PageMargins.Right <= BottomMarginUpDown.Maximum Then
+                BottomMarginUpDown.Value = FormatCommand.Options.Watermark.PageMargins.Right
             Else
-                FormatCommand.Options.PageLayout2.Margins.Right = BottomMarginUpDown.Minimum
-                BottomMarginUpDown.Value = FormatCommand.Options.PageLayout2.Margins.Right
+                FormatCommand.Options.Watermark.PageMargins.Right = BottomMarginUpDown.Minimum
+                BottomMarginUpDown.Value = FormatCommand.Options.Watermark.PageMargins.Right
             End If
 
             ' Each nudge changes Value, so NumericUpDown raises ValueChanged for every margin even
@@ -91,14 +91,14 @@ Partial Class PrintSettingsForm
             RightMarginInput.Value += 0.1D : RightMarginInput.Value -= 0.1D
             BottomMarginUpDown.Value += 0.1D : BottomMarginUpDown.Value -= 0.1D
             ' Each line logs the control's value next to the stored margin it was loaded from.
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51147), BottomMarginInput.Value, FormatCommand.Options.PageLayout2.Margins.Top))
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51250), PointSizeNumeric.Value, FormatCommand.Options.PageLayout2.Margins.Bottom))
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51353), RightMarginInput.Value, FormatCommand.Options.PageLayout2.Margins.Left))
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51456), BottomMarginUpDown.Value, FormatCommand.Options.PageLayout2.Margins.Right))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51147), BottomMarginInput.Value, FormatCommand.Options.Watermark.PageMargins.Top))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51250), PointSizeNumeric.Value, FormatCommand.Options.Watermark.PageMargins.Bottom))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51353), RightMarginInput.Value, FormatCommand.Options.Watermark.PageMargins.Left))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51456), BottomMarginUpDown.Value, FormatCommand.Options.Watermark.PageMargins.Right))
 
             FormatCommand.ProcessMessages()
             ' Only 1 selects actual size. Zero and any other value select fit to width.
-            Select Case FormatCommand.Options.PageLayout2.ScaleMode
+            Select Case FormatCommand.Options.Watermark.SizeMode
                 Case 0 : FitToWidthRadioButton.Checked = True
                 Case 1 : ActualSizeRadioButton.Checked = True
                 Case Else : FitToWidthRadioButton.Checked = True
@@ -115,16 +115,16 @@ Partial Class PrintSettingsForm
             DuplexCheckBox.Checked = FormatCommand.Options.FooterText.Enabled
             DataPathBox.Text = FormatCommand.Options.FooterText.Title
             HeaderInput.Text = FormatCommand.Options.HeaderText.Title
-            AutoPreviewCheckBox.Checked = FormatCommand.Options.ConnectingLines.Enabled
-            HeaderColorPicker.Enabled = FormatCommand.Options.ConnectingLines.Enabled
-            ZoomLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
-            ColorTargetBox.Enabled = FormatCommand.Options.ConnectingLines.Enabled
-            PreviewLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            AutoPreviewCheckBox.Checked = FormatCommand.Options.Margins.Enabled
+            HeaderColorPicker.Enabled = FormatCommand.Options.Margins.Enabled
+            ZoomLabel.Enabled = FormatCommand.Options.Margins.Enabled
+            ColorTargetBox.Enabled = FormatCommand.Options.Margins.Enabled
+            PreviewLabel.Enabled = FormatCommand.Options.Margins.Enabled
             ShowFooterCheckBox.Checked = FormatCommand.Options.CollapseSettings.ShowFooter
             PrintBackgroundCheckBox.Checked = FormatCommand.Options.CollapseSettings.PrintBackground
             ShowHeaderCheckBox.Checked = FormatCommand.Options.CollapseSettings.ShowHeader
             ShowPreviewCheckBox.Checked = FormatCommand.Options.CollapseSettings.ShowPreview
-            FooterTextBox.Text = FormatCommand.Options.Caption
+            FooterTextBox.Text = FormatCommand.Options.DocumentTitle
 
             ' FontItemList must hold at least one item, or Items(0) throws and the rest of the
             ' load is skipped. ElementList has the same rule.
@@ -133,28 +133,28 @@ Partial Class PrintSettingsForm
             FontItemList.SelectedIndex = 0
             ' The checkbox shows the inverse of ColorMode, while the two pickers below are enabled
             ' directly by ColorMode.
-            EmbedFontsCheckBox.Checked = Not FormatCommand.Options.PrintPreviewSettings.ColorMode
-            SelectColorUsing(FormatCommand.Options.PrintPreviewSettings.ColorUsing)
-            BorderColorPicker.Enabled = FormatCommand.Options.PrintPreviewSettings.ColorMode
-            BackgroundColorPicker.Enabled = FormatCommand.Options.PrintPreviewSettings.ColorMode
-            BackColorPicker.Color = FormatCommand.Options.AlternateLines.Color
-            ScaleNumeric.Value = FormatCommand.Options.AlternateLines.Transparency
+            EmbedFontsCheckBox.Checked = Not FormatCommand.Options.Fonts.ColorMode
+            SelectColorUsing(FormatCommand.Options.Fonts.ColorUsing)
+            BorderColorPicker.Enabled = FormatCommand.Options.Fonts.ColorMode
+            BackgroundColorPicker.Enabled = FormatCommand.Options.Fonts.ColorMode
+            BackColorPicker.Color = FormatCommand.Options.PageLayout.Color
+            ScaleNumeric.Value = FormatCommand.Options.PageLayout.Intensity
             ScaleNumeric.Refresh()
-            EnableCheckBox.Checked = FormatCommand.Options.AlternateLines.Show
-            BackColorPicker.Enabled = FormatCommand.Options.AlternateLines.Show
-            ScaleNumeric.Enabled = FormatCommand.Options.AlternateLines.Show
-            CloseButton.Enabled = FormatCommand.Options.AlternateLines.Show
-            UnitLabel.Enabled = FormatCommand.Options.AlternateLines.Show
-            UnitLabel.Enabled = FormatCommand.Options.AlternateLines.Show
+            EnableCheckBox.Checked = FormatCommand.Options.PageLayout.IsEnabled
+            BackColorPicker.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+            ScaleNumeric.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+            CloseButton.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+            UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+            UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
             FormatCommand.ProcessMessages()
-            footer = FormatCommand.Options.Layout.Footer
-            CollationComboBox.Text = footer.Left.Text
-            CenterComboBox.Text = footer.Center.Text
-            DuplexComboBox.Text = footer.Right.Text
-            header = FormatCommand.Options.Layout.Header
-            ScaleComboBox.Text = header.Left.Text
-            PaperSizeComboBox.Text = header.Center.Text
-            DpiComboBox.Text = header.Right.Text
+            footer = FormatCommand.Options.Alignment.Footer
+            CollationComboBox.Text = footer.Left.Value
+            CenterComboBox.Text = footer.Center.Value
+            DuplexComboBox.Text = footer.Right.Value
+            header = FormatCommand.Options.Alignment.Header
+            ScaleComboBox.Text = header.Left.Value
+            PaperSizeComboBox.Text = header.Center.Value
+            DpiComboBox.Text = header.Right.Value
             FormatCommand.ProcessMessages()
             LineSpacingInput.Value = FormatCommand.Options.LineNumbering.Interval
             FormatCommand.ProcessMessages()
@@ -168,15 +168,15 @@ Partial Class PrintSettingsForm
             ' The item's Value is converted through CInt before it is cast to SortOrder.
             LoadColorSetting(CType(CInt(item.Value), FormatCommand.SortOrder))
 
-            HeaderColorPicker.Color = FormatCommand.Options.ConnectingLines.Style.Color
-            ColorTargetBox.Text = CStr(FormatCommand.Options.ConnectingLines.Style.LineStyle)
+            HeaderColorPicker.Color = FormatCommand.Options.Margins.Pen.Color
+            ColorTargetBox.Text = CStr(FormatCommand.Options.Margins.Pen.Width)
             FormatCommand.ProcessMessages()
             PrintReport(False, Defaults.MarkupKind.Standard)
 
-            BoldCheckBox.Checked = FormatCommand.Options.TextStyle.Enabled
-            UnderlineCheckBox.Checked = FormatCommand.Options.TextStyle.Underline
-            StrikeoutCheckBox.Checked = FormatCommand.Options.TextStyle.Strikeout
-            ItalicCheckBox.Checked = FormatCommand.Options.TextStyle.Italic
+            BoldCheckBox.Checked = FormatCommand.Options.Orientation.IsBold
+            UnderlineCheckBox.Checked = FormatCommand.Options.Orientation.IsUnderline
+            StrikeoutCheckBox.Checked = FormatCommand.Options.Orientation.IsStrikeout
+            ItalicCheckBox.Checked = FormatCommand.Options.Orientation.IsItalic
 
         Catch sqlex As System.Exception
             Me.Cursor = Cursors.Default

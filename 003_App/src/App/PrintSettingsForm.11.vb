@@ -121,7 +121,7 @@ Partial Class PrintSettingsForm
             otree.Expand()
         End If
 
-        ShowNodePage(otree)
+        SelectTabForNode(otree)
 
         ' Only nodes using the folder icons 0 (open) and 1 (closed) are updated here. Other image
         ' indices are left as they are.
@@ -138,7 +138,7 @@ Partial Class PrintSettingsForm
         _optionsTreeNode = otree
         If Not otree.Parent Is Nothing Then
             Dim s As PrintSettingsForm = Me
-            s.MarkParentNode(otree.Parent)
+            s.ResetNodeImages(otree.Parent)
         End If
 
     End Sub
@@ -153,8 +153,8 @@ Partial Class PrintSettingsForm
             Try
                 Dim v As Decimal = ScaleNumeric.Value
                 ' Unchanged values are skipped, so only a real change re-renders the preview.
-                If Not FormatCommand.Options.AlternateLines.Zoom = v Then
-                    FormatCommand.Options.AlternateLines.Zoom = v
+                If Not FormatCommand.Options.PageLayout.Intensity = v Then
+                    FormatCommand.Options.PageLayout.Intensity = v
                     ' The flag is raised around the render so that control events fired during it
                     ' are ignored.
                     FormatCommand.IsAddInLoaded2 = True
@@ -174,7 +174,7 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
         ' This stores the value only, with no guard or refresh. The watermark shows at the next
         ' render.
-        FormatCommand.Options.PrintOptions.Watermark = FilePathTextBox.Text
+        FormatCommand.Options.PrintOptions.FilePath = FilePathTextBox.Text
     End Sub
 
 #Region " Top Margin "
@@ -187,8 +187,8 @@ Partial Class PrintSettingsForm
             Dim v As Decimal = PointSizeNumeric.Value
             ' The margin is written and the preview rebuilt only when the value differs. The same
             ' pattern applies to the other margins.
-            If Not FormatCommand.Options.PageLayout2.Margins.Top = v Then
-                FormatCommand.Options.PageLayout2.Margins.Top = v
+            If Not FormatCommand.Options.Watermark.PageMargins.Top = v Then
+                FormatCommand.Options.Watermark.PageMargins.Top = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -238,8 +238,8 @@ Partial Class PrintSettingsForm
 
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = RightMarginInput.Value
-            If Not FormatCommand.Options.PageLayout2.Margins.Right = v Then
-                FormatCommand.Options.PageLayout2.Margins.Right = v
+            If Not FormatCommand.Options.Watermark.PageMargins.Right = v Then
+                FormatCommand.Options.Watermark.PageMargins.Right = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -256,7 +256,7 @@ Partial Class PrintSettingsForm
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = LineSpacingInput.Value
             ' Unlike the margins, line spacing re-renders even when the value is unchanged.
-            FormatCommand.Options.LineNumbering.LineSpacing = v
+            FormatCommand.Options.LineNumbering.Interval = v
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
 
@@ -271,8 +271,8 @@ Partial Class PrintSettingsForm
 
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = BottomMarginUpDown.Value
-            If Not FormatCommand.Options.PageLayout2.Margins.Left = v Then
-                FormatCommand.Options.PageLayout2.Margins.Left = v
+            If Not FormatCommand.Options.Watermark.PageMargins.Left = v Then
+                FormatCommand.Options.Watermark.PageMargins.Left = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -288,8 +288,8 @@ Partial Class PrintSettingsForm
 
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = BottomMarginInput.Value
-            If Not FormatCommand.Options.PageLayout2.Margins.Bottom = v Then
-                FormatCommand.Options.PageLayout2.Margins.Bottom = v
+            If Not FormatCommand.Options.Watermark.PageMargins.Bottom = v Then
+                FormatCommand.Options.Watermark.PageMargins.Bottom = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If

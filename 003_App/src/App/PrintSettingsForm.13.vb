@@ -13,14 +13,14 @@ Namespace App
         ''' </summary>
         Private Sub ClampMargins()
 
-            If FormatCommand.Options.PageLayout.Margins.Left < BottomMarginInput.Minimum Or FormatCommand.Options.PageLayout.Margins.Left > BottomMarginInput.Maximum Then _
-                FormatCommand.Options.PageLayout.Margins.Left = CDec(IIf(FormatCommand.Options.PageLayout.Margins.Units = StringTable.ReadString(32393), 2, 0.5))
-            If FormatCommand.Options.PageLayout.Margins.Top < PointSizeNumeric.Minimum Or FormatCommand.Options.PageLayout.Margins.Top > PointSizeNumeric.Maximum Then _
-                FormatCommand.Options.PageLayout.Margins.Top = CDec(IIf(FormatCommand.Options.PageLayout.Margins.Units = StringTable.ReadString(32393), 2, 0.5))
-            If FormatCommand.Options.PageLayout.Margins.Right < RightMarginInput.Minimum Or FormatCommand.Options.PageLayout.Margins.Right > RightMarginInput.Maximum Then _
-                FormatCommand.Options.PageLayout.Margins.Right = CDec(IIf(FormatCommand.Options.PageLayout.Margins.Units = StringTable.ReadString(32393), 2, 0.5))
-            If FormatCommand.Options.PageLayout.Margins.Bottom < BottomMarginUpDown.Minimum Or FormatCommand.Options.PageLayout.Margins.Bottom > BottomMarginUpDown.Maximum Then _
-                FormatCommand.Options.PageLayout.Margins.Bottom = CDec(IIf(FormatCommand.Options.PageLayout.Margins.Units = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.Watermark.PageMargins.Left < BottomMarginInput.Minimum Or FormatCommand.Options.Watermark.PageMargins.Left > BottomMarginInput.Maximum Then _
+                FormatCommand.Options.Watermark.PageMargins.Left = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.Watermark.PageMargins.Top < PointSizeNumeric.Minimum Or FormatCommand.Options.Watermark.PageMargins.Top > PointSizeNumeric.Maximum Then _
+                FormatCommand.Options.Watermark.PageMargins.Top = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.Watermark.PageMargins.Right < RightMarginInput.Minimum Or FormatCommand.Options.Watermark.PageMargins.Right > RightMarginInput.Maximum Then _
+                FormatCommand.Options.Watermark.PageMargins.Right = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.Watermark.PageMargins.Bottom < BottomMarginUpDown.Minimum Or FormatCommand.Options.Watermark.PageMargins.Bottom > BottomMarginUpDown.Maximum Then _
+                FormatCommand.Options.Watermark.PageMargins.Bottom = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
         End Sub
 
         'Cancel
@@ -43,7 +43,7 @@ Namespace App
 
 
             'Load report configuration as normal
-            FormatCommand.Options.LoadSettings()
+            FormatCommand.Options.LoadPrintSettings()
 
             Me.Cursor = Cursors.Default
 
@@ -61,22 +61,22 @@ Namespace App
             ' Apply only acts when the add-in is not loaded. Otherwise nothing changes.
             If Not FormatCommand.IsAddInLoaded Then
                 c = CType(ColorUsingCombo.SelectedItem, ColorItem)
-                FormatCommand.Options.PrintPreviewSettings.ColorUsing = CType(c.Value, BelveNex.PrintPreview.enColorUsing)
+                FormatCommand.Options.Fonts.ColorUsing = CType(c.Value, BelveNex.PrintPreview.enColorUsing)
 
                 Me.Cursor = Cursors.WaitCursor
                 Me.Enabled = False
 
-                Select Case FormatCommand.Options.PrintPreviewSettings.ColorUsing
+                Select Case FormatCommand.Options.Fonts.ColorUsing
 
                     Case BelveNex.PrintPreview.enColorUsing.UserColor
 
                         'Update UserColors
-                        FormatCommand.Options.UpdateUserColors()
+                        FormatCommand.Options.ApplyCustomColors()
 
                         ' Counts the font items whose background is neither of the two string
                         ' table values. A warning is shown only when more than one such item
                         ' exists.
-                        Enumerator = CType(FormatCommand.Options.PrintPreviewSettings.EditorFontItems, DictionaryBase).GetEnumerator()
+                        Enumerator = CType(FormatCommand.Options.Fonts.EditorFontItems, DictionaryBase).GetEnumerator()
                         UiniqueBackItems = 0
                         While Enumerator.MoveNext()
                             r = CType(Enumerator.Value, BelveNex.PrintPreview.clsFontItem)
@@ -88,18 +88,18 @@ Namespace App
 
                     Case BelveNex.PrintPreview.enColorUsing.GrayScale
                         'Update GrayScale
-                        FormatCommand.Options.UpdateGrayScale()
+                        FormatCommand.Options.ApplyDefaultColors()
 
                     ' Every colour mode other than UserColor and GrayScale uses the user greyscale
                     ' update.
                     Case Else
                         'Update UserGrayScale
-                        FormatCommand.Options.UpdateUserGrayScale()
+                        FormatCommand.Options.ApplyFontColors(FormatCommand.Options.Fonts.ColorUsing)
 
                 End Select
 
                 'Update report to reflect new colors
-                RefreshReport()
+                PrintReport()
 
                 ' FontItemList must hold at least one item. The font item is reloaded only when
                 ' exactly one entry is selected.
@@ -127,7 +127,7 @@ Namespace App
             If Not FormatCommand.IsLoading Then
 
                 c = CType(FontItemList.Items.Item(e.Index), ColorItem)
-                y = FormatCommand.Options.PrintPreviewSettings.CurrentFontItems.Font(c.Value)
+                y = FormatCommand.Options.Fonts.CurrentFontItems.Font(c.Value)
 
                 e.DrawBackground()
 

@@ -55,8 +55,8 @@ Partial Friend Class PrintSettingsForm
                 BackColorPicker.Color = Color.LightSlateGray
                 ScaleNumeric.Value = 30
 
-                FormatCommand.Options.AlternateLines.BackColor = BackColorPicker.Color
-                FormatCommand.Options.AlternateLines.AlphaBlend = ScaleNumeric.Value
+                FormatCommand.Options.PageLayout.Color = BackColorPicker.Color
+                FormatCommand.Options.PageLayout.Intensity = ScaleNumeric.Value
 
                 PrintReport(False, Defaults.MarkupKind.Standard)
                 FormatCommand.IsAddInLoaded2 = False
@@ -123,7 +123,7 @@ Partial Friend Class PrintSettingsForm
                 For Each item As ColorItem In ElementList.SelectedItems
                     ' Every selected element gets the same width. The combo text is rounded to a
                     ' whole number before narrowing to Int16.
-                    FormatCommand.Options.Elements(item.Value).LineStyle.Width = CType(Math.Round(CType(ColorLevelCombo.SelectedItem.ToString, Double)), Int16)
+                    FormatCommand.Options.Entries(item.Value).Pen.Width = CType(Math.Round(CType(ColorLevelCombo.SelectedItem.ToString, Double)), Int16)
                 Next
 
                 ' _suppressRefresh lets callers change several values before a single preview
@@ -148,18 +148,18 @@ Partial Friend Class PrintSettingsForm
 
                 ' For any ColorUsing other than 2, only the single selected item changes, and both
                 ' its editor and custom font are renamed.
-                If FormatCommand.Options.PrintPreviewSettings.ColorUsing <> CType(2, BelveNex.PrintPreview.enColorUsing) Then
+                If FormatCommand.Options.Fonts.ColorUsing <> CType(2, BelveNex.PrintPreview.enColorUsing) Then
 
                     Dim item As ColorItem = FontItemList.SelectedItem
 
-                    fontItem = FormatCommand.Options.PrintPreviewSettings.EditorFontItems.Font(item.Value)
+                    fontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(item.Value)
                     fontItem.Name = EncodingComboBox.Text
-                    fontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(item.Value)
+                    fontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(item.Value)
                     fontItem.Name = EncodingComboBox.Text
 
                 Else
                     For Each item As ColorItem In FontItemList.SelectedItems
-                        fontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(item.Value)
+                        fontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(item.Value)
                         fontItem.Name = EncodingComboBox.Text
                     Next
 
@@ -170,7 +170,7 @@ Partial Friend Class PrintSettingsForm
 
                             ' The property named by the string table entry is read by name, with
                             ' the group as its argument.
-                            Dim groupFont As BelveNex.PrintPreview.clsFontItem = CType(CallByName(FormatCommand.Options.PrintPreviewSettings.CustomFontItems, StringTable.ReadString(37068), CallType.Get, _controlGroups(i)), BelveNex.PrintPreview.clsFontItem)
+                            Dim groupFont As BelveNex.PrintPreview.clsFontItem = CType(CallByName(FormatCommand.Options.Fonts.CustomFontItems, StringTable.ReadString(37068), CallType.Get, _controlGroups(i)), BelveNex.PrintPreview.clsFontItem)
 
                             If groupFont.isCodeFont Then
                                 groupFont.Name = EncodingComboBox.Text

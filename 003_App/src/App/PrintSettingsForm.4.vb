@@ -31,18 +31,18 @@ Partial Friend Class PrintSettingsForm
                     ' Outside Log mode only the single SelectedItem changes, in both the editor
                     ' and custom sets so the two stay in step. In Log mode every selected item
                     ' changes, but only in the custom set.
-                    If FormatCommand.Options.PrintPreviewSettings.ColorUsing <> enColorUsing.Log Then
+                    If FormatCommand.Options.Fonts.ColorUsing <> enColorUsing.Log Then
                         itm2 = CType(FontItemList.SelectedItem, ColorItem)
-                        FontItem = FormatCommand.Options.PrintPreviewSettings.EditorFontItems.Font(itm2.Value)
+                        FontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(itm2.Value)
                         FontItem.Size = CInt(FontSizeBox.Text)
-                        FontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(itm2.Value)
+                        FontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(itm2.Value)
                         FontItem.Size = CInt(FontSizeBox.Text)
                     Else
                         Dim enm As IDictionaryEnumerator
-                        enm = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.GetEnumerator
+                        enm = FormatCommand.Options.Fonts.CustomFontItems.GetEnumerator
 
                         For Each itm2 In FontItemList.SelectedItems
-                            FontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(itm2.Value)
+                            FontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(itm2.Value)
                             FontItem.Size = CInt(FontSizeBox.Text)
                         Next
 
@@ -53,7 +53,7 @@ Partial Friend Class PrintSettingsForm
                             For b As Integer = 1 To _controlGroups.Count
                                 ' The member name comes from the string table, so a wrong entry
                                 ' fails at run time rather than at compile time.
-                                Dim FntItm As clsFontItem = CType(CallByName(FormatCommand.Options.PrintPreviewSettings.CustomFontItems, StringTable.ReadString(37068), CallType.Get, _controlGroups(b)), clsFontItem)
+                                Dim FntItm As clsFontItem = CType(CallByName(FormatCommand.Options.Fonts.CustomFontItems, StringTable.ReadString(37068), CallType.Get, _controlGroups(b)), clsFontItem)
                                 If FntItm.isCodeFont = True Then
                                     FntItm.Size = CInt(FontSizeBox.Text)
                                 End If
@@ -122,7 +122,7 @@ Partial Friend Class PrintSettingsForm
             ' CDbl parses with the current culture. CShort rounds half to even, so "1.5" gives 2
             ' and "2.5" also gives 2. There is no Try here, so a conversion error leaves this
             ' handler.
-            FormatCommand.Options.ConnectingLines.LineStyle.Width = CShort(CDbl(ColorTargetBox.SelectedItem.ToString))
+            FormatCommand.Options.Margins.Pen.Width = CShort(CDbl(ColorTargetBox.SelectedItem.ToString))
 
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
@@ -133,8 +133,8 @@ Partial Friend Class PrintSettingsForm
         If FormatCommand.IsAddInLoaded2 = False Then
             Dim itm As ColorItem
             itm = CType(ColorNameCombo.SelectedItem, ColorItem)
-            FormatCommand.Options.PageLayout2.Margins.FontName = itm.Value
-            OptionsChanged()
+            FormatCommand.Options.Watermark.PageMargins.Unit = itm.Value
+            UpdateMargins()
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
     End Sub
@@ -149,7 +149,7 @@ Partial Friend Class PrintSettingsForm
                 ' ignored. The chosen kind, not Standard, is passed to PrintReport.
                 FormatCommand.IsAddInLoaded2 = True
                 kind = CType(itm.Value, Defaults.MarkupKind)
-                FormatCommand.Options.Current2.Mode = kind
+                FormatCommand.Options.Preview.Wrapping = kind
                 PrintReport(False, kind)
                 FormatCommand.IsAddInLoaded2 = False
             Catch ex As Exception
@@ -167,13 +167,13 @@ Partial Friend Class PrintSettingsForm
                 Dim FontItem As clsFontItem
                 For Each itm2 In FontItemList.SelectedItems
                     ' Unlike ApplyFontSize, every selected item changes in both modes.
-                    If FormatCommand.Options.PrintPreviewSettings.ColorUsing <> enColorUsing.Log Then
-                        FontItem = FormatCommand.Options.PrintPreviewSettings.EditorFontItems.Font(itm2.Value)
+                    If FormatCommand.Options.Fonts.ColorUsing <> enColorUsing.Log Then
+                        FontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(itm2.Value)
                         FontItem.Bold = BoldCheck.Checked
-                        FontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(itm2.Value)
+                        FontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(itm2.Value)
                         FontItem.Bold = BoldCheck.Checked
                     Else
-                        FontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems(itm2.Value)
+                        FontItem = FormatCommand.Options.Fonts.CustomFontItems(itm2.Value)
                         FontItem.Bold = BoldCheck.Checked
                     End If
                 Next
@@ -189,7 +189,7 @@ Partial Friend Class PrintSettingsForm
         Dim ErrLoc As String = ""
         If FormatCommand.IsAddInLoaded2 = False Then
             Try
-                FormatCommand.Options.CollapseSettings.Collapse = OptionCheckBox.Checked
+                FormatCommand.Options.CollapseSettings.IsCollapsed = OptionCheckBox.Checked
                 ' The flag is raised only after the option is saved and is cleared once the
                 ' preview is redrawn.
                 FormatCommand.IsAddInLoaded2 = True
@@ -205,9 +205,9 @@ Partial Friend Class PrintSettingsForm
         If FormatCommand.IsAddInLoaded2 = False Then
             ' ColorMode is the inverse of the check box, and the border colour picker is usable
             ' only while ColorMode is True.
-            FormatCommand.Options.PrintPreviewSettings.ColorMode = Not EmbedFontsCheckBox.Checked
-            If FormatCommand.Options.PrintPreviewSettings.ColorUsing <> enColorUsing.Log Then FormatCommand.Options.PrintPreviewSettings.ColorMode = Not EmbedFontsCheckBox.Checked
-            BorderColorPicker.Enabled = FormatCommand.Options.PrintPreviewSettings.ColorMode
+            FormatCommand.Options.Fonts.ColorMode = Not EmbedFontsCheckBox.Checked
+            If FormatCommand.Options.Fonts.ColorUsing <> enColorUsing.Log Then FormatCommand.Options.Fonts.ColorMode = Not EmbedFontsCheckBox.Checked
+            BorderColorPicker.Enabled = FormatCommand.Options.Fonts.ColorMode
 
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
@@ -235,7 +235,7 @@ Partial Friend Class PrintSettingsForm
         If FormatCommand.IsAddInLoaded2 = False Then
             ' Both the saved option and the running logger are set, so debug logging switches at
             ' once.
-            FormatCommand.Options.Logging.DebugEnabled = GrayscaleCheckBox.Checked
+            FormatCommand.Options.Diagnostics.HasStart = GrayscaleCheckBox.Checked
             FormatCommand.Logger.Enabled = GrayscaleCheckBox.Checked
         End If
     End Sub
@@ -244,11 +244,11 @@ Partial Friend Class PrintSettingsForm
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' The line colour and width controls are usable only while connecting lines are on.
-            FormatCommand.Options.ConnectingLines.Enabled = AutoPreviewCheckBox.Checked
-            HeaderColorPicker.Enabled = FormatCommand.Options.ConnectingLines.Enabled
-            ZoomLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
-            ColorTargetBox.Enabled = FormatCommand.Options.ConnectingLines.Enabled
-            PreviewLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            FormatCommand.Options.Margins.Enabled = AutoPreviewCheckBox.Checked
+            HeaderColorPicker.Enabled = FormatCommand.Options.Margins.Enabled
+            ZoomLabel.Enabled = FormatCommand.Options.Margins.Enabled
+            ColorTargetBox.Enabled = FormatCommand.Options.Margins.Enabled
+            PreviewLabel.Enabled = FormatCommand.Options.Margins.Enabled
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
     End Sub
@@ -276,28 +276,28 @@ Partial Friend Class PrintSettingsForm
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' Title font settings are saved without a redraw and appear at the next PrintReport.
-            FormatCommand.Options.TitleFont.Enabled = BoldCheckBox.Checked
+            FormatCommand.Options.Orientation.IsBold = BoldCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnFooterOptionTwoChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
-            FormatCommand.Options.TitleFont.Strikeout = StrikeoutCheckBox.Checked
+            FormatCommand.Options.Orientation.IsStrikeout = StrikeoutCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnFooterOptionThreeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
-            FormatCommand.Options.TitleFont.Underline = UnderlineCheckBox.Checked
+            FormatCommand.Options.Orientation.IsUnderline = UnderlineCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnFooterOptionFourChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
-            FormatCommand.Options.TitleFont.Italic = ItalicCheckBox.Checked
+            FormatCommand.Options.Orientation.IsItalic = ItalicCheckBox.Checked
         End If
     End Sub
 
@@ -319,15 +319,15 @@ Partial Friend Class PrintSettingsForm
         Dim ErrLoc As String = ""
         If FormatCommand.IsAddInLoaded2 = False Then
             Try
-                FormatCommand.Options.AlternateLines.Shade = EnableCheckBox.Checked
+                FormatCommand.Options.PageLayout.IsEnabled = EnableCheckBox.Checked
                 ' The flag is raised only after Shade is saved, so enabling the dependent controls
                 ' and redrawing cannot re-enter this or other handlers.
                 FormatCommand.IsAddInLoaded2 = True
-                BackColorPicker.Enabled = FormatCommand.Options.AlternateLines.Shade
-                ScaleNumeric.Enabled = FormatCommand.Options.AlternateLines.Shade
-                CloseButton.Enabled = FormatCommand.Options.AlternateLines.Shade
-                UnitLabel.Enabled = FormatCommand.Options.AlternateLines.Shade
-                UnitLabel.Enabled = FormatCommand.Options.AlternateLines.Shade
+                BackColorPicker.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+                ScaleNumeric.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+                CloseButton.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+                UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+                UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
                 PrintReport(False, Defaults.MarkupKind.Standard)
                 FormatCommand.IsAddInLoaded2 = False
             Catch ex As Exception

@@ -19,7 +19,7 @@ Partial Friend Class PrintSettingsForm
             Exit Sub
         End If
         Try
-            FormatCommand.Options.AlternateLines.Color = e.color
+            FormatCommand.Options.PageLayout.Color = e.color
             FormatCommand.IsAddInLoaded2 = True
             PrintReport(False, Defaults.MarkupKind.Normal)
             FormatCommand.IsAddInLoaded2 = False
@@ -34,7 +34,7 @@ Partial Friend Class PrintSettingsForm
         End If
 
         ' Stores the colour first so that the repaint and preview below both show it.
-        FormatCommand.Options.ConnectingLines.Style.Color = e.color
+        FormatCommand.Options.Margins.Pen.Color = e.color
         ColorTargetBox.Refresh()
         PrintReport(False, Defaults.MarkupKind.Normal)
     End Sub
@@ -47,7 +47,7 @@ Partial Friend Class PrintSettingsForm
                 ' Every selected element gets the same colour, so one pick can recolour several
                 ' elements.
                 For Each col As ColorItem In ElementList.SelectedItems
-                    FormatCommand.Options.Elements(CInt(col.Value)).Style.Color = e.color
+                    FormatCommand.Options.Entries(CInt(col.Value)).Pen.Color = e.color
                 Next
                 ' While this is set, colours are stored without a preview redraw.
                 If Not _suppressRefresh Then
@@ -66,13 +66,13 @@ Partial Friend Class PrintSettingsForm
                 For Each col As ColorItem In FontItemList.SelectedItems
                     ' Outside custom mode, the editor item and the custom item both get the colour
                     ' so the two sets stay in step. In custom mode only the custom item changes.
-                    If Not (FormatCommand.Options.PrintPreviewSettings.ColorUsing = BelveNex.PrintPreview.enColorUsing.UseCustomSettings) Then
-                        Dim obj As clsFontItem = FormatCommand.Options.PrintPreviewSettings.EditorFontItems(col.Value)
+                    If Not (FormatCommand.Options.Fonts.ColorUsing = BelveNex.PrintPreview.enColorUsing.UseCustomSettings) Then
+                        Dim obj As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems(col.Value)
                         obj.Background = System.Drawing.ColorTranslator.ToHtml(e.color)
-                        obj = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(col.Value)
+                        obj = FormatCommand.Options.Fonts.CustomFontItems.Font(col.Value)
                         obj.Background = System.Drawing.ColorTranslator.ToHtml(e.color)
                     Else
-                        Dim obj As clsFontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(col.Value)
+                        Dim obj As clsFontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(col.Value)
                         obj.Background = System.Drawing.ColorTranslator.ToHtml(e.color)
                     End If
                 Next
@@ -92,13 +92,13 @@ Partial Friend Class PrintSettingsForm
                 For Each col As ColorItem In FontItemList.SelectedItems
                     ' Same rule as the background handler: both sets outside custom mode, only the
                     ' custom set inside it.
-                    If Not (FormatCommand.Options.PrintPreviewSettings.ColorUsing = BelveNex.PrintPreview.enColorUsing.UseCustomSettings) Then
-                        Dim obj As clsFontItem = FormatCommand.Options.PrintPreviewSettings.EditorFontItems(col.Value)
+                    If Not (FormatCommand.Options.Fonts.ColorUsing = BelveNex.PrintPreview.enColorUsing.UseCustomSettings) Then
+                        Dim obj As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems(col.Value)
                         obj.Foreground = System.Drawing.ColorTranslator.ToHtml(e.color)
-                        obj = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(col.Value)
+                        obj = FormatCommand.Options.Fonts.CustomFontItems.Font(col.Value)
                         obj.Foreground = System.Drawing.ColorTranslator.ToHtml(e.color)
                     Else
-                        Dim obj As clsFontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(col.Value)
+                        Dim obj As clsFontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(col.Value)
                         obj.Foreground = System.Drawing.ColorTranslator.ToHtml(e.color)
                     End If
                 Next
@@ -118,7 +118,7 @@ Partial Friend Class PrintSettingsForm
 
         ' The printer name has to be stored before LoadPrintSettings, because the paper list is
         ' read for that stored name. The redraw comes last so it uses the new printer.
-        FormatCommand.Options.Printer.PrinterName = PaperSizeComboBox2.SelectedItem.ToString()
+        FormatCommand.Options.Printer.Path = PaperSizeComboBox2.SelectedItem.ToString()
         LoadPrintSettings()
         PrintReport(False, Defaults.MarkupKind.Normal)
     End Sub
@@ -132,7 +132,7 @@ Partial Friend Class PrintSettingsForm
         ' The item's Value holds the paper's RawKind as text, set in LoadPrintSettings. For
         ' example, "9" becomes PaperKind.A4.
         item = CType(FontComboBox.SelectedItem, ColorItem)
-        FormatCommand.Options.PageLayout2.PaperKind = CType(CInt(item.Value), System.Drawing.Printing.PaperKind)
+        FormatCommand.Options.Watermark.PaperSize = CType(CInt(item.Value), System.Drawing.Printing.PaperKind)
         PrintReport(False, Defaults.MarkupKind.Normal)
     End Sub
 
@@ -182,7 +182,7 @@ Partial Friend Class PrintSettingsForm
             BrowseButton.Enabled = False
 
             Me.Cursor = Cursors.WaitCursor
-            FormatCommand.Options.ExportToFile(StringTable.ReadString(48863), "")
+            FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(48863), "")
             Me.Cursor = Cursors.Default
             ' The OK result, which closes the dialog, is set only after the export returns. If the
             ' export throws, the dialog stays open.
@@ -268,7 +268,7 @@ Partial Friend Class PrintSettingsForm
             If PaperSizeComboBox2.Items.Count > 1 Then
                 FontComboBox.Items.Clear()
                 FormatCommand.Options.PaperSizes.Clear()
-                For Each ps As PaperSize In GetPaperSizes(FormatCommand.Options.Printer.PrinterName)
+                For Each ps As PaperSize In GetPaperSizes(FormatCommand.Options.Printer.Path)
                     ' A size that fails to add is skipped, so the rest are still listed.
                     Try
                         FontComboBox.Items.Add(New ColorItem(ps.PaperName, CStr(ps.RawKind)))

@@ -21,26 +21,26 @@ Partial Friend Class PrintSettingsForm
                 ' mean only the newly checked button writes its kind.
                 If sender Is MonochromeRadio Then
                     If MonochromeRadio.Checked Then
-                        FormatCommand.Options.Entries(header).Kind = FormatCommand.PageAlignment.Top
+                        FormatCommand.Options.Entries(header).Alignment = FormatCommand.PageAlignment.Top
                         ColorGroupBox3.Visible = False
                         If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
                     End If
                 ElseIf sender Is AllPagesRadio Then
                     If AllPagesRadio.Checked Then
-                        FormatCommand.Options.Entries(header).Kind = FormatCommand.PageAlignment.Left
+                        FormatCommand.Options.Entries(header).Alignment = FormatCommand.PageAlignment.Left
                         ColorGroupBox3.Visible = True
                         ' Loads the entry's current font size and color into the now visible
                         ' group, so the group never shows values left from another element.
                         With FormatCommand.Options.Entries(header)
-                            ColorLevelCombo.Text = .Font.Size 'fontsize
-                            ElementColorPicker.Color = .Font.Color 'fontcolor
+                            ColorLevelCombo.Text = .Pen.Width 'fontsize
+                            ElementColorPicker.Color = .Pen.Color 'fontcolor
                             ColorLevelCombo.Refresh()
                         End With
                         If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
                     End If
                 ElseIf sender Is GrayscaleRadio Then
                     If GrayscaleRadio.Checked Then
-                        FormatCommand.Options.Entries(header).Kind = FormatCommand.PageAlignment.Right
+                        FormatCommand.Options.Entries(header).Alignment = FormatCommand.PageAlignment.Right
                         ColorGroupBox3.Visible = False
                         ColorLevelCombo.Refresh()
                         If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
@@ -62,35 +62,39 @@ Partial Friend Class PrintSettingsForm
                 ' No selected item means the user typed text that is not in the list. The typed
                 ' text is read from the combo and stored under a fixed id from the string table,
                 ' not a list item id.
-                footerslist.Alignment.Title.Middle.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Title.Middle.Id = StringTable.ReadString(49025)
+                footerslist.Alignment.Header.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Header.Left.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Title.Middle.Text = x.Text
-                footerslist.Alignment.Title.Middle.Id = x.ID
+                footerslist.Alignment.Header.Left.Value = x.Text
+                footerslist.Alignment.Header.Left.Caption = x.ID
             End If
         ElseIf sender Is PaperSizeComboBox Then
             Dim x As VScodePrint.clsListItem = PaperSizeComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Title.OddPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Title.OddPages.Id = StringTable.ReadString(49025)
+                footerslist.Alignment.Header.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Header.Center.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Title.OddPages.Text = x.Text
-                footerslist.Alignment.Title.OddPages.Id = x.ID
+                footerslist.Alignment.Header.Center.Value = x.Text
+                footerslist.Alignment.Header.Center.Caption = x.ID
             End If
         ElseIf sender Is DpiComboBox Then
             Dim x As VScodePrint.clsListItem = DpiComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Title.EvenPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Title.EvenPages.Id = StringTable.ReadString(49025)
+                footerslist.Alignment.Header.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Header.Right.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Title.EvenPages.Text = x.Text
-                footerslist.Alignment.Title.EvenPages.Id = x.ID
+                footerslist.Alignment.Header.Right.Value = x.Text
+                footerslist.Alignment.Header.Right.Caption = x.ID
             End If
         End If
     End Sub
 
     Private Sub OnRefreshClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Call RefreshDisplay()
+    End Sub
+
+    Private Sub RefreshDisplay()
+        Me.Refresh()
     End Sub
 
     Private Sub OnFormLoad(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -108,9 +112,9 @@ Partial Friend Class PrintSettingsForm
         ' Falls back to the first node when no node was chosen before. This needs at least one
         ' node in the tree.
         If _optionsTreeNode Is Nothing Then
-            Call SelectNode(NavigationTree.Nodes(0))
+            Call SelectTabForNode(NavigationTree.Nodes(0))
         Else
-            Call SelectNode(_optionsTreeNode)
+            Call SelectTabForNode(_optionsTreeNode)
         End If
         FormatCommand.IsAddInLoaded2 = False
     End Sub
@@ -125,29 +129,29 @@ Partial Friend Class PrintSettingsForm
         If sender Is CollationComboBox Then
             Dim x As VScodePrint.clsListItem = CollationComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Footer.Middle.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Footer.Middle.Id = StringTable.ReadString(49025)
+                footerslist.Alignment.Footer.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Footer.Left.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Footer.Middle.Text = x.Text
-                footerslist.Alignment.Footer.Middle.Id = x.ID
+                footerslist.Alignment.Footer.Left.Value = x.Text
+                footerslist.Alignment.Footer.Left.Caption = x.ID
             End If
         ElseIf sender Is CenterComboBox Then
             Dim x As VScodePrint.clsListItem = CenterComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Footer.OddPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Footer.OddPages.Id = StringTable.ReadString(49025)
+                footerslist.Alignment.Footer.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Footer.Center.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Footer.OddPages.Text = x.Text
-                footerslist.Alignment.Footer.OddPages.Id = x.ID
+                footerslist.Alignment.Footer.Center.Value = x.Text
+                footerslist.Alignment.Footer.Center.Caption = x.ID
             End If
         ElseIf sender Is DuplexComboBox Then
             Dim x As VScodePrint.clsListItem = DuplexComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Footer.EvenPages.Text = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Footer.EvenPages.Id = StringTable.ReadString(49025)
+                footerslist.Alignment.Footer.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.Alignment.Footer.Right.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Footer.EvenPages.Text = x.Text
-                footerslist.Alignment.Footer.EvenPages.Id = x.ID
+                footerslist.Alignment.Footer.Right.Value = x.Text
+                footerslist.Alignment.Footer.Right.Caption = x.ID
             End If
         End If
     End Sub
@@ -158,16 +162,16 @@ Partial Friend Class PrintSettingsForm
         ' another button being unchecked while PortraitRadio is checked.
         If senderButton.Checked Then
             If ActualSizeRadio.Checked Then
-                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.ActualSize
+                FormatCommand.Options.Palette.Alignment = FormatCommand.ContentAlignment2.ActualSize
             ElseIf FitRadio.Checked Then
-                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.Fit
+                FormatCommand.Options.Palette.Alignment = FormatCommand.ContentAlignment2.Fit
             ElseIf RadioOptionThird.Checked Then
-                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.ThirdOption
+                FormatCommand.Options.Palette.Alignment = FormatCommand.ContentAlignment2.ThirdOption
             ElseIf LandscapeRadio.Checked Then
-                FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.Landscape
+                FormatCommand.Options.Palette.Alignment = FormatCommand.ContentAlignment2.Landscape
             End If
         ElseIf PortraitRadio.Checked Then
-            FormatCommand.Options.Palette.OutputMode = FormatCommand.ContentAlignment2.Portrait
+            FormatCommand.Options.Palette.Alignment = FormatCommand.ContentAlignment2.Portrait
         End If
     End Sub
 
@@ -180,10 +184,10 @@ Partial Friend Class PrintSettingsForm
             info.Name = ""
             info.StartLine = lineNumbers(counter)
             info.EndLine = lineNumbers(counter) + 10
-            info.Kind = EnvDTE.vsCMElement.vsCMElementFunction
+            info.ElementKind = EnvDTE.vsCMElement.vsCMElementFunction
             info.Element = Nothing
             info.Signature = ""
-            info.Comment = ""
+            info.FullName = ""
             ' Entries are keyed by start line, so passing the same number twice makes
             ' SortedList.Add throw.
             _entryMap.Add(lineNumbers(counter), info)

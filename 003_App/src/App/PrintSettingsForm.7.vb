@@ -122,8 +122,8 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.ColorUsingCombo.SelectedIndexChanged, AddressOf OnApplyClick
 				AddHandler Me.CloseButton.Click, AddressOf ApplySettingsClick
 				AddHandler Me.ApplyButton.Click, AddressOf OnExportClick
-				AddHandler Me.SaveButton.Click, AddressOf OnColorUsingChanged
-				AddHandler Me.BrowseButton2.Click, AddressOf OnFontListChanged
+				AddHandler Me.SaveButton.Click, AddressOf ExportToFile
+				AddHandler Me.BrowseButton2.Click, AddressOf RestoreOptions
 				AddHandler Me.ColorTargetBox.DrawItem, AddressOf DrawFontItem
 				AddHandler Me.ColorTargetBox.SelectedIndexChanged, AddressOf OnLineWidthChanged
 				AddHandler Me.ColorLevelCombo.DrawItem, AddressOf DrawListItem
@@ -167,17 +167,17 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.PrintButton.Click, AddressOf BrowseFolder
 				AddHandler Me.Resize, AddressOf OnRefreshClick
 				AddHandler Me.Shown, AddressOf Me.OnFormLoad
-				AddHandler Me.ElementList.SelectedIndexChanged, AddressOf OnElementChanged
-				AddHandler Me.FontItemList.SelectedIndexChanged, AddressOf OnFontItemChanged
+				AddHandler Me.ElementList.SelectedIndexChanged, AddressOf ElementList_SelectedIndexChanged
+				AddHandler Me.FontItemList.SelectedIndexChanged, AddressOf FontItemList_SelectedIndexChanged
 				AddHandler Me.RadioOptionThird.CheckedChanged, AddressOf OnOutputModeChanged
 				AddHandler Me.FitRadio.CheckedChanged, AddressOf OnOutputModeChanged
 				AddHandler Me.LandscapeRadio.CheckedChanged, AddressOf OnOutputModeChanged
 				AddHandler Me.ActualSizeRadio.CheckedChanged, AddressOf OnOutputModeChanged
-				AddHandler Me.ActualSizeRadioButton.CheckedChanged, AddressOf OnScaleModeChanged
-				AddHandler Me.FitToWidthRadioButton.CheckedChanged, AddressOf OnScaleModeChanged
-				AddHandler Me.CustomRangeRadioButton.CheckedChanged, AddressOf OnPageRangeChanged
-				AddHandler Me.CurrentPageRadioButton.CheckedChanged, AddressOf OnPageRangeChanged
-				AddHandler Me.AllPagesRadioButton.CheckedChanged, AddressOf OnPageRangeChanged
+				AddHandler Me.ActualSizeRadioButton.CheckedChanged, AddressOf ScaleRadioButton_CheckedChanged
+				AddHandler Me.FitToWidthRadioButton.CheckedChanged, AddressOf ScaleRadioButton_CheckedChanged
+				AddHandler Me.CustomRangeRadioButton.CheckedChanged, AddressOf RangeRadioButton_CheckedChanged
+				AddHandler Me.CurrentPageRadioButton.CheckedChanged, AddressOf RangeRadioButton_CheckedChanged
+				AddHandler Me.AllPagesRadioButton.CheckedChanged, AddressOf RangeRadioButton_CheckedChanged
 				AddHandler Me.AllPagesRadio.CheckedChanged, AddressOf OnElementSelectionChanged
 				AddHandler Me.MonochromeRadio.CheckedChanged, AddressOf OnElementSelectionChanged
 				AddHandler Me.GrayscaleRadio.CheckedChanged, AddressOf OnElementSelectionChanged
@@ -297,7 +297,7 @@ Partial Friend Class PrintSettingsForm
 				.SelectedIndex = 0
 			End With
 
-			Me.LoadElementStyles()
+			Me.FillColorCombos()
 
 			With Me.ColorNameCombo
 				.Items.Clear()
@@ -341,7 +341,7 @@ Partial Friend Class PrintSettingsForm
 				' Maps the saved Alignment to a list position. For example, a saved 5 selects
 				' index 2. A value not listed here selects nothing, because clearing the list left
 				' the index at -1. A match runs OnPageModeChanged.
-				Select Case CInt(FormatCommand.Options.Current2.Alignment)
+				Select Case CInt(FormatCommand.Options.Preview.Wrapping)
 					Case 0 : .SelectedIndex = 0
 					Case 1 : .SelectedIndex = 1
 					Case 5 : .SelectedIndex = 2
@@ -354,7 +354,7 @@ Partial Friend Class PrintSettingsForm
 
 			End With
 
-			BerichtStijlenVullen()
+			FillFontItemList()
 
 			FormatCommand.ProcessMessages()
 

@@ -189,7 +189,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub FooterHide_Changed(sender As Object, e As EventArgs)
 
         If Not FormatCommand.IsLoading Then
-            FormatCommand.Options.Footer.Visible = False
+            FormatCommand.Options.Footer.IsVisible = False
             PrintReport(False, Defaults.MarkupKind.None)
         End If
 
@@ -210,7 +210,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub FooterShow_Changed(sender As Object, e As EventArgs)
 
         If Not FormatCommand.IsLoading Then
-            FormatCommand.Options.Footer.Visible = True
+            FormatCommand.Options.Footer.IsVisible = True
             PrintReport(False, Defaults.MarkupKind.None)
         End If
 
@@ -260,7 +260,7 @@ Partial Friend Class PrintSettingsForm
             ' Each Maximum is changed before its value is converted. NumericUpDown clamps Value to
             ' a new Maximum, so when the limit drops to 5, a 12.7 is first clamped to 5 and then
             ' becomes 5 * 0.394 = 1.97.
-            Select Case FormatCommand.Options.Watermark.PageMargins.Units
+            Select Case FormatCommand.Options.Watermark.PageMargins.Unit
                 Case StringTable.ReadString(2214)
                     BottomMarginInput.Maximum = 5
                     PointSizeNumeric.Maximum = 5
@@ -354,11 +354,11 @@ Partial Friend Class PrintSettingsForm
             ' switch.
             If rbt.Checked Then
                 If CustomRangeRadioButton.Checked Then
-                    FormatCommand.Options.Scaling.PrintRange = FormatCommand.TextAlignment.Custom
+                    FormatCommand.Options.Scaling.Style = FormatCommand.TextAlignment.Custom
                 ElseIf CurrentPageRadioButton.Checked Then
-                    FormatCommand.Options.Scaling.PrintRange = FormatCommand.TextAlignment.CurrentPage
+                    FormatCommand.Options.Scaling.Style = FormatCommand.TextAlignment.CurrentPage
                 ElseIf AllPagesRadioButton.Checked Then
-                    FormatCommand.Options.Scaling.PrintRange = FormatCommand.TextAlignment.AllPages
+                    FormatCommand.Options.Scaling.Style = FormatCommand.TextAlignment.AllPages
                 End If
                 PrintReport(False, Defaults.MarkupKind.None)
             End If

@@ -25,7 +25,7 @@ Partial Friend Class PrintSettingsForm
                 .FileName = StringTable.ReadString(8289)
                 If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                     fileName = .FileName
-                    FormatCommand.Options.SetValue(StringTable.ReadString(51044), fileName)
+                    FormatCommand.Options.SaveSetting(StringTable.ReadString(51044), fileName)
                 End If
             End With
         Catch ex As Exception
@@ -85,7 +85,7 @@ Partial Friend Class PrintSettingsForm
             ' Raised while the controls are filled from the stored format and lowered only after
             ' the last of them is set.
             _suppressRefresh = True
-            format = FormatCommand.Options.ElementFormats(order)
+            format = FormatCommand.Options.Entries(order)
             ' Left shows the colour group and loads its level and colour; Right checks the
             ' grayscale option; any other alignment checks monochrome.
             If format.Alignment = FormatCommand.PageAlignment.Left Then
@@ -93,8 +93,8 @@ Partial Friend Class PrintSettingsForm
                 MonochromeRadio.Checked = False
                 ColorGroupBox3.Visible = True
                 ' The integer level is converted to text implicitly.
-                ColorLevelCombo.Text = CInt(format.ColorSetting.Level)
-                ElementColorPicker.Color = format.ColorSetting.Color
+                ColorLevelCombo.Text = CInt(format.Pen.Width)
+                ElementColorPicker.Color = format.Pen.Color
                 ColorLevelCombo.Refresh()
             ElseIf format.Alignment = FormatCommand.PageAlignment.Right Then
                 AllPagesRadio.Checked = False
@@ -126,12 +126,12 @@ Partial Friend Class PrintSettingsForm
                 FormatCommand.IsUpdating = True
                 ' The font comes from the custom list only in Custom colour mode; every other mode
                 ' reads the editor list.
-                If FormatCommand.Options.PreviewSettings.ColorUsing = enColorUsing.Custom Then
+                If FormatCommand.Options.Fonts.ColorUsing = enColorUsing.Custom Then
                     fontItem =
-                    FormatCommand.Options.PreviewSettings.CustomFontItems.Font(fontName)
+                    FormatCommand.Options.Fonts.CustomFontItems.Font(fontName)
                 Else
                     fontItem =
-                    FormatCommand.Options.PreviewSettings.EditorFontItems.Font(fontName)
+                    FormatCommand.Options.Fonts.EditorFontItems.Font(fontName)
                 End If
                 With fontItem
                     Dim text As String

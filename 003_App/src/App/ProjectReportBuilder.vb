@@ -135,7 +135,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     ''' a node that was not counted and is skipped.
     ''' </summary>
     Friend Sub AccumulateLineCounts(ByVal node As System.Windows.Forms.TreeNode, ByVal nodeTag As FormatCommand.ControlProperties, ByRef lineCount As Integer)
-        If nodeTag.LineCount <> -1 Then lineCount += nodeTag.LineCount
+        If nodeTag.LineNumber <> -1 Then lineCount += nodeTag.LineNumber
         For Each subNode As TreeNode In node.Nodes
             AccumulateLineCounts(subNode, subNode.Tag, lineCount)
         Next
@@ -209,7 +209,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
             Dim createInstanceAction As Boolean = False
             FormatCommand.ActiveProjectItem = Nothing
 
-            Dim lineCount As Integer = treeNodeTag.LineCount
+            Dim lineCount As Integer = treeNodeTag.LineNumber
             FormatCommand.ProcessMessages()
             ' Until this assignment, treeNodeTag holds only its default value, so lineCount starts
             ' from that default.
@@ -256,7 +256,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                         For t As Int16 = 0 To FormatCommand.ActiveProjectItem.FileCount - 1
                             lineCount = CountLines(FormatCommand.ActiveProjectItem.FileNames(t))
                         Next
-                        treeNodeTag.LineCount = lineCount
+                        treeNodeTag.LineNumber = lineCount
                         node.Tag = treeNodeTag
                         createInstanceAction = True
                     Catch ex As Exception
@@ -266,7 +266,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                     End Try
                 Else
                     ' Uses the count stored by the counting pass; no file is read here.
-                    lineCount = treeNodeTag.LineCount
+                    lineCount = treeNodeTag.LineNumber
                     createInstanceAction = True
                 End If
 

@@ -104,7 +104,7 @@ Friend Class RenderTextBuilder
 
         _rc.StartProgress(FormatCommand.BorderSide.Lines, parser.LineCount, item.Name)
         If parser.ConvertProjectItem(item, Nothing) Then
-            Font = FormatCommand.Options.PrintPreview.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
+            Font = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
             ' Each pass handles one source line. CurrentPage is the 1-based line counter here, and
             ' PageHeight passes the same number to TryGetLineInfo.
             While FormatCommand.CurrentPage <= parser.LineCount
@@ -122,7 +122,7 @@ Friend Class RenderTextBuilder
                         .Background = bgColor
                         .Bold = bld
                     End With
-                    _FontStyle = GetStyle4(Font, FormatCommand.Options.PrintPreview.ColorMode)
+                    _FontStyle = GetStyle4(Font, FormatCommand.Options.Fonts.ColorMode)
                     ' Falls back to the Default style when none can be built for the colour mode,
                     ' so RenderText always gets a style.
                     If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
@@ -175,7 +175,7 @@ Friend Class RenderTextBuilder
                 bgColor = ""
                 ciRTF = 0
                 cRTF = ""
-                FOnt = FormatCommand.Options.PrintPreview.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
+                FOnt = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
                 ' Reads words for the line number already held in PageHeight. Unlike RenderItem,
                 ' this method never sets or advances it.
                 While parser.TryGetLineInfo(FormatCommand.PageHeight, _
@@ -185,7 +185,7 @@ Friend Class RenderTextBuilder
                         .Background = bgColor
                         .Bold = Bld
                     End With
-                    _FontStyle = GetStyle4(FOnt, FormatCommand.Options.PrintPreview.ColorMode)
+                    _FontStyle = GetStyle4(FOnt, FormatCommand.Options.Fonts.ColorMode)
                     If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
                     LastWord = RenderText(cRTF, _FontStyle)
                     Pos = Pos + 1

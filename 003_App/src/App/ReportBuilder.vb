@@ -125,24 +125,24 @@ Friend Class ReportBuilder
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Cover
 
-            If FormatCommand.Options.HeaderText.PrintTermsAndConditions And Not Trim(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile) = "" Then
-                If Not FormatCommand.StartsWithIgnoreCase(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, StringTable.ReadString(17517)) Then
-                    If FormatCommand.FileExists(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile) Then
+            If FormatCommand.Options.HeaderText.PrintTermsAndConditions And Not Trim(FormatCommand.Options.HeaderText.Title) = "" Then
+                If Not FormatCommand.StartsWithIgnoreCase(FormatCommand.Options.HeaderText.Title, StringTable.ReadString(17517)) Then
+                    If FormatCommand.FileExists(FormatCommand.Options.HeaderText.Title) Then
                         Try
-                            FileOpen(1, FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, OpenMode.Input)
-                            sText = InputString(1, FileLen(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile))
+                            FileOpen(1, FormatCommand.Options.HeaderText.Title, OpenMode.Input)
+                            sText = InputString(1, FileLen(FormatCommand.Options.HeaderText.Title))
                             FileClose(1)
                             sContent = ""
                             ' EndsWith here is case-sensitive, so an extension in other letter
                             ' case falls to the message below.
-                            If FormatCommand.Options.HeaderText.gsTermsAndConditionsFile.EndsWith(StringTable.ReadString(17528)) Then
-                                rtb.LoadFile(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, RichTextBoxStreamType.PlainText)
-                            ElseIf FormatCommand.Options.HeaderText.gsTermsAndConditionsFile.EndsWith(StringTable.ReadString(17537)) Then
-                                rtb.LoadFile(FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, RichTextBoxStreamType.RichText)
+                            If FormatCommand.Options.HeaderText.Title.EndsWith(StringTable.ReadString(17528)) Then
+                                rtb.LoadFile(FormatCommand.Options.HeaderText.Title, RichTextBoxStreamType.PlainText)
+                            ElseIf FormatCommand.Options.HeaderText.Title.EndsWith(StringTable.ReadString(17537)) Then
+                                rtb.LoadFile(FormatCommand.Options.HeaderText.Title, RichTextBoxStreamType.RichText)
                             Else
                                 ' rtb stays empty in this case, and the steps below still add a
                                 ' blank page.
-                                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17546)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
+                                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17546)), FormatCommand.Options.HeaderText.Title), "", MsgBoxStyle.Exclamation)
                             End If
 
                             ' These four need an active solution and project. A failure in any of
@@ -178,11 +178,11 @@ Friend Class ReportBuilder
                             ' stays Cover.
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Body
                         Catch ex As Exception
-                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17851)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile, ex.ToString), "", MsgBoxStyle.Exclamation)
+                            FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17851)), FormatCommand.Options.HeaderText.Title, ex.ToString), "", MsgBoxStyle.Exclamation)
                             bPrint = False
                         End Try
                     Else
-                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17860)), FormatCommand.Options.HeaderText.gsTermsAndConditionsFile), "", MsgBoxStyle.Exclamation)
+                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(17860)), FormatCommand.Options.HeaderText.Title), "", MsgBoxStyle.Exclamation)
                     End If
                 End If
             End If

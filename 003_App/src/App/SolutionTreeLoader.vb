@@ -456,15 +456,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         FormatCommand.ProcessMessages()
 
                         ' Create the new item and assign to ctlChildNode.Tag.
-                        objItem.ElementName = NamespaceCodeElement.Name
-                        objItem.ElementKindEX = NamespaceCodeElement.Kind
-                        objItem.ElementKind = System.Enum.GetName(GetType(vsCMElement), NamespaceCodeElement.Kind)
+                        objItem.Caption = NamespaceCodeElement.Name
+                        objItem.ElementKind = NamespaceCodeElement.Kind
                         objItem.Element = NamespaceCodeElement
                         objItem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                         objItem.IsCodeElement = True
                         objItem.TreeNode = Nothing
                         objItem.FileName = FormatCommand.GetProjectItemFileName(objProjectItem)
-                        objItem.ElementCategory = FormatCommand.AnchorMode.Member
+                        objItem.Mode = FormatCommand.AnchorMode.Member
                         objItem.SolutionLoading = True
                         ctlChildNode.Tag = (objItem)
 
@@ -500,15 +499,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, ClassCodeElement.Name, 0, enmState)
 
                         ' Create the new item and assign to ctlChildNode.Tag.
-                        objItem.ElementName = ClassCodeElement.Name
-                        objItem.ElementKindEX = ClassCodeElement.Kind
-                        objItem.ElementKind = System.Enum.GetName(GetType(vsCMElement), ClassCodeElement.Kind)
+                        objItem.Caption = ClassCodeElement.Name
+                        objItem.ElementKind = ClassCodeElement.Kind
                         objItem.Element = ClassCodeElement
                         objItem.IsCodeElement = True
                         objItem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                         objItem.TreeNode = Nothing
                         objItem.FileName = FormatCommand.GetProjectItemFileName(objProjectItem)
-                        objItem.ElementCategory = FormatCommand.AnchorMode.Member
+                        objItem.Mode = FormatCommand.AnchorMode.Member
                         objItem.SolutionLoading = True
                         ctlChildNode.Tag = (objItem)
 
@@ -542,15 +540,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, ModuleCodeElement.Name & StringTable.ReadString(33077), 0, enmState)
 
                         ' Create the new item and assign to ctlChildNode.Tag.
-                        objItem.ElementName = ModuleCodeElement.Name
-                        objItem.ElementKindEX = ModuleCodeElement.Kind
-                        objItem.ElementKind = System.Enum.GetName(GetType(vsCMElement), ModuleCodeElement.Kind)
+                        objItem.Caption = ModuleCodeElement.Name
+                        objItem.ElementKind = ModuleCodeElement.Kind
                         objItem.Element = ModuleCodeElement
                         objItem.IsCodeElement = True
                         objItem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                         objItem.TreeNode = Nothing
                         objItem.FileName = FormatCommand.GetProjectItemFileName(objProjectItem)
-                        objItem.ElementCategory = FormatCommand.AnchorMode.Member
+                        objItem.Mode = FormatCommand.AnchorMode.Member
                         objItem.SolutionLoading = True
                         ctlChildNode.Tag = (objItem)
 
@@ -594,16 +591,15 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, FunctionCodeElement.Name & StringTable.ReadString(38122) & functionname & StringTable.ReadString(33077), 0, enmState)
 
                         ' Create the new item and assign to ctlChildNode.Tag.
-                        objItem.ElementName = FunctionCodeElement.Name
-                        objItem.ElementKindEX = FunctionCodeElement.Kind
-                        objItem.ElementKind = System.Enum.GetName(GetType(vsCMElement), FunctionCodeElement.Kind)
-                        objItem.FunctionDeclaration = functionname
+                        objItem.Caption = FunctionCodeElement.Name
+                        objItem.ElementKind = FunctionCodeElement.Kind
+                        objItem.Signature = functionname
                         objItem.Element = FunctionCodeElement
                         objItem.IsCodeElement = True
                         objItem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                         objItem.TreeNode = Nothing
                         objItem.FileName = FormatCommand.GetProjectItemFileName(objProjectItem)
-                        objItem.ElementCategory = FormatCommand.AnchorMode.Member
+                        objItem.Mode = FormatCommand.AnchorMode.Member
                         objItem.SolutionLoading = True
                         FormatCommand.ProcessMessages()
                         ctlChildNode.Tag = (objItem)
@@ -625,15 +621,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, PropertyCodeElement.Name & StringTable.ReadString(38122) & functionname & StringTable.ReadString(33077), 0, enmState)
 
                         ' Create the new item and assign to ctlChildNode.Tag.
-                        objItem.ElementName = PropertyCodeElement.Name
-                        objItem.ElementKindEX = PropertyCodeElement.Kind
-                        objItem.ElementKind = System.Enum.GetName(GetType(vsCMElement), PropertyCodeElement.Kind)
+                        objItem.Caption = PropertyCodeElement.Name
+                        objItem.ElementKind = PropertyCodeElement.Kind
                         objItem.Element = PropertyCodeElement
                         objItem.IsCodeElement = True
                         objItem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                         objItem.TreeNode = Nothing
                         objItem.FileName = FormatCommand.GetProjectItemFileName(objProjectItem)
-                        objItem.ElementCategory = FormatCommand.AnchorMode.Member
+                        objItem.Mode = FormatCommand.AnchorMode.Member
                         objItem.SolutionLoading = True
 
                         ctlChildNode.Tag = (objItem)
@@ -675,7 +670,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         ' matching key.
         ImageIndex = -1
         'Setup the object tag in both the node and the object
-        objItem.ElementName = ElementName
+        objItem.Caption = ElementName
         objItem.IsServerItem = False
 
         'Setup the element type and icon
@@ -736,9 +731,8 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                 ' SolutionLoading False marks the item as not yet loaded.
                 objFolderNode = parent.Nodes.Add(StringTable.ReadString(10914))
                 objProjectTag = New FormatCommand.ControlProperties
-                objProjectTag.ElementName = StringTable.ReadString(38211)
-                objProjectTag.ElementKindEX = EnvDTE.vsCMElement.vsCMElementOther
-                objProjectTag.ElementKind = StringTable.ReadString(38211)
+                objProjectTag.Caption = StringTable.ReadString(38211)
+                objProjectTag.ElementKind = EnvDTE.vsCMElement.vsCMElementOther
                 objProjectTag.SolutionLoading = False
                 objProjectTag.ElementGroup = 1
                 objProjectTag.FullName = StringTable.ReadString(10914)

@@ -497,7 +497,7 @@ Namespace App
 
                         ' Foreground, Background and Bold of this item are overwritten for each
                         ' part before its style is built.
-                        objFontItem = FormatCommand.Options.PrintPreviewSettings.CurrentFontItems.Font(CType(61, enFonts))
+                        objFontItem = FormatCommand.Options.Fonts.CurrentFontItems.Font(CType(61, enFonts))
 
                         If ShouldHideOutline(mOutLine) Then
                             strPart = strLine.Replace(StringTable.ReadString(3272), "").Trim()
@@ -515,7 +515,7 @@ Namespace App
                                     .Bold = blnBold
                                 End With
 
-                                m_fnt = GetStyle4(objFontItem, FormatCommand.Options.PrintPreviewSettings.ColorMode)
+                                m_fnt = GetStyle4(objFontItem, FormatCommand.Options.Fonts.ColorMode)
                                 If m_fnt Is Nothing Then
                                     m_fnt = GetStyle3(CType(3, enFonts))
                                 End If

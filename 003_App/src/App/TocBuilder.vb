@@ -43,7 +43,7 @@ Friend Class TocBuilder
             ciParent = _tvPnode.Parent
             If ciParent IsNot Nothing Then
                 _Otlnstchd = CType(ciParent.Tag, FormatCommand.ControlProperties)
-                _ns = _Otlnstchd.OutlineEntry
+                _ns = _Otlnstchd.Node
             End If
             ' A node with no anchor of its own borrows the first anchor found depth-first in its
             ' subtree. Its link then jumps to where that descendant is printed.
@@ -60,7 +60,7 @@ Friend Class TocBuilder
                 FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(38861), _tvPnode.FullPath))
             Else
                 With _docPrint
-                    sbDspNm.Append(otcur.DisplayName)
+                    sbDspNm.Append(otcur.Caption)
                     ' Items of this kind get a line only when they have child nodes, so empty ones
                     ' leave no entry.
                     If TypeOf otcur.Element Is EnvDTE.ProjectItem AndAlso FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(12999) Then
@@ -68,7 +68,7 @@ Friend Class TocBuilder
                             Dim rt As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                      New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                             Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                            otcur.OutlineEntry = _ns.Children(ci)
+                            otcur.Node = _ns.Children(ci)
                             ' Children read OutlineEntry back from this Tag, so the Tag must be
                             ' stored before recursing.
                             _tvPnode.Tag = otcur
@@ -78,7 +78,7 @@ Friend Class TocBuilder
                                   New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
 
                         Dim _nitmPart As New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name))
-                        otcur.OutlineEntry = PD.Outlines(PD.Outlines.Add(_nitmPart))
+                        otcur.Node = PD.Outlines(PD.Outlines.Add(_nitmPart))
                         _tvPnode.Tag = otcur
                         Dim _lvlLastPage As Integer
                         ' Adds a bookmark back to the anchor that BuildToc placed at the start of
@@ -95,7 +95,7 @@ Friend Class TocBuilder
                         Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                            New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                         Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.OutlineEntry = _ns.Children(ci)
+                        otcur.Node = _ns.Children(ci)
                         _tvPnode.Tag = otcur
 
                         If Not otcur.TotalAnchor Is Nothing Then
@@ -115,7 +115,7 @@ Friend Class TocBuilder
                                 Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                                 Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                                otcur.OutlineEntry = _ns.Children(ci)
+                                otcur.Node = _ns.Children(ci)
                                 _tvPnode.Tag = otcur
                             End If
                         End If
@@ -123,7 +123,7 @@ Friend Class TocBuilder
                         Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                           New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                         Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.OutlineEntry = _ns.Children(ci)
+                        otcur.Node = _ns.Children(ci)
                         _tvPnode.Tag = otcur
 
                         If Not otcur.TotalAnchor Is Nothing Then
@@ -140,14 +140,14 @@ Friend Class TocBuilder
                         ' parent.
                         If blMustToc And TypeOf otcur.Element Is EnvDTE.CodeProperty Or blSkipfunction And TypeOf otcur.Element Is EnvDTE.CodeFunction Then
                             Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                            otcur.OutlineEntry = _ns.Children(ci)
+                            otcur.Node = _ns.Children(ci)
                             Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                             _tvPnode.Tag = otcur
                         End If
                     Else
                         Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.OutlineEntry = _ns.Children(ci)
+                        otcur.Node = _ns.Children(ci)
                         Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                   New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                         _tvPnode.Tag = otcur

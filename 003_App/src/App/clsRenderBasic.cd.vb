@@ -97,8 +97,8 @@ Friend Class RenderBasic
     Me.mIsFirst = True
 
     mContext = New FormatCommand.ExportContext()
-    mContext.LineKind = Defaults.MarkupKind.Code
-    mContext.SizeMode = FormatCommand.ImageSizeMode.Normal
+    mContext.Markup = Defaults.MarkupKind.Code
+    mContext.ImageMode = FormatCommand.ImageSizeMode.Normal
     ' With IsCollecting False, ClassEnd and MethodEnd append nothing to Collected until something
     ' sets it.
     mContext.IsCollecting = False
@@ -184,7 +184,7 @@ Friend Class RenderBasic
     FormatCommand.CurrentPage = firstLine
 
     lineText = ""
-    fontItem = FormatCommand.Options.PrintPreviewSettings.CustomFontItems.Font(CType(61, enFonts))
+    fontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(CType(61, enFonts))
 
     ' The progress range is lastLine - firstLine. If lastLine is below firstLine, the For loop
     ' runs no times.
@@ -201,7 +201,7 @@ Friend Class RenderBasic
       ' segment restarts at 0 on every line and counts the pieces the parser returns for it. The
       ' loop ends when TryGetLineInfo returns False.
       Do While parser.TryGetLineInfo(lineNumber, segment, column, lineText, lineInfo, lineComment, isContinued)
-        Me.mStyle = GetStyle4(fontItem, FormatCommand.Options.PrintPreviewSettings.ColorMode)
+        Me.mStyle = GetStyle4(fontItem, FormatCommand.Options.Fonts.ColorMode)
         If Me.mStyle Is Nothing Then
           ' Falls back to font 3 when font item 61 has no style in the current color mode.
           Me.mStyle = GetStyle3(CType(3, enFonts))
@@ -291,14 +291,14 @@ Friend Class RenderBasic
 
             Case Defaults.FontKey.ClassEnd
               If Me.mContext.IsCollecting Then
-                Me.mContext.Collected.Append(item.Text)
+                Me.mContext.Buffer.Append(item.Text)
               End If
               Call WriteHeaderLine(True)
               Call RenderLineNumber(False)
 
             Case Defaults.FontKey.MethodEnd
               If Me.mContext.IsCollecting Then
-                Me.mContext.Collected.Append(item.Text)
+                Me.mContext.Buffer.Append(item.Text)
               End If
               Call WriteHeaderLine(True)
               ' Stops at the end of a method. The remaining items of this call are not rendered
@@ -336,14 +336,14 @@ Friend Class RenderBasic
 
               Dim statementChars As Char() = lineText.ToCharArray
 
-              Me.mContext.LineKind = FormatCommand.ParseVersionKind(statementText)
+              Me.mContext.Markup = FormatCommand.ParseVersionKind(statementText)
 
               Dim subMode As Defaults.ConnectionMode = Defaults.ConnectionMode.None2
 
               Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
 
               Dim parsed As Boolean
-              parsed = Me.mDefaults.ParseTokens(statementChars, subPosition, subItems, False, Me.mContext.LineKind)
+              parsed = Me.mDefaults.ParseTokens(statementChars, subPosition, subItems, False, Me.mContext.Markup)
 
               ' parseFirst is False because the tokens were already parsed into subItems just
               ' above. The recursive call also clears subItems.
@@ -353,7 +353,7 @@ Friend Class RenderBasic
                               , subMode _
                               , False _
                               , subItems _
-                              , Me.mContext.LineKind _
+                              , Me.mContext.Markup _
                               , isVisible)
 
               ' Skips the statement plus one character for the terminator, so the next ReadUntil
@@ -364,7 +364,7 @@ Friend Class RenderBasic
               ' restored only after the closing tokens. Any new exit path in between has to
               ' restore them as well.
               Dim savedKind As Defaults.MarkupKind = FormatCommand.ExportOptions
-              FormatCommand.ExportOptions = Me.mContext.LineKind
+              FormatCommand.ExportOptions = Me.mContext.Markup
 
               Dim savedDrawLines As Boolean = Me.mRenderSource.DrawConnectingLines
               Me.mRenderSource.DrawConnectingLines = False
@@ -572,8 +572,8 @@ Friend Class RenderBasic
               conditionText = item.Text
               Dim conditionMode As Defaults.ConnectionMode = Defaults.ConnectionMode.None2
 
-              Me.mContext.LineKind = FormatCommand.ParseVersionKind(conditionKey)
-              FormatCommand.ExportOptions = Me.mContext.LineKind
+              Me.mContext.Markup = FormatCommand.ParseVersionKind(conditionKey)
+              FormatCommand.ExportOptions = Me.mContext.Markup
 
               Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
 
@@ -584,8 +584,8 @@ Friend Class RenderBasic
               ' back.
               Do While conditionPosition < conditionChars.Length
                 Dim conditionParsed As Boolean
-                conditionParsed = Me.mDefaults.ParseTokens(conditionChars, conditionPosition, conditionItems, False, Me.mContext.LineKind)
-                Call RenderLine(conditionChars, conditionPosition, conditionResult, conditionMode, False, conditionItems, Me.mContext.LineKind, isVisible)
+                conditionParsed = Me.mDefaults.ParseTokens(conditionChars, conditionPosition, conditionItems, False, Me.mContext.Markup)
+                Call RenderLine(conditionChars, conditionPosition, conditionResult, conditionMode, False, conditionItems, Me.mContext.Markup, isVisible)
               Loop
 
               Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2

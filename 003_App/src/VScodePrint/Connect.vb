@@ -193,9 +193,9 @@ Public Class Connect
         ' key or any other result code leaves printing off.
         FormatCommand.IsPrintSupported = False
 
-        sProduct = Trim(FormatCommand.Options.Shading.ProductName)
-        sKey = Trim(FormatCommand.Options.Shading.LicenseKey)
-        sNetworkKey = Trim(FormatCommand.Options.Shading.NetworkKey)
+        sProduct = Trim(FormatCommand.Options.Shading.User)
+        sKey = Trim(FormatCommand.Options.Shading.Key)
+        sNetworkKey = Trim(FormatCommand.Options.Shading.UpgradeCode)
 
         Dim NetworkPermission As ValidationConstants.ResultCode
 

@@ -60,14 +60,15 @@ Public Class Tools
     End Function
 
     ''' <summary>
-    ''' Only ";" separates declarations, since line breaks just become spaces. For example,
-    ''' "color:red;" + vbCrLf + " font-weight:bold" becomes "color:red; font-weight:bold;".
+    ''' A line break separates declarations as ";" does, so the one-per-line text of NiceStyle comes
+    ''' back whole. For example, "color:red;" + vbCrLf + " font-weight:bold" becomes
+    ''' "color:red; font-weight:bold;".
     ''' </summary>
     Public Shared Function ProperStyle(ByVal nice As String) As String
         If nice Is Nothing Then Return Nothing
 
-        nice = nice.Replace(ChrW(13), " "c)
-        nice = nice.Replace(ChrW(10), " "c)
+        nice = nice.Replace(ChrW(13), ";"c)
+        nice = nice.Replace(ChrW(10), ";"c)
 
         Dim niceStyles() As String = nice.Split(New Char() {";"c})
 

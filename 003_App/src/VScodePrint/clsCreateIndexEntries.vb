@@ -258,7 +258,7 @@ Namespace App
                     .HeadingStyle.FontSize = (InIndexEntryStyle.FontSize + 4)
                     .HeadingStyle.FontBold = True
 
-                    If FormatCommand.Options.PrintPreviewSettings.ColorMode Then
+                    If FormatCommand.Options.Fonts.ColorMode Then
                         .HeadingStyle.TextColor = System.Drawing.Color.DarkBlue
                     Else
                         .HeadingStyle.TextColor = System.Drawing.Color.Black

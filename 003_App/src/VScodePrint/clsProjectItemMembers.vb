@@ -150,7 +150,7 @@ Public Class clsProjectItemMembers
                                 clsMem.intEndLine = objCodeNamespace.EndPoint.Line
                                 clsMem.intCodeElementKind = objCodeNamespace.Kind
                                 objProject = FormatCommand.GetContainingProject(objCodeNamespace.ProjectItem)
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = objCodeNamespace
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeNamespace.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeNamespace.ProjectItem.Name
@@ -220,7 +220,7 @@ Public Class clsProjectItemMembers
                                 clsMem.intEndLine = objCodeClass.EndPoint.Line
                                 clsMem.intCodeElementKind = objCodeClass.Kind
                                 objProject = FormatCommand.GetContainingProject(objCodeClass.ProjectItem)
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = objCodeClass
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeClass.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeClass.ProjectItem.Name
@@ -246,7 +246,7 @@ Public Class clsProjectItemMembers
                                 clsMem.intEndLine = objCodeStruct.EndPoint.Line
                                 clsMem.intCodeElementKind = objCodeStruct.Kind
                                 objProject = FormatCommand.GetContainingProject(objCodeStruct.ProjectItem)
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = objCodeStruct
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeStruct.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeStruct.ProjectItem.Name
@@ -273,7 +273,7 @@ Public Class clsProjectItemMembers
                                 clsMem.intEndLine = objCodeInterface.EndPoint.Line
                                 clsMem.intCodeElementKind = objCodeInterface.Kind
                                 objProject = FormatCommand.GetContainingProject(objCodeInterface.ProjectItem)
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = objCodeInterface
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeInterface.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeInterface.ProjectItem.Name
@@ -295,7 +295,7 @@ Public Class clsProjectItemMembers
                                 clsMem.intEndLine = varDelegate.EndPoint.Line
                                 clsMem.intCodeElementKind = varDelegate.Kind
                                 objProject = FormatCommand.GetContainingProject(varDelegate.ProjectItem)
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = varDelegate
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(varDelegate.ProjectItem).Name
                                 clsMem.strDocumentName = varDelegate.ProjectItem.Name
@@ -349,7 +349,7 @@ Public Class clsProjectItemMembers
                                 clsMem.intStartTextBodyPos = intPtTextBody
                                 clsMem.intCodeElementKind = objCodeFunc.Kind
                                 objProject = FormatCommand.GetContainingProject(objCodeFunc.ProjectItem)
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = objCodeFunc
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeFunc.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeFunc.ProjectItem.Name
@@ -398,7 +398,7 @@ Public Class clsProjectItemMembers
                                 Catch ex As Exception
                                     strWorkProjItmName = ""
                                 End Try
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = objCodeProp
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeProp.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeProp.ProjectItem.Name
@@ -440,7 +440,7 @@ Public Class clsProjectItemMembers
                                 Catch ex As Exception
                                     strWorkProjItmName = ""
                                 End Try
-                                clsMem.strProjectItemPath = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
+                                clsMem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
                                 clsMem.objCodeElement = objCodeElement
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeElement.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeElement.ProjectItem.Name
@@ -594,8 +594,8 @@ Public Class clsProjectItemMembers
                                                     ByVal objCode As FormatCommand.ControlProperties, _
                                                     ByRef rowCounter As Integer)
         Dim objCode2 As FormatCommand.ControlProperties
-        If Not objCode.intStartLine = -1 Then
-            rowCounter += objCode.intStartLine
+        If Not objCode.LineNumber = -1 Then
+            rowCounter += objCode.LineNumber
         End If
         Dim objTreeNode2 As TreeNode
         For Each objTreeNode2 In objTreeNode.Nodes

@@ -9,6 +9,8 @@ Public Class CopierPreferencesDialog
     Public Sub New(ByVal preferences As clsPreferences)
         Dim ignore As LinkLabel.Link
 
+        InitializeComponent()
+
         ' Each link covers a character range (start, length) of the label text, so the ranges must
         ' match that text. The data must stay a String, because the click handler casts it to one.
         ignore = copierUrlLink.Links.Add(46, 5, App.StringTable.ReadString(79990))
