@@ -131,5 +131,17 @@ Partial Class CodeElementPrinter
             Me.Logger.UpdateProgress(FormatCommand.BorderSide.Projects, Me._operationCount, "")
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Adds the number of items in items, and in all their sub-items, to count and returns it.
+    ''' </summary>
+    Private Function CountProjectItems(ByVal items As ProjectItems, ByVal count As Integer) As Integer
+        If items Is Nothing Then Return count
+        For Each item As ProjectItem In items
+            count += 1
+            count = CountProjectItems(item.ProjectItems, count)
+        Next
+        Return count
+    End Function
 End Class
 End Namespace

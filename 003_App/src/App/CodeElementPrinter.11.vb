@@ -642,5 +642,15 @@ Partial Friend Class CodeElementPrinter
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' The first of elements whose lines include line, or Nothing when none does.
+    ''' </summary>
+    Private Function FindElementAtLine(ByVal elements As CodeElements, ByVal line As Integer) As CodeElement
+        For Each element As CodeElement In elements
+            If element.StartPoint.Line <= line And element.EndPoint.Line >= line Then Return element
+        Next
+        Return Nothing
+    End Function
+
 End Class
 End Namespace

@@ -176,7 +176,7 @@ Namespace App
                         ' This loop ends only when RenderChars moves lLineStart to the end of
                         ' lChars, because nothing else in the body changes it.
                         Do While lLineStart < lChars.Length
-                            _appendixWriter.RenderChars(lChars, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions)
+                            _appendixWriter.RenderLine(lChars, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions)
 
                             ' Show feed back
                             If lLineStart Mod 50 = 0 Then ' Mỗi 50 dòng mới show thông tin progess ra để tăng hiệu suất.

@@ -208,7 +208,7 @@ Namespace App
                     ' loop to end.
                     While bufferIndex < s.Length
 
-                        oStarFormatter1.StarProcessLine(s, bufferIndex, sTextOfRegion, connectionMode, True, m_buffer, selectedView, True)
+                        oStarFormatter1.RenderLine(s, bufferIndex, sTextOfRegion, connectionMode, True, m_buffer, selectedView, True)
 
                     End While
 

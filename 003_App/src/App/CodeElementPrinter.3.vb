@@ -240,6 +240,34 @@ Partial Friend Class CodeElementPrinter
     End Sub
 
     ''' <summary>
+    ''' The licence check of this class, in the shape of AboutForm.DecodeSerialNumber: the name and
+    ''' serial go through LicenseValidator2 (SaveSetting), and its status is returned only when the
+    ''' name is not a filtered one and the serial's version part matches this version. Otherwise 0.
+    ''' </summary>
+    Private Function ValidateLicense(ByVal userName As String, ByVal serialNumber As String) As ValidationConstants.ResultCode
+        Dim nameMatches As Boolean = False
+        Dim filters() As String = FormatCommand.GetDefaultFilters()
+        Dim parts() As String
+        Dim major As Integer
+        Dim minor As Integer
+        _licenseState = 0
+        SaveSetting(userName, serialNumber)
+        For i As Integer = 0 To filters.Length - 1
+            If AesDecryptor.DecryptString(filters(i), FormatCommand.KeyBytes, FormatCommand.CipherSalt, FormatCommand.CipherVector) = userName Then nameMatches = True
+        Next
+        If nameMatches Then Return 0
+        If serialNumber Is Nothing Then Return 0
+        parts = serialNumber.Split("-"c)
+        If parts.Length <> 5 OrElse parts(2).Length <> 4 Then Return 0
+        major = CInt(Integer.Parse(parts(2).Substring(0, 2), System.Globalization.NumberStyles.HexNumber) / 8)
+        minor = CInt(Integer.Parse(parts(2).Substring(2), System.Globalization.NumberStyles.HexNumber) / 8)
+        If major = My.Application.Info.Version.Major And minor = My.Application.Info.Version.Minor Then
+            Return _licenseState
+        End If
+        Return 0
+    End Function
+
+    ''' <summary>
     ''' Counts recursively into enabledCount, so the caller must set it to zero first. Every node
     ''' logs an Enter2 entry.
     ''' </summary>
@@ -282,6 +310,21 @@ Partial Friend Class CodeElementPrinter
     ''' </summary>
     Private Sub SetScale(ByRef value As System.Int16) Handles Registration.VersionChanged
         _scale = value
+    End Sub
+
+    ''' <summary>
+    ''' Closes the progress and preview windows this class created; repeat calls do nothing.
+    ''' </summary>
+    Private Sub ReleaseResources(ByVal disposing As Boolean)
+        If Not _isDisposed Then
+            If disposing Then
+                If Logger IsNot Nothing Then Logger.Dispose()
+                Logger = Nothing
+                If Preview IsNot Nothing Then Preview.Dispose()
+                Preview = Nothing
+            End If
+        End If
+        _isDisposed = True
     End Sub
 
     Friend Sub Dispose() Implements IDisposable.Dispose

@@ -142,6 +142,34 @@ Partial Friend Class CodeElementPrinter
         Return rvalue
     End Function
 
+    ''' <summary>
+    ''' Tells the render source whether the outline at the current line is a closed one.
+    ''' </summary>
+    Private Sub UpdateClosedOutline()
+        _renderSource.isClosedOutline = IsOutlineCollapsed()
+    End Sub
+
+    ''' <summary>
+    ''' Fills outlines, in place, with the document's folding regions keyed by start line: every
+    ''' region when outlining is printed, only the collapsed ones otherwise. The renderers hold this
+    ''' same list, so it is cleared and refilled rather than replaced. A document that is not open
+    ''' has no regions.
+    ''' </summary>
+    Private Sub LoadOutlines(ByVal document As EnvDTE.Document, ByVal outlines As SortedList)
+        Dim reader As New BelveNex.Outlines.Outlines
+        Dim regions As SortedList
+        outlines.Clear()
+        If document Is Nothing Then Return
+        If FormatCommand.UseOutlining Then
+            regions = reader.GetOutlinedRegions(document.FullName, FormatCommand.Dte)
+        Else
+            regions = reader.GetCollapsedRegions(document.FullName, FormatCommand.Dte)
+        End If
+        For i As Integer = 0 To regions.Count - 1
+            outlines.Add(regions.GetKey(i), regions.GetByIndex(i))
+        Next
+    End Sub
+
     Private Function TryMatchSection(ByVal title As String, ByVal TokenLine As String, ByRef tokenTpye As ValidationConstants.ResultCode) As Boolean
         Dim dblTokenLine As Long
         Dim i As Integer

@@ -332,5 +332,29 @@ Partial Friend Class CodeElementPrinter
 
 	End Function
 
+	''' <summary>
+	''' The code elements that enclose the caret of the active document, one per kind, keyed by
+	''' the StringTable entries the callers look up: namespace, class, module, function and
+	''' property. A kind with no enclosing element is left out.
+	''' </summary>
+	Private Function CollectElementsAtSelection() As Collection
+		Dim elements As New Collection
+		Dim document As Document = FormatCommand.Dte.ActiveDocument
+		Dim point As TextPoint = CType(document.Selection, TextSelection).ActivePoint
+		Dim kinds() As vsCMElement = {vsCMElement.vsCMElementNamespace, vsCMElement.vsCMElementClass, _
+		  vsCMElement.vsCMElementModule, vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty}
+		Dim keys() As String = {StringTable.ReadString(9981), StringTable.ReadString(9539), _
+		  StringTable.ReadString(9572), StringTable.ReadString(10282), StringTable.ReadString(10321)}
+		For i As Integer = 0 To kinds.Length - 1
+			Try
+				Dim element As CodeElement = document.ProjectItem.FileCodeModel.CodeElementFromPoint(point, kinds(i))
+				If element IsNot Nothing Then elements.Add(element, keys(i))
+			Catch
+				' CodeElementFromPoint throws when no element of this kind encloses the point.
+			End Try
+		Next
+		Return elements
+	End Function
+
 End Class
 End Namespace

@@ -151,7 +151,7 @@ Partial Friend Class CodeElementPrinter
                     nMinIndent = 0
                 Else
                     If FormatCommand.UseOutlining = True Then
-                        _lineTokens.MinimumIndent = nMinIndent
+                        _lineTokens.OffsetX = nMinIndent
                     End If
                 End If
 
@@ -182,7 +182,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderWithOutline( _
+                        _appendixWriter.RenderProjectItem( _
                                         FormatCommand.ActiveProjectItem, _
                                         chSource, _
                                         sLineNumbers, oConnectionMode, True, aSubNodes, _
@@ -218,7 +218,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderWithOutline(FormatCommand.ActiveProjectItem, _
+                        _appendixWriter.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                chSource, _
                                sLineNumbers, oConnectionMode, True, aSubNodes, _
                                Defaults.MarkupKind.Xaml, _
@@ -253,7 +253,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderWithOutline(FormatCommand.ActiveProjectItem, _
+                        _appendixWriter.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                                                                         chSource, _
                                                                                         sLineNumbers, _
                                                                                         oConnectionMode, _
@@ -292,7 +292,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _chunkRenderer.RenderOutlinedRules(FormatCommand.ActiveProjectItem, _
+                        _chunkRenderer.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                                                                                         _lineTokens, _
                                                                                         nStartingLineNumber, _
@@ -305,7 +305,7 @@ Partial Friend Class CodeElementPrinter
 
                         For chSource = 0 To pchSourceArray.Length
 
-                            _chunkRenderer.RenderLine( _
+                            _chunkRenderer.RenderTokens( _
                                 pchSourceArray, _
                                 chSource, _
                                 aCSSNodes, _
@@ -320,7 +320,7 @@ Partial Friend Class CodeElementPrinter
                     ' Plain text is written line by line with no collapsing. PageHeight still
                     ' advances once per line so numbering stays aligned.
                     For nTextIndex As Integer = 0 To sLines.Length - 1
-                        _closingWriter.RenderLine(sLines(nTextIndex), False, _lineTokens)
+                        _closingWriter.RenderPage(sLines(nTextIndex), False, _lineTokens)
                         FormatCommand.PageHeight += 1
                     Next
 
@@ -395,7 +395,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
 
-                            _configurationStore.RenderLine(Defaults.MarkupKind.Cpp, _
+                            _configurationStore.EmitLine(Defaults.MarkupKind.Cpp, _
                                                                  FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -412,7 +412,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndentSize
 
-                            _anchorMap.RenderLine(Defaults.MarkupKind.Opening, _
+                            _anchorMap.EmitLine(Defaults.MarkupKind.Opening, _
                                                                  FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -427,7 +427,7 @@ Partial Friend Class CodeElementPrinter
 
                         Else
                             'Just write out the text.
-                            _closingWriter.RenderLine(sSourceCode, False, _lineTokens)
+                            _closingWriter.RenderPage(sSourceCode, False, _lineTokens)
                         End If
 
                         ' _outline is cleared whenever no outline is indexed at the current

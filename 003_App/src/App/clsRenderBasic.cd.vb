@@ -255,7 +255,7 @@ Friend Class RenderBasic
       ' The Select Case has no cases, so only the effects of ParseTokens on position and items
       ' matter. Its result is ignored.
       If parseFirst = True Then
-        Select Case mDefaults.ParseTokens(chars _
+        Select Case mDefaults.ParseLine(chars _
                                           , position _
                                           , items _
                                           , True _
@@ -287,7 +287,7 @@ Friend Class RenderBasic
 
           item = items(index)
 
-          Select Case item.ItemKind
+          Select Case item.Style
 
             Case Defaults.FontKey.ClassEnd
               If Me.mContext.IsCollecting Then
@@ -340,10 +340,10 @@ Friend Class RenderBasic
 
               Dim subMode As Defaults.ConnectionMode = Defaults.ConnectionMode.None2
 
-              Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
+              Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
 
               Dim parsed As Boolean
-              parsed = Me.mDefaults.ParseTokens(statementChars, subPosition, subItems, False, Me.mContext.Markup)
+              parsed = Me.mDefaults.ParseLine(statementChars, subPosition, subItems, False, Me.mContext.Markup)
 
               ' parseFirst is False because the tokens were already parsed into subItems just
               ' above. The recursive call also clears subItems.
@@ -455,10 +455,10 @@ Friend Class RenderBasic
               rendered = RenderText(StringTable.ReadString(110), Me.mStyle)
 
               Me.mRenderSource.DrawConnectingLines = savedDrawLines
-              Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
+              Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
               FormatCommand.ExportOptions = savedKind
 
-              Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
+              Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
 
             Case Defaults.FontKey.BlockComment
               Dim commentText As String = ""
@@ -560,7 +560,7 @@ Friend Class RenderBasic
               rendered = RenderText(StringTable.ReadString(71220), Me.mStyle)
               Me.mRenderSource.DrawConnectingLines = savedCommentDrawLines
 
-              Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
+              Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
 
             Case Defaults.FontKey.IfStatement
               Dim conditionKey As String = ""
@@ -575,7 +575,7 @@ Friend Class RenderBasic
               Me.mContext.Markup = FormatCommand.ParseVersionKind(conditionKey)
               FormatCommand.ExportOptions = Me.mContext.Markup
 
-              Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
+              Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
 
               Dim conditionChars As Char() = conditionText.ToCharArray
 
@@ -584,11 +584,11 @@ Friend Class RenderBasic
               ' back.
               Do While conditionPosition < conditionChars.Length
                 Dim conditionParsed As Boolean
-                conditionParsed = Me.mDefaults.ParseTokens(conditionChars, conditionPosition, conditionItems, False, Me.mContext.Markup)
+                conditionParsed = Me.mDefaults.ParseLine(conditionChars, conditionPosition, conditionItems, False, Me.mContext.Markup)
                 Call RenderLine(conditionChars, conditionPosition, conditionResult, conditionMode, False, conditionItems, Me.mContext.Markup, isVisible)
               Loop
 
-              Me.mDefaults.CurrentMode = Defaults.ConnectionMode.None2
+              Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
 
             Case Defaults.FontKey.IfEnd
               Me.mStyle = FindStyle(Defaults.FontKey.CommentDelimiter, lineKind)
@@ -633,7 +633,7 @@ Friend Class RenderBasic
             Case Else
               ' The item kind itself is the style key. A kind without a rule gets the default rule
               ' from Find.
-              Me.mStyle = FindStyle(item.ItemKind, lineKind)
+              Me.mStyle = FindStyle(item.Style, lineKind)
               rendered = RenderText(item.Text, mStyle)
           End Select
 

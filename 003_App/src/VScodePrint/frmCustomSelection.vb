@@ -159,6 +159,30 @@ Partial Public Class frmCustomSelection
         WaitLabel.Refresh()
     End Sub
 
+    ''' <summary>
+    ''' Takes the solution, project, project-item and code-model event objects from the host and
+    ''' attaches the handlers above to them by signature. Runs once per form.
+    ''' </summary>
+    Private Sub InitializeActions()
+        Dim objEvents As EnvDTE80.Events2 = CType(App.FormatCommand.Dte.Events, EnvDTE80.Events2)
+        m_SolutionEvents = objEvents.SolutionEvents
+        m_ProjectsEvents = objEvents.ProjectsEvents
+        m_ProjectItemsEvents = objEvents.ProjectItemsEvents
+        m_CodeModelEvents = objEvents.CodeModelEvents
+        AddHandler m_SolutionEvents.AfterClosing, AddressOf OnSolutionClosed
+        AddHandler m_ProjectsEvents.ItemAdded, AddressOf OnSolutionCreated
+        AddHandler m_ProjectsEvents.ItemRenamed, AddressOf OnSolutionOpened
+        AddHandler m_ProjectsEvents.ItemRemoved, AddressOf OnProjectRemoved
+        AddHandler m_ProjectItemsEvents.ItemAdded, AddressOf OnProjectItemAdded
+        AddHandler m_ProjectItemsEvents.ItemRemoved, AddressOf OnProjectItemOpened
+        AddHandler m_ProjectItemsEvents.ItemRenamed, AddressOf OnProjectItemRenamed
+        AddHandler m_ProjectItemsEvents.ItemRenamed, AddressOf OnProjectItemRemoved
+        AddHandler m_CodeModelEvents.ElementAdded, AddressOf OnCodeModelElementAdded
+        AddHandler m_CodeModelEvents.ElementChanged, AddressOf OnCodeModelElementChanged
+        AddHandler m_CodeModelEvents.ElementDeleted, AddressOf OnCodeModelElementRemoved
+        fblnInitialized = True
+    End Sub
+
 #End Region
 
 
