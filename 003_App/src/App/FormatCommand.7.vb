@@ -677,11 +677,35 @@ Partial Module FormatCommand
     End Structure
 
     Friend Structure CollapseOptions
+        ''' <summary>The scope a menu button sets (AddInCommandBars.SetPrintWhat).</summary>
         Friend PrintWhat As FormatCommand.PrintTag
-        Friend PrintTarget As FormatCommand.PrintTag
-        Friend PrintMode As FormatCommand.PrintTag
+        ''' <summary>What a run produces (Print, Outline, Summary).</summary>
         Friend Mode As FormatCommand.PrintTag
-        Friend CurrentMode As FormatCommand.CommandMode
+
+        ''' <summary>The scope the print run reads: the one the button set.</summary>
+        Friend ReadOnly Property PrintTarget() As FormatCommand.PrintTag
+            Get
+                Return PrintWhat
+            End Get
+        End Property
+
+        Friend ReadOnly Property PrintMode() As FormatCommand.PrintTag
+            Get
+                Return Mode
+            End Get
+        End Property
+
+        ''' <summary>The scope the smart-format run reads: the button's solution, project or item.</summary>
+        Friend ReadOnly Property CurrentMode() As FormatCommand.CommandMode
+            Get
+                Select Case PrintWhat
+                    Case PrintTag.CurrentSolution : Return CommandMode.Project
+                    Case PrintTag.CurrentProject : Return CommandMode.Document
+                    Case PrintTag.CurrentProjectItem : Return CommandMode.Text
+                End Select
+                Return CommandMode.Disabled
+            End Get
+        End Property
         Friend SummaryMode As FormatCommand.ContentAlignment2
         Friend ReportLayout As FormatCommand.ContentAlignment2
         Friend RootMarker As FormatCommand.ContentAlignment2
