@@ -15,7 +15,7 @@ export MONO_IOMAP=all
 dotnet build VScodePrint.sln -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 xml=$(mktemp)
-xvfb-run -a mono "$runner" tests/bin/Debug/VScodePrint.Tests.dll -noshadow -xml "$xml"
+xvfb-run -a mono "$runner" tests/bin/Debug/VScodePrint.Tests.dll -noshadow -parallel none -xml "$xml"
 rc=$?
 total=$(grep -o 'total="[0-9]*"' "$xml" | head -1 | grep -o '[0-9]*')
 failed=$(grep -o 'failed="[0-9]*"' "$xml" | head -1 | grep -o '[0-9]*')

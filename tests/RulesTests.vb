@@ -1,0 +1,69 @@
+' Rules of the add-in that run without its start-up (FormatCommand cannot initialise here: README).
+Public Class RulesTests
+
+    Private Shared Function Nodes(ParamArray titles() As String) As ArrayList
+        Dim list As New ArrayList
+        For Each t In titles
+            list.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Other, t, False, False))
+        Next
+        Return list
+    End Function
+
+    Private Shared Function Decide(options As RenderOptions) As String
+        If options Is Nothing Then Return "none"
+        Return If(options.IsLocked, "open", If(options.UseCache, "both", If(options.IsReadOnly, "close", "?"))) & options.Timeout & "/" & options.MaxItems
+    End Function
+
+    <Fact>
+    Public Sub ConnectionAnalyserOpensAndClosesBlocksByKeywordOrBrace()
+        Dim analyser As New ConnectionAnalyser()
+        Dim vb = Function(line As String) Decide(analyser.ParseConnection(New SortedList, 1, line, New ArrayList, False, False, False))
+        Assert.Equal("open0/1", vb("Public Shared Function F(x As Integer) As Integer"))
+        Assert.Equal("open0/1", vb("If x > 1 Then ' a comment"))
+        Assert.Equal("none", vb("If x > 1 Then y = 2"))
+        Assert.Equal("both-1/1", vb("ElseIf x = 0 Then"))
+        Assert.Equal("close-1/0", vb("End If"))
+        Assert.Equal("none", vb("MustOverride Sub G()"))
+        Assert.Equal("none", vb("x = ""If"" ' End If"))
+
+        Dim c = Function(nodes As ArrayList, inComment As Boolean) Decide(analyser.ParseTokens(Defaults.MarkupKind.CSharp, nodes, 0, 0, inComment))
+        Assert.Equal("open0/1", c(Nodes("if", "(", "x", ")", "{"), False))
+        Assert.Equal("both-1/1", c(Nodes("}", "else", "{"), False))
+        Assert.Equal("close-1/0", c(Nodes("}"), False))
+        Assert.Equal("none", c(Nodes("{", "x", "}"), False))
+        Assert.Equal("none", c(Nodes("{"), True))
+
+        Dim items = Nodes(" ", "  ", "End", " ")
+        ConnectionAnalyser.SkipWhitespace(items)
+        Assert.Equal(2, items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub LicenceKeysOfTheWrongShapeOrMadeUpAreRefused()
+        Dim sep = StringTable.ReadString(20587) ' the key's segment separator (hidden)
+        Dim madeUp = String.Join(sep, {"12AB", "34CD", "1028", "56EF", "789A"})
+        Dim validator As New LicenseValidator()
+        Assert.False(validator.CheckLicense("12AB-34CD", "user"))
+        Assert.False(validator.CheckLicense(madeUp, "user"))
+
+        Dim raised As New List(Of String)
+        Dim registration As New LicenseValidator2()
+        AddHandler registration.UserChanged, Sub(ByRef u As String) raised.Add("user")
+        AddHandler registration.ProductCodeChanged, Sub(ByRef c As ValidationConstants.ResultCode) raised.Add(c.ToString())
+        registration.ValidateKey("user", "not a key")
+        registration.ValidateKey("user", madeUp)
+        Assert.Empty(raised)
+    End Sub
+
+    <Fact>
+    Public Sub MailFieldsAreUrlEncodedWithTwoHexDigitsAndQuotesDropped()
+        Using mail As New SendMailForm(), report As New MessageComposer.MessageForm()
+            For Each encode In {New Func(Of String, String)(AddressOf mail.UrlEncode), AddressOf report.UrlEncodeField}
+                Assert.Equal("a%20b%40c%2Ed%09e", encode("  a b@c.d" & vbTab & "e "))
+                Assert.Equal("say%3Fhi", encode("say?""hi"""))
+                Assert.Equal("%" & Hex(Asc("é"c)), encode("é"))
+            Next
+        End Using
+    End Sub
+
+End Class
