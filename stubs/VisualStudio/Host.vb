@@ -54,6 +54,7 @@ Public Class MainWindow
         Catch ex As Exception
             Dim inner As Exception = If(TypeOf ex Is Reflection.TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
             Log(name & " threw " & inner.GetType().FullName & ": " & inner.Message)
+            If inner.InnerException IsNot Nothing Then Log("  because " & inner.InnerException.GetType().FullName & ": " & inner.InnerException.Message)
             Return Nothing
         End Try
     End Function
