@@ -193,7 +193,7 @@ Friend Class AboutForm
         Me.TranslationCreditsLink.Visible = False
     End Sub
 
-    Private Sub picFormTitle_MouseDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs)
+    Private Sub picFormTitle_MouseDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles FormTitle2.MouseDown
         MovePicture(Me.FormTitle2, eventArgs)
     End Sub
 

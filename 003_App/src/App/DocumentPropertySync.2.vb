@@ -81,6 +81,7 @@ Partial Friend Class DocumentPropertySync
                 ClearReadOnly(FormatCommand.GetAssemblyRelativePath())
                 ClearReadOnly(strSettingsFile)
                 FormatCommand.CopyFile(FormatCommand.GetAssemblyRelativePath(), strSettingsFile)
+                FormatCommand.PageDocument = New System.Xml.XmlDocument
                 FormatCommand.PageDocument.Load(strSettingsFile)
             End If
 

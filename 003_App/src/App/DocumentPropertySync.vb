@@ -195,6 +195,7 @@ Partial Friend Class DocumentPropertySync
                 ClearReadOnly(GetAssemblyRelativePath())
                 ClearReadOnly(configFile)
                 CopyFile(GetAssemblyRelativePath, configFile)
+                PageDocument = New System.Xml.XmlDocument
                 PageDocument.Load(configFile)
             End If
 

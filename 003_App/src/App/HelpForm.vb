@@ -7,8 +7,7 @@ Friend Class HelpForm
 	Friend Sub ShowHelpTopic(Optional ByVal Nav As HelpNavigator = HelpNavigator.TableOfContents, Optional ByVal nTopic As Integer = 1)
         Dim sPath As String
 
-		' No separator is added, so GetAssemblyDirectory must return a path ending in one.
-		sPath = FormatCommand.GetAssemblyDirectory() & "Help/BelveNexHelp.CHM"
+		sPath = System.IO.Path.Combine(FormatCommand.GetAssemblyDirectory(), "Help/BelveNexHelp.CHM")
 
 		System.Windows.Forms.Help.ShowHelp(Me, sPath, Nav)
 

@@ -240,7 +240,7 @@ Namespace App
 			
 		End Sub
 		
-		Private Sub picFormtitle_MouseDown(ByVal ctrl As System.Windows.Forms.Control, ByVal e As System.Windows.Forms.MouseEventArgs)
+		Private Sub picFormtitle_MouseDown(ByVal ctrl As System.Windows.Forms.Control, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitlePicture.MouseDown
 			
             If e.Button = System.Windows.Forms.MouseButtons.Left Then
                 ' Capture is released so the window manager can take the mouse. Sending

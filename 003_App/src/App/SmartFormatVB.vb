@@ -241,9 +241,6 @@ Namespace App
                                 End If
 
                                 ProcessMessages()
-                                If Not wasOpen Then
-                                    If Not itemWindow Is Nothing Then itemWindow.Close(EnvDTE.vsSaveChanges.vsSaveChangesNo)
-                                End If
                             Catch ex As Exception
                             Finally
                                 If Not wasOpen Then

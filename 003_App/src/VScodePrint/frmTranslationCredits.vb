@@ -23,7 +23,7 @@ Public Class frmTranslationCredits
         MoveForm(Me, e)
     End Sub
 
-    Private Sub picIcon_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub picIcon_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitlePictureBox.MouseDown
         MoveForm(FormTitlePictureBox, e)
     End Sub
 
