@@ -1,17 +1,28 @@
 ' Stand-in of the add-in's host, written from the add-in's calls (inventory host-api.md), not from the host's code.
 
-' The automation root: DTE2 with Version, Events and Solution, and the service provider that answers the solution
-' service. Members nothing reaches throw NotImplementedException.
+' The automation root: DTE2 with Version, Events, Solution, Commands, the open documents and their windows, the status
+' bar, options pages and source control, and the service provider that answers the solution service. Members nothing reaches throw NotImplementedException.
 Public Class HostDte
     Implements DTE2, Microsoft.VisualStudio.OLE.Interop.IServiceProvider
 
     Private ReadOnly _events As New HostEvents()
+    Private ReadOnly _commands As New HostCommands()
+    Friend ReadOnly OpenDocuments As New HostDocuments()
+    Private ReadOnly _windows As New HostWindows(OpenDocuments)
+    Friend ReadOnly Status As New HostStatusBar()
+    Private ReadOnly _sourceControl As New HostSourceControl()
+    ' The options pages the host has, by category and page, with their values at the host's defaults.
+    Private ReadOnly _options As New Dictionary(Of String, HostProperties)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly _solution As HostSolution
     Private _hierarchy As SolutionHierarchy
 
     ' Opens the solution file as the host opens it at start.
     Public Sub New(solutionFile As String)
         _solution = New HostSolution(Me, solutionFile)
+        For Each page As String In {"Basic", "CSharp", "PlainText", "AllLanguages"}
+            _options.Add("TextEditor|" & page, New HostProperties(Me, New Dictionary(Of String, Object) From {{"TabSize", 4}, {"IndentSize", 4}, {"InsertTabs", False}, {"IndentStyle", 2}}))
+        Next
+        _options.Add("FontsAndColors|TextEditor", New HostProperties(Me, New Dictionary(Of String, Object) From {{"FontFamily", "Consolas"}, {"FontSize", CShort(10)}}))
     End Sub
 
     Public ReadOnly Property Version As String Implements DTE2.Version, EnvDTE.DTE.Version
@@ -83,7 +94,7 @@ Public Class HostDte
     End Property
     Public ReadOnly Property Windows As EnvDTE.Windows Implements DTE2.Windows, EnvDTE.DTE.Windows
         Get
-            Throw New NotImplementedException()
+            Return _windows
         End Get
     End Property
     Public ReadOnly Property AddIns As AddIns Implements DTE2.AddIns, EnvDTE.DTE.AddIns
@@ -111,12 +122,13 @@ Public Class HostDte
     End Property
     Public ReadOnly Property Commands As Commands Implements DTE2.Commands, EnvDTE.DTE.Commands
         Get
-            Throw New NotImplementedException()
+            Return _commands
         End Get
     End Property
     Public ReadOnly Property Properties(ByVal Category As String, ByVal Page As String) As Properties Implements DTE2.Properties, EnvDTE.DTE.Properties
         Get
-            Throw New NotImplementedException()
+            If Not _options.ContainsKey(Category & "|" & Page) Then Throw New COMException("Member not found.", VSConstants.DISP_E_MEMBERNOTFOUND)
+            Return _options(Category & "|" & Page)
         End Get
     End Property
     Public ReadOnly Property SelectedItems As SelectedItems Implements DTE2.SelectedItems, EnvDTE.DTE.SelectedItems
@@ -146,12 +158,12 @@ Public Class HostDte
     End Property
     Public ReadOnly Property Documents As Documents Implements DTE2.Documents, EnvDTE.DTE.Documents
         Get
-            Throw New NotImplementedException()
+            Return OpenDocuments
         End Get
     End Property
     Public ReadOnly Property ActiveDocument As Document Implements DTE2.ActiveDocument, EnvDTE.DTE.ActiveDocument
         Get
-            Throw New NotImplementedException()
+            Return OpenDocuments.Active
         End Get
     End Property
     Public ReadOnly Property Globals As EnvDTE.Globals Implements DTE2.Globals, EnvDTE.DTE.Globals
@@ -161,7 +173,7 @@ Public Class HostDte
     End Property
     Public ReadOnly Property StatusBar As EnvDTE.StatusBar Implements DTE2.StatusBar, EnvDTE.DTE.StatusBar
         Get
-            Throw New NotImplementedException()
+            Return Status
         End Get
     End Property
     Public ReadOnly Property FullName As String Implements DTE2.FullName, EnvDTE.DTE.FullName
@@ -234,7 +246,7 @@ Public Class HostDte
     End Property
     Public ReadOnly Property SourceControl As SourceControl Implements DTE2.SourceControl, EnvDTE.DTE.SourceControl
         Get
-            Throw New NotImplementedException()
+            Return _sourceControl
         End Get
     End Property
     Public Property SuppressUI As Boolean Implements DTE2.SuppressUI, EnvDTE.DTE.SuppressUI
@@ -262,7 +274,8 @@ Public Class HostDte
     End Property
 End Class
 
-' Events.GetObject hands out the event objects under the host's own names and refuses any other name.
+' Events.GetObject hands out the event objects under the host's own names and refuses any other name; the solution,
+' project, project-item and code-model event objects are there too.
 Public Class HostEvents
     Implements Events2
 
@@ -270,6 +283,9 @@ Public Class HostEvents
         {"VBProjectsEvents", New ProjectsEventsSource()}, {"VBProjectItemsEvents", New ProjectItemsEventsSource()},
         {"CSharpProjectsEvents", New ProjectsEventsSource()}, {"CSharpProjectItemsEvents", New ProjectItemsEventsSource()},
         {"CodeModelEvents", New CodeModelEventsSource()}}
+    Private ReadOnly _solutionEvents As New SolutionEventsSource()
+    Private ReadOnly _projectItemsEvents As New ProjectItemsEventsSource()
+    Private ReadOnly _projectsEvents As New ProjectsEventsSource()
 
     Public Function GetObject(ByVal [Name] As String) As Object Implements Events2.GetObject, Events.GetObject
         If [Name] Is Nothing OrElse Not _objects.ContainsKey([Name]) Then Throw New ArgumentException("Value does not fall within the expected range.")
@@ -298,7 +314,7 @@ Public Class HostEvents
     End Property
     Public ReadOnly Property SolutionEvents As SolutionEvents Implements Events2.SolutionEvents, Events.SolutionEvents
         Get
-            Throw New NotImplementedException()
+            Return _solutionEvents
         End Get
     End Property
     Public ReadOnly Property BuildEvents As BuildEvents Implements Events2.BuildEvents, Events.BuildEvents
@@ -358,12 +374,12 @@ Public Class HostEvents
     End Property
     Public ReadOnly Property ProjectItemsEvents As ProjectItemsEvents Implements Events2.ProjectItemsEvents
         Get
-            Throw New NotImplementedException()
+            Return _projectItemsEvents
         End Get
     End Property
     Public ReadOnly Property ProjectsEvents As ProjectsEvents Implements Events2.ProjectsEvents
         Get
-            Throw New NotImplementedException()
+            Return _projectsEvents
         End Get
     End Property
     Public ReadOnly Property TextDocumentKeyPressEvents(Optional ByVal TextDocument As TextDocument = Nothing) As TextDocumentKeyPressEvents Implements Events2.TextDocumentKeyPressEvents
@@ -373,7 +389,7 @@ Public Class HostEvents
     End Property
     Public ReadOnly Property CodeModelEvents(Optional ByVal Reserved As CodeElement = Nothing) As CodeModelEvents Implements Events2.CodeModelEvents
         Get
-            Throw New NotImplementedException()
+            Return _objects("CodeModelEvents")
         End Get
     End Property
     Public ReadOnly Property WindowVisibilityEvents(Optional ByVal WindowFilter As Window = Nothing) As WindowVisibilityEvents Implements Events2.WindowVisibilityEvents

@@ -3,7 +3,7 @@
 ' VsHost.exe [SOLUTION.sln]: opens the solution (default: Sample/Sample.sln beside the program), reads the add-in
 ' registrations (*.AddIn beside the program), creates each add-in's class by reflection and connects it as the host
 ' does for an add-in loaded after start-up. The main window shows the host's own log of those calls. Closing it
-' calls OnBeginShutdown and OnDisconnection.
+' calls OnBeginShutdown and OnDisconnection. The status bar under the log shows the host's status-bar text.
 Public Module Program
 
     <STAThread>
@@ -38,6 +38,9 @@ Public Class MainWindow
         Text = Path.GetFileNameWithoutExtension(dte.Solution.FullName) & " - VsHost (host stand-in, version " & dte.Version & ")"
         Size = New Drawing.Size(900, 500)
         Controls.Add(_log)
+        Dim status As New Label With {.Dock = DockStyle.Bottom, .Height = 20}
+        Controls.Add(status)
+        AddHandler dte.Status.TextChanged, Sub() status.Text = dte.Status.Text
     End Sub
 
     Private Sub Log(line As String)

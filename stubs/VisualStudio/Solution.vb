@@ -218,6 +218,7 @@ Public Class HostProject
     Private ReadOnly _solution As HostSolution
     Private ReadOnly _name As String, _fullName As String, _uniqueName As String, _kind As String
     Private ReadOnly _items As HostProjectItems
+    Private _properties As HostProperties
 
     Public Sub New(solution As HostSolution, name As String, fullName As String, uniqueName As String, kind As String)
         _solution = solution : _name = name : _fullName = fullName : _uniqueName = uniqueName : _kind = kind
@@ -242,6 +243,15 @@ Public Class HostProject
         Dim dir As String = Path.GetDirectoryName(projectFile)
         Dim pattern As String = If(projectFile.EndsWith(".csproj", StringComparison.OrdinalIgnoreCase), "*.cs", "*.vb")
         Return Directory.GetFiles(dir, pattern, SearchOption.AllDirectories).Select(Function(f) f.Substring(dir.Length + 1).Replace("\"c, "/"c)).Where(Function(f) Not f.StartsWith("bin/") AndAlso Not f.StartsWith("obj/")).OrderBy(Function(f) f, StringComparer.Ordinal).ToList()
+    End Function
+
+    ' The properties the project file gives, with the defaults an SDK-style project takes.
+    Private Function ProjectProperties() As Dictionary(Of String, Object)
+        Dim xml As XDocument = If(File.Exists(_fullName), XDocument.Load(_fullName), New XDocument(New XElement("Project")))
+        Dim value As Func(Of String, String, String) = Function(name, fallback) If(xml.Descendants().Where(Function(e) e.Name.LocalName = name).Select(Function(e) e.Value).FirstOrDefault(), fallback)
+        Dim baseName As String = Path.GetFileNameWithoutExtension(_fullName)
+        Return New Dictionary(Of String, Object) From {{"AssemblyName", value("AssemblyName", baseName)}, {"RootNamespace", value("RootNamespace", baseName)}, {"DefaultNamespace", value("RootNamespace", baseName)},
+            {"OutputType", value("OutputType", "Library")}, {"FileName", Path.GetFileName(_fullName)}, {"FullPath", Path.GetDirectoryName(_fullName) & Path.DirectorySeparatorChar}, {"LocalPath", Path.GetDirectoryName(_fullName) & Path.DirectorySeparatorChar}}
     End Function
 
     Public Property [Name] As String Implements Project.Name
@@ -312,7 +322,8 @@ Public Class HostProject
     End Property
     Public ReadOnly Property Properties As Properties Implements Project.Properties
         Get
-            Throw New NotImplementedException()
+            If _properties Is Nothing Then _properties = New HostProperties(Me, ProjectProperties())
+            Return _properties
         End Get
     End Property
     Public ReadOnly Property [Object] As Object Implements Project.Object
@@ -439,10 +450,27 @@ Public Class HostProjectItem
     Private ReadOnly _collection As HostProjectItems
     Private ReadOnly _name As String, _path As String, _isFolder As Boolean
     Friend ReadOnly Children As HostProjectItems
+    Private _codeModel As HostFileCodeModel
 
     Public Sub New(project As HostProject, collection As HostProjectItems, name As String, path As String, isFolder As Boolean)
         _project = project : _collection = collection : _name = name : _path = path : _isFolder = isFolder
         Children = New HostProjectItems(Me, project)
+    End Sub
+
+    Private ReadOnly Property Documents As HostDocuments
+        Get
+            Return CType(_project.DTE, HostDte).OpenDocuments
+        End Get
+    End Property
+    Private ReadOnly Property OpenDocument As HostDocument
+        Get
+            Return Documents.List.Find(Function(d) d.ProjectItem Is Me)
+        End Get
+    End Property
+
+    ' The views a source file has: the code and text views, the primary view and any view; other kinds are refused.
+    Private Shared Sub CheckViewKind(viewKind As String)
+        If Not {EnvDTE.Constants.vsViewKindCode, EnvDTE.Constants.vsViewKindTextView, EnvDTE.Constants.vsViewKindPrimary, EnvDTE.Constants.vsViewKindAny, "{00000000-0000-0000-0000-000000000000}"}.Contains(viewKind, StringComparer.OrdinalIgnoreCase) Then Throw New ArgumentException("Value does not fall within the expected range.")
     End Sub
 
     Public Property [Name] As String Implements ProjectItem.Name
@@ -498,7 +526,9 @@ Public Class HostProjectItem
         Throw New NotImplementedException()
     End Function
     Public Function [Open](Optional ByVal ViewKind As String = "{00000000-0000-0000-0000-000000000000}") As Window Implements ProjectItem.Open
-        Throw New NotImplementedException()
+        CheckViewKind(ViewKind)
+        If _isFolder Then Throw New COMException("Unspecified error", VSConstants.E_FAIL)
+        Return Documents.Open(Me).ActiveWindow
     End Function
     Public Sub Remove() Implements ProjectItem.Remove
         Throw New NotImplementedException()
@@ -527,7 +557,8 @@ Public Class HostProjectItem
     End Property
     Public ReadOnly Property IsOpen(Optional ByVal ViewKind As String = "{FFFFFFFF-FFFF-FFFF-FFFF-FFFFFFFFFFFF}") As Boolean Implements ProjectItem.IsOpen
         Get
-            Throw New NotImplementedException()
+            CheckViewKind(ViewKind)
+            Return OpenDocument IsNot Nothing
         End Get
     End Property
     Public ReadOnly Property [Object] As Object Implements ProjectItem.Object
@@ -565,12 +596,16 @@ Public Class HostProjectItem
     End Property
     Public ReadOnly Property FileCodeModel As FileCodeModel Implements ProjectItem.FileCodeModel
         Get
-            Throw New NotImplementedException()
+            ' Source files have a code model, read from the open document's text or else from the file.
+            If _isFolder OrElse Not (_path.EndsWith(".vb", StringComparison.OrdinalIgnoreCase) OrElse _path.EndsWith(".cs", StringComparison.OrdinalIgnoreCase)) Then Return Nothing
+            Dim text As HostTextDocument = If(OpenDocument Is Nothing, New HostTextDocument(Nothing, _path, File.ReadAllText(_path)), OpenDocument.Text)
+            If _codeModel Is Nothing OrElse _codeModel.Text IsNot text OrElse _codeModel.Source <> text.AllText Then _codeModel = New HostFileCodeModel(Me, text)
+            Return _codeModel
         End Get
     End Property
     Public ReadOnly Property Document As Document Implements ProjectItem.Document
         Get
-            Throw New NotImplementedException()
+            Return OpenDocument
         End Get
     End Property
 End Class
