@@ -1,8 +1,7 @@
 ' Stand-in of the add-in's host, written from the add-in's calls (inventory host-api.md), not from the host's code.
 
-' The host's named commands. Command bars are not offered: their interfaces carry IAccessible's accHelpTopic, a property
-' with a ByRef parameter, which Visual Basic cannot implement. Members nothing reaches throw NotImplementedException.
-' An add-in's command is named ProgID.Name.
+' The host's named commands; a command adds its button to a command bar (CommandBars.vb). Members nothing reaches throw
+' NotImplementedException. An add-in's command is named ProgID.Name.
 Public Class HostCommands
     Implements Commands
     Private ReadOnly _list As New List(Of HostCommand)
@@ -62,6 +61,7 @@ End Class
 Public Class HostCommand
     Implements Command
     Private ReadOnly _commands As HostCommands
+    Private ReadOnly _controls As New List(Of HostBarButton)
     Private ReadOnly _addIn As AddIn
     Private ReadOnly _name As String
     Friend ReadOnly ButtonText As String, Tooltip As String
@@ -72,6 +72,9 @@ Public Class HostCommand
 
     Public Sub Delete() Implements Command.Delete
         _commands.Remove(Me)
+        For Each control As HostBarButton In _controls
+            control.Delete(Nothing)
+        Next
     End Sub
     Public ReadOnly Property [Name] As String Implements Command.Name
         Get
@@ -83,8 +86,13 @@ Public Class HostCommand
             Return _name
         End Get
     End Property
+    ' A button with the command's text on the bar Owner at the 1-based Position.
     Public Function AddControl(ByVal Owner As Object, Optional ByVal Position As Integer = 1) As Object Implements Command.AddControl
-        Throw New NotImplementedException()
+        Dim bar As HostCommandBar = TryCast(MemberProxy.TargetOf(Owner), HostCommandBar)
+        If bar Is Nothing Then Throw New ArgumentException("Value does not fall within the expected range.")
+        Dim button As New HostBarButton(bar.ControlList) With {.Caption = ButtonText}
+        _controls.Add(button)
+        Return bar.ControlList.AddControl(button, Position).Proxy
     End Function
     Public ReadOnly Property Collection As Commands Implements Command.Collection
         Get

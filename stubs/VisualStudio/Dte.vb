@@ -1,12 +1,13 @@
 ' Stand-in of the add-in's host, written from the add-in's calls (inventory host-api.md), not from the host's code.
 
-' The automation root: DTE2 with Version, Events, Solution, Commands, the open documents and their windows, the status
-' bar, options pages and source control, and the service provider that answers the solution service. Members nothing reaches throw NotImplementedException.
+' The automation root: DTE2 with Version, Events, Solution, Commands, CommandBars, the open documents and their windows,
+' the status bar, options pages and source control, and the service provider that answers the solution service. Members nothing reaches throw NotImplementedException.
 Public Class HostDte
     Implements DTE2, Microsoft.VisualStudio.OLE.Interop.IServiceProvider
 
     Private ReadOnly _events As New HostEvents()
     Private ReadOnly _commands As New HostCommands()
+    Private ReadOnly _commandBars As New HostCommandBars()
     Friend ReadOnly OpenDocuments As New HostDocuments()
     Private ReadOnly _windows As New HostWindows(OpenDocuments)
     Friend ReadOnly Status As New HostStatusBar()
@@ -89,7 +90,7 @@ Public Class HostDte
     End Property
     Public ReadOnly Property CommandBars As Object Implements DTE2.CommandBars, EnvDTE.DTE.CommandBars
         Get
-            Throw New NotImplementedException()
+            Return _commandBars.Proxy
         End Get
     End Property
     Public ReadOnly Property Windows As EnvDTE.Windows Implements DTE2.Windows, EnvDTE.DTE.Windows
