@@ -242,7 +242,7 @@ Partial Friend Class CodeElementPrinter
         Dim ErrorMsg As String = ""
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
-            FormatCommand.Options.CollapseSettings.Mode = FormatCommand.PrintTag.Print
+            FormatCommand.Options.CollapseSettings.PrintWhat = FormatCommand.PrintTag.CustomSelection
             RunPrintPreview(scope, loader, True)
 
         Catch ex As Exception
