@@ -717,10 +717,10 @@ Friend Class BasicRenderer
                                 If IO.File.Exists(strImagePath) Then
                                     mS1RenderSourceCode.FinaliseSourceCodeLines()
 
-                                    ' ImageAlignment values 1, 2 and 3 map to the same numbers in
+                                    ' PrintOptions.Alignment values 1, 2 and 3 map to the same numbers in
                                     ' FlowAlignEnum. Any other value leaves enumAlign at its
                                     ' default of 0.
-                                    Select Case CInt(FormatCommand.Options.PrintOptions.ImageAlignment)
+                                    Select Case CInt(FormatCommand.Options.PrintOptions.Alignment)
                                         Case 2
                                             enumAlign = CType(2, C1.C1Preview.FlowAlignEnum)
                                         Case 1

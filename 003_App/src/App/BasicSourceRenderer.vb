@@ -862,7 +862,7 @@ Friend Class BasicSourceRenderer
                                             renderSource.FinaliseSourceCodeLines()
                                             ' Alignment values other than 1 to 3 leave imageAlign
                                             ' at its default of 0.
-                                            Select Case FormatCommand.Options.PrintOptions.ImageAlignment
+                                            Select Case FormatCommand.Options.PrintOptions.Alignment
                                                 Case 2
                                                     imageAlign = CType(2, C1.C1Preview.FlowAlignEnum)
                                                 Case 1

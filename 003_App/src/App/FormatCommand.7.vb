@@ -321,9 +321,9 @@ Partial Module FormatCommand
         Com = 3
         Custom = 4
         [Default] = None
-        Left = 5
-        Center = 6
-        Right = 7
+        Left = Project
+        Center = Assembly
+        Right = Com
     End Enum
 
     Friend Enum SymbolKind

@@ -760,7 +760,7 @@ Friend Class PreviewRenderer
                                             ' An alignment value other than 1, 2 or 3 leaves
                                             ' eAlign as already set in this call, or at its zero
                                             ' default.
-                                            Select Case FormatCommand.Options.PrintOptions.ImageAlignment
+                                            Select Case FormatCommand.Options.PrintOptions.Alignment
                                                 Case 2
                                                     eAlign = FlowAlignEnum.Center
                                                 Case 1

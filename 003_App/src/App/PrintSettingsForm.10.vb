@@ -158,7 +158,7 @@ Partial Class PrintSettingsForm
             FormatCommand.ProcessMessages()
             LineSpacingInput.Value = FormatCommand.Options.LineNumbering.Interval
             FormatCommand.ProcessMessages()
-            FilePathTextBox.Text = FormatCommand.Options.PrintOptions.FilePath
+            FilePathTextBox.Text = FormatCommand.Options.PrintOptions.ImageFolder
             ' At most one button ends up pushed. If Alignment matches none of the three kinds, no
             ' button is pushed.
             AlignmentToolBar.Buttons(0).Pushed = FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Project

@@ -174,7 +174,7 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
         ' This stores the value only, with no guard or refresh. The watermark shows at the next
         ' render.
-        FormatCommand.Options.PrintOptions.FilePath = FilePathTextBox.Text
+        FormatCommand.Options.PrintOptions.ImageFolder = FilePathTextBox.Text
     End Sub
 
 #Region " Top Margin "

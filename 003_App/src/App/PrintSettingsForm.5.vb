@@ -142,7 +142,7 @@ Partial Friend Class PrintSettingsForm
         With FolderDialog
             .Description = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.General, StringTable.ReadString(48695))
             .ShowNewFolderButton = False
-            .SelectedPath = FormatCommand.Options.PrintOptions.OutputFolder
+            .SelectedPath = FormatCommand.Options.PrintOptions.ImageFolder
             If FolderDialog.ShowDialog() = DialogResult.OK Then
                 selectedPath = FolderDialog.SelectedPath
             End If
@@ -150,7 +150,7 @@ Partial Friend Class PrintSettingsForm
         ' An empty path means the dialog was cancelled, so the current output folder is kept.
         If Not selectedPath = "" Then
             FilePathTextBox.Text = selectedPath
-            FormatCommand.Options.PrintOptions.OutputFolder = selectedPath
+            FormatCommand.Options.PrintOptions.ImageFolder = selectedPath
         End If
     End Sub
 

@@ -726,7 +726,7 @@ Namespace App
                                             mLocalRenderSourceCode.FinaliseSourceCodeLines()
                                             ' Any other setting leaves alignment at its zero
                                             ' default.
-                                            Select Case CInt(FormatCommand.Options.PrintOptions.ImageAlignment)
+                                            Select Case CInt(FormatCommand.Options.PrintOptions.Alignment)
                                                 Case 2
                                                     alignment = CType(2, FlowAlignEnum)
                                                 Case 1
