@@ -102,7 +102,8 @@ Namespace App
         '------------------------------------------------------------------------------------------------
         '[ PROCEDIMENTOS E FUNÇÕES ]-- /// 
         Friend Function Find(ByVal keyword As String, ByVal kind As Defaults.MarkupKind) As Boolean
-            Dim result As Boolean = True
+            ' A kind with no table of its own holds no keyword.
+            Dim result As Boolean = False
             ' Lookups are trimmed and lower-cased to match the keys built by LoadKeywords. The
             ' substring removal done while loading is not done here, so callers must pass keywords
             ' without that text.
@@ -150,9 +151,10 @@ Namespace App
                     Else
                         result = False
                     End If
-                Case Defaults.MarkupKind.Opening
+                Case Defaults.MarkupKind.Opening, Defaults.MarkupKind.Operator, Defaults.MarkupKind.Code
+                    ' The Basic parser and renderer ask with Operator and Code: their language's table.
                     If _openingTable.Count = 0 Then
-                        LoadKeywords(kind)
+                        LoadKeywords(Defaults.MarkupKind.Opening)
                     End If
                     If _openingTable.ContainsKey(key) Then
                         _current = _openingTable(key)
