@@ -28,7 +28,7 @@ Partial Friend Class CodeElementPrinter
             With _renderSource
                 columnStyle = _printDocument.getStyle(enFonts.Column)
                 .OutputLineNumbers = FormatCommand.Options.LineNumbering.Enabled
-                .LineNumberIncrement = FormatCommand.Options.LineNumbering.Increment
+                .LineNumberIncrement = FormatCommand.Options.LineNumbering.Interval
                 .LineNumberStyle.Parent = columnStyle
                 .LineNumberStyle.AmbientParent = columnStyle
 

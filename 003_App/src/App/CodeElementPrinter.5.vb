@@ -550,14 +550,8 @@ Partial Friend Class CodeElementPrinter
                                     Else
                                         If FormatCommand.GetItemKind(l_item) = StringTable.ReadString(7376) Then
                                             Dim l_extension As String = Path.GetExtension(FormatCommand.GetProjectItemFileName(l_item)).ToUpper()
-                                            ' Option Compare Text makes this InStr
-                                            ' case-insensitive. It is a substring test on the
-                                            ' whole Extensions string: with ".VB;.CS", the
-                                            ' extension ".CS" returns 5 and counts as listed. When
-                                            ' Extensions is not empty, a file with no extension
-                                            ' passes an empty string, for which InStr returns 1,
-                                            ' so that file also counts as listed.
-                                            If InStr(FormatCommand.Options.CollapseSettings.Extensions, l_extension) = 0 Then
+                                            ' An extension counts as listed when the add-in knows it (FormatCommand.Extensions).
+                                            If Not FormatCommand.Extensions.ContainsExtension(l_extension) Then
                                                 ' Not binds tighter than And, so this reads (not
                                                 ' IncludeGeneratedFiles) and name-contains. Unlike
                                                 ' AndAlso, And evaluates both sides, so l_item.Name

@@ -234,7 +234,7 @@ Partial Friend Class DocumentPropertySync
             With FormatCommand.Options
                 strSection = StringTable.ReadString(30451)
                 .Palette.Alignment = CType(ReadAttributeValue(strSection, StringTable.ReadString(30482), 2, -1, -1), FormatCommand.ContentAlignment2)
-                .Palette.ShowNumbers = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30507), True, -1, -1))
+                .LineNumbering.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30507), True, -1, -1))
                 .Palette.ShowHidden = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30528), False, -1, -1))
                 .Palette.ShowBlank = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30581), False, -1, -1))
                 .Palette.ShowTitle = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30620), True, -1, -1))
@@ -329,7 +329,7 @@ Partial Friend Class DocumentPropertySync
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(32017)
-                .Scaling.Width = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32056), 1, 1, 100))
+                .LineNumbering.Interval = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32056), 1, 1, 20))
                 .Scaling.IsVisible = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), True, -1, -1))
                 .Scaling.IsLocked = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32073), False, -1, -1))
                 ' The enum cast accepts whatever integer is returned without further checks.

@@ -123,6 +123,7 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(30451)
+                    WriteAttribute(sSection, StringTable.ReadString(30507), .LineNumbering.Enabled)
                     WriteAttribute(sSection, StringTable.ReadString(30528), .Palette.ShowHidden)
                     WriteAttribute(sSection, StringTable.ReadString(30620), .Palette.ShowTitle)
                     WriteAttribute(sSection, StringTable.ReadString(30581), .Palette.ShowBlank)
@@ -160,7 +161,7 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32017)
-                    WriteAttribute(sSection, StringTable.ReadString(32056), .Scaling.Width)
+                    WriteAttribute(sSection, StringTable.ReadString(32056), .LineNumbering.Interval)
                     ' This Enabled flag lands under the scaling section only because sSection was
                     ' just reassigned.
                     WriteAttribute(sSection, StringTable.ReadString(30151), .Scaling.IsVisible)

@@ -222,7 +222,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
 
     ''' <summary>
     ''' Drops the special-named nodes, excluded or childless folder-like items, and files whose
-    ''' extension is not listed in CollapseSettings.Extensions.
+    ''' extension the add-in does not know (FormatCommand.Extensions).
     ''' </summary>
     Private Sub RemoveExcludedNodes(blnFilter As Boolean)
         Dim strName As String = ""
@@ -266,10 +266,8 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         If FormatCommand.GetItemKind(objProjectItem) = StringTable.ReadString(7376) Then
                             strFile = FormatCommand.GetProjectItemFileName(objProjectItem)
                             strExtension = Path.GetExtension(strFile).ToUpper
-                            ' Extensions are compared in upper case as a substring of the setting.
-                            ' For example, ".VB" is kept when Extensions holds ".VB;.CS", and
-                            ' InStr returning 0 means the extension is absent.
-                            If InStr(FormatCommand.Options.CollapseSettings.Extensions, strExtension) = 0 Then
+                            ' A file is kept when its extension is one the add-in knows (FormatCommand.Extensions).
+                            If Not FormatCommand.Extensions.ContainsExtension(strExtension) Then
                                 strName = String.Format(StringTable.ReadString(37867), tvNode.Text)
                                 tvNode.Remove()
                             Else
