@@ -68,9 +68,9 @@ Partial Module FormatCommand
         strExtension = System.IO.Path.GetExtension(GetProjectItemFileName(item)).ToUpper
         IncludeProject = True
 
-        ' Only these ColorUsing values lead to the item being inspected. Any other value skips the
-        ' inspection entirely.
-        Select Case Options.Palette.ColorUsing
+        ' Only these languages (CSS, HTML, JavaScript, J#, text, SQL: LanguageKind) lead to the item
+        ' being inspected, its colours captured from the editor. Any other language skips it.
+        Select Case GetItemLanguage(item)
             Case 3, 5, 6, 7, 8, 9
 
                 If Not item Is Nothing Then
