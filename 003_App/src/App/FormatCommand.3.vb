@@ -124,7 +124,7 @@ Partial Module FormatCommand
     End If
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{SOLUTION_NAME}@")
-    ' This and the item tokens below get a value only when OutputMode is Solution_A_Parte; in any
+    ' This and the item tokens below get a value only when OutputMode is Solution_A_Parte (Body: printing bodies); in any
     ' other mode the token is removed and leaves nothing behind.
     If text.Contains(token) = True Then
         solutionNameMode = OutputMode

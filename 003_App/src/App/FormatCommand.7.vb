@@ -60,7 +60,7 @@ Partial Module FormatCommand
         Summary = 13
         Contents = 14
         Source = 15
-        Solution_A_Parte = 16
+        Solution_A_Parte = Body
         Only_Project = 17
         Preview = 18
     End Enum
