@@ -116,7 +116,7 @@ Partial Friend Class CodeElementPrinter
 
 #Region "Utilities"
 
-    Private Sub CompleteGeneration() Handles Logger.Completed
+    Private Sub CompleteGeneration() Handles _multiDocument2.DocumentEnded
         FormatCommand.IsBusy = True
         Dim aboutForm As AboutBox
         If Not Logger Is Nothing Then
