@@ -856,6 +856,8 @@ Partial Friend Class CodeElementPrinter
 
             FormatCommand.HelpTopic = ""
             FormatCommand.IsPreviewing = False
+            FormatCommand.IsAddInLoaded = False
+            FormatCommand.IsReportClosed = False
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.None
             FormatCommand.ProjectSettings = FormatCommand.Corner.NoAction

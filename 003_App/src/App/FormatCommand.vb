@@ -111,6 +111,8 @@ Partial Module FormatCommand
     Friend IsAddInLoaded As Boolean
     Friend IsPrinting As Boolean
     Friend IsPreviewing As Boolean
+    ''' <summary>Set when the error report is closed, so one run shows it once (SendMailForm).</summary>
+    Friend IsReportClosed As Boolean
     Friend IsInitialized As Boolean
 
     Friend LastMessage As String

@@ -9,7 +9,7 @@ Partial Friend Class SendMailForm
 
     #Region "Form Event Handlers - Mouse"
     Private Sub CancelActionButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CancelActionButton.Click
-        FormatCommand.IsPreviewing = True
+        FormatCommand.IsReportClosed = True
         Me.Close()
     End Sub
 
@@ -27,9 +27,9 @@ Partial Friend Class SendMailForm
         Catch ex As Exception
             FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.ErrorReport, StringTable.ReadString(42632)), ex.Message), "", MsgBoxStyle.Critical)
         End Try
-        ' This runs whether or not the launch failed. While IsPreviewing stays True,
+        ' This runs whether or not the launch failed. While IsReportClosed stays True,
         ' ShowErrorReport does nothing.
-        FormatCommand.IsPreviewing = True
+        FormatCommand.IsReportClosed = True
         Me.Close()
 
     End Sub
@@ -78,7 +78,7 @@ Partial Friend Class SendMailForm
 
         assemblyInfo = New ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())
 
-        If FormatCommand.IsPreviewing = False Then
+        If FormatCommand.IsReportClosed = False Then
             If FormatCommand.Messages IsNot Nothing Then
                 FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ErrorReport, Me, True)
             End If
