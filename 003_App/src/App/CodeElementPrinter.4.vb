@@ -28,7 +28,7 @@ Partial Friend Class CodeElementPrinter
             With _renderSource
                 columnStyle = _printDocument.getStyle(enFonts.Column)
                 .OutputLineNumbers = FormatCommand.Options.LineNumbering.Enabled
-                .LineNumberIncrement = FormatCommand.Options.LineNumbering.Increment
+                .LineNumberIncrement = FormatCommand.Options.LineNumbering.Interval
                 .LineNumberStyle.Parent = columnStyle
                 .LineNumberStyle.AmbientParent = columnStyle
 
@@ -116,7 +116,7 @@ Partial Friend Class CodeElementPrinter
 
 #Region "Utilities"
 
-    Private Sub CompleteGeneration() Handles Logger.Completed
+    Private Sub CompleteGeneration() Handles _multiDocument2.DocumentEnded
         FormatCommand.IsBusy = True
         Dim aboutForm As AboutBox
         If Not Logger Is Nothing Then
@@ -242,7 +242,7 @@ Partial Friend Class CodeElementPrinter
         Dim ErrorMsg As String = ""
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
-            FormatCommand.Options.CollapseSettings.Mode = FormatCommand.PrintTag.Print
+            FormatCommand.Options.CollapseSettings.PrintWhat = FormatCommand.PrintTag.CustomSelection
             RunPrintPreview(scope, loader, True)
 
         Catch ex As Exception

@@ -60,7 +60,7 @@ Partial Module FormatCommand
         Summary = 13
         Contents = 14
         Source = 15
-        Solution_A_Parte = 16
+        Solution_A_Parte = Body
         Only_Project = 17
         Preview = 18
     End Enum
@@ -184,17 +184,17 @@ Partial Module FormatCommand
         SelectedProject = 11
         SolutionTree = 12
         Unsupported = 13
-        CurrentSolution = Solution
+        CurrentSolution = SelectedNodes
         CurrentSelection = Selection
-        CurrentProject = ActiveProject
+        CurrentProject = SelectedProject
         CurrentProjectItem = ProjectItem
         CurrentNamespace = CurrentElement
         CurrentClass = SelectedElement
         CurrentMember = CodeElement
         CurrentProcedure = CodeElement
-        CurrentSolutionDetails = SummarySolution
-        CurrentProjectDetails = SummaryProject
-        CustomSelection = SelectedNodes
+        CurrentSolutionDetails = Solution
+        CurrentProjectDetails = ActiveProject
+        CustomSelection = SolutionTree
         SummarySelection = 15
         SummaryElement = 16
         SummaryItem = 17
@@ -321,9 +321,9 @@ Partial Module FormatCommand
         Com = 3
         Custom = 4
         [Default] = None
-        Left = 5
-        Center = 6
-        Right = 7
+        Left = Project
+        Center = Assembly
+        Right = Com
     End Enum
 
     Friend Enum SymbolKind
