@@ -703,18 +703,18 @@ Friend Class AddInCommandBars
             frmSplash.Dispose()
 
             ' The path is the temp folder joined with the assembly name plus a fixed suffix; with
-            ' a temp folder of C:\Temp\ and an assembly named Foo it begins C:\Temp\Foo. It is
-            ' stored as a setting before the dialog opens, and the same path goes to the sync call
-            ' when the dialog is not accepted.
+            ' a temp folder of C:\Temp\ and an assembly named Foo it begins C:\Temp\Foo. The
+            ' settings are saved to it before the dialog opens, and the same path goes to the sync
+            ' call when the dialog is not accepted.
             strLauncher = IO.Path.Combine(IO.Path.GetTempPath, My.Application.Info.AssemblyName & StringTable.ReadString(19629))
-            FormatCommand.Options.SaveSetting(StringTable.ReadString(25856), strLauncher)
+            FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(25856), strLauncher)
 
             res = FormatCommand.Options2.ShowDialog()
 
-            ' OK clears one setting and marks the add-in ready. Any other result syncs the file at
+            ' OK saves the settings and marks the add-in ready. Any other result syncs the file at
             ' strLauncher with the application data folder instead.
             If res = System.Windows.Forms.DialogResult.OK Then
-                FormatCommand.Options.SaveSetting(StringTable.ReadString(25959), "")
+                FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(25959), "")
                 FormatCommand.IsReady = True
             Else
                 Dim oSyncer As New XmlSyncer()

@@ -75,10 +75,6 @@ Partial Friend Class DocumentPropertySync
         IsDirty = False
     End Sub
 
-    Friend Sub SaveSetting(ByVal name As String, ByVal value As String)
-        WriteAttribute(OptionsKey, name, value)
-    End Sub
-
     Friend Function GetOrientationName(ByVal landscape As Boolean) As String
         Return IIf(landscape, My.Resources.c0b5af700e481cc0aa1peUI8WCStringsP, My.Resources.c95aa27056ba0d1cff225e72ecf07ea70P)
 

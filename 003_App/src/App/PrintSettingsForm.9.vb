@@ -7,8 +7,8 @@ Partial Friend Class PrintSettingsForm
 #Region "Methods"
 
     ''' <summary>
-    ''' Asks the user for a target path and stores it in the options; cancelling the dialog leaves
-    ''' the stored option unchanged.
+    ''' Asks the user for a target path and saves the settings file there; cancelling the dialog
+    ''' writes nothing.
     ''' </summary>
     Private Sub ExportToFile()
         Dim errorInfo As String = ""
@@ -25,7 +25,7 @@ Partial Friend Class PrintSettingsForm
                 .FileName = StringTable.ReadString(8289)
                 If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                     fileName = .FileName
-                    FormatCommand.Options.SaveSetting(StringTable.ReadString(51044), fileName)
+                    FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(51044), fileName)
                 End If
             End With
         Catch ex As Exception
