@@ -245,9 +245,9 @@ Partial Friend Class DocumentPropertySync
                 .Palette.SubtitleFormat = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31166), StringTable.ReadString(31211), -1, -1)).ToUpper()
             End With
 
-            strText = FormatCommand.Options.Palette.TitleFormat
-            ' The footer label is rebuilt from the title format on every load, so any earlier
-            ' footer label is replaced.
+            ' The footer label is read from where SaveSettingsFile writes it; until one is saved,
+            ' the title format stands in.
+            strText = CStr(ReadAttributeValue(StringTable.ReadString(29966), StringTable.ReadString(36089), FormatCommand.Options.Palette.TitleFormat, -1, -1))
             FormatCommand.Options.Footer.Label = strText.Replace(StringTable.ReadString(12872), StringTable.ReadString(3822))
 
             '-----------------------------------

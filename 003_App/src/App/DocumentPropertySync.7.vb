@@ -117,7 +117,7 @@ Partial Friend Class DocumentPropertySync
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(30332)
                     sCleanText = .Template.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
-                    WriteAttribute(sSection, StringTable.ReadString(30373), .Template)
+                    WriteAttribute(sSection, StringTable.ReadString(30373), sCleanText)
                 End With
                 ApplyFontSettings()
 
@@ -202,7 +202,7 @@ Partial Friend Class DocumentPropertySync
                     WriteAttribute(sSection, StringTable.ReadString(30067), .Footer.IsVisible)
                     WriteAttribute(sSection, StringTable.ReadString(30028), .Footer.IsDefault)
                     sCleanText = .Footer.Label.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
-                    WriteAttribute(sSection, StringTable.ReadString(36089), .Footer.Label)
+                    WriteAttribute(sSection, StringTable.ReadString(36089), sCleanText)
                 End With
 
                 With FormatCommand.Options
