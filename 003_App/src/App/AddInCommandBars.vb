@@ -537,6 +537,12 @@ Friend Class AddInCommandBars
 
             FormatCommand.Logger.BeginAction(StringTable.ReadString(23063), StringTable.ReadString(25771), "")
 
+            ' Deleting the code-window popup deletes its submenus and buttons with it.
+            If (Not (Me.cbcCodeWindowVSCodePrintMenus Is Nothing)) Then
+                Me.cbcCodeWindowVSCodePrintMenus.Delete(System.Reflection.Missing.Value)
+                Me.cbcCodeWindowVSCodePrintMenus = Nothing
+            End If
+
         Catch ex As Exception
 
             blnRes = False

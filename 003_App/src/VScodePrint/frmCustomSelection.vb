@@ -120,7 +120,7 @@ Partial Public Class frmCustomSelection
         WaitLabel.Refresh()
     End Sub
 
-    Private Sub OnProjectItemRemoved(ByVal projectItem As EnvDTE.ProjectItem, ByVal oldName As String)
+    Private Sub OnProjectItemRemoved(ByVal projectItem As EnvDTE.ProjectItem)
         App.FormatCommand.IsReady = True
         If fblnAllowedToLoad Then
             WaitPanel.Visible = True
@@ -161,7 +161,7 @@ Partial Public Class frmCustomSelection
 
     ''' <summary>
     ''' Takes the solution, project, project-item and code-model event objects from the host and
-    ''' attaches the handlers above to them by signature. Runs once per form.
+    ''' attaches each event to its own handler above. Runs once per form.
     ''' </summary>
     Private Sub InitializeActions()
         Dim objEvents As EnvDTE80.Events2 = CType(App.FormatCommand.Dte.Events, EnvDTE80.Events2)
@@ -174,9 +174,8 @@ Partial Public Class frmCustomSelection
         AddHandler m_ProjectsEvents.ItemRenamed, AddressOf OnSolutionOpened
         AddHandler m_ProjectsEvents.ItemRemoved, AddressOf OnProjectRemoved
         AddHandler m_ProjectItemsEvents.ItemAdded, AddressOf OnProjectItemAdded
-        AddHandler m_ProjectItemsEvents.ItemRemoved, AddressOf OnProjectItemOpened
+        AddHandler m_ProjectItemsEvents.ItemRemoved, AddressOf OnProjectItemRemoved
         AddHandler m_ProjectItemsEvents.ItemRenamed, AddressOf OnProjectItemRenamed
-        AddHandler m_ProjectItemsEvents.ItemRenamed, AddressOf OnProjectItemRemoved
         AddHandler m_CodeModelEvents.ElementAdded, AddressOf OnCodeModelElementAdded
         AddHandler m_CodeModelEvents.ElementChanged, AddressOf OnCodeModelElementChanged
         AddHandler m_CodeModelEvents.ElementDeleted, AddressOf OnCodeModelElementRemoved
