@@ -28,7 +28,6 @@ Partial Friend Class CodeElementPrinter
         Dim l_ErrNumber As Integer = 0
         Dim l_failed As Boolean
 
-        FormatCommand.Logger.Silent = False
         ' Set first so that later branches, the TOC and ResetNodeTags all use this run's tree
         ' loader.
         _nodeLocator = treeLoader

@@ -117,8 +117,6 @@ Friend Class DiagnosticLogger
         End Get
     End Property
 
-    Friend Silent As Boolean
-
     ''' <summary>
     ''' пишем в файл отстуцп + строка
     ''' </summary>

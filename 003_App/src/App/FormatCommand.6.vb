@@ -493,7 +493,6 @@ Partial Module FormatCommand
         Friend IsVisible As Boolean
         Friend IsLocked As Boolean
         Friend Order As Integer
-        Friend KeepSetting As Boolean
     End Structure
 
 End Module

@@ -195,31 +195,11 @@ Partial Friend Class PrintSettingsForm
 
     End Sub
 
-    ''' <summary>
-    ''' The Keep options only store the flag and do not reprint. The visibility options below
-    ''' reprint.
-    ''' </summary>
-    Private Sub FooterKeepOff_Changed(sender As Object, e As EventArgs)
-
-        If Not FormatCommand.IsLoading Then
-            FormatCommand.Options.Footer.KeepSetting = False
-        End If
-
-    End Sub
-
     Private Sub FooterShow_Changed(sender As Object, e As EventArgs)
 
         If Not FormatCommand.IsLoading Then
             FormatCommand.Options.Footer.IsVisible = True
             PrintReport(False, Defaults.MarkupKind.None)
-        End If
-
-    End Sub
-
-    Private Sub FooterKeepOn_Changed(sender As Object, e As EventArgs)
-
-        If Not FormatCommand.IsLoading Then
-            FormatCommand.Options.Footer.KeepSetting = True
         End If
 
     End Sub
