@@ -695,13 +695,15 @@ Partial Module FormatCommand
             End Get
         End Property
 
-        ''' <summary>The scope the smart-format run reads: the button's solution, project or item.</summary>
+        ''' <summary>The scope the smart-format run reads: the button's solution, project or item, or
+        ''' (Selection) its namespace, class or procedure at the caret.</summary>
         Friend ReadOnly Property CurrentMode() As FormatCommand.CommandMode
             Get
                 Select Case PrintWhat
                     Case PrintTag.CurrentSolution : Return CommandMode.Project
                     Case PrintTag.CurrentProject : Return CommandMode.Document
                     Case PrintTag.CurrentProjectItem : Return CommandMode.Text
+                    Case PrintTag.CurrentNamespace, PrintTag.CurrentClass, PrintTag.CurrentProcedure : Return CommandMode.Selection
                 End Select
                 Return CommandMode.Disabled
             End Get

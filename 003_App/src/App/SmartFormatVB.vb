@@ -77,8 +77,9 @@ Namespace App
                 ' starts.
                 ProcessMessages()
 
-                ' Only Text (one item), Document (one project) and Project (whole solution) do
-                ' work. Any other mode just shows and disposes the progress window.
+                ' Only Text (one item), Document (one project), Project (whole solution) and
+                ' Selection (the element at the caret) do work. Any other mode just shows and
+                ' disposes the progress window.
                 Select Case Options.CollapseSettings.CurrentMode 'used by toolbar controls to call this
                     Case CommandMode.Text
                         Dim selectedItem As EnvDTE.ProjectItem = Nothing
@@ -122,6 +123,16 @@ Namespace App
                         End If
                     Case CommandMode.Project
                         FormatSolution(Dte.Solution.Projects)
+                    Case CommandMode.Selection
+                        Dim selectedElement As EnvDTE.CodeElement = GetElementAtCaret(Options.CollapseSettings.PrintWhat)
+                        If selectedElement Is Nothing Then
+                            ShowMessage("No code element of this scope is at the caret.", "", MsgBoxStyle.Exclamation)
+                        Else
+                            progressForm.ProjectItemName = selectedElement.Name
+                            ProcessMessages()
+                            selectedElement.StartPoint.CreateEditPoint().SmartFormat(selectedElement.EndPoint)
+                            ProcessMessages()
+                        End If
                 End Select
             Catch ex As Exception
             Finally
@@ -259,22 +270,55 @@ Namespace App
 
         Private Sub FormatProject(ByVal targetProject As Project)
             If Not targetProject Is Nothing Then
-                If Not targetProject.ProjectItems Is Nothing Then
-                    ' Only the project's top-level items are visited. Items nested under folders
-                    ' are not reached, since neither this loop nor FormatProjectItem recurses.
-                    For Each childItem As ProjectItem In targetProject.ProjectItems
-                        FormatProjectItem(childItem)
-                        ' IsPreviewing acts as a stop flag, so the remaining items of this project
-                        ' are skipped once it is set.
-                        If IsPreviewing Then
-                            Exit For
-                        Else
-                            ProcessMessages()
-                        End If
-                    Next
-                End If
+                FormatProjectItems(targetProject.ProjectItems)
             End If
         End Sub
+
+        ''' <summary>
+        ''' Formats each item, then the items under it: a folder's files and a file's dependent
+        ''' files, at any depth.
+        ''' </summary>
+        Private Sub FormatProjectItems(ByVal items As ProjectItems)
+            If Not items Is Nothing Then
+                For Each childItem As ProjectItem In items
+                    FormatProjectItem(childItem)
+                    FormatProjectItems(childItem.ProjectItems)
+                    ' IsPreviewing acts as a stop flag, so the remaining items of this project
+                    ' are skipped once it is set.
+                    If IsPreviewing Then
+                        Exit For
+                    Else
+                        ProcessMessages()
+                    End If
+                Next
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' The namespace, class (or module) or procedure (or property) around the caret of the
+        ''' active document, as the scope's button asks, found through the file's code model as
+        ''' the print path finds it; Nothing when there is none.
+        ''' </summary>
+        Private Function GetElementAtCaret(ByVal scope As PrintTag) As EnvDTE.CodeElement
+            Dim kinds() As vsCMElement
+            Select Case scope
+                Case PrintTag.CurrentNamespace : kinds = {vsCMElement.vsCMElementNamespace}
+                Case PrintTag.CurrentClass : kinds = {vsCMElement.vsCMElementClass, vsCMElement.vsCMElementModule}
+                Case Else : kinds = {vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty}
+            End Select
+            Dim document As EnvDTE.Document = Dte.ActiveDocument
+            If document Is Nothing Then Return Nothing
+            Dim point As EnvDTE.TextPoint = CType(document.Selection, EnvDTE.TextSelection).ActivePoint
+            For Each kind As vsCMElement In kinds
+                Try
+                    Dim element As EnvDTE.CodeElement = document.ProjectItem.FileCodeModel.CodeElementFromPoint(point, kind)
+                    If element IsNot Nothing Then Return element
+                Catch
+                    ' CodeElementFromPoint throws when no element of this kind encloses the point.
+                End Try
+            Next
+            Return Nothing
+        End Function
 
     End Module
 
