@@ -108,11 +108,11 @@ Partial Friend Class DocumentPropertySync
                 sSection = StringTable.ReadString(35963)
                 ' The culture name, for example "en-US", is stored with the settings.
                 WriteAttribute(sSection, StringTable.ReadString(20386), System.Globalization.CultureInfo.CurrentCulture.Name)
-                ' Each sort order is updated by its own call, and all four run on every save.
-                UpdateEntryValue(FormatCommand.SortOrder.ByName)
-                UpdateEntryValue(FormatCommand.SortOrder.ByType)
-                UpdateEntryValue(FormatCommand.SortOrder.ByDate)
-                UpdateEntryValue(FormatCommand.SortOrder.BySize)
+                ' Each of the four colour entries is updated by its own call, and all four run on every save.
+                UpdateEntryValue(FormatCommand.SortOrder.Primary)
+                UpdateEntryValue(FormatCommand.SortOrder.Secondary)
+                UpdateEntryValue(FormatCommand.SortOrder.Tertiary)
+                UpdateEntryValue(FormatCommand.SortOrder.Quaternary)
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(30332)

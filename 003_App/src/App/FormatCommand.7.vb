@@ -222,16 +222,16 @@ Partial Module FormatCommand
         TypeLevel = 8
         MethodLevel = 9
         PropertyLevel = 10
-        Primary = 11
-        Secondary = 12
-        Tertiary = 13
-        Quaternary = 14
-        Editor = 15
-        Text_Editor = 16
-        Basic_Text_Editor = 17
-        C_C_Plus_Plus_Text_Editor = 18
-        ByDate = 19
-        BySize = 20
+        ' The four editor colour entries: ApplyColorSetting reads entry 1 to 4 under the sub-key
+        ' that UpdateEntryValue writes for the same entry.
+        Primary = 1
+        Secondary = 2
+        Tertiary = 3
+        Quaternary = 4
+        Basic_Text_Editor = 1
+        C_C_Plus_Plus_Text_Editor = 2
+        Editor = 3
+        Text_Editor = 4
         Member = 21
         Import = 22
         Region = 23

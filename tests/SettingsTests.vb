@@ -1,0 +1,38 @@
+' The settings file as the Options dialog's OK saves it (DocumentPropertySync.SaveSettingsFile).
+Public Class SettingsTests
+
+    ' Section names are hidden paths: a marker names only the document's root, so the file's root is the section
+    ' looked at. A full LoadPrintSettings stops here at hidden default numbers (README).
+    <Fact>
+    Public Sub OptionsOkSavesTheExtensionListCleanedWhereTheLoadReadsIt()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "settings-" & Guid.NewGuid().ToString("N"))
+        Dim previous As String = Environment.CurrentDirectory
+        IO.Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        Try
+            Dim file As String = FormatCommand.BuildAppDataFolderPath()
+            IO.File.WriteAllText(file, "<" & StringTable.ReadString(29966) & "/>")
+            FormatCommand.PageDocument = New Xml.XmlDocument()
+            FormatCommand.PageDocument.Load(file)
+            FormatCommand.Messages = New VScodePrint.clsMessages()
+            FormatCommand.Options = New DocumentPropertySync()
+            With FormatCommand.Options
+                ' What a load leaves behind.
+                .Entries = New FormatCommand.ElementFormat(15) {}
+                .IsDirty = True
+                .Template = ""
+                .Footer.Label = ".vb" & StringTable.ReadString(3272) & ".cs" & StringTable.ReadString(10511)
+                .SaveSettingsFile(StringTable.ReadString(25959), "")
+            End With
+
+            FormatCommand.PageDocument = New Xml.XmlDocument()
+            FormatCommand.PageDocument.Load(file)
+            Assert.Equal(".vb" & StringTable.ReadString(12872) & ".cs",
+                         FormatCommand.Options.ReadAttributeValue(StringTable.ReadString(29966), StringTable.ReadString(36089), ""))
+        Finally
+            Environment.CurrentDirectory = previous
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+End Class
