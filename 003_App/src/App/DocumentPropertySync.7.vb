@@ -108,16 +108,16 @@ Partial Friend Class DocumentPropertySync
                 sSection = StringTable.ReadString(35963)
                 ' The culture name, for example "en-US", is stored with the settings.
                 WriteAttribute(sSection, StringTable.ReadString(20386), System.Globalization.CultureInfo.CurrentCulture.Name)
-                ' Each sort order is updated by its own call, and all four run on every save.
-                UpdateEntryValue(FormatCommand.SortOrder.ByName)
-                UpdateEntryValue(FormatCommand.SortOrder.ByType)
-                UpdateEntryValue(FormatCommand.SortOrder.ByDate)
-                UpdateEntryValue(FormatCommand.SortOrder.BySize)
+                ' Each of the four colour entries is updated by its own call, and all four run on every save.
+                UpdateEntryValue(FormatCommand.SortOrder.Primary)
+                UpdateEntryValue(FormatCommand.SortOrder.Secondary)
+                UpdateEntryValue(FormatCommand.SortOrder.Tertiary)
+                UpdateEntryValue(FormatCommand.SortOrder.Quaternary)
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(30332)
                     sCleanText = .Template.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
-                    WriteAttribute(sSection, StringTable.ReadString(30373), .Template)
+                    WriteAttribute(sSection, StringTable.ReadString(30373), sCleanText)
                 End With
                 ApplyFontSettings()
 
@@ -203,7 +203,7 @@ Partial Friend Class DocumentPropertySync
                     WriteAttribute(sSection, StringTable.ReadString(30067), .Footer.IsVisible)
                     WriteAttribute(sSection, StringTable.ReadString(30028), .Footer.IsDefault)
                     sCleanText = .Footer.Label.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
-                    WriteAttribute(sSection, StringTable.ReadString(36089), .Footer.Label)
+                    WriteAttribute(sSection, StringTable.ReadString(36089), sCleanText)
                 End With
 
                 With FormatCommand.Options
