@@ -136,13 +136,14 @@ Partial Friend Class DocumentPropertySync
             End With
 
             '-----------------------------------
-            ' Printer reference
+            ' Printer reference and image alignment
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(29897)
                 ' CType to an enum does not range-check, so any stored integer is accepted as a
-                ' ReferenceKind.
-                .Printer.Kind = CType(ReadAttributeValue(strSection, StringTable.ReadString(29928), FormatCommand.ReferenceKind.Default, -1, -1), FormatCommand.ReferenceKind)
+                ' ReferenceKind. The file's one ReferenceKind is the image alignment the Options
+                ' dialog sets and the renderers read.
+                .PrintOptions.Alignment = CType(ReadAttributeValue(strSection, StringTable.ReadString(29928), FormatCommand.ReferenceKind.Default, -1, -1), FormatCommand.ReferenceKind)
                 .Printer.Path = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29947), "", -1, -1))
             End With
 

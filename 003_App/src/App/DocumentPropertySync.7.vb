@@ -75,7 +75,7 @@ Partial Friend Class DocumentPropertySync
                 sSection = StringTable.ReadString(29349)
                 sSection = StringTable.ReadString(29897)
                 With FormatCommand.Options
-                    WriteAttribute(sSection, StringTable.ReadString(29928), .Printer.Kind)
+                    WriteAttribute(sSection, StringTable.ReadString(29928), .PrintOptions.Alignment)
                     WriteAttribute(sSection, StringTable.ReadString(29947), .Printer.Path)
                 End With
 

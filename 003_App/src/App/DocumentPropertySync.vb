@@ -73,6 +73,8 @@ Partial Friend Class DocumentPropertySync
     Friend IsDirty As Boolean = False
     Public sub New()
         IsDirty = False
+        ' The settings file holds no image folder: no folder until the Options dialog sets one.
+        PrintOptions.ImageFolder = ""
     End Sub
 
     Friend Sub SaveSetting(ByVal name As String, ByVal value As String)
