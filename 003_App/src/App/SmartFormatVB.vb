@@ -131,6 +131,8 @@ Namespace App
                     progressForm.Dispose()
                     progressForm = Nothing
                 End If
+                ' The progress form's Cancel stops this run only.
+                IsPreviewing = False
             End Try
         End Sub
 

@@ -339,6 +339,8 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         CopyNodesToCopyTree()
         FormatCommand.IsReady = False
         _frmProgress.Hide()
+        ' The progress form's Cancel stops this load only.
+        FormatCommand.IsPreviewing = False
         RaiseEvent ProgressChanged(intNodeCount, FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Status, StringTable.ReadString(37955)))
     End Sub
 
