@@ -45,4 +45,35 @@ Public Class PrintPathTests
         Assert.Equal(3D, source.LineNumberIncrement)
     End Sub
 
+    ' The image folder and alignment set through the Options dialog's own controls, on the dialog made as its job
+    ' makes it (AddInCommandBars.ShowOptionsForm), are the values the renderers join an image's path to and align it
+    ' by (PrintOptions.ImageFolder / Alignment, BasicRenderer.vb:706-729, PreviewRenderer.vb:750-770): the centre
+    ' button is FlowAlignEnum.Center.
+    <Fact>
+    Public Sub TheOptionsDialogSetsTheImageFolderAndAlignmentTheRenderersRead()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        Dim folder As String = System.IO.Path.GetTempPath()
+        ' With no settings loaded (README: hidden texts), filling the dialog shows the add-in's error reports (modal forms,
+        ' closed by a timer) and stops before PopulateControls' last step, which clears the flag its handlers skip under.
+        Using timer As New Timer With {.Interval = 200}, dialog As New PrintSettingsForm()
+            AddHandler timer.Tick, Sub()
+                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                           If form.Modal Then form.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            dialog.LoadOptions()
+            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
+            dialog.PopulateControls(False)
+            FormatCommand.IsAddInLoaded2 = False
+            dialog.FilePathTextBox.Text = folder
+            Dim bar As ToolBar = dialog.AlignmentToolBar
+            GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                .Invoke(bar, {New ToolBarButtonClickEventArgs(bar.Buttons(1))})
+        End Using
+        Assert.Equal(folder, FormatCommand.Options.PrintOptions.ImageFolder)
+        Assert.Equal(CInt(FlowAlignEnum.Center), CInt(FormatCommand.Options.PrintOptions.Alignment))
+    End Sub
+
 End Class
