@@ -134,7 +134,7 @@ namespace BelveNex.Outlines
 
                 // RDT_NoLock finds the document without taking a table lock, so no matching unlock
                 // call is made.
-                if (Microsoft.VisualStudio.ErrorHandler.Succeeded(RunningDocumentTable.FindAndLockDocument((uint)_VSRDTFLAGS.RDT_NoLock, filePath, out hierarchy, out itemId, out docData, out cookie)))
+                if (Microsoft.VisualStudio.ErrorHandler.Succeeded(RunningDocumentTable.FindAndLockDocument((uint)_VSRDTFLAGS.RDT_NoLock, filePath, out hierarchy, out itemId, out docData, out cookie)) && docData != IntPtr.Zero)
                 {
                     try
                     {
@@ -304,9 +304,9 @@ namespace BelveNex.Outlines
                                 outline.SpanText = region.CollapsedHintForm.ToString();
                                 outline.IsExpanded = !region.IsCollapsed;
                                 // SortedList.Add throws on a duplicate key, so a second region
-                                // starting on the same line aborts the loop. Through the catch,
-                                // the method then returns the partial list.
-                                outlinedRegions.Add(outline.StartLine, outline);
+                                // starting on the same line is skipped and the first one kept.
+                                if (!outlinedRegions.ContainsKey(outline.StartLine))
+                                    outlinedRegions.Add(outline.StartLine, outline);
                             }
                         }
                     }
@@ -317,8 +317,7 @@ namespace BelveNex.Outlines
         }
 
         /// <summary>
-        /// Has no try/catch, unlike GetOutlinedRegions. A duplicate start line or a null region set
-        /// throws to the caller.
+        /// Has no try/catch, unlike GetOutlinedRegions. A null region set throws to the caller.
         /// </summary>
         public virtual System.Collections.SortedList GetCollapsedRegions(string Filename, DTE2 dte)
         {
@@ -360,7 +359,9 @@ namespace BelveNex.Outlines
                         outline.StartRow = -1;
                         outline.EndRow = -1;
                         outline.IsExpanded = false;
-                        outlinedRegions.Add(outline.StartLine, outline);
+                        // Of two regions starting on the same line, the first one is kept.
+                        if (!outlinedRegions.ContainsKey(outline.StartLine))
+                            outlinedRegions.Add(outline.StartLine, outline);
                     }
                 }
             }
