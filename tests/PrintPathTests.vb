@@ -76,4 +76,82 @@ Public Class PrintPathTests
         Assert.Equal(CInt(FlowAlignEnum.Center), CInt(FormatCommand.Options.PrintOptions.Alignment))
     End Sub
 
+    ' The print path reads a document's collapsed regions through the host's document table. For a file it does not hold,
+    ' the table answers S_FALSE with no document: the read gives no regions rather than throwing into the print run.
+    <Fact>
+    Public Sub CollapsedRegionsOfAFileTheHostDoesNotHoldAreNone()
+        Dim dte As New DocumentTableHost(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample", "Sample.sln"))
+        dte.Solution.Projects.Item(1).ProjectItems.Item("Greeter.vb").Open(EnvDTE.Constants.vsViewKindCode).Activate()
+        Dim regions As SortedList = New BelveNex.Outlines.Outlines().GetCollapsedRegions(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Closed.vb"), dte)
+        Assert.Equal(0, regions.Count)
+    End Sub
+
+    ' The host with a document table that holds no document.
+    Private Class DocumentTableHost
+        Inherits VsHost.HostDte
+        Implements Microsoft.VisualStudio.OLE.Interop.IServiceProvider, IVsRunningDocumentTable
+
+        Public Sub New(solutionFile As String)
+            MyBase.New(solutionFile)
+        End Sub
+
+        Public Function QueryService(ByRef guidService As Guid, ByRef riid As Guid, ByRef ppvObject As IntPtr) As Integer Implements Microsoft.VisualStudio.OLE.Interop.IServiceProvider.QueryService
+            ppvObject = IntPtr.Zero
+            If guidService <> GetType(SVsRunningDocumentTable).GUID Then Return VSConstants.E_NOINTERFACE
+            ppvObject = Runtime.InteropServices.Marshal.GetIUnknownForObject(Me)
+            Return VSConstants.S_OK
+        End Function
+
+        Public Function FindAndLockDocument(dwRDTLockType As UInteger, pszMkDocument As String, ByRef ppHier As IVsHierarchy, ByRef pitemid As UInteger, ByRef ppunkDocData As IntPtr, ByRef pdwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.FindAndLockDocument
+            ppunkDocData = IntPtr.Zero
+            Return VSConstants.S_FALSE
+        End Function
+
+        Public Function RegisterAndLockDocument(grfRDTLockType As UInteger, pszMkDocument As String, pHier As IVsHierarchy, itemid As UInteger, punkDocData As IntPtr, ByRef pdwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.RegisterAndLockDocument
+            Throw New NotImplementedException()
+        End Function
+        Public Function LockDocument(grfRDTLockType As UInteger, dwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.LockDocument
+            Throw New NotImplementedException()
+        End Function
+        Public Function UnlockDocument(grfRDTLockType As UInteger, dwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.UnlockDocument
+            Throw New NotImplementedException()
+        End Function
+        Public Function RenameDocument(pszMkDocumentOld As String, pszMkDocumentNew As String, pHier As IntPtr, itemidNew As UInteger) As Integer Implements IVsRunningDocumentTable.RenameDocument
+            Throw New NotImplementedException()
+        End Function
+        Public Function AdviseRunningDocTableEvents(pSink As IVsRunningDocTableEvents, ByRef pdwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.AdviseRunningDocTableEvents
+            Throw New NotImplementedException()
+        End Function
+        Public Function UnadviseRunningDocTableEvents(dwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.UnadviseRunningDocTableEvents
+            Throw New NotImplementedException()
+        End Function
+        Public Function GetDocumentInfo(docCookie As UInteger, ByRef pgrfRDTFlags As UInteger, ByRef pdwReadLocks As UInteger, ByRef pdwEditLocks As UInteger, ByRef pbstrMkDocument As String, ByRef ppHier As IVsHierarchy, ByRef pitemid As UInteger, ByRef ppunkDocData As IntPtr) As Integer Implements IVsRunningDocumentTable.GetDocumentInfo
+            Throw New NotImplementedException()
+        End Function
+        Public Function NotifyDocumentChanged(dwCookie As UInteger, grfDocChanged As UInteger) As Integer Implements IVsRunningDocumentTable.NotifyDocumentChanged
+            Throw New NotImplementedException()
+        End Function
+        Public Function NotifyOnAfterSave(dwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.NotifyOnAfterSave
+            Throw New NotImplementedException()
+        End Function
+        Public Function GetRunningDocumentsEnum(ByRef ppenum As IEnumRunningDocuments) As Integer Implements IVsRunningDocumentTable.GetRunningDocumentsEnum
+            Throw New NotImplementedException()
+        End Function
+        Public Function SaveDocuments(grfSaveOpts As UInteger, pHier As IVsHierarchy, itemid As UInteger, docCookie As UInteger) As Integer Implements IVsRunningDocumentTable.SaveDocuments
+            Throw New NotImplementedException()
+        End Function
+        Public Function NotifyOnBeforeSave(dwCookie As UInteger) As Integer Implements IVsRunningDocumentTable.NotifyOnBeforeSave
+            Throw New NotImplementedException()
+        End Function
+        Public Function RegisterDocumentLockHolder(grfRDLH As UInteger, dwCookie As UInteger, pLockHolder As IVsDocumentLockHolder, ByRef pdwLHCookie As UInteger) As Integer Implements IVsRunningDocumentTable.RegisterDocumentLockHolder
+            Throw New NotImplementedException()
+        End Function
+        Public Function UnregisterDocumentLockHolder(dwLHCookie As UInteger) As Integer Implements IVsRunningDocumentTable.UnregisterDocumentLockHolder
+            Throw New NotImplementedException()
+        End Function
+        Public Function ModifyDocumentFlags(docCookie As UInteger, grfFlags As UInteger, fSet As Integer) As Integer Implements IVsRunningDocumentTable.ModifyDocumentFlags
+            Throw New NotImplementedException()
+        End Function
+    End Class
+
 End Class
