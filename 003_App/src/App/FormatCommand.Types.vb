@@ -88,8 +88,8 @@ Partial Module FormatCommand
         Size15 = 15
         Size16 = 16
         Size17 = 17
-        ' The options-tree pages: each node's tag (PrintSettingsForm.7) is the page it selects
-        ' (PrintSettingsForm.8), in the order both lists give them.
+        ' The options-tree pages: each node's tag (PrintSettingsForm.PopulateControls.vb) is the page it selects
+        ' (PrintSettingsForm.ListsAndTabs.vb), in the order both lists give them.
         Positioning = 0
         Display = 1
         LineNumbers = 2
