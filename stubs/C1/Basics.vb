@@ -4,7 +4,6 @@ Namespace C1.C1Preview
 
     Public Enum UnitTypeEnum
         Twip = 0
-        Twips = 0
         Point = 1
         Inch = 2
         Cm = 3

@@ -50,14 +50,14 @@ Friend Class ProjectReportBuilder : Implements IDisposable
 
         Dim i As Integer
         For i = 0 To colCount
-            detailTable.Cols(i).Width = New Unit(textWidth, UnitTypeEnum.Twips)
+            detailTable.Cols(i).Width = New Unit(textWidth, UnitTypeEnum.Twip)
             detailTable.Cols(i).SizingMode = TableSizingModeEnum.Fixed
         Next
         ' After the loop, i is colCount + 1, so this is the column just past the last indent
         ' column.
-        detailTable.Cols(i).Width = New Unit(restColTextwidth, UnitTypeEnum.Twips)
+        detailTable.Cols(i).Width = New Unit(restColTextwidth, UnitTypeEnum.Twip)
         detailTable.Cols(i).SizingMode = TableSizingModeEnum.Fixed
-        detailTable.Cols(i + 1).Width = New Unit(ValueColumnWidth, UnitTypeEnum.Twips)
+        detailTable.Cols(i + 1).Width = New Unit(ValueColumnWidth, UnitTypeEnum.Twip)
         detailTable.Cols(i + 1).SizingMode = TableSizingModeEnum.Fixed
 
         detailTable.Cols(i + 1).Style.TextAlignHorz = AlignHorzEnum.Right
@@ -68,9 +68,9 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     ''' </summary>
     Private ReadOnly Property PrintableWidth() As Int64
         Get
-            Dim result As Int64 = CLng(printDocument.PageLayout.PageSettings.Width.ConvertUnit(UnitTypeEnum.Twips))
-            result -= CLng(printDocument.PageLayout.PageSettings.LeftMargin.ConvertUnit(UnitTypeEnum.Twips))
-            result -= CLng(printDocument.PageLayout.PageSettings.RightMargin.ConvertUnit(UnitTypeEnum.Twips))
+            Dim result As Int64 = CLng(printDocument.PageLayout.PageSettings.Width.ConvertUnit(UnitTypeEnum.Twip))
+            result -= CLng(printDocument.PageLayout.PageSettings.LeftMargin.ConvertUnit(UnitTypeEnum.Twip))
+            result -= CLng(printDocument.PageLayout.PageSettings.RightMargin.ConvertUnit(UnitTypeEnum.Twip))
             Return result
         End Get
     End Property
