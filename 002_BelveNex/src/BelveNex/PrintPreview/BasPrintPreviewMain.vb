@@ -32,7 +32,7 @@ Public Module BasPrintPreviewMain
     Private Const MF_GRAYED As Integer = &H1
     Private Const MF_DISABLED As Integer = &H2
 
-    Friend PreviewActive As Boolean
+    Friend DrawingConnectionLabels As Boolean
     Friend PreviewGraphics As Graphics
 
     Friend Declare Function ShellExecuteA Lib "shell32.dll" _
@@ -58,7 +58,7 @@ Public Module BasPrintPreviewMain
     '==========================================================================
 #End Region 'ShellExecute
 
-    Friend PreviewHost As New MessageComposer.TraceLogger
+    Friend TraceLog As New MessageComposer.TraceLogger
 
     Friend EnglishCulture As New Globalization.CultureInfo("en-US")
 

@@ -461,7 +461,7 @@ Public Class S1RenderSourceCode
 
     Public WriteOnly Property Trace As Boolean
         Set(value As Boolean)
-            BasPrintPreviewMain.PreviewHost.Enabled = value
+            BasPrintPreviewMain.TraceLog.Enabled = value
         End Set
     End Property
 
@@ -606,7 +606,7 @@ Public Class S1RenderSourceCode
         Dim iChar As Integer
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "AppendText", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "AppendText", "")
 
             miNumberOfChars = 0
             Remainder = 0
@@ -725,7 +725,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "CheckForLineWrap", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "CheckForLineWrap", "")
 
             Dim sglCharWidth As Double = 0
             Dim sglCharSpace As Double = 0
@@ -1290,7 +1290,7 @@ Public Class S1RenderSourceCode
         Dim ExtraCol As Integer
         Dim strProcedure As String = ""
 
-        BasPrintPreviewMain.PreviewHost.Log(msModuleName, "MergeTextColumns", "")
+        BasPrintPreviewMain.TraceLog.Log(msModuleName, "MergeTextColumns", "")
         ExtraCol = 0
         If mlbnIndentLeft Then ExtraCol = 1
 
@@ -1325,7 +1325,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "NewPage", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "NewPage", "")
             ' The break is added straight to the document body, ahead of any block not yet
             ' finalised.
             If miCurrentRow > 0 Then
@@ -1344,7 +1344,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "PrepareNextLine", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "PrepareNextLine", "")
 
             mblnNewLineStarted = True
             ' Each source line owns two table rows. The anchor, number, icon and line-end cells
@@ -1397,7 +1397,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "RenderImage", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "RenderImage", "")
             Dim ra As New C1.C1Preview.RenderArea
             Dim img As New C1.C1Preview.RenderImage
 
@@ -1421,7 +1421,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "RenderOutlineMarker", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "RenderOutlineMarker", "")
             ' Each outline kind places its own copy of a template shape in the icon cell. None
             ' leaves the cell empty and isClosedOutline unchanged.
             If rndOutlineMarkerIsClosed Is Nothing Then

@@ -375,12 +375,12 @@ Namespace BelveNex.PrintPreview
 
 
             If Me.TableCell.Col >= 2 Then
-                ' PreviewActive is shared state that outlives this call. A label in column 2 or
+                ' DrawingConnectionLabels is shared state that outlives this call. A label in column 2 or
                 ' later turns it on, and labels in columns 0 and 1 draw only while an earlier
                 ' label left it on. Each check below that stops drawing turns it off again.
-                BasPrintPreviewMain.PreviewActive = True
+                BasPrintPreviewMain.DrawingConnectionLabels = True
             End If
-            If BasPrintPreviewMain.PreviewActive = True Then
+            If BasPrintPreviewMain.DrawingConnectionLabels = True Then
                 ' A label in the first row of a fragment refers to where the previous fragment
                 ' ended, so its end row is taken from the fragment before this one.
                 If Me.TableCell.Row = 0 Then
@@ -398,12 +398,12 @@ Namespace BelveNex.PrintPreview
                     End If
                 Next
                 If tc Is Nothing Then
-                    BasPrintPreviewMain.PreviewActive = False
+                    BasPrintPreviewMain.DrawingConnectionLabels = False
                     Return
                 End If
 
                 If Not (TypeOf (tc.RenderObject) Is S1RenderConnectionLine) Then
-                    BasPrintPreviewMain.PreviewActive = False
+                    BasPrintPreviewMain.DrawingConnectionLabels = False
                     Return
                 End If
 
@@ -411,7 +411,7 @@ Namespace BelveNex.PrintPreview
                 ' more than one row past e. For example, Row 5 with SpanRows 10 ends at row 14, so
                 ' labels appear for e up to 12.
                 If tc.Row + tc.SpanRows - 2 <= e Then
-                    BasPrintPreviewMain.PreviewActive = False
+                    BasPrintPreviewMain.DrawingConnectionLabels = False
                     Return
                 End If
 
