@@ -938,17 +938,17 @@ Public Class S1RenderSourceCode
 
     Private Sub CreateIcons()
         Dim sIconMargin As String
-        Dim sIconName As String
-        Dim sIconSponsor As String
-        Dim sIconBottom As String
+        Dim sIconSize As String
+        Dim sIconHalfSize As String
+        Dim sIconTop As String
 
         ' The shapes are built only once. Later calls, including those from the TextStyle setter,
         ' leave the existing shapes unchanged.
         If rndOutlineMarker Is Nothing Then
-            sIconName = StringTable.ReadString(16058)
-            sIconSponsor = StringTable.ReadString(16069)
+            sIconSize = StringTable.ReadString(16058)
+            sIconHalfSize = StringTable.ReadString(16069)
             sIconMargin = StringTable.ReadString(15846)
-            sIconBottom = StringTable.ReadString(16080)
+            sIconTop = StringTable.ReadString(16080)
 
             rndOutlineMarker = New C1.C1Preview.RenderPolygon
 
@@ -957,13 +957,13 @@ Public Class S1RenderSourceCode
                 .Width = Unit.Empty
                 .Height = Unit.Empty
                 With .Line
-                    .Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconName, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconName, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconSponsor, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconSponsor, Unit))}
+                    .Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconSize, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconSize, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconHalfSize, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconHalfSize, Unit))}
                 End With
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(CType(StringTable.ReadString(16117), Unit), Color.DimGray)
@@ -979,9 +979,9 @@ Public Class S1RenderSourceCode
                 .Height = Unit.Empty
 
                 'midpoint
-                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(0, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(StringTable.ReadString(16045), Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(StringTable.ReadString(16045), Unit))}
+                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(0, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(StringTable.ReadString(16045), Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(StringTable.ReadString(16045), Unit))}
 
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(CType(StringTable.ReadString(16117), Unit), Color.DimGray)
@@ -998,16 +998,16 @@ Public Class S1RenderSourceCode
                 .Width = Unit.Empty
                 .Height = Unit.Empty
 
-                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconSponsor, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconSponsor, Unit))}
+                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconHalfSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconHalfSize, Unit))}
 
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(New C1.C1Preview.Unit(2, UnitTypeEnum.Twip), Color.SlateGray)
@@ -1023,8 +1023,8 @@ Public Class S1RenderSourceCode
                 .Width = Unit.Empty
                 .Height = Unit.Empty
 
-                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(0, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(StringTable.ReadString(16045), Unit))}
+                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(0, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(StringTable.ReadString(16045), Unit))}
 
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(New C1.C1Preview.Unit(2, UnitTypeEnum.Twip), Color.SlateGray)
