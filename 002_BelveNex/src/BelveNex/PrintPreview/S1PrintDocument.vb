@@ -437,7 +437,7 @@ Namespace BelveNex.PrintPreview
 
         End Function
 
-        Private Function createHeader(ByVal Text As String, ByVal cssFooter As Style) As RenderTable
+        Private Function createHeader(ByVal Text As String, ByVal cssHeader As Style) As RenderTable
             Dim Table As New C1.C1Preview.RenderTable(1, 3)
             Table = New C1.C1Preview.RenderTable(1, 2)
             Dim value As String() = Text.Split(New Char() {"|"c})
@@ -451,8 +451,8 @@ Namespace BelveNex.PrintPreview
                 Table.Cells(0, 1).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
                 Table.Cells(0, 2).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Right
 
-                Table.Style.Parent = cssFooter
-                Table.Style.AmbientParent = cssFooter
+                Table.Style.Parent = cssHeader
+                Table.Style.AmbientParent = cssHeader
 
                 Table.Style.Borders.Bottom = New _
                     LineDef(New Unit("2pt"), Color.DarkGray)
