@@ -92,7 +92,7 @@ Namespace BelveNex.PrintPreview
             Dim strTexts As String = ""
             Dim strText As String
 
-            Dim s1Grsort As String()
+            Dim aryCells As String()
 
             ' Leading empty texts are dropped without a separator, but later ones are kept: ("",
             ' "a", "b") gives "a|b" and two cells, while ("a", "", "b") gives "a||b" and three.
@@ -106,11 +106,11 @@ Namespace BelveNex.PrintPreview
 
             ' Any | inside a text also starts a new cell. An empty argument list still yields one
             ' empty cell.
-            s1Grsort = strTexts.Split("|"c)
+            aryCells = strTexts.Split("|"c)
 
-            For n As Integer = 0 To s1Grsort.Length - 1
+            For n As Integer = 0 To aryCells.Length - 1
 
-                celltxt = New RenderText(s1Grsort(n), Me.TextStyle)
+                celltxt = New RenderText(aryCells(n), Me.TextStyle)
 
                 ' Alignment is read from the cell before its content is set, and 1mm of padding
                 ' goes on the aligned side so the text clears the cell border.
@@ -312,7 +312,7 @@ Namespace BelveNex.PrintPreview
         ''' E.g.: ColumnHeadings("Number|Text|Price")
         ''' </remarks>
         Public Sub ColumnHeadings(ByVal ColumnColumnHeadings As String)
-            Dim b As Boolean = False
+            Dim blnRotated As Boolean = False
             Dim rt As RenderText
             Dim str As String = ""
 
@@ -325,17 +325,17 @@ Namespace BelveNex.PrintPreview
             Dim i As Integer
             For i = 0 To ary.Length - 1
                 str = ary(i)
-                b = False
+                blnRotated = False
                 ' A leading "!" marks a rotated heading and is stripped: "!Qty" prints "Qty"
                 ' turned 90 degrees.
                 If str.StartsWith("!") Then
                     str = Mid(str, 2)
-                    b = True
+                    blnRotated = True
                 End If
                 rt = New RenderText(str, Me.HeaderStyle)
                 ' Bottom alignment makes headings of different heights share a baseline.
                 Me.Cells(0, i).Style.TextAlignVert = AlignVertEnum.Bottom
-                If b Then
+                If blnRotated Then
                     rt.Style.TextAngle = 90
                     Me.Cells(0, i).Style.TextAlignHorz = AlignHorzEnum.Left
                     Me.Cells(0, i).Style.TextAlignVert = AlignVertEnum.Center
@@ -378,19 +378,19 @@ Namespace BelveNex.PrintPreview
         ''' </summary>
         ''' <param name="Data">The text, i.e. a series of text parts separated by the ColumnSeparator character, to be appended</param>
         Public Sub FillCells(ByVal Data As String)
-            Dim s1Grsort As String() = Data.Split(Me.RowSeparator)
+            Dim aryRows As String() = Data.Split(Me.RowSeparator)
             Dim col As Integer
 
             ' New rows start after the last existing row, not at CurrentRowIndex.
             Dim cntrow As Integer = Me.Rows.Count
             Dim firstCol As Integer = CurrentColumnIndex
-            For row As Integer = cntrow To cntrow + s1Grsort.Length - 1
+            For row As Integer = cntrow To cntrow + aryRows.Length - 1
 
-                Dim s1Gcols As String() = s1Grsort(row - cntrow).Split("|"c)
+                Dim aryCols As String() = aryRows(row - cntrow).Split("|"c)
 
                 ' Columns before the starting CurrentColumnIndex are left empty in every added row.
-                For col = firstCol To s1Gcols.Length - 1
-                    Dim celltxt As New RenderText(s1Gcols(col), Me.TextStyle)
+                For col = firstCol To aryCols.Length - 1
+                    Dim celltxt As New RenderText(aryCols(col), Me.TextStyle)
 
                     If Me.Cells(row, col).Style.TextAlignHorz = AlignHorzEnum.Left Then
                         celltxt.Style.Padding.Left = "1mm"
