@@ -22,10 +22,10 @@ Namespace MessageComposer
                 ' Each field is encoded first, so an "&" or "=" typed into a field cannot split
                 ' the string into extra parameters.
                 sEmailMessage = "to=" & UrlEncodeField(_txtTo.Text) & "&subject=" & UrlEncodeField(_txtSubject.Text) & "&body=" & UrlEncodeField(_txtBody.Text)
-                Dim sFileOpen As String = "email:"
-                Dim sFileSave As String = vbNullString
-                Dim sFilter As String = "1"
-                lRet = BelveNex.PrintPreview.BasPrintPreviewMain.ShellExecuteA(Me.Handle.ToInt32, sFileOpen, sEmailMessage, sFileSave, sFilter, 1)
+                Dim sOperation As String = "email:"
+                Dim sParameters As String = vbNullString
+                Dim sDirectory As String = "1"
+                lRet = BelveNex.PrintPreview.BasPrintPreviewMain.ShellExecuteA(Me.Handle.ToInt32, sOperation, sEmailMessage, sParameters, sDirectory, 1)
             Catch exp As Exception
                 MsgBox("There was an error Sending The Email." & vbNewLine & exp.Message, MsgBoxStyle.Information)
             End Try

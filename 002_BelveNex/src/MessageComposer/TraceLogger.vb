@@ -107,7 +107,7 @@ Friend Class TraceLogger
     '''   Dispose the TraceListener. Other classes must call Dispose().
     ''' </summary>
     ''' <param name="disposing">True if disposing; false if not disposing.</param>
-    Protected Overridable Sub Dispose2(ByVal disposing As Boolean)
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             ' Clearing the field makes a second Dispose do nothing. Close also flushes any pending
             ' output to the file.
@@ -123,7 +123,7 @@ Friend Class TraceLogger
     '''   Dispose the TraceListener.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Me.Dispose2(True)
+        Me.Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
 #End Region
