@@ -262,7 +262,7 @@ namespace BelveNex.Outlines
 
             if (dte != null)
             {
-                try { EnvDTE.Document CurrentDocument = dte.ActiveDocument;
+                try {
                     if (dte.ActiveDocument != null && dte.ActiveDocument.FullName != null)
                     {
                         // Must be set before GetTextView, since every service lookup reads this
