@@ -33,27 +33,27 @@ namespace BelveNex.SolutionEnumerator
                 // Lock-free subscribe: rebuild the invocation list and retry while another thread
                 // swapped _changed between the read and the CompareExchange.
                 NodeAdded handler = _changed;
-                NodeAdded compareHanler;
+                NodeAdded compareHandler;
                 do
                 {
-                    compareHanler = handler;
-                    NodeAdded value2 = (NodeAdded) Delegate.Combine(compareHanler, value);
-                    handler = Interlocked.CompareExchange(ref this._changed, value2, compareHanler);
+                    compareHandler = handler;
+                    NodeAdded value2 = (NodeAdded) Delegate.Combine(compareHandler, value);
+                    handler = Interlocked.CompareExchange(ref this._changed, value2, compareHandler);
                 }
-                while ((object)handler != (object)compareHanler);
+                while ((object)handler != (object)compareHandler);
             }
             remove
             {
                 // Same compare-and-swap loop as add, so concurrent removals are never lost.
                 NodeAdded handler = _changed;
-                NodeAdded compareHanler;
+                NodeAdded compareHandler;
                 do
                 {
-                    compareHanler = handler;
-                    NodeAdded value2 = (NodeAdded) Delegate.Remove(compareHanler, value);
-                    handler = Interlocked.CompareExchange(ref this._changed, value2, compareHanler);
+                    compareHandler = handler;
+                    NodeAdded value2 = (NodeAdded) Delegate.Remove(compareHandler, value);
+                    handler = Interlocked.CompareExchange(ref this._changed, value2, compareHandler);
                 }
-                while ((object)handler != (object)compareHanler);
+                while ((object)handler != (object)compareHandler);
             }
         }
         #endregion
@@ -161,7 +161,7 @@ namespace BelveNex.SolutionEnumerator
             IntPtr nestedHierarchyObj = IntPtr.Zero;
             uint nestedItemId = 0;
             object pVar = null;
-            uint curSiblingItemdId;
+            uint curSiblingItemId;
             Guid hierGuid;
             IVsHierarchy nestedHierarchy;
             TreeNode Node=null;
@@ -210,23 +210,23 @@ namespace BelveNex.SolutionEnumerator
                         break;
                     }
 
-                    curSiblingItemdId = Convert.ToUInt32(pVar);
+                    curSiblingItemId = Convert.ToUInt32(pVar);
                     // The returned node is stored in ParentNode, but the children loop always
                     // passes Node, so this value is not used later.
-                    ParentNode = ProcessHierarchyNodeRecursively(hierarchy, curSiblingItemdId, recursionLevel, hierIsSolution,Node,HarvestIcons,visibleNodesOnly);
+                    ParentNode = ProcessHierarchyNodeRecursively(hierarchy, curSiblingItemId, recursionLevel, hierIsSolution,Node,HarvestIcons,visibleNodesOnly);
                     _traceIndent -= 2;
 
                     pVar = null;
 
                     // Siblings are fetched with the same visible or all rule as the first child,
                     // so one level never mixes the two walks.
-                    hr = hierarchy.GetProperty(curSiblingItemdId,  (((visibleNodesOnly != true) && ((hierIsSolution != true) || (recursionLevel != 1))) ? (int)__VSHPROPID.VSHPROPID_NextSibling : (int)__VSHPROPID.VSHPROPID_NextVisibleSibling), out pVar);
+                    hr = hierarchy.GetProperty(curSiblingItemId,  (((visibleNodesOnly != true) && ((hierIsSolution != true) || (recursionLevel != 1))) ? (int)__VSHPROPID.VSHPROPID_NextSibling : (int)__VSHPROPID.VSHPROPID_NextVisibleSibling), out pVar);
 
                     // if the call succedded and the property was not found, preTest in the while statement will terminate
                     if (VSConstants.S_OK == hr)
                     {
                         // if the call succedded preTest while statement
-                        curSiblingItemdId = GetItemId(pVar);
+                        curSiblingItemId = GetItemId(pVar);
                         continue;
                     }
 
@@ -266,7 +266,7 @@ namespace BelveNex.SolutionEnumerator
             object pVar=null;
             string nodeText="";
             string canonicalName="";
-            object hideValue;
+            object extObject;
 
             TreeNode Node;
             int closeIconIndex =0;
@@ -276,7 +276,7 @@ namespace BelveNex.SolutionEnumerator
             hr = hierarchy.GetProperty(itemId, (int)__VSHPROPID.VSHPROPID_Name, out pVar);
 
             // Get the automation object of the canonical node
-            hierarchy.GetProperty(itemId, (int)__VSHPROPID.VSHPROPID_ExtObject, out hideValue);
+            hierarchy.GetProperty(itemId, (int)__VSHPROPID.VSHPROPID_ExtObject, out extObject);
 
             if ((hr == VSConstants.S_OK) && (pVar!=null)) nodeText = pVar.ToString();
             // Get the name of the canonical node
@@ -284,7 +284,7 @@ namespace BelveNex.SolutionEnumerator
 
 
             //fire Change event
-            _changed(ParentNode,out Node,hideValue,nodeText,canonicalName,out closeIconIndex);
+            _changed(ParentNode,out Node,extObject,nodeText,canonicalName,out closeIconIndex);
             // A null node from the handler means the item is not shown; its children then attach
             // to the parent node, so skipped levels flatten into the tree.
             if (Node == null) Node = ParentNode;
@@ -424,7 +424,7 @@ namespace BelveNex.SolutionEnumerator
         {
             int hr, returnValue;
             object pVar = null;
-            IntPtr pUnknown;
+            IntPtr imageListHandle;
             object pvarIndex = null;
             int index = 0;
             IntPtr handle = IntPtr.Zero;
@@ -437,7 +437,7 @@ namespace BelveNex.SolutionEnumerator
             {
                 // Convert.ToInt64 accepts an int or long boxed handle, so 32 and 64 bit pointers
                 // both work.
-                pUnknown = new System.IntPtr(Convert.ToInt64(pVar));
+                imageListHandle = new System.IntPtr(Convert.ToInt64(pVar));
                 hr = 1;
                 switch (NodeState)
                 {
@@ -453,7 +453,7 @@ namespace BelveNex.SolutionEnumerator
                     index = Convert.ToInt32(pvarIndex);
                     // ImageList_GetIcon makes a new icon that this code owns, so AddImage is told
                     // to destroy it.
-                    handle = ImageList_GetIcon(pUnknown, index, 0);
+                    handle = ImageList_GetIcon(imageListHandle, index, 0);
                     if (handle != IntPtr.Zero)
                     {
                         returnValue = AddImage(handle, ShouldDestroyIcon.Yes, canonicalName, NodeState);
