@@ -249,7 +249,7 @@ Public Class Connect
         FormatCommand.IsReady = True
     End Sub
 
-    Private Sub DeletingCodeElement(ByVal element As CodeElement) Handles m_CodeModelEvents.ElementAdded
+    Private Sub CodeElementAdded(ByVal element As CodeElement) Handles m_CodeModelEvents.ElementAdded
         FormatCommand.IsReady = True
     End Sub
 
