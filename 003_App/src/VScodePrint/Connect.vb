@@ -632,8 +632,8 @@ Public Class Connect
             Dim MsgResult As MsgBoxResult = MsgBox(strErrorMsg, MsgBoxStyle.OkOnly)
             FormatCommand.IsStarted = False
             FormatCommand.IsBusy2 = False
-            ' Finally still runs ExitScope after this Return, so every Enter2 in this method is
-            ' matched.
+            ' Finally still runs Logger.Reset after this Return, so every BeginAction in this
+            ' method is matched.
             Return
         Finally
             FormatCommand.Logger.Reset()

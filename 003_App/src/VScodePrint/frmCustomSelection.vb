@@ -13,7 +13,7 @@ Partial Public Class frmCustomSelection
 #Region " Private Constants "
 
     ''' <summary>
-    ''' Passed as the first argument to Logger.Enter2 on each logged entry in this form.
+    ''' Passed as the first argument to Logger.BeginAction on each logged entry in this form.
     ''' </summary>
     Private Const kFileDescription As String = "CustomSelection"
 

@@ -32,7 +32,7 @@ Public Class frmTranslationCredits
         ' Applies the current culture to the form and its controls
         FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Normal, Me, True)
 
-        ' Set after ApplyCulture so the status text replaces the designer's version placeholder.
+        ' Set after ApplyTranslation so the status text replaces the designer's version placeholder.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
 
         ' Fills the list view with localized column headers and rows
