@@ -815,7 +815,7 @@ Friend Class CodeWindowRtfParser
             ' before parsing.
             Me.ParseRtf(rtf.Replace(StringTable.GetString2(10785), StringTable.GetString2(465).PadLeft(moPreferences.TabSize)))
             ' Computed after parsing because it scans the finished lines.
-            moTokens.LineIndex = FindDominantIndent()
+            moTokens.DominantIndent = FindDominantIndent()
         Catch ex As Exception
             FormatCommand.LogError(ex, FormatCommand.Logger.ProcedureName)
         End Try

@@ -16,7 +16,7 @@ Public Class clsTokenisedLines
     Private m_objTokenStack As System.Collections.Stack
     Private m_objCurrentToken As clsLineToken
 
-    Private m_longestLine As Integer = 0
+    Private m_dominantIndent As Integer = 0
 
     Public Sub New()
         m_objLines = New System.Collections.ArrayList
@@ -126,12 +126,12 @@ Public Class clsTokenisedLines
         End Set
     End Property
 
-    Friend Property LineIndex() As Integer
+    Friend Property DominantIndent() As Integer
         Get
-            Return Me.m_longestLine
+            Return Me.m_dominantIndent
         End Get
         Set(ByVal value As Integer)
-            Me.m_longestLine = value
+            Me.m_dominantIndent = value
         End Set
     End Property
 
