@@ -313,8 +313,8 @@ Public Class clsProjectItemMembers
                                 Dim strAttrTextBody As String = ""
                                 Dim intPtTextBody As Integer = -1
                                 Dim varPT As EnvDTE.EditPoint = objCodeElement.StartPoint.CreateEditPoint()
-                                Dim intNameStartPos As Integer = varPT.Line
                                 Dim intRealStartPos As Integer = varPT.Line
+                                Dim intNameStartPos As Integer = varPT.Line
                                 objCodeFunc = CType(objCodeElement, CodeFunction)
                                 Dim objPT4function As EnvDTE.TextPoint
                                 Try
@@ -323,7 +323,7 @@ Public Class clsProjectItemMembers
                                     ' line is kept.
                                     objPT4function = objCodeFunc.GetStartPoint(vsCMPart.vsCMPartHeaderWithAttributes)
                                     varPT.MoveToPoint(objPT4function)
-                                    intNameStartPos = varPT.Line
+                                    intRealStartPos = varPT.Line
                                 Catch ex As Exception
                                 End Try
                                 ' The body position falls back to the header line, or to the
@@ -339,12 +339,11 @@ Public Class clsProjectItemMembers
                                 End Try
                                 clsMem = New FormatCommand.CodeElementInfo
                                 clsMem.strItemName = objCodeFunc.Name
-                                ' Despite the local names, intStartLine gets the StartPoint line
-                                ' and intRealStartLine gets the header line with attributes, the
-                                ' same meaning the class case uses. The StartPoint line is also
-                                ' the list key.
-                                clsMem.intStartLine = intRealStartPos
-                                clsMem.intRealStartLine = intNameStartPos
+                                ' intStartLine gets the StartPoint line and intRealStartLine the
+                                ' header line with attributes, the same meaning the class case
+                                ' uses. The StartPoint line is also the list key.
+                                clsMem.intStartLine = intNameStartPos
+                                clsMem.intRealStartLine = intRealStartPos
                                 clsMem.intEndLine = objCodeFunc.EndPoint.Line
                                 clsMem.intStartTextBodyPos = intPtTextBody
                                 clsMem.intCodeElementKind = objCodeFunc.Kind
