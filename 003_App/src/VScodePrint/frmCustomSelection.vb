@@ -63,7 +63,7 @@ Partial Public Class frmCustomSelection
 
 #Region " Solution Events "
 
-    Private Sub OnSolutionCreated(ByVal sender As EnvDTE.Project)
+    Private Sub OnProjectAdded(ByVal sender As EnvDTE.Project)
         ' Marks a reload as pending for the next RefreshTree; every solution, project and code
         ' model handler below sets the same flag.
         App.FormatCommand.IsReady = True
@@ -72,7 +72,7 @@ Partial Public Class frmCustomSelection
         WaitLabel.Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "loading")
         WaitLabel.Refresh()
     End Sub
-    Private Sub OnSolutionOpened(ByVal sender As EnvDTE.Project, ByVal projectItem As String)
+    Private Sub OnProjectRenamed(ByVal sender As EnvDTE.Project, ByVal oldName As String)
         App.FormatCommand.IsReady = True
 
         WaitPanel.Visible = False
@@ -170,8 +170,8 @@ Partial Public Class frmCustomSelection
         m_ProjectItemsEvents = objEvents.ProjectItemsEvents
         m_CodeModelEvents = objEvents.CodeModelEvents
         AddHandler m_SolutionEvents.AfterClosing, AddressOf OnSolutionClosed
-        AddHandler m_ProjectsEvents.ItemAdded, AddressOf OnSolutionCreated
-        AddHandler m_ProjectsEvents.ItemRenamed, AddressOf OnSolutionOpened
+        AddHandler m_ProjectsEvents.ItemAdded, AddressOf OnProjectAdded
+        AddHandler m_ProjectsEvents.ItemRenamed, AddressOf OnProjectRenamed
         AddHandler m_ProjectsEvents.ItemRemoved, AddressOf OnProjectRemoved
         AddHandler m_ProjectItemsEvents.ItemAdded, AddressOf OnProjectItemAdded
         AddHandler m_ProjectItemsEvents.ItemRemoved, AddressOf OnProjectItemRemoved
@@ -223,7 +223,7 @@ Partial Public Class frmCustomSelection
     End Sub
     Private Sub ExportTreeNodeToFile(ByVal objNode As System.Windows.Forms.TreeNode, ByVal file As StreamWriter)
         Dim strData As String = ""
-        Dim objParent As System.Windows.Forms.TreeNode
+        Dim objChild As System.Windows.Forms.TreeNode
         Dim enuState As App.Tier
         Try
             App.FormatCommand.Logger.BeginAction(kFileDescription, "Export", "")
@@ -234,8 +234,8 @@ Partial Public Class frmCustomSelection
             ' layout back.
             file.WriteLine(objNode.FullPath & vbTab & CInt(enuState))
 
-            For Each objParent In objNode.Nodes
-                ExportTreeNodeToFile(objParent, file)
+            For Each objChild In objNode.Nodes
+                ExportTreeNodeToFile(objChild, file)
             Next
         Catch e As Exception
             App.FormatCommand.LogError(e, strData)
@@ -308,16 +308,16 @@ Partial Public Class frmCustomSelection
     End Sub
     ''' <summary>
     ''' Depth-first search from objNode that checks a node before its children. It returns the first
-    ''' node whose FullPath equals phaseID, or Nothing.
+    ''' node whose FullPath equals fullPath, or Nothing.
     ''' </summary>
-    Private Function FindTreeNode(ByVal objNode As System.Windows.Forms.TreeNode, ByVal phaseID As String) As System.Windows.Forms.TreeNode
-        Dim objParent As System.Windows.Forms.TreeNode
+    Private Function FindTreeNode(ByVal objNode As System.Windows.Forms.TreeNode, ByVal fullPath As String) As System.Windows.Forms.TreeNode
+        Dim objChild As System.Windows.Forms.TreeNode
         Dim matchNode As System.Windows.Forms.TreeNode
-        If objNode.FullPath = phaseID Then
+        If objNode.FullPath = fullPath Then
             Return objNode
         Else
-            For Each objParent In objNode.Nodes
-                matchNode = Me.FindTreeNode(objParent, phaseID)
+            For Each objChild In objNode.Nodes
+                matchNode = Me.FindTreeNode(objChild, fullPath)
                 If Not matchNode Is Nothing Then
                     Return matchNode
                 End If
@@ -329,21 +329,21 @@ Partial Public Class frmCustomSelection
     ''' Nodes whose FullPath is a key get the stored state; all others are unchecked, and the same
     ''' runs for every child.
     ''' </summary>
-    Private Sub ImportTreeNodeFromFile(ByVal objNode As System.Windows.Forms.TreeNode, ByVal nodeSates As Hashtable)
+    Private Sub ImportTreeNodeFromFile(ByVal objNode As System.Windows.Forms.TreeNode, ByVal nodeStates As Hashtable)
         Dim strData As String = ""
-        Dim objParent As System.Windows.Forms.TreeNode
+        Dim objChild As System.Windows.Forms.TreeNode
         Dim enuState As App.Tier
         Try
             App.FormatCommand.Logger.BeginAction(kFileDescription, "Import", "")
-            If nodeSates.ContainsKey(objNode.FullPath) Then
-                enuState = CType(CInt(nodeSates(objNode.FullPath)), App.Tier)
+            If nodeStates.ContainsKey(objNode.FullPath) Then
+                enuState = CType(CInt(nodeStates(objNode.FullPath)), App.Tier)
                 m_SolutionLoader.SolutionView.SetNodeCheckState(objNode, enuState)
             Else
                 objNode.Checked = False
             End If
 
-            For Each objParent In objNode.Nodes
-                ImportTreeNodeFromFile(objParent, nodeSates)
+            For Each objChild In objNode.Nodes
+                ImportTreeNodeFromFile(objChild, nodeStates)
             Next
 
         Catch e As Exception
@@ -358,7 +358,7 @@ Partial Public Class frmCustomSelection
     ''' </summary>
     Private Sub AddCheckedNodeToCollection(ByVal objNode As System.Windows.Forms.TreeNode, ByVal checkedTags As Collection)
         Dim strData As String = ""
-        Dim objParent As System.Windows.Forms.TreeNode
+        Dim objChild As System.Windows.Forms.TreeNode
         Dim ptyElement As App.FormatCommand.ControlProperties = CType(If(objNode.Tag Is Nothing, New App.FormatCommand.ControlProperties, objNode.Tag), App.FormatCommand.ControlProperties)
 
         Dim enuState As App.Tier
@@ -376,14 +376,14 @@ Partial Public Class frmCustomSelection
                             checkedTags.Add(objNode)
                         Else
                             checkedTags.Add(objNode)
-                            For Each objParent In objNode.Nodes
-                                AddCheckedNodeToCollection(objParent, checkedTags)
+                            For Each objChild In objNode.Nodes
+                                AddCheckedNodeToCollection(objChild, checkedTags)
                             Next
                         End If
                     End If
                 Else
-                    For Each objParent In objNode.Nodes
-                        AddCheckedNodeToCollection(objParent, checkedTags)
+                    For Each objChild In objNode.Nodes
+                        AddCheckedNodeToCollection(objChild, checkedTags)
                     Next
                 End If
             End If
@@ -436,7 +436,7 @@ Partial Public Class frmCustomSelection
 
 #Region " Form Events "
 
-    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub frmCustomSelection_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         ' Buttons are looked up by the Name keys set in the designer, and the text is localized
         ' again on every activation. A rename there must be matched here.
         BottomToolBar.Buttons.Item("btnRefresh").Text = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "btnRefresh")
@@ -445,14 +445,14 @@ Partial Public Class frmCustomSelection
 
         fstrNewImageList = App.FormatCommand.Messages.GetTextByEnum(App.FormatCommand.SymbolKind.Current, "NewImageList")
     End Sub
-    Private Sub Form1_Closing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub frmCustomSelection_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' Every close is cancelled and the form is only hidden, so the loaded tree and the loader
         ' survive to be shown again.
         e.Cancel = True
         Me.Visible = False
     End Sub
 
-    Private Sub Form1_Closed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub frmCustomSelection_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         'clean up and remove all objects here
         m_SolutionLoader.ClearTrees()
         ' Cleared so that RefreshTree creates a new loader the next time it runs.
@@ -465,7 +465,7 @@ Partial Public Class frmCustomSelection
         RefreshTree(False, False)
     End Sub
 
-    Private Sub Form1_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+    Private Sub frmCustomSelection_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
         tsPrint.Enabled = App.FormatCommand.IsPrintSupported
         tsExport.Enabled = App.FormatCommand.IsPrintSupported
 
