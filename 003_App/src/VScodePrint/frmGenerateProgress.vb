@@ -33,7 +33,7 @@ Public Class frmGenerateProgress
         SetProgress(text, 0.5F)
     End Sub
 
-    Private Sub frmGenerateProgress_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+    Private Sub frmGenerateProgress_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
 
         Dim bClosable As Boolean
 

@@ -19,15 +19,15 @@ Public Class frmTranslationCredits
         MoveForm(lblInformation, e)
     End Sub
 
-    Private Sub lblProductInfo_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub frmTranslationCredits_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         MoveForm(Me, e)
     End Sub
 
-    Private Sub picIcon_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitlePictureBox.MouseDown
+    Private Sub FormTitlePictureBox_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitlePictureBox.MouseDown
         MoveForm(FormTitlePictureBox, e)
     End Sub
 
-    Private Sub frmNewInfo_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub frmTranslationCredits_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         ' Applies the current culture to the form and its controls
         FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Normal, Me, True)
