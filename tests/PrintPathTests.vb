@@ -1,4 +1,4 @@
-' The preview / print path of 003 reading what its settings and buttons set (issue 16).
+' The preview / print path of 003 reading what its settings and buttons set.
 Public Class PrintPathTests
 
     ' Each menu scope is the PrintTag whose branch in CodeElementPrinter.RunPrintPreview prints that scope.
