@@ -53,28 +53,28 @@ Public Class HostFileCodeModel
     Public Function AddNamespace(ByVal [Name] As String, Optional ByVal Position As Object = Nothing) As CodeNamespace Implements FileCodeModel.AddNamespace
         Throw New NotImplementedException()
     End Function
-    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeClass Implements FileCodeModel.AddClass
+    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeClass Implements FileCodeModel.AddClass
         Throw New NotImplementedException()
     End Function
-    Public Function AddInterface(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeInterface Implements FileCodeModel.AddInterface
+    Public Function AddInterface(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeInterface Implements FileCodeModel.AddInterface
         Throw New NotImplementedException()
     End Function
-    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeFunction Implements FileCodeModel.AddFunction
+    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeFunction Implements FileCodeModel.AddFunction
         Throw New NotImplementedException()
     End Function
-    Public Function AddVariable(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeVariable Implements FileCodeModel.AddVariable
+    Public Function AddVariable(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeVariable Implements FileCodeModel.AddVariable
         Throw New NotImplementedException()
     End Function
     Public Function AddAttribute(ByVal [Name] As String, ByVal Value As String, Optional ByVal Position As Object = Nothing) As CodeAttribute Implements FileCodeModel.AddAttribute
         Throw New NotImplementedException()
     End Function
-    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeStruct Implements FileCodeModel.AddStruct
+    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeStruct Implements FileCodeModel.AddStruct
         Throw New NotImplementedException()
     End Function
-    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeEnum Implements FileCodeModel.AddEnum
+    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeEnum Implements FileCodeModel.AddEnum
         Throw New NotImplementedException()
     End Function
-    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeDelegate Implements FileCodeModel.AddDelegate
+    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeDelegate Implements FileCodeModel.AddDelegate
         Throw New NotImplementedException()
     End Function
     Public Sub Remove(ByVal Element As Object) Implements FileCodeModel.Remove
@@ -136,10 +136,10 @@ Public Class HostCodeNamespace
         E = data
     End Sub
 
-    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetStartPoint, CodeNamespace.GetStartPoint
+    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeNamespace.GetStartPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyStart, If(Part = vsCMPart.vsCMPartHeader OrElse Part = vsCMPart.vsCMPartWhole OrElse Part = vsCMPart.vsCMPartNavigate, E.HeaderStart, E.WholeStart)))
     End Function
-    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetEndPoint, CodeNamespace.GetEndPoint
+    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetEndPoint, CodeNamespace.GetEndPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyEnd, E.WholeEnd))
     End Function
     Public ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeNamespace.Collection
@@ -233,19 +233,19 @@ Public Class HostCodeNamespace
     Public Function AddNamespace(ByVal [Name] As String, Optional ByVal Position As Object = Nothing) As CodeNamespace Implements CodeNamespace.AddNamespace
         Throw New NotImplementedException()
     End Function
-    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeClass Implements CodeNamespace.AddClass
+    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeClass Implements CodeNamespace.AddClass
         Throw New NotImplementedException()
     End Function
-    Public Function AddInterface(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeInterface Implements CodeNamespace.AddInterface
+    Public Function AddInterface(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeInterface Implements CodeNamespace.AddInterface
         Throw New NotImplementedException()
     End Function
-    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeStruct Implements CodeNamespace.AddStruct
+    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeStruct Implements CodeNamespace.AddStruct
         Throw New NotImplementedException()
     End Function
-    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeEnum Implements CodeNamespace.AddEnum
+    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeEnum Implements CodeNamespace.AddEnum
         Throw New NotImplementedException()
     End Function
-    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeDelegate Implements CodeNamespace.AddDelegate
+    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeDelegate Implements CodeNamespace.AddDelegate
         Throw New NotImplementedException()
     End Function
     Public Sub Remove(ByVal Element As Object) Implements CodeNamespace.Remove
@@ -277,10 +277,10 @@ Public Class HostCodeClass
         E = data
     End Sub
 
-    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetStartPoint, CodeClass.GetStartPoint, CodeType.GetStartPoint
+    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeClass.GetStartPoint, CodeType.GetStartPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyStart, If(Part = vsCMPart.vsCMPartHeader OrElse Part = vsCMPart.vsCMPartWhole OrElse Part = vsCMPart.vsCMPartNavigate, E.HeaderStart, E.WholeStart)))
     End Function
-    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetEndPoint, CodeClass.GetEndPoint, CodeType.GetEndPoint
+    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetEndPoint, CodeClass.GetEndPoint, CodeType.GetEndPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyEnd, E.WholeEnd))
     End Function
     Public ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeClass.Collection, CodeType.Collection
@@ -386,25 +386,25 @@ Public Class HostCodeClass
     Public Function AddImplementedInterface(ByVal Base As Object, Optional ByVal Position As Object = Nothing) As CodeInterface Implements CodeClass.AddImplementedInterface
         Throw New NotImplementedException()
     End Function
-    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess), Optional ByVal Location As Object = Nothing) As CodeFunction Implements CodeClass.AddFunction
+    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional ByVal Location As Object = Nothing) As CodeFunction Implements CodeClass.AddFunction
         Throw New NotImplementedException()
     End Function
-    Public Function AddVariable(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess), Optional ByVal Location As Object = Nothing) As CodeVariable Implements CodeClass.AddVariable
+    Public Function AddVariable(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional ByVal Location As Object = Nothing) As CodeVariable Implements CodeClass.AddVariable
         Throw New NotImplementedException()
     End Function
-    Public Function AddProperty(ByVal GetterName As String, ByVal PutterName As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess), Optional ByVal Location As Object = Nothing) As CodeProperty Implements CodeClass.AddProperty
+    Public Function AddProperty(ByVal GetterName As String, ByVal PutterName As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional ByVal Location As Object = Nothing) As CodeProperty Implements CodeClass.AddProperty
         Throw New NotImplementedException()
     End Function
-    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeClass Implements CodeClass.AddClass
+    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeClass Implements CodeClass.AddClass
         Throw New NotImplementedException()
     End Function
-    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeStruct Implements CodeClass.AddStruct
+    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeStruct Implements CodeClass.AddStruct
         Throw New NotImplementedException()
     End Function
-    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeEnum Implements CodeClass.AddEnum
+    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeEnum Implements CodeClass.AddEnum
         Throw New NotImplementedException()
     End Function
-    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeDelegate Implements CodeClass.AddDelegate
+    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeDelegate Implements CodeClass.AddDelegate
         Throw New NotImplementedException()
     End Function
     Public Sub RemoveInterface(ByVal Element As Object) Implements CodeClass.RemoveInterface
@@ -482,10 +482,10 @@ Public Class HostCodeStruct
         E = data
     End Sub
 
-    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetStartPoint, CodeStruct.GetStartPoint, CodeType.GetStartPoint
+    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeStruct.GetStartPoint, CodeType.GetStartPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyStart, If(Part = vsCMPart.vsCMPartHeader OrElse Part = vsCMPart.vsCMPartWhole OrElse Part = vsCMPart.vsCMPartNavigate, E.HeaderStart, E.WholeStart)))
     End Function
-    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetEndPoint, CodeStruct.GetEndPoint, CodeType.GetEndPoint
+    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetEndPoint, CodeStruct.GetEndPoint, CodeType.GetEndPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyEnd, E.WholeEnd))
     End Function
     Public ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeStruct.Collection, CodeType.Collection
@@ -591,25 +591,25 @@ Public Class HostCodeStruct
     Public Function AddImplementedInterface(ByVal Base As Object, Optional ByVal Position As Object = Nothing) As CodeInterface Implements CodeStruct.AddImplementedInterface
         Throw New NotImplementedException()
     End Function
-    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess), Optional ByVal Location As Object = Nothing) As CodeFunction Implements CodeStruct.AddFunction
+    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional ByVal Location As Object = Nothing) As CodeFunction Implements CodeStruct.AddFunction
         Throw New NotImplementedException()
     End Function
-    Public Function AddVariable(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess), Optional ByVal Location As Object = Nothing) As CodeVariable Implements CodeStruct.AddVariable
+    Public Function AddVariable(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional ByVal Location As Object = Nothing) As CodeVariable Implements CodeStruct.AddVariable
         Throw New NotImplementedException()
     End Function
-    Public Function AddProperty(ByVal GetterName As String, ByVal PutterName As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess), Optional ByVal Location As Object = Nothing) As CodeProperty Implements CodeStruct.AddProperty
+    Public Function AddProperty(ByVal GetterName As String, ByVal PutterName As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional ByVal Location As Object = Nothing) As CodeProperty Implements CodeStruct.AddProperty
         Throw New NotImplementedException()
     End Function
-    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeClass Implements CodeStruct.AddClass
+    Public Function AddClass(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeClass Implements CodeStruct.AddClass
         Throw New NotImplementedException()
     End Function
-    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeStruct Implements CodeStruct.AddStruct
+    Public Function AddStruct(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal ImplementedInterfaces As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeStruct Implements CodeStruct.AddStruct
         Throw New NotImplementedException()
     End Function
-    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeEnum Implements CodeStruct.AddEnum
+    Public Function AddEnum(ByVal [Name] As String, Optional ByVal Position As Object = Nothing, Optional ByVal Bases As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeEnum Implements CodeStruct.AddEnum
         Throw New NotImplementedException()
     End Function
-    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeDelegate Implements CodeStruct.AddDelegate
+    Public Function AddDelegate(ByVal [Name] As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeDelegate Implements CodeStruct.AddDelegate
         Throw New NotImplementedException()
     End Function
     Public Sub RemoveInterface(ByVal Element As Object) Implements CodeStruct.RemoveInterface
@@ -687,10 +687,10 @@ Public Class HostCodeInterface
         E = data
     End Sub
 
-    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetStartPoint, CodeInterface.GetStartPoint, CodeType.GetStartPoint
+    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeInterface.GetStartPoint, CodeType.GetStartPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyStart, If(Part = vsCMPart.vsCMPartHeader OrElse Part = vsCMPart.vsCMPartWhole OrElse Part = vsCMPart.vsCMPartNavigate, E.HeaderStart, E.WholeStart)))
     End Function
-    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetEndPoint, CodeInterface.GetEndPoint, CodeType.GetEndPoint
+    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetEndPoint, CodeInterface.GetEndPoint, CodeType.GetEndPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyEnd, E.WholeEnd))
     End Function
     Public ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeInterface.Collection, CodeType.Collection
@@ -793,10 +793,10 @@ Public Class HostCodeInterface
     Public Sub RemoveMember(ByVal Element As Object) Implements CodeInterface.RemoveMember, CodeType.RemoveMember
         Throw New NotImplementedException()
     End Sub
-    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess)) As CodeFunction Implements CodeInterface.AddFunction
+    Public Function AddFunction(ByVal [Name] As String, ByVal Kind As vsCMFunction, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeFunction Implements CodeInterface.AddFunction
         Throw New NotImplementedException()
     End Function
-    Public Function AddProperty(ByVal GetterName As String, ByVal PutterName As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = CType(32, vsCMAccess), Optional ByVal Location As Object = Nothing) As CodeProperty Implements CodeInterface.AddProperty
+    Public Function AddProperty(ByVal GetterName As String, ByVal PutterName As String, ByVal [Type] As Object, Optional ByVal Position As Object = Nothing, Optional ByVal Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional ByVal Location As Object = Nothing) As CodeProperty Implements CodeInterface.AddProperty
         Throw New NotImplementedException()
     End Function
     Public ReadOnly Property [Namespace] As CodeNamespace Implements CodeInterface.Namespace, CodeType.Namespace
@@ -858,10 +858,10 @@ Public Class HostCodeFunction
         E = data
     End Sub
 
-    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetStartPoint, CodeFunction.GetStartPoint
+    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeFunction.GetStartPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyStart, If(Part = vsCMPart.vsCMPartHeader OrElse Part = vsCMPart.vsCMPartWhole OrElse Part = vsCMPart.vsCMPartNavigate, E.HeaderStart, E.WholeStart)))
     End Function
-    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetEndPoint, CodeFunction.GetEndPoint
+    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetEndPoint, CodeFunction.GetEndPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyEnd, E.WholeEnd))
     End Function
     Public ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeFunction.Collection
@@ -1052,10 +1052,10 @@ Public Class HostCodeProperty
         E = data
     End Sub
 
-    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetStartPoint, CodeProperty.GetStartPoint
+    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeProperty.GetStartPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyStart, If(Part = vsCMPart.vsCMPartHeader OrElse Part = vsCMPart.vsCMPartWhole OrElse Part = vsCMPart.vsCMPartNavigate, E.HeaderStart, E.WholeStart)))
     End Function
-    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetEndPoint, CodeProperty.GetEndPoint
+    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetEndPoint, CodeProperty.GetEndPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyEnd, E.WholeEnd))
     End Function
     Public ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeProperty.Collection
@@ -1212,10 +1212,10 @@ Public Class HostCodeParameter
         E = data
     End Sub
 
-    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetStartPoint, CodeParameter.GetStartPoint
+    Public Function GetStartPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeParameter.GetStartPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyStart, If(Part = vsCMPart.vsCMPartHeader OrElse Part = vsCMPart.vsCMPartWhole OrElse Part = vsCMPart.vsCMPartNavigate, E.HeaderStart, E.WholeStart)))
     End Function
-    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = CType(10, vsCMPart)) As TextPoint Implements CodeElement.GetEndPoint, CodeParameter.GetEndPoint
+    Public Function GetEndPoint(Optional ByVal Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetEndPoint, CodeParameter.GetEndPoint
         Return E.PointAt(If(Part = vsCMPart.vsCMPartBody, E.BodyEnd, E.WholeEnd))
     End Function
     Public ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeParameter.Collection

@@ -262,7 +262,7 @@ Public Class HostWindow
         _visible = True
         _document.Activate()
     End Sub
-    Public Sub Close(Optional ByVal SaveChanges As vsSaveChanges = CType(2, vsSaveChanges)) Implements Window.Close
+    Public Sub Close(Optional ByVal SaveChanges As vsSaveChanges = vsSaveChanges.vsSaveChangesNo) Implements Window.Close
         _document.Close(If(SaveChanges = vsSaveChanges.vsSaveChangesPrompt, vsSaveChanges.vsSaveChangesNo, SaveChanges))
     End Sub
     Public Property Visible As Boolean Implements Window.Visible
@@ -476,7 +476,7 @@ Public Class HostDocuments
     Public Function Add(ByVal Kind As String) As Document Implements Documents.Add
         Throw New NotImplementedException()
     End Function
-    Public Sub CloseAll(Optional ByVal Save As vsSaveChanges = CType(3, vsSaveChanges)) Implements Documents.CloseAll
+    Public Sub CloseAll(Optional ByVal Save As vsSaveChanges = vsSaveChanges.vsSaveChangesPrompt) Implements Documents.CloseAll
         Throw New NotImplementedException()
     End Sub
     Public Sub SaveAll() Implements Documents.SaveAll
@@ -515,7 +515,7 @@ Public Class HostDocument
     Public Sub Activate() Implements Document.Activate
         _documents.Active = Me
     End Sub
-    Public Sub Close(Optional ByVal Save As vsSaveChanges = CType(3, vsSaveChanges)) Implements Document.Close
+    Public Sub Close(Optional ByVal Save As vsSaveChanges = vsSaveChanges.vsSaveChangesPrompt) Implements Document.Close
         If Save = vsSaveChanges.vsSaveChangesYes Then Me.Save()
         _documents.Remove(Me)
     End Sub
@@ -817,7 +817,7 @@ Public Class HostTextSelection
     Public Sub EndOfLine(Optional ByVal Extend As Boolean = False) Implements TextSelection.EndOfLine
         MoveCaret(_line, Integer.MaxValue, Extend)
     End Sub
-    Public Sub StartOfLine(Optional ByVal Where As vsStartOfLineOptions = CType(0, vsStartOfLineOptions), Optional ByVal Extend As Boolean = False) Implements TextSelection.StartOfLine
+    Public Sub StartOfLine(Optional ByVal Where As vsStartOfLineOptions = vsStartOfLineOptions.vsStartOfLineOptionsFirstColumn, Optional ByVal Extend As Boolean = False) Implements TextSelection.StartOfLine
         Dim line As String = _text.Lines(_line - 1)
         MoveCaret(_line, If(Where = vsStartOfLineOptions.vsStartOfLineOptionsFirstText, line.Length - line.TrimStart().Length + 1, 1), Extend)
     End Sub
@@ -916,7 +916,7 @@ Public Class HostTextSelection
     Public Sub DeleteLeft(Optional ByVal Count As Integer = 1) Implements TextSelection.DeleteLeft
         Throw New NotImplementedException()
     End Sub
-    Public Sub DeleteWhitespace(Optional ByVal Direction As vsWhitespaceOptions = CType(0, vsWhitespaceOptions)) Implements TextSelection.DeleteWhitespace
+    Public Sub DeleteWhitespace(Optional ByVal Direction As vsWhitespaceOptions = vsWhitespaceOptions.vsWhitespaceOptionsHorizontal) Implements TextSelection.DeleteWhitespace
         Throw New NotImplementedException()
     End Sub
     Public Sub EndOfDocument(Optional ByVal Extend As Boolean = False) Implements TextSelection.EndOfDocument
@@ -1162,7 +1162,7 @@ Public Class HostEditPoint
     Public Function GreaterThan(ByVal Point As TextPoint) As Boolean Implements EditPoint.GreaterThan, TextPoint.GreaterThan, VirtualPoint.GreaterThan
         Throw New NotImplementedException()
     End Function
-    Public Function TryToShow(Optional ByVal How As vsPaneShowHow = CType(0, vsPaneShowHow), Optional ByVal PointOrCount As Object = Nothing) As Boolean Implements EditPoint.TryToShow, TextPoint.TryToShow, VirtualPoint.TryToShow
+    Public Function TryToShow(Optional ByVal How As vsPaneShowHow = vsPaneShowHow.vsPaneShowCentered, Optional ByVal PointOrCount As Object = Nothing) As Boolean Implements EditPoint.TryToShow, TextPoint.TryToShow, VirtualPoint.TryToShow
         Throw New NotImplementedException()
     End Function
     Public Sub CharLeft(Optional ByVal Count As Integer = 1) Implements EditPoint.CharLeft
@@ -1237,7 +1237,7 @@ Public Class HostEditPoint
     Public Sub ChangeCase(ByVal PointOrCount As Object, ByVal How As vsCaseOptions) Implements EditPoint.ChangeCase
         Throw New NotImplementedException()
     End Sub
-    Public Sub DeleteWhitespace(Optional ByVal Direction As vsWhitespaceOptions = CType(0, vsWhitespaceOptions)) Implements EditPoint.DeleteWhitespace
+    Public Sub DeleteWhitespace(Optional ByVal Direction As vsWhitespaceOptions = vsWhitespaceOptions.vsWhitespaceOptionsHorizontal) Implements EditPoint.DeleteWhitespace
         Throw New NotImplementedException()
     End Sub
     Public ReadOnly Property DTE As DTE Implements EditPoint.DTE, TextPoint.DTE, VirtualPoint.DTE
