@@ -16,7 +16,6 @@ Namespace MessageComposer
         End Sub
 
         Private Sub cmdSend_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles _cmdSend.Click
-            Dim lRet As Integer
             Dim sEmailMessage As String = ""
             Try
                 ' Each field is encoded first, so an "&" or "=" typed into a field cannot split
@@ -25,7 +24,7 @@ Namespace MessageComposer
                 Dim sOperation As String = "email:"
                 Dim sParameters As String = vbNullString
                 Dim sDirectory As String = "1"
-                lRet = BelveNex.PrintPreview.BasPrintPreviewMain.ShellExecuteA(Me.Handle.ToInt32, sOperation, sEmailMessage, sParameters, sDirectory, 1)
+                BelveNex.PrintPreview.BasPrintPreviewMain.ShellExecuteA(Me.Handle.ToInt32, sOperation, sEmailMessage, sParameters, sDirectory, 1)
             Catch exp As Exception
                 MsgBox("There was an error Sending The Email." & vbNewLine & exp.Message, MsgBoxStyle.Information)
             End Try
@@ -93,7 +92,7 @@ Namespace MessageComposer
             Me.Refresh()
             ' Blocks until the user sends or cancels. The body is filled first so the report is
             ' showing when the dialog opens.
-            Dim dummy As System.Windows.Forms.DialogResult = Me.ShowDialog
+            Me.ShowDialog()
         End Sub
     End Class
 End Namespace

@@ -131,7 +131,7 @@ Namespace BelveNex.PrintPreview
                 ' character has this width. On failure a message box is shown and 0 is returned.
                 renCharMetrix = New C1.C1Preview.RenderText("W", TextStyle)
 
-                Dim intIndex As Integer = MyBase.Body.Children.Add(renCharMetrix)
+                MyBase.Body.Children.Add(renCharMetrix)
 
                 sizCharMetrix = renCharMetrix.CalcSize(New C1.C1Preview.Unit("1in"), New C1.C1Preview.Unit("1in"))
 
@@ -142,8 +142,7 @@ Namespace BelveNex.PrintPreview
                 CharWidth = sizCharMetrix.Width
 
             Catch ex As Exception
-                Dim rsp As MsgBoxResult
-                rsp = MsgBox("PrintDocument.CharWidth: " & ex.ToString, 48)
+                MsgBox("PrintDocument.CharWidth: " & ex.ToString, 48)
             End Try
 
         End Function
@@ -163,8 +162,8 @@ Namespace BelveNex.PrintPreview
                 renWord = New C1.C1Preview.RenderText(Text, TextStyle)
                 renCharMetrix = New C1.C1Preview.RenderText("W", TextStyle)
 
-                Dim intIndex As Integer = MyBase.Body.Children.Add(renWord)
-                Dim intCharIndex As Integer = MyBase.Body.Children.Add(renCharMetrix)
+                MyBase.Body.Children.Add(renWord)
+                MyBase.Body.Children.Add(renCharMetrix)
 
                 sizWord = renWord.CalcSize(New C1.C1Preview.Unit("1in"), New C1.C1Preview.Unit("1in"))
                 sizCharMetrix = renCharMetrix.CalcSize(New C1.C1Preview.Unit("1in"), New C1.C1Preview.Unit("1in"))
@@ -178,8 +177,7 @@ Namespace BelveNex.PrintPreview
                 CalcText = sizWord.Width
 
             Catch ex As Exception
-                Dim rsp As MsgBoxResult
-                rsp = MsgBox("PrintDocument.CalcText: " & Text & vbCrLf & ex.ToString, 48)
+                MsgBox("PrintDocument.CalcText: " & Text & vbCrLf & ex.ToString, 48)
             End Try
 
         End Function
@@ -345,7 +343,7 @@ Namespace BelveNex.PrintPreview
             ' A key already in the Dictionary keeps its first image, and the passed image is
             ' ignored.
             If MyBase.Dictionary.IndexOfName(key) < 0 Then
-                Dim intItemAdded As Integer = MyBase.Dictionary.Add( _
+                MyBase.Dictionary.Add( _
                       New DictionaryImage(key, image))
             End If
         End Sub
@@ -554,7 +552,7 @@ Namespace BelveNex.PrintPreview
                 BasPrintPreviewMain.ShowErrorDialog(ex, strFunction)
             End Try
             If getStyle Is Nothing Then
-                Dim rsp As MsgBoxResult = MsgBox(String.Format("Style '{0}' not found.", StyleId), MsgBoxStyle.Exclamation)
+                MsgBox(String.Format("Style '{0}' not found.", StyleId), MsgBoxStyle.Exclamation)
             End If
         End Function
 
@@ -608,7 +606,7 @@ Namespace BelveNex.PrintPreview
             ' negative count adds none. ForceLandscape only ever turns landscape on and never
             ' resets it to portrait.
             For i As Integer = 1 To Columns
-                Dim column As Integer = MyBase.PageLayout.Columns.Add()
+                MyBase.PageLayout.Columns.Add()
             Next
             If ForceLandscape Then MyBase.PageLayout.PageSettings.Landscape = True
 

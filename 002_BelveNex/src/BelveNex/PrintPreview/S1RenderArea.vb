@@ -30,13 +30,12 @@ Namespace BelveNex.PrintPreview
             Dim tf As StringFormat
             Dim sz As SizeD
             Dim rt As RenderText
-            Dim n As Integer
 
             tf = StringFormat.GenericTypographic
             rt = New RenderText(Text, TextStyle)
             ' The text is added to the document body only for measuring, then removed so the body
             ' is left as it was.
-            n = m_doc.Body.Children.Add(rt)
+            m_doc.Body.Children.Add(rt)
             sz = rt.CalcSize(CType("1cm", Unit), CType("1cm", Unit))
             m_doc.Body.Children.Remove(rt)
             Return sz.Height
@@ -49,13 +48,12 @@ Namespace BelveNex.PrintPreview
             Dim tf As StringFormat
             Dim sz As SizeD
             Dim rt As RenderText
-            Dim n As Integer
             Dim r As Double
 
             tf = StringFormat.GenericTypographic
             Try
                 rt = New RenderText(Text, TextStyle)
-                n = m_doc.Body.Children.Add(rt)
+                m_doc.Body.Children.Add(rt)
                 sz = rt.CalcSize(CType("1cm", Unit), CType("1cm", Unit))
                 m_doc.Body.Children.Remove(rt)
                 rt = Nothing
@@ -133,7 +131,7 @@ Namespace BelveNex.PrintPreview
                 .Style.Padding.Left = paddingLeft
             End With
             Paragraph = ro
-            Dim n As Integer = Children.Add(ro)
+            Children.Add(ro)
         End Function
 
         <Description("Renders text at the end of current line.")>
@@ -145,7 +143,7 @@ Namespace BelveNex.PrintPreview
                 .Style.Padding.Left = paddingLeft
             End With
             Paragraph = ro
-            Dim n As Integer = Children.Add(ro)
+            Children.Add(ro)
         End Function
 
         <Description("Renders text at the end of current line.")>
@@ -153,7 +151,7 @@ Namespace BelveNex.PrintPreview
             Dim ro As New RenderText
             ro.Text = value
             Paragraph = ro
-            Dim n As Integer = Children.Add(ro)
+            Children.Add(ro)
         End Function
 
         Public Overloads Function Paragraph(ByVal value As String, ByVal PaddingLeft As Unit, ByVal PaddingTop As Unit,
@@ -167,7 +165,7 @@ Namespace BelveNex.PrintPreview
                 .Style.Padding.Bottom = PaddingBottom
             End With
             Paragraph = ro
-            Dim n As Integer = Children.Add(ro)
+            Children.Add(ro)
         End Function
 
         Public Overloads Function Paragraph(ByVal value As String, ByVal style As C1.C1Preview.Style, ByVal PaddingLeft As Unit, ByVal PaddingTop As Unit,
@@ -190,20 +188,18 @@ Namespace BelveNex.PrintPreview
 
         Public Overloads Function Paragraph(ByVal text As String, ByVal style As C1.C1Preview.Style) As RenderObject
             Dim ro As New RenderText
-            Dim i As Integer
 
             With ro
                 .Text = text
                 .Style.Parent = style
                 .Style.AmbientParent = style
             End With
-            i = Children.Add(ro)
+            Children.Add(ro)
             Paragraph = ro
         End Function
 
         Public Overloads Function Paragraph(ByVal text As String, ByVal style As C1.C1Preview.Style, ByVal paddingTop As Unit, ByVal paddingBottom As Unit) As RenderObject
             Dim ro As New RenderText
-            Dim i As Integer
 
             With ro
                 .Text = text
@@ -212,7 +208,7 @@ Namespace BelveNex.PrintPreview
                 .Style.Padding.Top = paddingTop
                 .Style.Padding.Bottom = paddingBottom
             End With
-            i = Children.Add(ro)
+            Children.Add(ro)
             Paragraph = ro
         End Function
 
@@ -259,14 +255,13 @@ Namespace BelveNex.PrintPreview
 
         Public Sub RenderLine(ByVal color As Color, ByVal Thickness As Unit, ByVal PaddingTop As Unit, ByVal PaddingBottom As Unit)
             Dim tb As New C1.C1Preview.RenderTable
-            Dim n As Integer
 
             With tb
                 .Style.Padding.Top = PaddingTop
                 .Style.Padding.Bottom = PaddingBottom
             End With
             ' The table goes into the document body, not into this area's children.
-            n = m_doc.Body.Children.Add(tb)
+            m_doc.Body.Children.Add(tb)
         End Sub
 
         Private m_style As C1.C1Preview.Style
