@@ -142,7 +142,7 @@ Namespace BelveNex.PrintPreview
                 CharWidth = sizCharMetrix.Width
 
             Catch ex As Exception
-                MsgBox("PrintDocument.CharWidth: " & ex.ToString, 48)
+                MsgBox("PrintDocument.CharWidth: " & ex.ToString, MsgBoxStyle.Exclamation)
             End Try
 
         End Function
@@ -177,7 +177,7 @@ Namespace BelveNex.PrintPreview
                 CalcText = sizWord.Width
 
             Catch ex As Exception
-                MsgBox("PrintDocument.CalcText: " & Text & vbCrLf & ex.ToString, 48)
+                MsgBox("PrintDocument.CalcText: " & Text & vbCrLf & ex.ToString, MsgBoxStyle.Exclamation)
             End Try
 
         End Function
