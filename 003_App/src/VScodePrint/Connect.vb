@@ -378,7 +378,7 @@ Public Class Connect
                             StringTable.ReadString(14371), _
                             StringTable.ReadString(14978))
 
-            Dim bConfigInitialized As Boolean = FormatCommand.Options.InitializeConfig()
+            FormatCommand.Options.InitializeConfig()
 
             FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                             StringTable.ReadString(14371), _
@@ -426,7 +426,7 @@ Public Class Connect
                                         FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                         StringTable.ReadString(14371), _
                                                         StringTable.ReadString(15120))
-                                        Dim bSynced As Boolean = xmlSync.SyncFiles(FormatCommand.GetAppDataFolder(), FormatCommand.GetAppDataFolder())
+                                        xmlSync.SyncFiles(FormatCommand.GetAppDataFolder(), FormatCommand.GetAppDataFolder())
                                         FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                                         StringTable.ReadString(14371), _
                                                         StringTable.ReadString(10067))
@@ -591,12 +591,12 @@ Public Class Connect
                                     End If
                                 Else
                                     FormatCommand.Logger.LogMessage(StringTable.ReadString(16144), True)
-                                    Dim SettingsMsgResult As MsgBoxResult = MsgBox(StringTable.ReadString(16189), MsgBoxStyle.Critical)
+                                    MsgBox(StringTable.ReadString(16189), MsgBoxStyle.Critical)
                                     FormatCommand.IsStarted = False
                                 End If
                             End If
                         Else
-                            Dim VersionMsgResult As MsgBoxResult = FormatCommand.ShowMessage(StringTable.ReadString(16282), "", MsgBoxStyle.Information)
+                            FormatCommand.ShowMessage(StringTable.ReadString(16282), "", MsgBoxStyle.Information)
                             FormatCommand.IsStarted = False
                         End If
                 End Select
@@ -629,7 +629,7 @@ Public Class Connect
             strErrorMsg = String.Format(StringTable.ReadString(16753), strException, ex.ToString)
             FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                         StringTable.ReadString(14371), strErrorMsg)
-            Dim MsgResult As MsgBoxResult = MsgBox(strErrorMsg, MsgBoxStyle.OkOnly)
+            MsgBox(strErrorMsg, MsgBoxStyle.OkOnly)
             FormatCommand.IsStarted = False
             FormatCommand.IsBusy2 = False
             ' Finally still runs Logger.Reset after this Return, so every BeginAction in this

@@ -219,7 +219,7 @@ Namespace App
                                 Me._pvtIndexEntryColl.Add(strTempIndexEntry, New IndexEntry(strTempIndexEntry))
                             End If
                             anchorIndexEntry = New C1Anchor(String.Format("VSCodeIE{0}_{1}_", InVSCodeIndexEntryRenderObject.GetHashCode(), strTempIndexEntry))
-                            Dim AnchorIndex As Int32 = InVSCodeIndexEntryRenderObject.Anchors.Add(anchorIndexEntry)
+                            InVSCodeIndexEntryRenderObject.Anchors.Add(anchorIndexEntry)
                             Me._pvtIndexEntryColl.Item(strTempIndexEntry).Occurrences.Add(New IndexEntryOccurrence(New C1LinkTargetAnchor(anchorIndexEntry.Name)))
                         End If
                     End If

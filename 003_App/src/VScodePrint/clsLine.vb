@@ -11,10 +11,8 @@ Public Class clsLine
     End Sub
 
     Public Sub Add(Token As clsLineToken)
-        Dim Index As Integer
-
         ' The returned index is not used; pieces stay in the order they were added.
-        Index = _tokens.Add(Token)
+        _tokens.Add(Token)
     End Sub
 
     Public ReadOnly Property HasContent As Boolean

@@ -80,7 +80,7 @@ Public Class clsTokenisedLines
 
     Private Sub StartNewLine()
         m_objCurrentLine = New clsLine
-        Dim l As Integer = m_objLines.Add(m_objCurrentLine)
+        m_objLines.Add(m_objCurrentLine)
         ' The first token of the new line is based on the current token, so formatting carries
         ' across line breaks.
         StartNewToken(m_objCurrentToken)

@@ -460,7 +460,7 @@ Partial Public Class frmCustomSelection
     End Sub
 
     Private Sub frmCustomSelection_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-        Dim blnApplied As Boolean = App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.Current, Me, True)
+        App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.Current, Me, True)
         Me.Text = App.FormatCommand.StatusPrefix & App.StringTable.ReadString(465) & App.FormatCommand.StatusMessage
         RefreshTree(False, False)
     End Sub

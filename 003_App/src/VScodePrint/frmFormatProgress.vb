@@ -8,7 +8,7 @@ Public Class frmFormatProgress
     End Sub
 
     Private Sub frmFormatProgress_Shown(sender As Object, e As EventArgs) Handles Me.Shown
-        Dim blnResult As Boolean = FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ParentForm, Me, True)
+        FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ParentForm, Me, True)
         ' Set after ApplyTranslation, so any text that call puts on this label is replaced.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
 

@@ -35,9 +35,7 @@ Public Class frmGenerateProgress
 
     Private Sub frmGenerateProgress_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
 
-        Dim bClosable As Boolean
-
-        bClosable = App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.ClosableProgressForm, Me, True)
+        App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.ClosableProgressForm, Me, True)
 
         ProductVersionLabel.Text = App.FormatCommand.StatusMessage
         ' Clears a Cancel left from an earlier showing so Cancelled starts False.

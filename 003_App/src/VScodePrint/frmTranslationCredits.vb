@@ -72,8 +72,7 @@ Public Class frmTranslationCredits
 
 
             .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Usage"), -1, Windows.Forms.HorizontalAlignment.Left)
-            Dim itm As Windows.Forms.ColumnHeader
-            itm = .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Names"), -1, Windows.Forms.HorizontalAlignment.Left)
+            .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Names"), -1, Windows.Forms.HorizontalAlignment.Left)
 
             .Items.Clear()
             oItem = .Items.Add("Selection")
