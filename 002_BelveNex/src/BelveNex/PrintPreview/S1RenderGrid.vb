@@ -278,7 +278,7 @@ Namespace BelveNex.PrintPreview
                 If Not (colwidth.EndsWith("cm")) Then
                     colwidth += "cm"
                 End If
-                Me.Cols(n).Width = CStr(colwidth)
+                Me.Cols(n).Width = colwidth
             Next n
 
         End Sub
