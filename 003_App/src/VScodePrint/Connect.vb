@@ -783,11 +783,9 @@ Public Class Connect
 
     Private Function ColorTransform(ByVal strColor As String) As String
 
-        Dim sColor As String = strColor
-
         ' Select Case follows Option Compare Text, so the registry value matches without regard to
         ' case.
-        Select Case sColor
+        Select Case strColor
 
             Case StringTable.ReadString(17287)
                 Return StringTable.ReadString(17360)
