@@ -376,7 +376,7 @@ namespace BelveNex.SolutionEnumerator
             hr = serviceProvider.QueryService(ref SIDGuid, ref IIDGuid, out pointer);
 
             // Any non-zero HRESULT, including success codes such as S_FALSE, is thrown.
-            if (hr != 0)
+            if (hr != VSConstants.S_OK)
             {
                 Marshal.ThrowExceptionForHR(hr);
             }
