@@ -33,11 +33,9 @@ Public Class frmGenerateProgress
         SetProgress(text, 0.5F)
     End Sub
 
-    Private Sub frmGenerateProgress_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+    Private Sub frmGenerateProgress_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
 
-        Dim bClosable As Boolean
-
-        bClosable = App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.ClosableProgressForm, Me, True)
+        App.FormatCommand.Messages.ApplyTranslation(App.FormatCommand.SymbolKind.ClosableProgressForm, Me, True)
 
         ProductVersionLabel.Text = App.FormatCommand.StatusMessage
         ' Clears a Cancel left from an earlier showing so Cancelled starts False.

@@ -19,20 +19,20 @@ Public Class frmTranslationCredits
         MoveForm(lblInformation, e)
     End Sub
 
-    Private Sub lblProductInfo_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub frmTranslationCredits_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         MoveForm(Me, e)
     End Sub
 
-    Private Sub picIcon_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitlePictureBox.MouseDown
+    Private Sub FormTitlePictureBox_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitlePictureBox.MouseDown
         MoveForm(FormTitlePictureBox, e)
     End Sub
 
-    Private Sub frmNewInfo_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub frmTranslationCredits_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         ' Applies the current culture to the form and its controls
         FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Normal, Me, True)
 
-        ' Set after ApplyCulture so the status text replaces the designer's version placeholder.
+        ' Set after ApplyTranslation so the status text replaces the designer's version placeholder.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
 
         ' Fills the list view with localized column headers and rows
@@ -72,8 +72,7 @@ Public Class frmTranslationCredits
 
 
             .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Usage"), -1, Windows.Forms.HorizontalAlignment.Left)
-            Dim itm As Windows.Forms.ColumnHeader
-            itm = .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Names"), -1, Windows.Forms.HorizontalAlignment.Left)
+            .Columns.Add(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Normal, "Names"), -1, Windows.Forms.HorizontalAlignment.Left)
 
             .Items.Clear()
             oItem = .Items.Add("Selection")

@@ -461,7 +461,7 @@ Public Class S1RenderSourceCode
 
     Public WriteOnly Property Trace As Boolean
         Set(value As Boolean)
-            BasPrintPreviewMain.PreviewHost.Enabled = value
+            BasPrintPreviewMain.TraceLog.Enabled = value
         End Set
     End Property
 
@@ -606,7 +606,7 @@ Public Class S1RenderSourceCode
         Dim iChar As Integer
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "AppendText", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "AppendText", "")
 
             miNumberOfChars = 0
             Remainder = 0
@@ -725,7 +725,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "CheckForLineWrap", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "CheckForLineWrap", "")
 
             Dim sglCharWidth As Double = 0
             Dim sglCharSpace As Double = 0
@@ -938,17 +938,17 @@ Public Class S1RenderSourceCode
 
     Private Sub CreateIcons()
         Dim sIconMargin As String
-        Dim sIconName As String
-        Dim sIconSponsor As String
-        Dim sIconBottom As String
+        Dim sIconSize As String
+        Dim sIconHalfSize As String
+        Dim sIconTop As String
 
         ' The shapes are built only once. Later calls, including those from the TextStyle setter,
         ' leave the existing shapes unchanged.
         If rndOutlineMarker Is Nothing Then
-            sIconName = StringTable.ReadString(16058)
-            sIconSponsor = StringTable.ReadString(16069)
+            sIconSize = StringTable.ReadString(16058)
+            sIconHalfSize = StringTable.ReadString(16069)
             sIconMargin = StringTable.ReadString(15846)
-            sIconBottom = StringTable.ReadString(16080)
+            sIconTop = StringTable.ReadString(16080)
 
             rndOutlineMarker = New C1.C1Preview.RenderPolygon
 
@@ -957,13 +957,13 @@ Public Class S1RenderSourceCode
                 .Width = Unit.Empty
                 .Height = Unit.Empty
                 With .Line
-                    .Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconName, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconName, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconSponsor, Unit)), _
-                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconSponsor, Unit))}
+                    .Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconSize, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconSize, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconHalfSize, Unit)), _
+                               New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconHalfSize, Unit))}
                 End With
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(CType(StringTable.ReadString(16117), Unit), Color.DimGray)
@@ -979,9 +979,9 @@ Public Class S1RenderSourceCode
                 .Height = Unit.Empty
 
                 'midpoint
-                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(0, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(StringTable.ReadString(16045), Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(StringTable.ReadString(16045), Unit))}
+                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(0, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(StringTable.ReadString(16045), Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(StringTable.ReadString(16045), Unit))}
 
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(CType(StringTable.ReadString(16117), Unit), Color.DimGray)
@@ -998,16 +998,16 @@ Public Class S1RenderSourceCode
                 .Width = Unit.Empty
                 .Height = Unit.Empty
 
-                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(sIconBottom, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconName, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconBottom + sIconSponsor, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconName, Unit), CType(sIconBottom + sIconSponsor, Unit))}
+                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(sIconTop, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin, Unit), CType(sIconTop + sIconHalfSize, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSize, Unit), CType(sIconTop + sIconHalfSize, Unit))}
 
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(New C1.C1Preview.Unit(2, UnitTypeEnum.Twip), Color.SlateGray)
@@ -1023,8 +1023,8 @@ Public Class S1RenderSourceCode
                 .Width = Unit.Empty
                 .Height = Unit.Empty
 
-                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(0, Unit)), _
-                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconSponsor, Unit), CType(StringTable.ReadString(16045), Unit))}
+                .Line.Points = {New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(0, Unit)), _
+                                New C1.C1Preview.UnitPoint(CType(sIconMargin + sIconHalfSize, Unit), CType(StringTable.ReadString(16045), Unit))}
 
                 .Style.BackColor = Color.Transparent
                 .Style.ShapeLine = New C1.C1Preview.LineDef(New C1.C1Preview.Unit(2, UnitTypeEnum.Twip), Color.SlateGray)
@@ -1290,7 +1290,7 @@ Public Class S1RenderSourceCode
         Dim ExtraCol As Integer
         Dim strProcedure As String = ""
 
-        BasPrintPreviewMain.PreviewHost.Log(msModuleName, "MergeTextColumns", "")
+        BasPrintPreviewMain.TraceLog.Log(msModuleName, "MergeTextColumns", "")
         ExtraCol = 0
         If mlbnIndentLeft Then ExtraCol = 1
 
@@ -1325,7 +1325,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "NewPage", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "NewPage", "")
             ' The break is added straight to the document body, ahead of any block not yet
             ' finalised.
             If miCurrentRow > 0 Then
@@ -1344,7 +1344,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "PrepareNextLine", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "PrepareNextLine", "")
 
             mblnNewLineStarted = True
             ' Each source line owns two table rows. The anchor, number, icon and line-end cells
@@ -1397,7 +1397,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "RenderImage", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "RenderImage", "")
             Dim ra As New C1.C1Preview.RenderArea
             Dim img As New C1.C1Preview.RenderImage
 
@@ -1421,7 +1421,7 @@ Public Class S1RenderSourceCode
         Dim strProcedure As String = ""
 
         Try
-            BasPrintPreviewMain.PreviewHost.Log(msModuleName, "RenderOutlineMarker", "")
+            BasPrintPreviewMain.TraceLog.Log(msModuleName, "RenderOutlineMarker", "")
             ' Each outline kind places its own copy of a template shape in the icon cell. None
             ' leaves the cell empty and isClosedOutline unchanged.
             If rndOutlineMarkerIsClosed Is Nothing Then
