@@ -304,8 +304,8 @@ Friend Class BasicRenderer
 
             ProcessMessages()
             ' The connection type is reset before the preview check, so an early exit still leaves
-            ' type 1.
-            mS1RenderSourceCode.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
+            ' None.
+            mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
 
             If FormatCommand.IsPreviewing Then
                 Exit Sub
@@ -438,7 +438,7 @@ Friend Class BasicRenderer
                 If Not blnConnectionChecked Then
                     If Not ShouldHideOutline(mOutline) Then
                         blnConnectionChecked = True
-                        mS1RenderSourceCode.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
+                        mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
 
                         If blnEndParentheses Then
                             ' The items are cloned so that SkipWhitespace does not remove anything
@@ -460,13 +460,13 @@ Friend Class BasicRenderer
                             ' applied after WriteHeaderLine, shifts it for the lines that follow.
                             mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.Timeout
                             ' The checks run in order, so IsLocked wins over UseCache, and
-                            ' UseCache wins over IsReadOnly. With none set, the type stays 1.
+                            ' UseCache wins over IsReadOnly. With none set, the type stays None.
                             If objRenderOptions.IsLocked Then
-                                mS1RenderSourceCode.CurrentLineConnectionType = CType(2, BasPrintPreviewMain.LineConnectionType)
+                                mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
                             ElseIf objRenderOptions.UseCache Then
-                                mS1RenderSourceCode.CurrentLineConnectionType = CType(4, BasPrintPreviewMain.LineConnectionType)
+                                mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
                             ElseIf objRenderOptions.IsReadOnly Then
-                                mS1RenderSourceCode.CurrentLineConnectionType = CType(3, BasPrintPreviewMain.LineConnectionType)
+                                mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Close
                             End If
                         End If
                     End If

@@ -563,25 +563,25 @@ Friend Class BasicSourceRenderer
                         If Not (connectionChecked) Then
                             If Not (ShouldHideOutline(currentOutline)) Then
                                 connectionChecked = True
-                                ' The default is type 1, which is used when no options come back.
-                                ' Locked gives type 2, UseCache type 4 and IsReadOnly type 3.
+                                ' The default is None, which is used when no options come back.
+                                ' Locked gives Open, UseCache OpenClose and IsReadOnly Close.
                                 ' UseCache and IsReadOnly also lower the indent level for this
                                 ' line. After drawing, Locked and UseCache raise it again, so
                                 ' across the line the net change is +1 for Locked, 0 for UseCache
                                 ' and -1 for IsReadOnly.
-                                renderSource.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
+                                renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
                                 If labelEntries.ContainsKey(FormatCommand.PageHeight) Then
                                     isExpanded = True
                                 End If
                                 lineOptions = connectionAnalyser.ParseTokensFromCursor(kind, tokens, tokenIndex, cursorPos, isExpanded)
                                 If Not (lineOptions Is Nothing) Then
                                     If lineOptions.IsLocked Then
-                                        renderSource.CurrentLineConnectionType = CType(2, BasPrintPreviewMain.LineConnectionType)
+                                        renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
                                     ElseIf lineOptions.UseCache Then
-                                        renderSource.CurrentLineConnectionType = CType(4, BasPrintPreviewMain.LineConnectionType)
+                                        renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
                                         renderSource.CurrentIndentLevel -= 1
                                     ElseIf lineOptions.IsReadOnly Then
-                                        renderSource.CurrentLineConnectionType = CType(3, BasPrintPreviewMain.LineConnectionType)
+                                        renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Close
                                         renderSource.CurrentIndentLevel -= 1
                                     End If
                                 End If

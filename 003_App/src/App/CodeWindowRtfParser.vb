@@ -584,13 +584,13 @@ Friend Class CodeWindowRtfParser
     End Function
 
     Friend Function GetLineConnectionType(ByVal nLine As Integer) As STP.LineConnectionType
-        Dim nType As STP.LineConnectionType = CType(1, STP.LineConnectionType)
+        Dim nType As STP.LineConnectionType = STP.LineConnectionType.None
         Dim oLine As VScodePrint.clsLine
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75966), "")
             ' Walks backward from nLine to the nearest line with content and takes its connection
-            ' type. If there is none, the initial value of 1 is returned.
+            ' type. If there is none, the initial None is returned.
             While True
                 If nLine - 1 >= 0 And nLine - 1 < moTokens.Lines.Count Then
                     oLine = CType(moTokens.Lines.Item(nLine - 1), VScodePrint.clsLine)
