@@ -112,8 +112,8 @@ Friend Class CheckableTreeView
         Dim intRet As Integer
         Dim intImageIndex As Integer
         Dim tvi As NativeItem
-        ' 24 is StateFlag Or HandleFlag: only ItemHandle, State and StateMask are used.
-        tvi.Mask = 24
+        ' Only ItemHandle, State and StateMask are used.
+        tvi.Mask = StateFlag Or HandleFlag
         tvi.ItemHandle = node.Handle
         tvi.StateMask = StateImageMask
         tvi.State = StateImageNone
@@ -141,7 +141,7 @@ Friend Class CheckableTreeView
                 Case Tier.Quaternary : intImageIndex = StateImageMixed
             End Select
             Dim tvi As NativeItem
-            tvi.Mask = 24
+            tvi.Mask = StateFlag Or HandleFlag
             tvi.ItemHandle = node.Handle
             tvi.StateMask = StateImageMask
             ' The mark index sits in bits 12 to 15, for example checked is 2 * 4096 = &H2000.
