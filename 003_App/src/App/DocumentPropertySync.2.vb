@@ -214,15 +214,15 @@ Partial Friend Class DocumentPropertySync
             strSection = StringTable.ReadString(30384)
             With FormatCommand.Options.Fonts
                 .ColorMode = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30411), True, -1, -1))
-                .ColorUsing = CType(ReadAttributeValue(strSection, StringTable.ReadString(30430), CType(1, enColorUsing), -1, -1), enColorUsing)
+                .ColorUsing = CType(ReadAttributeValue(strSection, StringTable.ReadString(30430), enColorUsing.CUSTOM_FONTS_AND_COLORS, -1, -1), enColorUsing)
             End With
 
             ' Fonts are loaded in every branch. Mode 0 then applies the default colours, mode 1
             ' the custom colours, and any other value keeps the colours already held.
-            If FormatCommand.Options.Fonts.ColorUsing = CType(0, enColorUsing) Then
+            If FormatCommand.Options.Fonts.ColorUsing = enColorUsing.EDITOR_FONTS_AND_COLORS Then
                 LoadCustomFonts()
                 ApplyDefaultColors()
-            ElseIf FormatCommand.Options.Fonts.ColorUsing = CType(1, enColorUsing) Then
+            ElseIf FormatCommand.Options.Fonts.ColorUsing = enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                 LoadCustomFonts()
                 ApplyCustomColors()
             Else

@@ -7,17 +7,16 @@ Partial Friend Class DocumentPropertySync
     Public Sub ClearReadOnly(ByVal filePath As String)
         '파일이 있는지 없는지 확인
         If System.IO.File.Exists(filePath) = True Then
-            Dim strpath As New System.IO.FileInfo(filePath)
+            Dim fi As New System.IO.FileInfo(filePath)
             '읽기 전용 인가?
-            If (strpath.Attributes And 1) > 0 Then
-                ' 1 is the ReadOnly bit; And Not 1 clears only that bit and keeps the other
-                ' attributes.
-                strpath.Attributes = strpath.Attributes And Not 1
+            If (fi.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
+                ' And Not clears only the ReadOnly bit and keeps the other attributes.
+                fi.Attributes = fi.Attributes And Not System.IO.FileAttributes.ReadOnly
             End If
             '다른속성 포함
-            If (strpath.Attributes And Not 0) Then
-                ' 2 is the Hidden bit, cleared the same way without touching the other flags.
-                strpath.Attributes = strpath.Attributes And Not 2
+            If (fi.Attributes And Not 0) Then
+                ' The Hidden bit is cleared the same way without touching the other flags.
+                fi.Attributes = fi.Attributes And Not System.IO.FileAttributes.Hidden
             End If
         End If
     End Sub
