@@ -17,8 +17,8 @@ Friend Class DiagnosticLogger
     Private Shared bSwitch As BooleanSwitch
     Private Shared ts As TraceSwitch
 
-    Private Shared sModuleName2 As String
-    Private Shared sModuleName3 As String
+    Private Shared sModuleName As String
+    Private Shared sProcedureName As String
     Private Shared sLastString As String
     Private Shared fs As FileStream
 
@@ -31,17 +31,17 @@ Friend Class DiagnosticLogger
             String.Format(StringTable.ReadString(39099), Now.Ticks))
     End Sub
 
-    Friend Sub WriteEntry(ByVal NModuleName2 As String, ByVal NModuleName3 As String, ByVal NLastString As String)
+    Friend Sub WriteEntry(ByVal NModuleName As String, ByVal NProcedureName As String, ByVal NLastString As String)
         '---This subroutine used to write out trace information to a logfile
-        WriteToFile(String.Format(StringTable.ReadString(39026), Now.ToString, NModuleName2, NModuleName3,
+        WriteToFile(String.Format(StringTable.ReadString(39026), Now.ToString, NModuleName, NProcedureName,
                   NLastString))
     End Sub
 
     ''' <summary>
     ''' основной метод записи строки в файл
     ''' </summary>
-    ''' <param name="ModuleNameShort">строка записи</param>
-    Friend Sub WriteToFile(ByVal ModuleNameShort As String)
+    ''' <param name="NLine">строка записи</param>
+    Friend Sub WriteToFile(ByVal NLine As String)
         '---This subroutine used to write out trace information to a logfile
         Dim sw As StreamWriter = Nothing
 
@@ -53,7 +53,7 @@ Friend Class DiagnosticLogger
             fs = New FileStream(FormatCommand.EmptyText, FileMode.Append, FileAccess.Write)
             sw = New StreamWriter(fs)
             Dim nPos As Long = sw.BaseStream.Seek(0, SeekOrigin.End)       'встаем в конец потока
-            sw.WriteLine(ModuleNameShort)
+            sw.WriteLine(NLine)
             sw.Flush()
             sw.Close()
 
@@ -85,8 +85,8 @@ Friend Class DiagnosticLogger
                      Optional ByVal NLastString As String = "")
         ' This context prefixes every later LogStep, LogEnd and AppendLog line until Reset or the
         ' next BeginAction.
-        sModuleName2 = NModuleNameShort
-        sModuleName3 = NModuleNameLong
+        sModuleName = NModuleNameShort
+        sProcedureName = NModuleNameLong
         sLastString = NLastString
 
         'если в параметре пустая строка, то останется пустая строка
@@ -94,8 +94,8 @@ Friend Class DiagnosticLogger
     End Sub
 
     Friend Sub Reset()
-        sModuleName2 = ""
-        sModuleName3 = ""
+        sModuleName = ""
+        sProcedureName = ""
         sLastString = ""
     End Sub
 
@@ -103,8 +103,8 @@ Friend Class DiagnosticLogger
     ''' Closes a traced block: the names become the context and the text is written as its end line.
     ''' </summary>
     Friend Sub Leave(ByVal NModuleNameShort As String, ByVal NModuleNameLong As String, ByVal NLastString As String)
-        sModuleName2 = NModuleNameShort
-        sModuleName3 = NModuleNameLong
+        sModuleName = NModuleNameShort
+        sProcedureName = NModuleNameLong
         LogEnd(NLastString)
     End Sub
 
@@ -113,7 +113,7 @@ Friend Class DiagnosticLogger
     ''' </summary>
     Friend ReadOnly Property ProcedureName() As String
         Get
-            Return sModuleName3
+            Return sProcedureName
         End Get
     End Property
 
@@ -125,7 +125,7 @@ Friend Class DiagnosticLogger
         ' This writes only while the switch is on; LogStep and LogEnd differ only in the separator
         ' placed between the two names.
         If bSwitch.Enabled Then
-            AppendLog(sModuleName2 & StringTable.ReadString(39059) & sModuleName3 & StringTable.ReadString(465) & NLastString)
+            AppendLog(sModuleName & StringTable.ReadString(39059) & sProcedureName & StringTable.ReadString(465) & NLastString)
         End If
     End Sub
 
@@ -135,7 +135,7 @@ Friend Class DiagnosticLogger
     ''' <param name="NLastString">Строка записи</param>
     Friend Sub LogEnd(ByVal NLastString As String)
         If bSwitch.Enabled Then
-            AppendLog(sModuleName2 & StringTable.ReadString(39074) & sModuleName3 & StringTable.ReadString(465) & NLastString)
+            AppendLog(sModuleName & StringTable.ReadString(39074) & sProcedureName & StringTable.ReadString(465) & NLastString)
         End If
     End Sub
 
@@ -146,7 +146,7 @@ Friend Class DiagnosticLogger
         ' The message goes to two files: the fixed-name log through AppendLog, only when enabled,
         ' and the per-run file through WriteEntry, which ignores the switch.
         AppendLog(NLastString)
-        WriteEntry(sModuleName2, sModuleName3, NLastString)
+        WriteEntry(sModuleName, sProcedureName, NLastString)
     End Sub
 
     ''' <summary>
@@ -163,7 +163,7 @@ Friend Class DiagnosticLogger
             Try
                 ' This file name has no tick count, so every run appends to the same file.
                 sw = File.AppendText(Path.Combine(Path.GetTempPath(), My.Application.Info.AssemblyName & StringTable.ReadString(28528)))
-                sw.WriteLine(Now & StringTable.ReadString(465) & sModuleName2 & StringTable.ReadString(39089) & sModuleName3 & StringTable.ReadString(39094) & NLastString)
+                sw.WriteLine(Now & StringTable.ReadString(465) & sModuleName & StringTable.ReadString(39089) & sProcedureName & StringTable.ReadString(39094) & NLastString)
                 sw.Flush()
 
             Catch ex As Exception
