@@ -20,8 +20,8 @@ Friend Class BasicCodeParser
     Private aPartsList As ArrayList
     Private mbEndsWithKeyword As Boolean
     ''' <summary>
-    ''' Replaced by every ParseItems call and released by Dispose3. It is Nothing before the first
-    ''' parse and after disposal.
+    ''' Replaced by every ParseItems call and released by ReleaseResources. It is Nothing before the
+    ''' first parse and after disposal.
     ''' </summary>
     Private mSP As TextScanner
     Private mnOpenBraceCount As Integer
@@ -136,11 +136,11 @@ Friend Class BasicCodeParser
     ''' <summary>
     ''' Tests whether the data ends with one of the keywords.
     ''' </summary>
-    ''' <param name="iWord">Data to check.</param>
+    ''' <param name="sWord">Data to check.</param>
     ''' <returns>Boolean indicating result of test.</returns>
-    Friend Overloads Function IsKeyword(ByVal iWord As String) As Boolean
+    Friend Overloads Function IsKeyword(ByVal sWord As String) As Boolean
         ' Builds its own scanner, so mSP and its cursor are left untouched.
-        Dim sp As TextScanner = New TextScanner(iWord)
+        Dim sp As TextScanner = New TextScanner(sWord)
         Return sp.EndsWithAny(maKeywords)
     End Function
     ''' <summary>
@@ -643,7 +643,7 @@ Friend Class BasicCodeParser
 #Region "IDisposable Support"
 
     ''' <summary>Implementing IDisposable</summary>
-    Protected Overridable Sub Dispose3(ByVal disposing As Boolean)
+    Protected Overridable Sub ReleaseResources(ByVal disposing As Boolean)
         ' Only the first call releases the scanner. mbIsDisposing is set even when disposing is
         ' False, so any later call does nothing.
         If Not mbIsDisposing Then
@@ -659,7 +659,7 @@ Friend Class BasicCodeParser
 
     ''' <summary>Dispose</summary>
     Friend Sub Dispose() Implements IDisposable.Dispose
-        Dispose3(True)
+        ReleaseResources(True)
         ' Tells the runtime not to finalize this object once it has been disposed explicitly.
         GC.SuppressFinalize(Me)
     End Sub

@@ -168,7 +168,7 @@ Partial Friend Class CodeElementPrinter
     ''' <summary>
     ''' Raised by the progress window's Completed event; completedState is not used.
     ''' </summary>
-    Private Sub Dispose4(ByVal completedState As Boolean) Handles Logger.Completed
+    Private Sub OnLoggerCompleted(ByVal completedState As Boolean) Handles Logger.Completed
         MarkInitialized()
     End Sub
 
