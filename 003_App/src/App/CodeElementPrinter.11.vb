@@ -231,15 +231,15 @@ Partial Friend Class CodeElementPrinter
                                 If blNoIndentFound = False Then
 
                                     ' The outlines must be loaded before the index is handed to
-                                    ' the bookmark, configuration, anchor and body writers below,
-                                    ' so that each of them sees this file's entries.
+                                    ' the four line renderers below, so that each of them sees this
+                                    ' file's entries.
                                     Me.LoadOutlines(prjItem.Document, _nodeIndex)
                                     BuildDocument(_printDocument, _renderSource)
 
-                                    _bookmarkMap.OutlinesByEndLine = _nodeIndex
-                                    _configurationStore.OutlinesByEndLine = _nodeIndex
-                                    _anchorMap.OutlinesByEndLine = _nodeIndex
-                                    _bodyWriter.OutlinesByEndLine = _nodeIndex
+                                    _basicRenderer.OutlinesByEndLine = _nodeIndex
+                                    _previewRenderer.OutlinesByEndLine = _nodeIndex
+                                    _sourceCodeRenderer.OutlinesByEndLine = _nodeIndex
+                                    _basicSourceRenderer.OutlinesByEndLine = _nodeIndex
 
                                     ' PrintItemLines is recomputed only when bAllLines is True;
                                     ' otherwise it keeps its current value. Every printing branch

@@ -128,7 +128,7 @@ Partial Class CodeElementPrinter
                         For i As Integer = 0 To sourceLines.Length - 1
                             FormatCommand.PageHeight = i + 1
                             FormatCommand.CurrentPage = FormatCommand.PageHeight
-                            _configurationStore.EmitLine(Defaults.MarkupKind.Code, FormatCommand.PageHeight, sourceLines(i) & StringTable.ReadString(3272), _
+                            _previewRenderer.EmitLine(Defaults.MarkupKind.Code, FormatCommand.PageHeight, sourceLines(i) & StringTable.ReadString(3272), _
                                     vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _pageCursor, collapseRegions, _lineTokens)
 
                             If i Mod 10 = 0 Then
@@ -186,7 +186,7 @@ Partial Class CodeElementPrinter
     Friend Sub PrintMarkupFile(ByVal SelectedProjectItem As EnvDTE.ProjectItem)
 
 
-        ' Prints a markup file, either through _chunkRenderer for printable items or token by
+        ' Prints a markup file, either through _cssRenderer for printable items or token by
         ' token from the file text. Missing items, projects and files are handled as in
         ' PrintCodeFile.
         Dim METHOD_NAME As String = ""
@@ -240,7 +240,7 @@ Partial Class CodeElementPrinter
 
                     FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem(SelectedProjectItem, _lineTokens, Logger)
                     If FormatCommand.ItemPrintable Then
-                        _chunkRenderer.RenderProjectItem(SelectedProjectItem, FormatCommand.Options.CollapseSettings.Enabled, _lineTokens, 1, _lineTokens.LineCount)
+                        _cssRenderer.RenderProjectItem(SelectedProjectItem, FormatCommand.Options.CollapseSettings.Enabled, _lineTokens, 1, _lineTokens.LineCount)
                     Else
                         CodeFilePath = FormatCommand.GetProjectItemFileName(SelectedProjectItem)
                         FormatCommand.LastMessage = CodeFilePath
@@ -288,7 +288,7 @@ Partial Class CodeElementPrinter
                             ' previewing starts, so each RenderTokens call must move charIndex
                             ' forward. An empty file gives zero chars, and nothing is rendered.
                             Do While charIndex < codeChars.Length
-                                _chunkRenderer.RenderTokens(codeChars, charIndex, tokens, FormatCommand.Options.CollapseSettings.Enabled)
+                                _cssRenderer.RenderTokens(codeChars, charIndex, tokens, FormatCommand.Options.CollapseSettings.Enabled)
 
                                 ' This fires only when charIndex lands on a multiple of 10 after a
                                 ' call. If charIndex moves by more than one per call, updates can

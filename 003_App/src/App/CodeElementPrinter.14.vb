@@ -159,7 +159,7 @@ Namespace App
                     End If
 
                     If FormatCommand.IsOutlineView Then ' outliner view
-                        _appendixWriter.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _lineTokens, FormatCommand.CurrentPage, _lineTokens.LineCount)
+                        _renderBasic.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _lineTokens, FormatCommand.CurrentPage, _lineTokens.LineCount)
 
                         Call UpdateClosedOutline()
                         Logger.UpdateProgress(FormatCommand.BorderSide.Detail, lRowCount, "")
@@ -176,7 +176,7 @@ Namespace App
                         ' This loop ends only when RenderChars moves lLineStart to the end of
                         ' lChars, because nothing else in the body changes it.
                         Do While lLineStart < lChars.Length
-                            _appendixWriter.RenderLine(lChars, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions)
+                            _renderBasic.RenderLine(lChars, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions)
 
                             ' Show feed back
                             If lLineStart Mod 50 = 0 Then ' Mỗi 50 dòng mới show thông tin progess ra để tăng hiệu suất.
@@ -270,7 +270,7 @@ Namespace App
                 If FormatCommand.IsOutlineView Then
                     ' The outline path does not check that the file exists and applies no header
                     ' or footer here.
-                    _closingWriter.RenderItem(pProjectItem, _lineTokens)
+                    _textBuilder.RenderItem(pProjectItem, _lineTokens)
                 Else
                     lsTempfile = FormatCommand.GetProjectItemFileName(pProjectItem)
 
@@ -308,7 +308,7 @@ Namespace App
                         Dim lIntCount As Integer
                         For lIntCount = 0 To lLines.Length - 1 Step 1
                             Dim lLine As String = lLines(lIntCount)
-                            _closingWriter.RenderPage(lLine, False, _lineTokens)
+                            _textBuilder.RenderPage(lLine, False, _lineTokens)
 
                             ' Show progress
                             FormatCommand.PageHeight = FormatCommand.PageHeight + 1

@@ -184,10 +184,10 @@ Partial Friend Class CodeElementPrinter
 
                             ' All four renderers share the one outline list rather than separate
                             ' copies.
-                            _bookmarkMap.OutlinesByEndLine = _nodeIndex
-                            _configurationStore.OutlinesByEndLine = _nodeIndex
-                            _anchorMap.OutlinesByEndLine = _nodeIndex
-                            _bodyWriter.OutlinesByEndLine = _nodeIndex
+                            _basicRenderer.OutlinesByEndLine = _nodeIndex
+                            _previewRenderer.OutlinesByEndLine = _nodeIndex
+                            _sourceCodeRenderer.OutlinesByEndLine = _nodeIndex
+                            _basicSourceRenderer.OutlinesByEndLine = _nodeIndex
 
                             _renderSource.ProcessingMarkupLanguage = False
                             _renderSource.Trace = FormatCommand.Options.Diagnostics.HasEnd

@@ -303,25 +303,25 @@ Partial Friend Class CodeElementPrinter
                     If FileLanguage = FormatCommand.ZoomLevel.Basic Then
                         _renderSource.IndentSize = FormatCommand.Options.BasicIndentSize
                         ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
-                        _bookmarkMap.RenderLine(ThisLine, PrintCodeElType, "", InElement, True, False, False, ThisLine.EndsWith(StringTable.ReadString(8464)), CommentBlockBegin, _
+                        _basicRenderer.RenderLine(ThisLine, PrintCodeElType, "", InElement, True, False, False, ThisLine.EndsWith(StringTable.ReadString(8464)), CommentBlockBegin, _
                                                _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                     Else
                         If FileLanguage = FormatCommand.ZoomLevel.CSharp Then
                             _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
                             ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
-                            _bodyWriter.RenderLine(Defaults.MarkupKind.CSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                            _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
                                                   _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                         Else
                             If FileLanguage = FormatCommand.ZoomLevel.JSharp Then
                                 _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
                                 ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
-                                _bodyWriter.RenderLine(Defaults.MarkupKind.JSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                                _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
                                                       _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                             Else
                                 If FileLanguage = FormatCommand.ZoomLevel.Cpp Then
                                     _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
                                     ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
-                                    _configurationStore.EmitLine(Defaults.MarkupKind.Cpp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                                    _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
                                                                   _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                                 End If
                             End If

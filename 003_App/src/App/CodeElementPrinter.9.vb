@@ -182,7 +182,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderProjectItem( _
+                        _renderBasic.RenderProjectItem( _
                                         FormatCommand.ActiveProjectItem, _
                                         chSource, _
                                         sLineNumbers, oConnectionMode, True, aSubNodes, _
@@ -198,7 +198,7 @@ Partial Friend Class CodeElementPrinter
                         ' RenderLine moves chSource forward past the end of the array.
                         While chSource < pchSourceArray.Length
 
-                            _appendixWriter.RenderLine( _
+                            _renderBasic.RenderLine( _
                                 pchSourceArray, _
                                 chSource, _
                                 sLineNumbers, oConnectionMode, True, aSubNodes, _
@@ -218,7 +218,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderProjectItem(FormatCommand.ActiveProjectItem, _
+                        _renderBasic.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                chSource, _
                                sLineNumbers, oConnectionMode, True, aSubNodes, _
                                Defaults.MarkupKind.Xaml, _
@@ -234,7 +234,7 @@ Partial Friend Class CodeElementPrinter
                         ' RenderLine moves chSource forward past the end of the array.
                         While chSource < pchSourceArray.Length
 
-                            _appendixWriter.RenderLine( _
+                            _renderBasic.RenderLine( _
                                 pchSourceArray, _
                                 chSource, _
                                 sLineNumbers, oConnectionMode, True, aSubNodes, _
@@ -253,7 +253,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderProjectItem(FormatCommand.ActiveProjectItem, _
+                        _renderBasic.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                                                                         chSource, _
                                                                                         sLineNumbers, _
                                                                                         oConnectionMode, _
@@ -273,7 +273,7 @@ Partial Friend Class CodeElementPrinter
                         ' RenderLine moves chSource forward past the end of the array.
                         While chSource < pchSourceArray.Length
 
-                            _appendixWriter.RenderLine(pchSourceArray, _
+                            _renderBasic.RenderLine(pchSourceArray, _
                                                                                                 chSource, _
                                                                                                 sLineNumbers, _
                                                                                                 oConnectionMode, _
@@ -292,7 +292,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _chunkRenderer.RenderProjectItem(FormatCommand.ActiveProjectItem, _
+                        _cssRenderer.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                                                                                         _lineTokens, _
                                                                                         nStartingLineNumber, _
@@ -305,7 +305,7 @@ Partial Friend Class CodeElementPrinter
 
                         For chSource = 0 To pchSourceArray.Length
 
-                            _chunkRenderer.RenderTokens( _
+                            _cssRenderer.RenderTokens( _
                                 pchSourceArray, _
                                 chSource, _
                                 aCSSNodes, _
@@ -320,7 +320,7 @@ Partial Friend Class CodeElementPrinter
                     ' Plain text is written line by line with no collapsing. PageHeight still
                     ' advances once per line so numbering stays aligned.
                     For nTextIndex As Integer = 0 To sLines.Length - 1
-                        _closingWriter.RenderPage(sLines(nTextIndex), False, _lineTokens)
+                        _textBuilder.RenderPage(sLines(nTextIndex), False, _lineTokens)
                         FormatCommand.PageHeight += 1
                     Next
 
@@ -346,7 +346,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.BasicIndentSize
 
-                            _bookmarkMap.RenderLine(sSourceCode, _
+                            _basicRenderer.RenderLine(sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
                                                                                         "", _
                                                                                         False, _
@@ -361,7 +361,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
 
-                            _bodyWriter.RenderLine(Defaults.MarkupKind.CSharp, _
+                            _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, _
                                                                     FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -378,7 +378,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
 
-                            _bodyWriter.RenderLine(Defaults.MarkupKind.JSharp, _
+                            _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, _
                                                                     FormatCommand.PageHeight, _
                                                                                     sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -395,7 +395,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
 
-                            _configurationStore.EmitLine(Defaults.MarkupKind.Cpp, _
+                            _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, _
                                                                  FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -412,7 +412,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndentSize
 
-                            _anchorMap.EmitLine(Defaults.MarkupKind.Opening, _
+                            _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, _
                                                                  FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -427,7 +427,7 @@ Partial Friend Class CodeElementPrinter
 
                         Else
                             'Just write out the text.
-                            _closingWriter.RenderPage(sSourceCode, False, _lineTokens)
+                            _textBuilder.RenderPage(sSourceCode, False, _lineTokens)
                         End If
 
                         ' _outline is cleared whenever no outline is indexed at the current

@@ -41,13 +41,13 @@ Partial Friend Class CodeElementPrinter
 	Private _pageState As IndexBuilder = New IndexBuilder()
 	Private _projectItemMembers As VScodePrint.clsProjectItemMembers
 
-	Private _bookmarkMap As BasicRenderer
-	Private _configurationStore As PreviewRenderer
-	Private _chunkRenderer As CssPreviewRenderer
-	Private _anchorMap As SourceCodeRenderer
-	Private _appendixWriter As RenderBasic
-	Private _bodyWriter As BasicSourceRenderer
-	Private _closingWriter As RenderTextBuilder
+	Private _basicRenderer As BasicRenderer
+	Private _previewRenderer As PreviewRenderer
+	Private _cssRenderer As CssPreviewRenderer
+	Private _sourceCodeRenderer As SourceCodeRenderer
+	Private _renderBasic As RenderBasic
+	Private _basicSourceRenderer As BasicSourceRenderer
+	Private _textBuilder As RenderTextBuilder
 
 	Private _nodeIndex As SortedList = New SortedList
 	Private _paperSizes As Collection
@@ -75,43 +75,43 @@ Partial Friend Class CodeElementPrinter
 
     Friend ReadOnly Property ClassWriter() As BasicRenderer
         Get
-            Return _bookmarkMap
+            Return _basicRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Configuration() As PreviewRenderer
         Get
-            Return _configurationStore
+            Return _previewRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Templates() As CssPreviewRenderer
         Get
-            Return _chunkRenderer
+            Return _cssRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Output() As SourceCodeRenderer
         Get
-            Return _anchorMap
+            Return _sourceCodeRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Formats() As RenderBasic
         Get
-            Return _appendixWriter
+            Return _renderBasic
         End Get
     End Property
 
     Friend ReadOnly Property AttributeWriter() As BasicSourceRenderer
         Get
-            Return _bodyWriter
+            Return _basicSourceRenderer
         End Get
     End Property
 
     Friend ReadOnly Property View() As RenderTextBuilder
         Get
-            Return _closingWriter
+            Return _textBuilder
         End Get
     End Property
 
