@@ -30,7 +30,7 @@ Namespace App
                 Dim markupLanguage As Boolean
                 Dim orderKind As FormatCommand.SortOrder
                 Dim connectionMode As Defaults.ConnectionMode
-                Dim projectItemMember As CodeWindowRtfParser = Nothing
+                Dim oRtfParser As CodeWindowRtfParser = Nothing
                 Dim projectItemMembers As New VScodePrint.clsProjectItemMembers()
                 ' Views not listed here keep the renderer's own indent size.
                 Select Case selectedView
@@ -60,16 +60,16 @@ Namespace App
                 ProjectMembers = projectItemMembers
                 BuildDocument(oPrintDocument, oRenderSourceCode)
 
-                Dim oProjectItemMembers = ClassWriter
-                Dim projectItemMembers1 = AttributeWriter
-                Dim oStarFormatter = Configuration
-                Dim oStarFormatter1 = Formats
-                Dim oStarFormatter2 = Templates
+                Dim oBasicRenderer = ClassWriter
+                Dim oSourceRenderer = AttributeWriter
+                Dim oPreviewRenderer = Configuration
+                Dim oRenderBasic = Formats
+                Dim oCssRenderer = Templates
 
 
-                ' Both writers read the same line-number list.
-                oProjectItemMembers.Variables = listLineNumbers
-                projectItemMembers1.LabelMap = listLineNumbers
+                ' Both renderers read the same line-number list.
+                oBasicRenderer.Variables = listLineNumbers
+                oSourceRenderer.LabelMap = listLineNumbers
                 ' Starting with Class means the first ordinary line gets Class as its kind even
                 ' when no marker line came before it.
                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass
@@ -83,7 +83,7 @@ Namespace App
                     FormatCommand.PageHeight = index
                     ' Every line gets the same template and ends with a carriage return. The
                     ' buffered views below build their text the same way.
-                    Dim rawSourecLine = String.Format(StringTable.ReadString(1452), toPrint(index), ControlChars.Cr)
+                    Dim rawSourceLine = String.Format(StringTable.ReadString(1452), toPrint(index), ControlChars.Cr)
                     Select Case selectedView
                         Case Defaults.MarkupKind.Pretty, Defaults.MarkupKind.Classy, Defaults.MarkupKind.CB_ColorsBar, Defaults.MarkupKind.cbTraditional
 
@@ -91,7 +91,7 @@ Namespace App
                             ' line. The marker line itself is rendered with the kind left over
                             ' from the previous line. orderKind changes only when the hotkey
                             ' option is Left, and otherwise keeps its last value.
-                            If rawSourecLine.IndexOf(StringTable.ReadString(1465)) >= 0 Then
+                            If rawSourceLine.IndexOf(StringTable.ReadString(1465)) >= 0 Then
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementNamespace
                                 Select Case FormatCommand.Options.Entries(4).Alignment
@@ -99,7 +99,7 @@ Namespace App
                                         orderKind = FormatCommand.SortOrder.Region
                                     Case Else
                                 End Select
-                            ElseIf rawSourecLine.IndexOf(StringTable.ReadString(1488)) >= 0 Then
+                            ElseIf rawSourceLine.IndexOf(StringTable.ReadString(1488)) >= 0 Then
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass
                                 Select Case FormatCommand.Options.Entries(3).Alignment
@@ -107,7 +107,7 @@ Namespace App
                                         orderKind = FormatCommand.SortOrder.Member
                                     Case Else
                                 End Select
-                            ElseIf rawSourecLine.IndexOf(StringTable.ReadString(1503)) >= 0 Then
+                            ElseIf rawSourceLine.IndexOf(StringTable.ReadString(1503)) >= 0 Then
                                 ' Line numbering restarts at 1 only when numbering is enabled and
                                 ' its mode is Restart.
                                 If FormatCommand.Options.LineNumbering.Enabled And FormatCommand.Options.LineNumbering.Mode = FormatCommand.TextAlignment.Restart Then FormatCommand.CurrentPage = 1
@@ -141,7 +141,7 @@ Namespace App
                     FormatCommand.IsPreviewing = False
 
                     If selectedView = Defaults.MarkupKind.Pretty Then
-                        oProjectItemMembers.RenderLine(rawSourecLine, specialKind, "", findIncludeKind, True, False, False, False, False, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
+                        oBasicRenderer.RenderLine(rawSourceLine, specialKind, "", findIncludeKind, True, False, False, False, False, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, oRtfParser)
                         oRenderSourceCode.IndentSize = FormatCommand.Options.cboPrettyIndentSize
                         ' Clearing the flag after each render keeps a marker's flag from reaching
                         ' later lines.
@@ -149,17 +149,17 @@ Namespace App
 
                     ElseIf selectedView = Defaults.MarkupKind.Classy Then
                         oRenderSourceCode.IndentSize = FormatCommand.Options.cboClassyIndentSize
-                        projectItemMembers1.RenderLine(Defaults.MarkupKind.Classy, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
+                        oSourceRenderer.RenderLine(Defaults.MarkupKind.Classy, index, rawSourceLine, specialKind, rawSourceLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, oRtfParser)
                         findIncludeKind = False
 
                     ElseIf selectedView = Defaults.MarkupKind.CB_ColorsBar Then
                         oRenderSourceCode.IndentSize = FormatCommand.Options.cb_ColorsBarIndentSize
-                        projectItemMembers1.RenderLine(Defaults.MarkupKind.CB_ColorsBar, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
+                        oSourceRenderer.RenderLine(Defaults.MarkupKind.CB_ColorsBar, index, rawSourceLine, specialKind, rawSourceLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, oRtfParser)
                         findIncludeKind = False
 
                     ElseIf selectedView = Defaults.MarkupKind.cbTraditional Then
                         oRenderSourceCode.IndentSize = FormatCommand.Options.cbTraditionalIndentSize
-                        oStarFormatter.EmitLine(Defaults.MarkupKind.cbTraditional, index, rawSourecLine, specialKind, rawSourecLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, projectItemMember)
+                        oPreviewRenderer.EmitLine(Defaults.MarkupKind.cbTraditional, index, rawSourceLine, specialKind, rawSourceLine, findIncludeKind, markupLanguage, False, False, True, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, oRtfParser)
                         findIncludeKind = False
 
                     End If
@@ -183,7 +183,7 @@ Namespace App
 
                     oRenderSourceCode.ProcessingMarkupLanguage = True
                     While bufferIndex < s.Length
-                        oStarFormatter2.RenderTokens(s, bufferIndex, buffer, FormatCommand.Options.CollapseSettings.IsEnabled)
+                        oCssRenderer.RenderTokens(s, bufferIndex, buffer, FormatCommand.Options.CollapseSettings.IsEnabled)
 
                     End While
                 ElseIf selectedView = Defaults.MarkupKind.Cb_End2EndBar Or selectedView = Defaults.MarkupKind.CB_Rectangular Or selectedView = Defaults.MarkupKind.CB_Compact Then
@@ -208,7 +208,7 @@ Namespace App
                     ' loop to end.
                     While bufferIndex < s.Length
 
-                        oStarFormatter1.RenderLine(s, bufferIndex, sTextOfRegion, connectionMode, True, m_buffer, selectedView, True)
+                        oRenderBasic.RenderLine(s, bufferIndex, sTextOfRegion, connectionMode, True, m_buffer, selectedView, True)
 
                     End While
 
