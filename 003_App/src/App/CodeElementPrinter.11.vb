@@ -470,7 +470,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' so that the summary built after the loop covers
                                                                 ' this file only.
                                                                 If FormatCommand.Options.CollapseSettings.SummaryMode = FormatCommand.ContentAlignment2.Appended Then
-                                                                    _pageState.Reset()
+                                                                    _indexBuilder.Reset()
                                                                 End If
 
                                                                 objTextDocument = prjItem.Document.Object(StringTable.ReadString(12602))
@@ -547,7 +547,7 @@ Partial Friend Class CodeElementPrinter
                                                                         objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Sheet.Landscape)
                                                                         AddProjectItemAnchor(objSummaryDocument, prjItem)
                                                                         ApplyPrinterSettings(objSummaryDocument)
-                                                                        Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_pageState.CreateRenderArea(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
+                                                                        Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_indexBuilder.CreateRenderArea(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
                                                                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                                                         _multiDocument2.AddDocument(objSummaryDocument, False)
                                                                         Logger.CurrentStatus = ""

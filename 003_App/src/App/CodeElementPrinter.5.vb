@@ -101,14 +101,14 @@ Partial Friend Class CodeElementPrinter
             ' The cover document exists only when HeaderText is enabled. It is filled and inserted
             ' later under the same test.
             If FormatCommand.Options.HeaderText.Enabled Then
-                _headerDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
-                ApplyPrinterSettings(_headerDocument)
+                _coverDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
+                ApplyPrinterSettings(_coverDocument)
             End If
 
             ' Always created, because it is the target for the table of contents. StartOnNewPage
             ' controls its page break.
-            _footerDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
-            ApplyPrinterSettings(_footerDocument)
+            _contentsDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+            ApplyPrinterSettings(_contentsDocument)
 
             FormatCommand.Logger.AppendLog(StringTable.ReadString(4567))
             FormatCommand.IsPrinting = False
@@ -128,7 +128,7 @@ Partial Friend Class CodeElementPrinter
             ' Only windows added during this run are closed in Finally.
             _documentCollection.Clear()
 
-            _pageState.Reset()
+            _indexBuilder.Reset()
 
             ' Maps the scope to an output action: None exports, SelectedProject prints,
             ' ActiveDocument previews. Any other scope leaves ProjectSettings as it was, and the
@@ -145,9 +145,9 @@ Partial Friend Class CodeElementPrinter
             ' change while printing.
             l_tpPrintObj = FormatCommand.Options.CollapseSettings.PrintTarget
             ' PromptBeforeSave is turned off while documents are processed. The old value is kept
-            ' in _isInitializing and restored both after the Select and in Finally, so it comes
-            ' back even after an exception.
-            _isInitializing = PromptBeforeSave
+            ' in _savedPromptBeforeSave and restored both after the Select and in Finally, so it
+            ' comes back even after an exception.
+            _savedPromptBeforeSave = PromptBeforeSave
             PromptBeforeSave = False
 
             ' ProjectCount is the maximum passed to every StartProgress call below.
@@ -650,7 +650,7 @@ Partial Friend Class CodeElementPrinter
             End If
 
             FormatCommand.ProcessMessages()
-            PromptBeforeSave = _isInitializing
+            PromptBeforeSave = _savedPromptBeforeSave
             Cursor.Current = Cursors.Default
 
             ' Any branch that sets l_failed only needs to set the flag. The Logger is disposed
@@ -685,7 +685,7 @@ Partial Friend Class CodeElementPrinter
                             ' OutputMode tells the shared code which part of the document is being
                             ' produced: summary, cover, contents or body.
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Summary
-                            objPrintDoc.Body.Children.Add(_pageState.CreateRenderArea(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
+                            objPrintDoc.Body.Children.Add(_indexBuilder.CreateRenderArea(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                             _multiDocument2.AddDocument(objPrintDoc, False)
@@ -705,11 +705,11 @@ Partial Friend Class CodeElementPrinter
                     Dim l_report As ReportBuilder
                     l_report = New ReportBuilder
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Cover
-                    If (l_report.BuildReport(_headerDocument)) Then
+                    If (l_report.BuildReport(_coverDocument)) Then
                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
                         ' l_report_create records this so the TOC can be placed after it.
-                        _multiDocument2.AddDocument(_headerDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                        _multiDocument2.AddDocument(_coverDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                         Logger.CurrentStatus = ""
                         l_report_create = True
                     End If
@@ -736,20 +736,20 @@ Partial Friend Class CodeElementPrinter
                                     l_tree = _nodeLocator.CopyTree
                                 End If
 
-                                ' The TOC is rendered into _footerDocument, which is always
+                                ' The TOC is rendered into _contentsDocument, which is always
                                 ' created at the start of the run whether or not the TOC is
                                 ' enabled. UseSolutionView selects the live solution tree instead
                                 ' of the copied one.
-                                l_tp.BuildToc(_multiDocument2, _footerDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
+                                l_tp.BuildToc(_multiDocument2, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
 
                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                 ' The TOC goes in at index 1 when a cover was inserted at index 0,
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.
                                 If l_report_create Then
-                                    _multiDocument2.AddDocument(_footerDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                    _multiDocument2.AddDocument(_contentsDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 Else
-                                    _multiDocument2.AddDocument(_footerDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                    _multiDocument2.AddDocument(_contentsDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 End If
 
                             End If
@@ -851,7 +851,7 @@ Partial Friend Class CodeElementPrinter
 
             ' The node index is cleared on every exit, so the next run starts with an empty index.
             _nodeIndex.Clear()
-            PromptBeforeSave = _isInitializing
+            PromptBeforeSave = _savedPromptBeforeSave
 
             FormatCommand.HelpTopic = ""
             FormatCommand.IsPreviewing = False

@@ -38,7 +38,7 @@ Partial Friend Class CodeElementPrinter
 
 	Private _pendingDocuments As Collection
 	Private _lineTokens As CodeWindowRtfParser
-	Private _pageState As IndexBuilder = New IndexBuilder()
+	Private _indexBuilder As IndexBuilder = New IndexBuilder()
 	Private _projectItemMembers As VScodePrint.clsProjectItemMembers
 
 	Private _basicRenderer As BasicRenderer
@@ -59,9 +59,9 @@ Partial Friend Class CodeElementPrinter
 	Private _scale As Double
 	Private _renderSource As BelveNex.PrintPreview.S1RenderSourceCode
 	Private _printDocument As BelveNex.PrintPreview.S1PrintDocument
-	Private _headerDocument As BelveNex.PrintPreview.S1PrintDocument
-	Private _footerDocument As BelveNex.PrintPreview.S1PrintDocument
-	Private _isInitializing As Boolean = False
+	Private _coverDocument As BelveNex.PrintPreview.S1PrintDocument
+	Private _contentsDocument As BelveNex.PrintPreview.S1PrintDocument
+	Private _savedPromptBeforeSave As Boolean = False
 	Private _documentCollection As Collection = New Collection
 	Private _nodeLocator As SolutionTreeLoader
 	Private WithEvents _multiDocument2 As BelveNex.PrintPreview.S1MultiDocument
