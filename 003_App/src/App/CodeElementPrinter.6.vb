@@ -28,26 +28,26 @@ Partial Friend Class CodeElementPrinter
         Dim ErrorContext As String = ""
         Dim ProjectMissing As Boolean
         Dim ElementStartLine As Integer
-        Dim SelectedCodeElementFontColor As FormatCommand.CodeElementInfo
+        Dim MemberEntry As FormatCommand.CodeElementInfo
         Dim EndRowIndex As Integer
         Dim LineNumber As Integer
         Dim CommentBlockBegin As Boolean
         Dim StartRowIndex As Integer
         Dim ThisLine As String
-        Dim i2 As Integer
+        Dim MinIndent As Integer
         Dim LineOffset As Integer
         Dim LineIndex As Integer
         Dim StartLine As Integer
         Dim SelectedCodeElementLine As Integer
-        Dim mg As EnvDTE.Configuration
-        Dim pr As EnvDTE.Properties
-        Dim co As String
-        Dim ss As String()
-        Dim s1 As String
-        Dim ss2 As String()
-        Dim i3 As Integer
-        Dim ln As String
-        Dim s2 As String
+        Dim ActiveConfig As EnvDTE.Configuration
+        Dim ConfigProperties As EnvDTE.Properties
+        Dim ConfigValue As String
+        Dim ConfigEntries As String()
+        Dim ConfigEntry As String
+        Dim EntryParts As String()
+        Dim EntryIndex As Integer
+        Dim TrimmedLine As String
+        Dim TrimmedLower As String
         Dim CurrentElement As EnvDTE.CodeElement
 
         Try
@@ -112,17 +112,17 @@ Partial Friend Class CodeElementPrinter
                 ' goes on with whatever was added.
                 Try
 
-                    mg = FormatCommand.CurrentProject.ConfigurationManager.ActiveConfiguration
-                    pr = mg.Properties
-                    If pr Is Nothing = False Then
-                        If Not mg.Properties.Item(StringTable.ReadString(8373)) Is Nothing Then
-                            co = mg.Properties.Item(StringTable.ReadString(8373)).Value.ToString
-                            ss = co.Split(","c)
-                            For i3 = 0 To ss.Length - 1
-                                s1 = ss(i3)
-                                ss2 = s1.Split("="c)
-                                If co.Length > 1 Then
-                                    _pageTable.Add(ss2(0), ss2(0))
+                    ActiveConfig = FormatCommand.CurrentProject.ConfigurationManager.ActiveConfiguration
+                    ConfigProperties = ActiveConfig.Properties
+                    If ConfigProperties Is Nothing = False Then
+                        If Not ActiveConfig.Properties.Item(StringTable.ReadString(8373)) Is Nothing Then
+                            ConfigValue = ActiveConfig.Properties.Item(StringTable.ReadString(8373)).Value.ToString
+                            ConfigEntries = ConfigValue.Split(","c)
+                            For EntryIndex = 0 To ConfigEntries.Length - 1
+                                ConfigEntry = ConfigEntries(EntryIndex)
+                                EntryParts = ConfigEntry.Split("="c)
+                                If ConfigValue.Length > 1 Then
+                                    _pageTable.Add(EntryParts(0), EntryParts(0))
                                 End If
                             Next
                         End If
@@ -141,10 +141,10 @@ Partial Friend Class CodeElementPrinter
                 End If
                 LineOffset = 1
                 SelectedCodeElementLine = LineNumber - StartLine
-                ' i2 becomes the smallest leading whitespace over non-empty lines, e.g. lines
+                ' MinIndent becomes the smallest leading whitespace over non-empty lines, e.g. lines
                 ' indented 8 and 12 give 8. Integer.MaxValue marks "no non-empty line seen" and is
                 ' turned into 0.
-                i2 = Integer.MaxValue
+                MinIndent = Integer.MaxValue
                 If FollowVerticalPosition Then
                     ' FollowVerticalPosition needs a non-null SelectedCodeElement, since its start
                     ' point is read here.
@@ -152,18 +152,18 @@ Partial Friend Class CodeElementPrinter
                     For LineIndex = StartLine To LineNumber - 1
                         ThisLine = FormatCommand.GetLineWithoutIndent(CurrentPosEdPoint, LineIndex, -1)
                         ThisLine = ReplaceSpecialCharacters(ThisLine)
-                        ln = LTrim(ThisLine)
+                        TrimmedLine = LTrim(ThisLine)
                         If ThisLine.Length > 0 Then
-                            If (ThisLine.Length - ln.Length) < i2 Then
-                                i2 = ThisLine.Length - ln.Length
+                            If (ThisLine.Length - TrimmedLine.Length) < MinIndent Then
+                                MinIndent = ThisLine.Length - TrimmedLine.Length
                             End If
                         End If
                     Next
-                    If i2 = Integer.MaxValue Then
-                        i2 = 0
+                    If MinIndent = Integer.MaxValue Then
+                        MinIndent = 0
                     Else
                         If FormatCommand.TrimIndent Then
-                            _lineTokens.OffsetX = i2
+                            _lineTokens.OffsetX = MinIndent
                         End If
                     End If
                 End If
@@ -192,7 +192,7 @@ Partial Friend Class CodeElementPrinter
                     If CurrentPosEdPoint Is Nothing Then
                         CurrentPosEdPoint = SelectedCodeElement.StartPoint.CreateEditPoint
                     End If
-                    ThisLine = FormatCommand.GetLineWithoutIndent(CurrentPosEdPoint, FormatCommand.PageHeight, i2)
+                    ThisLine = FormatCommand.GetLineWithoutIndent(CurrentPosEdPoint, FormatCommand.PageHeight, MinIndent)
                     ThisLine = ReplaceSpecialCharacters(ThisLine)
 
                     CurrentPosEdPoint.MoveToLineAndOffset(FormatCommand.PageHeight, 1) ' set cursor to line start
@@ -211,19 +211,19 @@ Partial Friend Class CodeElementPrinter
                     ' line.
                     ElementStartLine = -1
                     If _projectItemMembers.Entries.ContainsKey(FormatCommand.PageHeight) Then
-                        SelectedCodeElementFontColor = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
-                        PrintCodeElType = SelectedCodeElementFontColor.ElementKind
+                        MemberEntry = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+                        PrintCodeElType = MemberEntry.ElementKind
 
-                        Select Case SelectedCodeElementFontColor.ElementKind
+                        Select Case MemberEntry.ElementKind
                             Case vsCMElement.vsCMElementClass, vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementModule, _
                                  vsCMElement.vsCMElementNamespace, vsCMElement.vsCMElementDelegate, vsCMElement.vsCMElementProperty
                                 InElement = True
-                                ElementStartLine = SelectedCodeElementFontColor.StartLine
-                                ElementEndLine = SelectedCodeElementFontColor.EndLine
+                                ElementStartLine = MemberEntry.StartLine
+                                ElementEndLine = MemberEntry.EndLine
                                 ' The starting row of a function or property is kept so that all
                                 ' of its rows can be grouped when its last line is printed.
                                 If FormatCommand.Options.CollapseSettings.KeepMembersTogether Then
-                                    Select Case SelectedCodeElementFontColor.ElementKind
+                                    Select Case MemberEntry.ElementKind
                                         Case vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty
                                             StartRowIndex = _renderSource.CurrentRowIndex
                                     End Select
@@ -261,8 +261,8 @@ Partial Friend Class CodeElementPrinter
                                     End If
                                     If PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty Then
                                         FormatCommand.MemberLevel = 1
-                                        Logger.StartProgress(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, SelectedCodeElementFontColor.Name)
-                                        Me.WriteLog(String.Format(StringTable.ReadString(8469), SelectedCodeElementFontColor.Name))
+                                        Logger.StartProgress(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, MemberEntry.Name)
+                                        Me.WriteLog(String.Format(StringTable.ReadString(8469), MemberEntry.Name))
                                     End If
                             End Select
                         End If
@@ -275,13 +275,13 @@ Partial Friend Class CodeElementPrinter
                         End If
                     End If
 
-                    s2 = ThisLine.Trim(FormatCommand.Separators).ToLower
-                    SelectedCodeElementFontColor = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+                    TrimmedLower = ThisLine.Trim(FormatCommand.Separators).ToLower
+                    MemberEntry = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
 
                     ' When regions are not expanded, a line starting with either marker collapses
                     ' the outline attached to that line.
                     If Not FormatCommand.Options.CollapseSettings.ExpandRegions And _
-                       (s2.StartsWith(StringTable.ReadString(8494)) Or s2.StartsWith(StringTable.ReadString(8591))) Then
+                       (TrimmedLower.StartsWith(StringTable.ReadString(8494)) Or TrimmedLower.StartsWith(StringTable.ReadString(8591))) Then
                         If Not _outline Is Nothing Then
                             _outline.IsCollapsed = True
                         End If
@@ -292,9 +292,9 @@ Partial Friend Class CodeElementPrinter
                     ' Bookmarks are made only for lines whose member entry has a declaration,
                     ' anchoring the member's signature to the current render position.
                     If FormatCommand.Options.CollapseSettings.CreateBookmarks Then
-                        If Not SelectedCodeElementFontColor.Element Is Nothing Then
+                        If Not MemberEntry.Element Is Nothing Then
                             AddProjectItemAnchor(_printDocument, FormatCommand.ActiveProjectItem)
-                            Me.AttachAnchorToNode(FormatCommand.ActiveProjectItem, FormatCommand.BuildMethodSignature(FormatCommand.CurrentProject, SelectedCodeElementFontColor.Element), _renderSource.RenderAnchor())
+                            Me.AttachAnchorToNode(FormatCommand.ActiveProjectItem, FormatCommand.BuildMethodSignature(FormatCommand.CurrentProject, MemberEntry.Element), _renderSource.RenderAnchor())
                         End If
                     End If
 
