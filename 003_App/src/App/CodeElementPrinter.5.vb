@@ -22,8 +22,8 @@ Partial Friend Class CodeElementPrinter
 
         _progressTextFormat = FormatCommand.Messages.ResolveText(StringTable.ReadString(3827))
 
-        Dim l_tpPrintObj As FormatCommand.PrintTag
-        Dim l_DTEActive As Project
+        Dim l_printTarget As FormatCommand.PrintTag
+        Dim l_activeProject As Project
         Dim l_progress As String = ""
         Dim l_ErrNumber As Integer = 0
         Dim l_failed As Boolean
@@ -143,7 +143,7 @@ Partial Friend Class CodeElementPrinter
 
             ' The target is read once, so the Select below uses one value even if preferences
             ' change while printing.
-            l_tpPrintObj = FormatCommand.Options.CollapseSettings.PrintTarget
+            l_printTarget = FormatCommand.Options.CollapseSettings.PrintTarget
             ' PromptBeforeSave is turned off while documents are processed. The old value is kept
             ' in _savedPromptBeforeSave and restored both after the Select and in Finally, so it
             ' comes back even after an exception.
@@ -163,20 +163,20 @@ Partial Friend Class CodeElementPrinter
                 _lineTokens = New CodeWindowRtfParser
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(4672))
 
-                Select Case l_tpPrintObj
+                Select Case l_printTarget
                     Case FormatCommand.PrintTag.ActiveProject
-                        Dim l_db As Document = Nothing
+                        Dim l_doc As Document = Nothing
                         ' A failing read of ActiveDocument is treated the same as having no active
                         ' document. The same pattern is used in every later case.
                         Try
-                            l_db = FormatCommand.Dte.ActiveDocument
+                            l_doc = FormatCommand.Dte.ActiveDocument
                         Catch ex As Exception
                         End Try
-                        If (l_db Is Nothing) Then
+                        If (l_doc Is Nothing) Then
                             ' With no open document, the project selected in the solution is used
                             ' instead. When that is also missing, the run fails.
-                            l_DTEActive = FormatCommand.GetSelectedProject()
-                            If (l_DTEActive Is Nothing) Then
+                            l_activeProject = FormatCommand.GetSelectedProject()
+                            If (l_activeProject Is Nothing) Then
                                 If Not Logger Is Nothing Then
                                     Logger.Dispose()
                                     Logger = Nothing
@@ -191,8 +191,8 @@ Partial Friend Class CodeElementPrinter
                                 _printDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
                                 ApplyPrinterSettings(_printDocument)
 
-                                WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
-                                l_builder.BuildProjectReport(l_DTEActive, _printDocument, _nodeLocator)
+                                WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_activeProject.Name))
+                                l_builder.BuildProjectReport(l_activeProject, _printDocument, _nodeLocator)
                                 WriteLog(StringTable.ReadString(3836), StringTable.ReadString(4965))
 
                                 Logger.CurrentStatus = StringTable.ReadString(4976)
@@ -211,9 +211,9 @@ Partial Friend Class CodeElementPrinter
                                 Try
                                     l_progress = StringTable.ReadString(5007)
 
-                                    l_DTEActive = FormatCommand.GetContainingProject(FormatCommand.Dte.ActiveDocument.ProjectItem)
+                                    l_activeProject = FormatCommand.GetContainingProject(FormatCommand.Dte.ActiveDocument.ProjectItem)
 
-                                    If (l_DTEActive Is Nothing) Then
+                                    If (l_activeProject Is Nothing) Then
                                         FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.Dte.ActiveDocument.ProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind).ToString(), FormatCommand.GetLanguageFromName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind)), MsgBoxStyle.Exclamation)
                                         l_failed = True
                                     Else
@@ -224,14 +224,14 @@ Partial Friend Class CodeElementPrinter
 
                                         l_progress = StringTable.ReadString(5107)
 
-                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
-                                        l_builder.BuildProjectReport(l_DTEActive, _printDocument, _nodeLocator)
+                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_activeProject.Name))
+                                        l_builder.BuildProjectReport(l_activeProject, _printDocument, _nodeLocator)
 
                                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                         l_progress = StringTable.ReadString(5211)
                                         _multiDocument2.AddDocument(_printDocument, False)
 
-                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4965), l_DTEActive.Name))
+                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4965), l_activeProject.Name))
                                         Logger.CurrentStatus = ""
                                         l_builder = Nothing
                                     End If
@@ -700,7 +700,7 @@ Partial Friend Class CodeElementPrinter
 
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
                 Cursor.Current = Cursors.Hand
-                Dim l_report_create As Boolean = False
+                Dim l_coverAdded As Boolean = False
                 If FormatCommand.Options.HeaderText.Enabled Then
                     Dim l_report As ReportBuilder
                     l_report = New ReportBuilder
@@ -708,10 +708,10 @@ Partial Friend Class CodeElementPrinter
                     If (l_report.BuildReport(_coverDocument)) Then
                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
-                        ' l_report_create records this so the TOC can be placed after it.
+                        ' l_coverAdded records this so the TOC can be placed after it.
                         _multiDocument2.AddDocument(_coverDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                         Logger.CurrentStatus = ""
-                        l_report_create = True
+                        l_coverAdded = True
                     End If
                 End If
 
@@ -726,8 +726,8 @@ Partial Friend Class CodeElementPrinter
                             Logger.StartProgress(FormatCommand.BorderSide.Contents, 0, FormatCommand.Messages.ResolveText(StringTable.ReadString(8280)))
                             If FormatCommand.Options.TocSettings.Enabled Then
                                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
-                                Dim l_tp As TocBuilder
-                                l_tp = New TocBuilder
+                                Dim l_toc As TocBuilder
+                                l_toc = New TocBuilder
                                 Dim l_tree As TreeView = Nothing
 
                                 If FormatCommand.Options.TocSettings.UseSolutionView Then
@@ -740,13 +740,13 @@ Partial Friend Class CodeElementPrinter
                                 ' created at the start of the run whether or not the TOC is
                                 ' enabled. UseSolutionView selects the live solution tree instead
                                 ' of the copied one.
-                                l_tp.BuildToc(_multiDocument2, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
+                                l_toc.BuildToc(_multiDocument2, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
 
                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                 ' The TOC goes in at index 1 when a cover was inserted at index 0,
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.
-                                If l_report_create Then
+                                If l_coverAdded Then
                                     _multiDocument2.AddDocument(_contentsDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 Else
                                     _multiDocument2.AddDocument(_contentsDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
