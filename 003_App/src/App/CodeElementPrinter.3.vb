@@ -13,7 +13,7 @@ Partial Friend Class CodeElementPrinter
     Friend Sub ApplyPrinterSettings(document As S1PrintDocument)
 
         Dim sMsg As String
-        Dim ControlPaper As String
+        Dim MarginUnit As String
 
         sMsg = ""
 
@@ -38,7 +38,7 @@ Partial Friend Class CodeElementPrinter
                     _paperSizes = document.PaperSizes(.Printer)
                 End If
 
-                Dim f As Boolean = False
+                Dim PaperFound As Boolean = False
 
                 Dim P As PaperSize
 
@@ -46,7 +46,7 @@ Partial Friend Class CodeElementPrinter
                     ' The match is on RawKind, and the first match wins. If nothing matches,
                     ' PaperKind keeps its previous value and only a message is logged.
                     If P.RawKind = FormatCommand.Options.Watermark.PaperSize Then
-                        f = True
+                        PaperFound = True
                         If P.Kind = System.Drawing.Printing.PaperKind.Custom Then
 
                             .PaperKind = Printing.PaperKind.Custom
@@ -77,7 +77,7 @@ Partial Friend Class CodeElementPrinter
 
                 Next
 
-                If Not f Then
+                If Not PaperFound Then
                     FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.Watermark.PaperSize, .Printer), True)
                 End If
 
@@ -90,65 +90,65 @@ Partial Friend Class CodeElementPrinter
                 .Landscape = (FormatCommand.Options.Watermark.Orientation = FormatCommand.MeasureUnit.Landscape)
                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2164), .Landscape), True)
 
-                ControlPaper = FormatCommand.Options.Watermark.PageMargins.Unit
+                MarginUnit = FormatCommand.Options.Watermark.PageMargins.Unit
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2189) & FormatCommand.Options.Watermark.PageMargins.Top & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2189) & FormatCommand.Options.Watermark.PageMargins.Top & MarginUnit, True)
 
                 Try
 
                     ' Margins are in inches only when the unit matches this entry. Any other unit,
                     ' including an empty one, is read as centimetres. Option Compare Text makes
                     ' the match case-insensitive.
-                    If ControlPaper = StringTable.ReadString(2214) Then
+                    If MarginUnit = StringTable.ReadString(2214) Then
                         document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
                         document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.Watermark.PageMargins.Top & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.Watermark.PageMargins.Top & MarginUnit, ex.ToString), True)
                     document.MarginTop = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2314) & FormatCommand.Options.Watermark.PageMargins.Bottom & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2314) & FormatCommand.Options.Watermark.PageMargins.Bottom & MarginUnit, True)
 
                 Try
 
-                    If ControlPaper = StringTable.ReadString(2214) Then
+                    If MarginUnit = StringTable.ReadString(2214) Then
                         document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
                         document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.Watermark.PageMargins.Bottom & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.Watermark.PageMargins.Bottom & MarginUnit, ex.ToString), True)
                     document.MarginBottom = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2446) & FormatCommand.Options.Watermark.PageMargins.Left & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2446) & FormatCommand.Options.Watermark.PageMargins.Left & MarginUnit, True)
                 Try
 
-                    If ControlPaper = StringTable.ReadString(2214) Then
+                    If MarginUnit = StringTable.ReadString(2214) Then
 
                         document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
                         document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.Watermark.PageMargins.Left & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.Watermark.PageMargins.Left & MarginUnit, ex.ToString), True)
                     document.MarginLeft = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2570) & FormatCommand.Options.Watermark.PageMargins.Right & ControlPaper, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2570) & FormatCommand.Options.Watermark.PageMargins.Right & MarginUnit, True)
 
                 Try
 
-                    If ControlPaper = StringTable.ReadString(2214) Then
+                    If MarginUnit = StringTable.ReadString(2214) Then
                         document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
                         document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As Exception
                     document.MarginRight = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.Watermark.PageMargins.Right & ControlPaper, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.Watermark.PageMargins.Right & MarginUnit, ex.ToString), True)
                 End Try
 
                 ' This must run before Reserved is set, because the next line reads
