@@ -39,7 +39,7 @@ Partial Friend Class CodeElementPrinter
             Dim blWindowWasOpen As Boolean
             Dim wndDocument As EnvDTE.Window
             Dim strProjectFileExt As String
-            Dim strtmpName As String
+            Dim strMatchedPattern As String
             Dim strExtension As String
             Dim blNoIndentFound As Boolean
             Dim strFilePath As String
@@ -129,16 +129,16 @@ Partial Friend Class CodeElementPrinter
                 End If
 
                 ' Exclude patterns are tested only for items that passed the checks above and have
-                ' at least one file. strtmpName is reset before the call and then used in the log
-                ' message.
+                ' at least one file. strMatchedPattern is reset before the call and then used in the
+                ' log message.
                 If blNoPrinting = False And prjItem.FileCount > 0 Then
                     '///////////////////////////////////////////
                     'PRINT A SINGLE FILE PRINT DOCUMENT
                     '///////////////////////////////////////////
                     strDocumentFilePath = FormatCommand.GetProjectItemFileName(prjItem)
-                    strtmpName = ""
-                    If FormatCommand.MatchesExcludePattern(strDocumentFilePath, strtmpName) = True Then
-                        Me.WriteLog(StringTable.ReadString(10927), String.Format(StringTable.ReadString(5695), prjItem.Name, strtmpName))
+                    strMatchedPattern = ""
+                    If FormatCommand.MatchesExcludePattern(strDocumentFilePath, strMatchedPattern) = True Then
+                        Me.WriteLog(StringTable.ReadString(10927), String.Format(StringTable.ReadString(5695), prjItem.Name, strMatchedPattern))
                         blNoPrinting = True
                     End If
                 End If

@@ -60,7 +60,7 @@ Partial Class CodeElementPrinter
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(12777))
             Else
                 result = ""
-                Dim hasProccessedSuccess As Boolean = True
+                Dim hasProcessedSuccess As Boolean = True
 
                 '遍历项目结构 加载窗体 类 模块 的结构 
                 FormatCommand.ActiveProjectItem = SelectedProjectItem
@@ -219,7 +219,7 @@ Partial Class CodeElementPrinter
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(12777))
             Else
                 result = ""
-                Dim hasProccessedSuccess As Boolean = True
+                Dim hasProcessedSuccess As Boolean = True
 
                 '遍历项目结构 加载窗体 类 模块 的结构 
                 FormatCommand.ActiveProjectItem = SelectedProjectItem

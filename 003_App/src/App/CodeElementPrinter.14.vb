@@ -96,7 +96,7 @@ Namespace App
                     End If
                 End If
 
-                Dim lIsLoadSucess As Boolean = True
+                Dim lIsLoadSuccess As Boolean = True
 
                 ' Reached only when no editor text was obtained. A missing file is not an error,
                 ' so the message below renders in place of the code.
@@ -107,11 +107,11 @@ Namespace App
                         lsString = sr.ReadToEnd()
                         sr.Close()
                     Else
-                        lIsLoadSucess = False
+                        lIsLoadSuccess = False
                     End If
                 End If
 
-                If lIsLoadSucess Then
+                If lIsLoadSuccess Then
                     ' Two different sequences are mapped to the same replacement, and one more
                     ' copy is appended so the text always ends with it.
                     lsString = FormatCommand.WrapText(lsString, 0, Defaults.MarkupKind.Text2).Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272)) & StringTable.ReadString(3272)

@@ -204,21 +204,21 @@ Partial Friend Class CodeElementPrinter
 
                             Dim index As Integer
                             Dim n As TreeNode
-                            Dim fp2 As FormatCommand.ControlProperties
-                            Dim ce As CodeElement
+                            Dim fpSibling As FormatCommand.ControlProperties
+                            Dim siblingElement As CodeElement
 
                             For index = 0 To nodesByLine.Count - 1
 
                                 n = DirectCast(nodesByLine.GetByIndex(index), TreeNode)
 
-                                fp2 = n.Tag
+                                fpSibling = n.Tag
                                 ' Flagging each sibling here makes its own later visit skip it, so
                                 ' it is not printed a second time.
-                                fp2.IsSelected = True
-                                n.Tag = fp2
+                                fpSibling.IsSelected = True
+                                n.Tag = fpSibling
 
-                                ce = DirectCast(fp2.DTE2Object, CodeElement)
-                                PrintCodeElement(ce, False)
+                                siblingElement = DirectCast(fpSibling.DTE2Object, CodeElement)
+                                PrintCodeElement(siblingElement, False)
 
                             Next index
 

@@ -119,18 +119,18 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
     End Sub
 
     Private Sub ResetNodeState(ByVal objNode As TreeNode)
-        Dim objNd As TreeNode
-        Dim objtv As Tier
+        Dim objChild As TreeNode
+        Dim nodeState As Tier
         Dim objCtrl As FormatCommand.ControlProperties = objNode.Tag
-        objtv = _nodeLocator.SolutionView.GetNodeCheckState(objNode)
+        nodeState = _nodeLocator.SolutionView.GetNodeCheckState(objNode)
         objCtrl.IsSelected = False
         ' Only Tertiary nodes get the changed info written back to Tag; the recursion below still
         ' visits every child.
-        If objtv = Tier.Tertiary Then
+        If nodeState = Tier.Tertiary Then
             objNode.Tag = objCtrl
         End If
-        For Each objNd In objNode.Nodes
-            ResetNodeState(objNd)
+        For Each objChild In objNode.Nodes
+            ResetNodeState(objChild)
         Next
     End Sub
 

@@ -19,7 +19,7 @@ Partial Friend Class CodeElementPrinter
             Dim i_node As TreeNode = Nothing
 
             Dim ProjName As String = FormatCommand.BuildItemKey(projitem)
-            Dim rStyleName As FormatCommand.ControlProperties
+            Dim nodeInfo As FormatCommand.ControlProperties
             Dim anch As C1Anchor = Nothing
             Dim rndEmpty As RenderEmpty = Nothing
 
@@ -27,7 +27,7 @@ Partial Friend Class CodeElementPrinter
             ' otherwise no anchor is added.
             i_node = _nodeLocator.FindNodeByProjectItem(_nodeLocator.SolutionView.Nodes(0), projitem)
             If Not i_node Is Nothing Then
-                If rStyleName.StartAnchor Is Nothing Then
+                If nodeInfo.StartAnchor Is Nothing Then
 
                     '--- 创建一个目录
                     rndEmpty = New RenderEmpty
@@ -38,19 +38,19 @@ Partial Friend Class CodeElementPrinter
 
                     '--- 插入到前面位置
                     sender.Body.Children.Insert(0, rndEmpty)
-                    rStyleName = CType(i_node.Tag, FormatCommand.ControlProperties)
-                    rStyleName.StartAnchor = anch
-                    rStyleName.ItemPath = i_node.FullPath
+                    nodeInfo = CType(i_node.Tag, FormatCommand.ControlProperties)
+                    nodeInfo.StartAnchor = anch
+                    nodeInfo.ItemPath = i_node.FullPath
                     ' Tag is assigned back so the node keeps the updated properties whatever kind
                     ' of type ControlProperties is.
-                    i_node.Tag = rStyleName
+                    i_node.Tag = nodeInfo
 
                     '--- 修改标签 Tree1
-                    Dim i_node1 As TreeNode = _nodeLocator.FindNodeByProjectItem(_nodeLocator.CopyTree.Nodes(0), projitem)
+                    Dim copyNode As TreeNode = _nodeLocator.FindNodeByProjectItem(_nodeLocator.CopyTree.Nodes(0), projitem)
                     ' The copy tree gets the same properties, so both trees refer to one anchor.
                     ' If no node matches here, the exception comes after the anchor is already in
                     ' the document.
-                    i_node1.Tag = rStyleName     ' Tree1
+                    copyNode.Tag = nodeInfo     ' Tree1
                 End If
 
             Else
@@ -72,7 +72,7 @@ Partial Friend Class CodeElementPrinter
             Dim i_node As TreeNode = Nothing
 
             Dim ProjName As String = FormatCommand.GetProjectUniqueName(cprj)
-            Dim rStyleName As FormatCommand.ControlProperties
+            Dim nodeInfo As FormatCommand.ControlProperties
             Dim anch As C1Anchor = Nothing
 
             Dim rndEmpty As RenderEmpty = Nothing
@@ -88,14 +88,14 @@ Partial Friend Class CodeElementPrinter
 
                 '--- 插入到前面位置
                 sender.Body.Children.Insert(0, rndEmpty)
-                rStyleName = CType(i_node.Tag, FormatCommand.ControlProperties)
-                rStyleName.StartAnchor = anch
-                rStyleName.ItemPath = i_node.FullPath
-                i_node.Tag = rStyleName
+                nodeInfo = CType(i_node.Tag, FormatCommand.ControlProperties)
+                nodeInfo.StartAnchor = anch
+                nodeInfo.ItemPath = i_node.FullPath
+                i_node.Tag = nodeInfo
 
                 '--- 修改标签 Tree1
-                Dim i_node1 As TreeNode = _nodeLocator.FindNodeByProject(_nodeLocator.CopyTree.Nodes(0), cprj)
-                i_node1.Tag = rStyleName         ' Tree1
+                Dim copyNode As TreeNode = _nodeLocator.FindNodeByProject(_nodeLocator.CopyTree.Nodes(0), cprj)
+                copyNode.Tag = nodeInfo         ' Tree1
             Else
                 FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(14151), ProjName))
             End If
@@ -115,7 +115,7 @@ Partial Friend Class CodeElementPrinter
             Dim rndEmpty As RenderEmpty = Nothing
             Dim ItemName As String = FormatCommand.GetSolutionFullName(CSolution)
 
-            Dim rStyleName As FormatCommand.ControlProperties
+            Dim nodeInfo As FormatCommand.ControlProperties
             i_node = _nodeLocator.FindNodeBySolution(_nodeLocator.SolutionView.Nodes(0), CSolution)
             If Not i_node Is Nothing Then
 
@@ -127,15 +127,15 @@ Partial Friend Class CodeElementPrinter
                 '--- 插入到前面位置
                 sender.Body.Children.Insert(0, rndEmpty)
 
-                rStyleName = CType(i_node.Tag, FormatCommand.ControlProperties)
-                ' A solution's anchor goes in ProjectAnchor, the same field a project uses.
-                rStyleName.StartAnchor = anch
-                rStyleName.ItemPath = i_node.FullPath
-                i_node.Tag = rStyleName
+                nodeInfo = CType(i_node.Tag, FormatCommand.ControlProperties)
+                ' A solution's anchor goes in StartAnchor, the same field a project uses.
+                nodeInfo.StartAnchor = anch
+                nodeInfo.ItemPath = i_node.FullPath
+                i_node.Tag = nodeInfo
 
                 '--- 修改标签 Tree1
-                Dim i_node1 As TreeNode = _nodeLocator.FindNodeBySolution(_nodeLocator.CopyTree.Nodes(0), CSolution)
-                i_node1.Tag = rStyleName         ' Tree1
+                Dim copyNode As TreeNode = _nodeLocator.FindNodeBySolution(_nodeLocator.CopyTree.Nodes(0), CSolution)
+                copyNode.Tag = nodeInfo         ' Tree1
             Else
                 FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(14261), ItemName))
             End If

@@ -20,7 +20,7 @@ Partial Friend Class CodeElementPrinter
 		Try
 			FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
 
-			Dim iBufferId As Integer = -1
+			Dim iCurrentLine As Integer = -1
 			Dim iSelectionLine As Integer = 0
 			Dim iLines As Integer = 0
 			Dim bWasAlreadyOpen As Boolean = False
@@ -103,8 +103,8 @@ Partial Friend Class CodeElementPrinter
 
 			_projectItemMembers.RebuildCache(pProjectItem, _nodeLocator, Logger)
 
-			' A buffer id of -1 is passed because no buffer has been chosen at this point.
-			Call PrintCodeElement(pCodeElement, iBufferId, _
+			' A current line of -1 makes printing start at the element's first line.
+			Call PrintCodeElement(pCodeElement, iCurrentLine, _
 			  FormatCommand.Options.CollapseSettings.Enabled, Nothing, True)
 			If bDisplay = True Then
 
@@ -289,7 +289,7 @@ Partial Friend Class CodeElementPrinter
 					bHasErrorOrAlert = True
 
 				Else
-					Dim iBufferId As Integer = -1
+					Dim iCurrentLine As Integer = -1
 					Dim iSelectionLine As Integer = 0
 					Dim iLines As Integer = 0
 					FormatCommand.PageNumber = 1

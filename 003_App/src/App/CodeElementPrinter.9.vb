@@ -126,7 +126,7 @@ Partial Friend Class CodeElementPrinter
                 ' by the replacements above stays in the pieces.
                 Dim sLines() As String = sSourceCode.Split(ControlChars.Cr)
                 Dim nMaxLines As Integer = sLines.Length
-                Dim nThisLine As String
+                Dim sThisLine As String
                 Dim sTrimLine As String
 
                 Logger.StartProgress(FormatCommand.BorderSide.Main, nMaxLines, FormatCommand.ActiveProjectItem.Name)
@@ -138,10 +138,10 @@ Partial Friend Class CodeElementPrinter
                 nMinIndent = Integer.MaxValue
 
                 For s As Integer = 0 To nMaxLines - 1
-                    nThisLine = sLines(s)
-                    sTrimLine = LTrim(nThisLine)
-                    If nThisLine.Length > 0 AndAlso nThisLine.Length - sTrimLine.Length < nMinIndent Then
-                        nMinIndent = nThisLine.Length - sTrimLine.Length
+                    sThisLine = sLines(s)
+                    sTrimLine = LTrim(sThisLine)
+                    If sThisLine.Length > 0 AndAlso sThisLine.Length - sTrimLine.Length < nMinIndent Then
+                        nMinIndent = sThisLine.Length - sTrimLine.Length
                     End If
                 Next
 
