@@ -12,50 +12,50 @@ Namespace App
         ''' missing page, family or size shows a message and changes nothing.
         ''' </summary>
         Friend Sub ApplyFontColors(ByVal intColorUsing As enColorUsing)
-            Dim strZZ As String = ""
+            Dim strProcName As String = ""
             Dim blnStatus As Boolean = True
             Dim strName As String
-            Dim enum2 As IDictionaryEnumerator
+            Dim fontEnumerator As IDictionaryEnumerator
             Try
                 FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(34385), "")
                 If (Not FormatCommand.Dte Is Nothing) Then
-                    Dim fndFCItems As FontsAndColorsItems
-                    Dim fndFC As ColorableItems
+                    Dim colorableItems As FontsAndColorsItems
+                    Dim colorable As ColorableItems
                     Dim prpFamily As [Property]
                     Dim prpSize As [Property]
-                    Dim clsCIfnt As clsFontItem
+                    Dim customFont As clsFontItem
                     Dim clsCI As clsFontItem
                     Dim prpProperty As [Property]
-                    Dim fndFCPR As Properties
+                    Dim pageProperties As Properties
 
                     ' Both modes read the same category; only the page differs. ApplyDefaultColors
                     ' and ApplyCustomColors select between them.
                     If intColorUsing = enColorUsing.enUsingSCP Then
-                        fndFCPR = FormatCommand.Dte.Properties(StringTable.ReadString(33344), StringTable.ReadString(33434))
+                        pageProperties = FormatCommand.Dte.Properties(StringTable.ReadString(33344), StringTable.ReadString(33434))
                     Else
-                        fndFCPR = FormatCommand.Dte.Properties(StringTable.ReadString(33344), StringTable.ReadString(15408))
+                        pageProperties = FormatCommand.Dte.Properties(StringTable.ReadString(33344), StringTable.ReadString(15408))
                     End If
-                    If fndFCPR Is Nothing Then
+                    If pageProperties Is Nothing Then
                         FormatCommand.ShowMessage(StringTable.ReadString(33480), StringTable.ReadString(33489), MsgBoxStyle.Exclamation)
                     Else
-                        prpFamily = fndFCPR.Item(StringTable.ReadString(33396))
+                        prpFamily = pageProperties.Item(StringTable.ReadString(33396))
                         If prpFamily Is Nothing Then
                             FormatCommand.ShowMessage(StringTable.ReadString(33608), StringTable.ReadString(33617), MsgBoxStyle.Exclamation)
                         Else
-                            prpSize = fndFCPR.Item(StringTable.ReadString(33417))
+                            prpSize = pageProperties.Item(StringTable.ReadString(33417))
                             If prpSize Is Nothing Then
                                 FormatCommand.ShowMessage(StringTable.ReadString(33728), StringTable.ReadString(33737), MsgBoxStyle.Exclamation)
                             Else
                                 Try
                                     FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(34385), "")
                                     FormatCommand.Logger.LastMessage = StringTable.ReadString(33844)
-                                    prpProperty = fndFCPR.Item(StringTable.ReadString(33931))
-                                    If fndFCPR Is Nothing Then
+                                    prpProperty = pageProperties.Item(StringTable.ReadString(33931))
+                                    If pageProperties Is Nothing Then
                                         FormatCommand.ShowMessage(StringTable.ReadString(33970), StringTable.ReadString(33979), MsgBoxStyle.Exclamation)
                                     Else
                                         FormatCommand.Logger.LastMessage = StringTable.ReadString(34109)
-                                        fndFCItems = prpProperty.Object
-                                        If fndFCItems Is Nothing Then
+                                        colorableItems = prpProperty.Object
+                                        If colorableItems Is Nothing Then
                                             FormatCommand.ShowMessage(StringTable.ReadString(34184), StringTable.ReadString(34193), MsgBoxStyle.Exclamation)
                                         Else
                                             ' Stays True for the whole rebuild and is cleared
@@ -68,9 +68,9 @@ Namespace App
                                             ' and items checks pass, so a failed check leaves the
                                             ' old editor fonts in place.
                                             FormatCommand.Options.Fonts.EditorFontItems.Clear()
-                                            enum2 = FormatCommand.Options.Fonts.CustomFontItems.GetEnumerator()
-                                            Do While enum2.MoveNext()
-                                                Dim minfonts As clsFontItem = CType(enum2.Value, clsFontItem)
+                                            fontEnumerator = FormatCommand.Options.Fonts.CustomFontItems.GetEnumerator()
+                                            Do While fontEnumerator.MoveNext()
+                                                Dim minfonts As clsFontItem = CType(fontEnumerator.Value, clsFontItem)
                                                 Dim objF As New clsFontItem
                                                 With objF
                                                     ' Code-font items are the ones shown disabled.
@@ -96,9 +96,9 @@ Namespace App
                                                 FormatCommand.ProcessMessages()
                                             Loop
 
-                                            For Each fndFC In fndFCItems
-                                                If Not fndFC Is Nothing Then
-                                                    strName = fndFC.Name
+                                            For Each colorable In colorableItems
+                                                If Not colorable Is Nothing Then
+                                                    strName = colorable.Name
                                                     ' The key built here must match the one
                                                     ' LoadCustomFonts builds: the same prefix and the
                                                     ' same chain of replacements. If either chain
@@ -107,20 +107,20 @@ Namespace App
                                                     ' logged.
                                                     strName = StringTable.ReadString(34300) & strName.Replace(StringTable.ReadString(34313), StringTable.ReadString(19895)).Replace(StringTable.ReadString(34316), StringTable.ReadString(19895)).Replace(StringTable.ReadString(465), StringTable.ReadString(19895)).Replace(StringTable.ReadString(462), StringTable.ReadString(19895)).Replace(StringTable.ReadString(33077), StringTable.ReadString(19895)).Replace(StringTable.ReadString(23060), StringTable.ReadString(19895)).Replace(StringTable.ReadString(20587), StringTable.ReadString(19895)).Replace(StringTable.ReadString(34319), StringTable.ReadString(19895))
 
-                                                    clsCIfnt = FormatCommand.Options.Fonts.CustomFontItems.Font(strName.ToUpper)
+                                                    customFont = FormatCommand.Options.Fonts.CustomFontItems.Font(strName.ToUpper)
                                                     FormatCommand.ProcessMessages()
 
                                                     ' With no custom match, the editor copy keeps the
                                                     ' custom values made in the loop above.
-                                                    If clsCIfnt Is Nothing Then
+                                                    If customFont Is Nothing Then
                                                         FormatCommand.Logger.WriteEntry(StringTable.ReadString(29123), StringTable.ReadString(34385), String.Format(StringTable.ReadString(34416), strName))
                                                     Else
-                                                        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(34479), clsCIfnt.ID, FormatCommand.GetTextAfter(strName, StringTable.ReadString(34300)), FormatCommand.GetTextAfter(strName, StringTable.ReadString(34300)).Replace(StringTable.ReadString(19895), StringTable.ReadString(465)), fndFC.Foreground, prpFamily.Value, prpSize.Value, fndFC.Bold, fndFC.Background, False))
+                                                        FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(34479), customFont.ID, FormatCommand.GetTextAfter(strName, StringTable.ReadString(34300)), FormatCommand.GetTextAfter(strName, StringTable.ReadString(34300)).Replace(StringTable.ReadString(19895), StringTable.ReadString(465)), colorable.Foreground, prpFamily.Value, prpSize.Value, colorable.Bold, colorable.Background, False))
                                                         ' The lookup above upper-cases the key, but this
                                                         ' comparison is exact. An item found with a
                                                         ' differently cased FontFor is logged and left
                                                         ' unchanged.
-                                                        If strName.Equals(clsCIfnt.FontFor) Then
+                                                        If strName.Equals(customFont.FontFor) Then
                                                             FormatCommand.Logger.WriteEntry(StringTable.ReadString(29123), StringTable.ReadString(34385), String.Format(StringTable.ReadString(34883), strName))
                                                             Dim cls As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(strName.ToUpper)
                                                             If Not cls Is Nothing Then
@@ -131,14 +131,14 @@ Namespace App
                                                                 With cls
                                                                     .Name = prpFamily.Value
                                                                     .Size = prpSize.Value
-                                                                    .Foreground = fndFC.Foreground
-                                                                    .Background = fndFC.Background
-                                                                    .Bold = fndFC.Bold
+                                                                    .Foreground = colorable.Foreground
+                                                                    .Background = colorable.Background
+                                                                    .Bold = colorable.Bold
                                                                     .Italic = False
                                                                     .Underline = False
                                                                     .FontFor = strName
-                                                                    .ID = clsCIfnt.ID
-                                                                    .DisplayName = fndFC.Name
+                                                                    .ID = customFont.ID
+                                                                    .DisplayName = colorable.Name
                                                                 End With
                                                             End If
                                                         End If
@@ -149,14 +149,14 @@ Namespace App
                                             ' Runs after all IDE colors are applied, so the print
                                             ' text font follows whatever family and size the
                                             ' editor font item ended with.
-                                            Dim cls1 As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(enFonts.enEditorFontItem)
-                                            FormatCommand.Options.Fonts.EditorFontItems.Font(enFonts.enPrintText).Name = cls1.Name
-                                            FormatCommand.Options.Fonts.EditorFontItems.Font(enFonts.enPrintText).Size = cls1.Size
+                                            Dim editorFontItem As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(enFonts.enEditorFontItem)
+                                            FormatCommand.Options.Fonts.EditorFontItems.Font(enFonts.enPrintText).Name = editorFontItem.Name
+                                            FormatCommand.Options.Fonts.EditorFontItems.Font(enFonts.enPrintText).Size = editorFontItem.Size
 
                                         End If
                                     End If
                                 Catch ex As Exception
-                                    FormatCommand.LogError(ex, strZZ)
+                                    FormatCommand.LogError(ex, strProcName)
                                 End Try
                             End If
                         End If
@@ -164,7 +164,7 @@ Namespace App
                 End If
                 FormatCommand.IsChangingColor = False
             Catch ex As Exception
-                FormatCommand.LogError(ex, strZZ)
+                FormatCommand.LogError(ex, strProcName)
             End Try
         End Sub
 
@@ -184,7 +184,7 @@ Namespace App
         ''' </summary>
         Friend Sub LoadCustomFonts()
             Dim strAllowColor, strBackground, strBold, strDisplayName, strFontName, strSize, strForeground, strID, strCodeFont, strItalic, strFontFor As String
-            Dim strZZ As String = ""
+            Dim strProcName As String = ""
             Dim strUnderline As String
             Dim xnFont As XmlNode
             Dim xnlFonts As XmlNodeList
@@ -241,7 +241,7 @@ Namespace App
                         strAllowColor = StringTable.ReadString(35326) Or strAllowColor = StringTable.ReadString(19892))
                 Next
             Catch ex As Exception
-                FormatCommand.LogError(ex, strZZ)
+                FormatCommand.LogError(ex, strProcName)
             End Try
         End Sub
 #End Region
