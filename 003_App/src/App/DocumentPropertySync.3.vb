@@ -42,7 +42,7 @@ Partial Friend Class DocumentPropertySync
 
             For Each XSet As XmlElement In xmlNodeList
                 Dim strPWC As String
-                Dim SetTmp As String()
+                Dim StyleValues As String()
 
                 Dim Item As New StyleSettings
                 With Item
@@ -56,18 +56,18 @@ Partial Friend Class DocumentPropertySync
                     strPWC = Replace(strPWC, CStr(ControlChars.Tab), "")
                     ' Appending the separator before splitting adds one trailing element. The
                     ' check below counts that element, and only indexes 0 to 3 are read.
-                    SetTmp = Split(strPWC & StringTable.ReadString(29824), StringTable.ReadString(29824))
+                    StyleValues = Split(strPWC & StringTable.ReadString(29824), StringTable.ReadString(29824))
                     ' A malformed entry only shows a message and is skipped; the loop and the True
                     ' result go on.
-                    If UBound(SetTmp) < 3 Then
+                    If UBound(StyleValues) < 3 Then
                         FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(33080)), SetCodePath, .Name), "", MsgBoxStyle.Critical)
                     Else
                         ' A non-numeric field throws to the outer handler. Loading stops and False
                         ' is returned, but entries already added stay in Resources.
-                        .Size = CInt(SetTmp(0))
-                        .Indent = CInt(SetTmp(1))
-                        .Spacing = CInt(SetTmp(2))
-                        .Padding = CInt(SetTmp(3))
+                        .Size = CInt(StyleValues(0))
+                        .Indent = CInt(StyleValues(1))
+                        .Spacing = CInt(StyleValues(2))
+                        .Padding = CInt(StyleValues(3))
                         .Bold = XSet.GetAttribute(StringTable.ReadString(33089)) = StringTable.ReadString(33118)
                         .Italic = XSet.GetAttribute(StringTable.ReadString(33121)) = StringTable.ReadString(33118)
                         ' A failed Add is ignored so one rejected entry does not stop the rest
@@ -97,8 +97,8 @@ Partial Friend Class DocumentPropertySync
 
     Private Sub ApplyColorSetting(ByVal Item_t As FormatCommand.SortOrder)
         Dim ErrRoutine As String = ""
-        Dim RegKey, Font As String
-        Dim FontArr As String()
+        Dim RegKey, strColor As String
+        Dim arrColor As String()
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(33164), "")
             RegKey = StringTable.ReadString(33187)
@@ -120,21 +120,21 @@ Partial Friend Class DocumentPropertySync
 
             RegKey &= StringTable.ReadString(33310)
             With FormatCommand.Options.Entries(Item_t)
-                Font = CStr(ReadAttributeValue(RegKey, StringTable.ReadString(29784), StringTable.ReadString(30251), -1, -1))
+                strColor = CStr(ReadAttributeValue(RegKey, StringTable.ReadString(29784), StringTable.ReadString(30251), -1, -1))
                 ' Three parts are read as R, G, B. Four or more use parts 1 to 3 and ignore part
                 ' 0. Two parts fail on index 3. A part above 255 fails in CByte. Both failures are
                 ' logged and leave the pen colour unchanged.
-                If FormatCommand.ContainsText(Font, StringTable.ReadString(29824)) Then
-                    FontArr = Split(Font, StringTable.ReadString(29824))
-                    If UBound(FontArr) = 2 Then
-                        .Pen.Color = Color.FromArgb(CByte(FontArr(0)), CByte(FontArr(1)), CByte(FontArr(2)))
+                If FormatCommand.ContainsText(strColor, StringTable.ReadString(29824)) Then
+                    arrColor = Split(strColor, StringTable.ReadString(29824))
+                    If UBound(arrColor) = 2 Then
+                        .Pen.Color = Color.FromArgb(CByte(arrColor(0)), CByte(arrColor(1)), CByte(arrColor(2)))
                     Else
-                        .Pen.Color = Color.FromArgb(CByte(FontArr(1)), CByte(FontArr(2)), CByte(FontArr(3)))
+                        .Pen.Color = Color.FromArgb(CByte(arrColor(1)), CByte(arrColor(2)), CByte(arrColor(3)))
                     End If
                 Else
                     ' A name Color.FromName does not know gives a colour with all ARGB components
                     ' zero, not an error.
-                    .Pen.Color = Color.FromName(Font)
+                    .Pen.Color = Color.FromName(strColor)
                 End If
 
                 .Pen.Width = CShort(ReadAttributeValue(RegKey, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
