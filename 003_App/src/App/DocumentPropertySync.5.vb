@@ -271,8 +271,7 @@ Partial Friend Class DocumentPropertySync
             strXpath = strConfigEntry
         End If
 
-        Dim xe As XmlElement = FormatCommand.PageDocument.CreateElement(strXpath)
-        Return xe
+        Return FormatCommand.PageDocument.CreateElement(strXpath)
 
     End Function
 

@@ -90,8 +90,7 @@ Partial Friend Class DocumentPropertySync
     Friend Function ToOleColor(ByVal value As Color) As UInteger
         Dim oleColor As Integer = ColorTranslator.ToOle(value)
         Dim bytes() As Byte = BitConverter.GetBytes(oleColor)
-        Dim result As UInteger = BitConverter.ToUInt32(bytes, 0)
-        Return result
+        Return BitConverter.ToUInt32(bytes, 0)
     End Function
 
     Private Function JoinArray(ByVal items As Object, ByVal separator As String) As String
