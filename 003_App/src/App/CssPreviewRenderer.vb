@@ -18,35 +18,35 @@ Namespace App
         Private bUsingAdd As Boolean
         Private bEnumsAdd As Boolean
 
-        Private aFonts As SortedList = New SortedList
+        Private aMemberEntries As SortedList = New SortedList
 
         Dim hWorkLines As Integer
 
         Dim mOutlines As BelveNex.Outlines.Outline
         Dim mStyle As Style
 
-        Private aProjectObject As ProgressForm
+        Private aProgressForm As ProgressForm
         Dim sParameter As String
 
         Private oIndexBuilder As IndexBuilder = New IndexBuilder
         Private objSourceCodeHelper As IniScanner
         Private aSource As S1.S1RenderSourceCode
-        Private aOutlineFonts As SortedList
+        Private aLineOutlines As SortedList
         Private objOwner As FormatCommand.SortOrder
         Private prjSource As FormatCommand.PrintNode
         Private bLocalDisposeFlag As Boolean
 
-        Friend Sub New(ByVal inProjectObject As ProgressForm, ByRef rpt As S1.S1RenderSourceCode, ByRef inFonts As SortedList, _
-          ByRef OutlineRtf As IndexBuilder, _
-          ByRef OutlineRtfFonts As SortedList _
+        Friend Sub New(ByVal inProgressForm As ProgressForm, ByRef rpt As S1.S1RenderSourceCode, ByRef inMemberEntries As SortedList, _
+          ByRef objIndexBuilder As IndexBuilder, _
+          ByRef scolLineOutlines As SortedList _
                 )
-            MyBase.New(rpt, inProjectObject, OutlineRtfFonts)
+            MyBase.New(rpt, inProgressForm, scolLineOutlines)
 
-            aProjectObject = inProjectObject
+            aProgressForm = inProgressForm
             aSource = rpt
-            aFonts = inFonts
-            oIndexBuilder = OutlineRtf
-            aOutlineFonts = OutlineRtfFonts
+            aMemberEntries = inMemberEntries
+            oIndexBuilder = objIndexBuilder
+            aLineOutlines = scolLineOutlines
             bEnumsAdd = False
             bUsingAdd = False
             objSourceCodeHelper = New IniScanner
@@ -64,7 +64,7 @@ Namespace App
             Dim sCutText As String = LineText.Replace(StringTable.ReadString(465), "").Replace(StringTable.ReadString(3822), "").Replace(StringTable.ReadString(3272), "").Replace(StringTable.ReadString(10511), "")
 
             Dim cLineText() As Char
-            Dim iPosLeftBrace As Int32 = 0
+            Dim iBraceDepth As Int32 = 0
             cLineText = LineText.ToCharArray()
             Dim i As Int32
 
@@ -74,13 +74,13 @@ Namespace App
             If LineText.StartsWith(StringTable.ReadString(72826)) Then
                 For i = 0 To cLineText.Length - 1
                     If cLineText(i) = StringTable.ReadString(462) Then
-                        iPosLeftBrace += 1
+                        iBraceDepth += 1
                     ElseIf cLineText(i) = StringTable.ReadString(33077) Then
-                        iPosLeftBrace -= 1
+                        iBraceDepth -= 1
                     End If
                 Next
 
-                If iPosLeftBrace = 0 Then
+                If iBraceDepth = 0 Then
                     iLastPosRightBrace = sCutText.LastIndexOf(StringTable.ReadString(33077))
                     ' If no closer is found, or it is at index 0, NewLine keeps its previous value
                     ' even though the result stays True.
@@ -104,7 +104,7 @@ Namespace App
         ''' line gets a line number before it and a header line after it. Nothing is rendered when
         ''' ConvertProjectItem returns False.
         ''' </summary>
-        Friend Sub RenderProjectItem(ByRef ProjectItem As EnvDTE.ProjectItem, ByVal FinalEditWork As Boolean, ByVal objProjektCode As CodeWindowRtfParser, ByVal aLastLine As Int32, ByVal aCurrentLine As Int32)
+        Friend Sub RenderProjectItem(ByRef ProjectItem As EnvDTE.ProjectItem, ByVal FinalEditWork As Boolean, ByVal objRtfParser As CodeWindowRtfParser, ByVal aLastLine As Int32, ByVal aCurrentLine As Int32)
             Dim bReadBold As Boolean
             Dim sReadBackColor, sReadText As String
             Dim iLine As Int32
@@ -120,16 +120,16 @@ Namespace App
             FormatCommand.CurrentPage = aLastLine
             sReadText = ""
 
-            aProjectObject.StartProgress(FormatCommand.BorderSide.Primary, objProjektCode.LineCount, ProjectItem.Name)
+            aProgressForm.StartProgress(FormatCommand.BorderSide.Primary, objRtfParser.LineCount, ProjectItem.Name)
 
             Dim aFPointer As S1.clsFontItem
             Dim oProgress As ProgressForm = Nothing
-            If objProjektCode.ConvertProjectItem(ProjectItem, oProgress) Then
+            If objRtfParser.ConvertProjectItem(ProjectItem, oProgress) Then
 
                 aFPointer = FormatCommand.Options.Fonts.CurrentFontItems.Font(S1.enFonts.RepToolMailSignature)
                 ' Once conversion succeeds, this range total replaces the LineCount total set
                 ' above.
-                aProjectObject.StartProgress(FormatCommand.BorderSide.Primary, aCurrentLine - aLastLine, ProjectItem.Name)
+                aProgressForm.StartProgress(FormatCommand.BorderSide.Primary, aCurrentLine - aLastLine, ProjectItem.Name)
 
                 For iLine = aLastLine To aCurrentLine
                     ' TryGetLineInfo reads its line from PageHeight, so PageHeight must be set
@@ -138,9 +138,9 @@ Namespace App
                     ' iCount indexes the runs within one line and restarts for every line.
                     iCount = 0
                     RenderLineNumber(True)
-                    aProjectObject.UpdateProgress(FormatCommand.BorderSide.Secondary, 0, String.Format(StringTable.ReadString(10514), iLine, aCurrentLine))
+                    aProgressForm.UpdateProgress(FormatCommand.BorderSide.Secondary, 0, String.Format(StringTable.ReadString(10514), iLine, aCurrentLine))
 
-                    Do While objProjektCode.TryGetLineInfo(FormatCommand.PageHeight, iCount, iLevel, sReadText, sReadForeColor, sReadBackColor, bReadBold)
+                    Do While objRtfParser.TryGetLineInfo(FormatCommand.PageHeight, iCount, iLevel, sReadText, sReadForeColor, sReadBackColor, bReadBold)
                         ' One font item is reused for every run. Only colours and bold change, so
                         ' other attributes come from the RepToolMailSignature entry.
                         With aFPointer
@@ -158,12 +158,12 @@ Namespace App
                     Loop
 
                     WriteHeaderLine(True)
-                    aProjectObject.UpdateProgress(FormatCommand.BorderSide.Primary, FormatCommand.CurrentPage, "")
+                    aProgressForm.UpdateProgress(FormatCommand.BorderSide.Primary, FormatCommand.CurrentPage, "")
                     ' Cancellation is checked only after a whole line, so a started line always
                     ' gets its header line.
                     If FormatCommand.IsPreviewing Then Exit For
                 Next
-                objProjektCode = Nothing
+                objRtfParser = Nothing
 
             End If
         End Sub
