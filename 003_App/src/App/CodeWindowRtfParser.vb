@@ -29,7 +29,7 @@ Friend Class CodeWindowRtfParser
     ''' Shared and compiled across instances. ExplicitCapture keeps only the named groups. The first
     ''' group accepts a single digit from 0 to 3, and the other two accept any run of digits.
     ''' </summary>
-    Private Shared mrPreformatOptions As New Regex("(?<Level>[0-3])\:(?<Begin>[0-9]+)\,(?<Finish>[0-9]+)", RegexOptions.ExplicitCapture Or RegexOptions.Compiled)
+    Private Shared mrColourEntry As New Regex("(?<Level>[0-3])\:(?<Begin>[0-9]+)\,(?<Finish>[0-9]+)", RegexOptions.ExplicitCapture Or RegexOptions.Compiled)
 
     Friend Sub New()
         moPreferences = New VScodePrint.clsPreferences()
@@ -76,15 +76,15 @@ Friend Class CodeWindowRtfParser
         Dim nPos As Integer
         Dim nBlue As Integer
         Dim oMatch As Match
-        Dim nBegin As Integer
+        Dim nIndex As Integer
         Dim nGreen As Integer
         Dim nEnd As Integer
         Dim nFrom As Integer
-        Dim nLevel As Integer
+        Dim nRed As Integer
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75027), "")
-            nBegin = 0
+            nIndex = 0
             nEnd = rtf.Length
             nPos = [next]
             nFrom = nPos
@@ -93,20 +93,20 @@ Friend Class CodeWindowRtfParser
             ' returned count excludes the brace.
             While nPos < nEnd AndAlso rtf(nPos) <> "}"c
                 If rtf(nPos) = ";"c Then
-                    oMatch = mrPreformatOptions.Match(rtf.Substring(nFrom, nPos - nFrom))
+                    oMatch = mrColourEntry.Match(rtf.Substring(nFrom, nPos - nFrom))
                     If oMatch.Success Then
-                        nLevel = System.Convert.ToInt32(oMatch.Groups("Level").Value)
+                        nRed = System.Convert.ToInt32(oMatch.Groups("Level").Value)
                         nGreen = System.Convert.ToInt32(oMatch.Groups("Begin").Value)
                         nBlue = System.Convert.ToInt32(oMatch.Groups("Finish").Value)
                         ' The three captured groups are used as the red, green and blue parts of a
                         ' colour at the current table index.
-                        Me.moStyleTable.SetColor(nBegin, New RgbColor(nLevel, nGreen, nBlue))
+                        Me.moStyleTable.SetColor(nIndex, New RgbColor(nRed, nGreen, nBlue))
                     End If
 
                     ' The index advances for every ';', including entries the pattern does not
                     ' match. For example, "1:2,3;;4:5,6;" sets index 0 and index 2, and leaves
                     ' index 1 empty.
-                    nBegin += 1
+                    nIndex += 1
                     nFrom = nPos + 1
                 End If
                 nPos += 1
