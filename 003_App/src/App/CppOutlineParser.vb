@@ -63,14 +63,14 @@ Friend Class CppOutlineParser
     ''' <summary>
     ''' pbIsExpanded is passed ByVal, so the places below that clear it affect only the rest of this
     ''' call. pbIsEnabled is ByRef, so when it is cleared or set here the caller sees the new value
-    ''' and can hand it back for the next buffer. pacSource and plLength are only read. Nodes are
+    ''' and can hand it back for the next buffer. pacSource and plPosition are only read. Nodes are
     ''' appended and existing items are never cleared, except that the operator merge may remove the
     ''' last two.
     ''' </summary>
     Friend Sub ParseLines( _
         ByVal peKind As Defaults.MarkupKind, _
         ByRef pacSource() As Char, _
-        ByRef plLength As Integer, _
+        ByRef plPosition As Integer, _
         ByRef colItems As ArrayList, _
         ByVal pbIsExpanded As Boolean, _
         ByRef pbIsEnabled As Boolean, _
@@ -108,7 +108,7 @@ Friend Class CppOutlineParser
             iCount = 0
             ' A new scanner is made per call, so the read position never carries over between
             ' calls; only mbIn_Comment does.
-            mclsTokenScanner = New TextScanner(pacSource, plLength)
+            mclsTokenScanner = New TextScanner(pacSource, plPosition)
 
             ' Resume a block left open by an earlier call before normal tokenizing. Text is
             ' gathered until the entry 70880 character followed by entry 23060, which clears the
@@ -519,7 +519,7 @@ Friend Class CppOutlineParser
     ''' Every node is built with expanded False and with mbAccolade_is_following as its enabled
     ''' flag.
     ''' </summary>
-    Friend Sub ParseLines(ByRef pacSource() As Char, ByRef plLength As Integer, ByRef colItems As ArrayList)
+    Friend Sub ParseLines(ByRef pacSource() As Char, ByRef plPosition As Integer, ByRef colItems As ArrayList)
 
         Dim sProcedure As String = ""
         Dim bStart As Boolean
@@ -536,7 +536,7 @@ Friend Class CppOutlineParser
             iCount = 0
             sVbToken = ""
             bIsExpanded = False
-            mclsTokenScanner = New TextScanner(pacSource, plLength)
+            mclsTokenScanner = New TextScanner(pacSource, plPosition)
 
             While True
                 sChar = CStr(mclsTokenScanner.Peek())
