@@ -526,7 +526,7 @@ Friend Class AddInCommandBars
 
     End Function 'CreateVSCodePrintMenu
 
-    Private Sub CleanupSummUIItems()
+    Private Sub CleanupContextMenuItems()
 
         Dim blnRes As Boolean
         Dim strMsg As String = ""
@@ -772,7 +772,7 @@ Friend Class AddInCommandBars
         m_oCustomSelectionHandler.ProjectMembers = m_oEnumerator
 
         CleanupUIMenuItems()
-        CleanupSummUIItems()
+        CleanupContextMenuItems()
 
         If CreateVSCodePrintMenu() Then
             If CreateVSCodePrintContextMenu() Then
@@ -804,7 +804,7 @@ Friend Class AddInCommandBars
             m_oCustomSelectionHandler = Nothing
             m_oEnumerator = Nothing
 
-            CleanupSummUIItems()
+            CleanupContextMenuItems()
             CleanupUIMenuItems()
 
         Catch ex As Exception
