@@ -10,7 +10,7 @@ Partial Friend Class AboutBox
         Dim retVal As Boolean
         retVal = FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ChildFormName, Me, True)
 
-        ' Set after ApplyCulture, so this text is the last one written.
+        ' Set after ApplyTranslation, so this text is the last one written.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
 
         ' Like with no wildcard characters matches the whole string only.

@@ -6,7 +6,7 @@ Partial Friend Class BuyNowDialog
 
     Private Sub frmBuyNow_Shown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Shown
         Call FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.ProductType, Me, True)
-        ' Set after ApplyCulture, so this text is the last one written.
+        ' Set after ApplyTranslation, so this text is the last one written.
         ProductVersionLabel.Text = FormatCommand.StatusMessage
     End Sub
 
