@@ -12,24 +12,24 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
 #End Region
 
 #Region "Local Subs/Functions"
-    Private Sub AddReservedNotice(ByVal objPageSetup As S1PrintDocument)
+    Private Sub AddReservedNotice(ByVal objDocument As S1PrintDocument)
         Dim strParam As String = ""
         Dim ra As New RenderArea()
         FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13456), "")
 
         Try
 
-            If objPageSetup.Reserved = True Then
+            If objDocument.Reserved = True Then
 
                 Dim tbl As New RenderTable
                 ' The three styles are children of the document's style, so anything they do not
                 ' set comes from it.
                 Dim stTitle As C1.C1Preview.Style =
-                    (CType(objPageSetup, C1PrintDocument)).Style.Children.Add()
+                    (CType(objDocument, C1PrintDocument)).Style.Children.Add()
                 Dim stProject As C1.C1Preview.Style =
-                    (CType(objPageSetup, C1PrintDocument)).Style.Children.Add()
+                    (CType(objDocument, C1PrintDocument)).Style.Children.Add()
                 Dim stFullname As C1.C1Preview.Style =
-                    (CType(objPageSetup, C1PrintDocument)).Style.Children.Add()
+                    (CType(objDocument, C1PrintDocument)).Style.Children.Add()
 
                 stTitle.BackColor = Color.WhiteSmoke
                 stTitle.Font = New Font(StringTable.ReadString(13507), 28)
@@ -69,7 +69,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                 ra.Children.Add(tbl)
 
                 ' Replaces any existing page overlay; nothing is set when Reserved is False.
-                CType(objPageSetup, C1PrintDocument).PageLayout.Overlay = ra
+                CType(objDocument, C1PrintDocument).PageLayout.Overlay = ra
             End If
 
         Catch ex As Exception
@@ -82,7 +82,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
 
     End Sub
 
-    Private Sub AddWatermark(ByVal objPageSetup As S1PrintDocument)
+    Private Sub AddWatermark(ByVal objDocument As S1PrintDocument)
         Dim strParam As String = ""
 
         Try
@@ -99,15 +99,15 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                     ra.Height = StringTable.ReadString(13685)
                     ' The image is added to the document dictionary under this name only once;
                     ' later calls reuse the stored image.
-                    Dim index As Int32 = CType(objPageSetup, C1PrintDocument).Dictionary.IndexOfName(StringTable.ReadString(13694))
-                    If index < 0 Then objPageSetup.AddImage(StringTable.ReadString(13694), FormatCommand.Options.FooterText.Title)
+                    Dim index As Int32 = CType(objDocument, C1PrintDocument).Dictionary.IndexOfName(StringTable.ReadString(13694))
+                    If index < 0 Then objDocument.AddImage(StringTable.ReadString(13694), FormatCommand.Options.FooterText.Title)
                     WaterImg.ImageName = StringTable.ReadString(13694)
                     WaterImg.Style.FlowAlign = FlowAlignEnum.Center
                     WaterImg.X = StringTable.ReadString(13713)
                     WaterImg.Y = StringTable.ReadString(13768)
                     ra.Children.Add(WaterImg)
                     ' Assigning replaces any watermark already set on the page layout.
-                    CType(objPageSetup, C1PrintDocument).PageLayout.Watermark = ra
+                    CType(objDocument, C1PrintDocument).PageLayout.Watermark = ra
                 End If
             End If
 
