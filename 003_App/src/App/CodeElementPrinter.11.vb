@@ -83,7 +83,7 @@ Partial Friend Class CodeElementPrinter
                 ' The outline index is per file. Clearing it here stops outlines from the previous
                 ' item from matching line numbers in this one; LoadOutlines refills it before
                 ' printing.
-                _nodeIndex.Clear()
+                _outlinesByLine.Clear()
 
                 If prjItem Is Nothing Then
                     Me.WriteLog(StringTable.ReadString(10927), String.Format(StringTable.ReadString(7202)))
@@ -233,13 +233,13 @@ Partial Friend Class CodeElementPrinter
                                     ' The outlines must be loaded before the index is handed to
                                     ' the four line renderers below, so that each of them sees this
                                     ' file's entries.
-                                    Me.LoadOutlines(prjItem.Document, _nodeIndex)
+                                    Me.LoadOutlines(prjItem.Document, _outlinesByLine)
                                     BuildDocument(_printDocument, _renderSource)
 
-                                    _basicRenderer.OutlinesByEndLine = _nodeIndex
-                                    _previewRenderer.OutlinesByEndLine = _nodeIndex
-                                    _sourceCodeRenderer.OutlinesByEndLine = _nodeIndex
-                                    _basicSourceRenderer.OutlinesByEndLine = _nodeIndex
+                                    _basicRenderer.OutlinesByEndLine = _outlinesByLine
+                                    _previewRenderer.OutlinesByEndLine = _outlinesByLine
+                                    _sourceCodeRenderer.OutlinesByEndLine = _outlinesByLine
+                                    _basicSourceRenderer.OutlinesByEndLine = _outlinesByLine
 
                                     ' PrintItemLines is recomputed only when bAllLines is True;
                                     ' otherwise it keeps its current value. Every printing branch
@@ -502,10 +502,10 @@ Partial Friend Class CodeElementPrinter
                                                                     ' an outline entry. It is cleared on every other
                                                                     ' line so that the previous entry is never reapplied
                                                                     ' to later lines.
-                                                                    If _nodeIndex Is Nothing Then
+                                                                    If _outlinesByLine Is Nothing Then
                                                                         _outline = Nothing
-                                                                    ElseIf _nodeIndex.ContainsKey(intLine) Then
-                                                                        _outline = _nodeIndex(intLine)
+                                                                    ElseIf _outlinesByLine.ContainsKey(intLine) Then
+                                                                        _outline = _outlinesByLine(intLine)
                                                                         blCodeElementsFound = True
                                                                     Else
                                                                         _outline = Nothing

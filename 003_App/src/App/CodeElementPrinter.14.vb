@@ -121,7 +121,7 @@ Namespace App
                     _renderSource.IndentSize = FormatCommand.Options.IndentSize
                     _renderSource.ProcessingMarkupLanguage = True
 
-                    Call LoadOutlines(FormatCommand.ActiveProjectItem.Document, _nodeIndex)
+                    Call LoadOutlines(FormatCommand.ActiveProjectItem.Document, _outlinesByLine)
                     Call BuildDocument(_printDocument, _renderSource)
 
                     Call ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)

@@ -178,16 +178,16 @@ Partial Friend Class CodeElementPrinter
 
                             ' The outline list must be loaded before it is handed to the renderers
                             ' below.
-                            Me.LoadOutlines(FormatCommand.ActiveProjectItem.Document, _nodeIndex)
+                            Me.LoadOutlines(FormatCommand.ActiveProjectItem.Document, _outlinesByLine)
 
                             BuildDocument(_printDocument, _renderSource)
 
                             ' All four renderers share the one outline list rather than separate
                             ' copies.
-                            _basicRenderer.OutlinesByEndLine = _nodeIndex
-                            _previewRenderer.OutlinesByEndLine = _nodeIndex
-                            _sourceCodeRenderer.OutlinesByEndLine = _nodeIndex
-                            _basicSourceRenderer.OutlinesByEndLine = _nodeIndex
+                            _basicRenderer.OutlinesByEndLine = _outlinesByLine
+                            _previewRenderer.OutlinesByEndLine = _outlinesByLine
+                            _sourceCodeRenderer.OutlinesByEndLine = _outlinesByLine
+                            _basicSourceRenderer.OutlinesByEndLine = _outlinesByLine
 
                             _renderSource.ProcessingMarkupLanguage = False
                             _renderSource.Trace = FormatCommand.Options.Diagnostics.HasEnd

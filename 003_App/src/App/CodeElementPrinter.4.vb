@@ -52,31 +52,31 @@ Partial Friend Class CodeElementPrinter
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3359), ""))
 
-            _basicRenderer = New BasicRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _nodeIndex)
+            _basicRenderer = New BasicRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3416), ""))
 
-            _basicSourceRenderer = New BasicSourceRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _nodeIndex)
+            _basicSourceRenderer = New BasicSourceRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3473), ""))
 
-            _sourceCodeRenderer = New SourceCodeRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _nodeIndex)
+            _sourceCodeRenderer = New SourceCodeRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3534), ""))
 
-            _previewRenderer = New PreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _nodeIndex)
+            _previewRenderer = New PreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3587), ""))
 
-            _renderBasic = New RenderBasic(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _nodeIndex)
+            _renderBasic = New RenderBasic(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3664), ""))
 
-            _cssRenderer = New CssPreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _nodeIndex)
+            _cssRenderer = New CssPreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3717), ""))
 
-            _textBuilder = New RenderTextBuilder(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _nodeIndex)
+            _textBuilder = New RenderTextBuilder(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
         Catch ex As Exception
             FormatCommand.LogError(ex, ErrorMsg)

@@ -849,8 +849,8 @@ Partial Friend Class CodeElementPrinter
 
             Cursor.Current = Cursors.Default
 
-            ' The node index is cleared on every exit, so the next run starts with an empty index.
-            _nodeIndex.Clear()
+            ' The outline list is cleared on every exit, so the next run starts with an empty list.
+            _outlinesByLine.Clear()
             PromptBeforeSave = _savedPromptBeforeSave
 
             FormatCommand.HelpTopic = ""

@@ -182,10 +182,10 @@ Partial Friend Class CodeElementPrinter
                     LineOffset = LineOffset + 1
                     ' An outline applies only to the line it is keyed by; every other line gets
                     ' Nothing.
-                    If _nodeIndex Is Nothing Then
+                    If _outlinesByLine Is Nothing Then
                         _outline = Nothing
-                    ElseIf _nodeIndex.ContainsKey(FormatCommand.PageHeight) Then
-                        _outline = CType(_nodeIndex.Item(FormatCommand.PageHeight), Outline)
+                    ElseIf _outlinesByLine.ContainsKey(FormatCommand.PageHeight) Then
+                        _outline = CType(_outlinesByLine.Item(FormatCommand.PageHeight), Outline)
                     Else
                         _outline = Nothing
                     End If

@@ -95,11 +95,11 @@ Partial Friend Class CodeElementPrinter
 			' The shared outline list is cleared first so outlines from a previously printed item
 			' do not carry into this one. The same list object is then handed to the render
 			' source.
-			_nodeIndex.Clear()
-			Call LoadOutlines(pProjectItem.Document, _nodeIndex)
+			_outlinesByLine.Clear()
+			Call LoadOutlines(pProjectItem.Document, _outlinesByLine)
 
 			_renderSource.OutlinesByStartLineNumber = _
-				_nodeIndex
+				_outlinesByLine
 
 			_projectItemMembers.RebuildCache(pProjectItem, _nodeLocator, Logger)
 

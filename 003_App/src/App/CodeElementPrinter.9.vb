@@ -108,8 +108,8 @@ Partial Friend Class CodeElementPrinter
                     _renderSource.IndentSize = FormatCommand.Options.XmlIndentSize
                 End If
 
-                ' _nodeIndex must be filled here, before the render loop looks up outlines in it.
-                LoadOutlines(FormatCommand.ActiveProjectItem.Document, _nodeIndex)
+                ' _outlinesByLine must be filled here, before the render loop looks up outlines in it.
+                LoadOutlines(FormatCommand.ActiveProjectItem.Document, _outlinesByLine)
 
                 BuildDocument(_printDocument, _renderSource)
 
@@ -167,7 +167,7 @@ Partial Friend Class CodeElementPrinter
                 Dim chSource As Integer = 0
 
                 ' PageHeight is seeded with the first selected line's number and advanced as lines
-                ' are printed. It is the document line number used as the key into _nodeIndex.
+                ' are printed. It is the document line number used as the key into _outlinesByLine.
                 ' CurrentPage is kept equal to it throughout.
                 FormatCommand.PageHeight = nStartingLineNumber
                 FormatCommand.CurrentPage = FormatCommand.PageHeight
@@ -433,11 +433,11 @@ Partial Friend Class CodeElementPrinter
                         ' _outline is cleared whenever no outline is indexed at the current
                         ' document line. A region found on an earlier line therefore never carries
                         ' over to a later one.
-                        If _nodeIndex Is Nothing Then
+                        If _outlinesByLine Is Nothing Then
                             _outline = Nothing
                         Else
-                            If _nodeIndex.ContainsKey(FormatCommand.PageHeight) Then
-                                _outline = DirectCast(_nodeIndex(FormatCommand.PageHeight), BelveNex.Outlines.Outline)
+                            If _outlinesByLine.ContainsKey(FormatCommand.PageHeight) Then
+                                _outline = DirectCast(_outlinesByLine(FormatCommand.PageHeight), BelveNex.Outlines.Outline)
                             Else
                                 _outline = Nothing
                             End If

@@ -49,7 +49,7 @@ Partial Friend Class CodeElementPrinter
 	Private _basicSourceRenderer As BasicSourceRenderer
 	Private _textBuilder As RenderTextBuilder
 
-	Private _nodeIndex As SortedList = New SortedList
+	Private _outlinesByLine As SortedList = New SortedList
 	Private _paperSizes As Collection
 	Private _isDisposed2 As Boolean
 	Private _licenseState As ValidationConstants.ResultCode
