@@ -74,7 +74,7 @@ Friend Class BasicRenderer
     Private Sub AddToS1SourceCode(ByVal blnTesting As Boolean,
                                   ByRef colAggregations As ArrayList,
                                   ByRef eSortOrder As FormatCommand.SortOrder,
-                                  ByVal blnIsObjectFromCIDIdentifier_4 As Boolean,
+                                  ByVal blnCollapseEnabled As Boolean,
                                   ByVal objParser As CodeWindowRtfParser)
         Dim strErrorText As String = ""
         Dim blnWriteBanner As Boolean
@@ -98,7 +98,7 @@ Friend Class BasicRenderer
             ' line that triggered the flush is rendered under its own ID.
             intSavedLineID = FormatCommand.PageHeight
 
-            If blnIsObjectFromCIDIdentifier_4 Then
+            If blnCollapseEnabled Then
 
                 If colAggregations.Count > 0 Then
 
@@ -120,7 +120,7 @@ Friend Class BasicRenderer
                                 ' blnWriteBanner lands in the blnSkipBuffering position and is
                                 ' True. Without that, the replayed line would be queued again
                                 ' instead of rendered.
-                                RenderLine(strBannerText, enumElementType, strBannerText, blnDeleteLastLine, blnTesting, blnUseBanner, blnWriteBanner, False, False, eSortOrder, blnIsObjectFromCIDIdentifier_4, objParser)
+                                RenderLine(strBannerText, enumElementType, strBannerText, blnDeleteLastLine, blnTesting, blnUseBanner, blnWriteBanner, False, False, eSortOrder, blnCollapseEnabled, objParser)
                         End Select
                     Next
 
@@ -137,7 +137,7 @@ Friend Class BasicRenderer
                 eSortOrder = FormatCommand.SortOrder.None2
             End If
 
-            ' The buffer is cleared even when blnIsObjectFromCIDIdentifier_4 is False, so lines
+            ' The buffer is cleared even when blnCollapseEnabled is False, so lines
             ' buffered in that case are dropped.
             colAggregations.Clear()
 
@@ -152,7 +152,7 @@ Friend Class BasicRenderer
     ''' </summary>
     Private Sub AddToS1SourceCodePreColon(ByRef colPreColonLines As ArrayList,
                                           ByRef eSortOrder As FormatCommand.SortOrder,
-                                          ByVal blnIsObjectFromCIDIdentifier_4 As Boolean,
+                                          ByVal blnCollapseEnabled As Boolean,
                                           ByVal objParser As CodeWindowRtfParser)
 
         Dim intCIDLevel As Integer
@@ -174,7 +174,7 @@ Friend Class BasicRenderer
             strBanner = ""
             intSavedLineID = FormatCommand.PageHeight
 
-            If blnIsObjectFromCIDIdentifier_4 Then
+            If blnCollapseEnabled Then
 
                 ' The loop bound comes from the parameter, but the items come from
                 ' mcolPreColonLines. The one call shown passes that same list.
@@ -208,7 +208,7 @@ Friend Class BasicRenderer
                     ' enumElementType and intCIDLevel are never assigned here. So every line is
                     ' passed element kind 0 and blnIsFirstLine = True. blnSkipBuffering is True,
                     ' so the replay does not re-enter the buffers.
-                    RenderLine(strPrintText, enumElementType, strBannerText, False, True, False, True, True, intCIDLevel = 0, eSortOrder, blnIsObjectFromCIDIdentifier_4, objParser)
+                    RenderLine(strPrintText, enumElementType, strBannerText, False, True, False, True, True, intCIDLevel = 0, eSortOrder, blnCollapseEnabled, objParser)
 
                 Next
 
@@ -259,7 +259,7 @@ Friend Class BasicRenderer
                           ByVal blnEndParentheses As Boolean,
                           ByVal blnIsFirstLine As Boolean,
                           ByRef eSortOrder As FormatCommand.SortOrder,
-                          ByVal blnIsObjectFromCIDIdentifier_4 As Boolean,
+                          ByVal blnCollapseEnabled As Boolean,
                           ByVal objParser As CodeWindowRtfParser)
 
         Dim blnBold As Boolean
@@ -334,7 +334,7 @@ Friend Class BasicRenderer
                 If Not blnSkipBuffering Then
                     ' Any pending 10782 group is flushed before the directive test. The two
                     ' buffers are therefore never open at the same time in this order.
-                    Call AddToS1SourceCode(blnTesting, mcolPostStyleConversionLines, eSortOrder, blnIsObjectFromCIDIdentifier_4, objParser)
+                    Call AddToS1SourceCode(blnTesting, mcolPostStyleConversionLines, eSortOrder, blnCollapseEnabled, objParser)
                 End If
                 mblnAddFromPostStyleConversion = False
 
@@ -349,7 +349,7 @@ Friend Class BasicRenderer
                 If mblnAddFromPreColon Then
                     Call mcolPreColonLines.Add(FormatCommand.PageHeight & StringTable.ReadString(3272) & strLine)
                     mblnAddFromPreColon = False
-                    Call AddToS1SourceCodePreColon(mcolPreColonLines, eSortOrder, blnIsObjectFromCIDIdentifier_4, objParser)
+                    Call AddToS1SourceCodePreColon(mcolPreColonLines, eSortOrder, blnCollapseEnabled, objParser)
                     mblnAddFromPreColon = False
 
                     Exit Sub
@@ -672,7 +672,7 @@ Friend Class BasicRenderer
 
                         Case 1
                             strImageText = ""
-                            If blnIsObjectFromCIDIdentifier_4 Then
+                            If blnCollapseEnabled Then
                                 strImageText = recItem.Title
                                 strImageText = Replace(strImageText, StringTable.ReadString(465), "")
                                 If FormatCommand.ContainsText(strImageText, StringTable.ReadString(72705)) Or FormatCommand.ContainsText(strImageText, StringTable.ReadString(72728)) Or FormatCommand.ContainsText(strImageText, StringTable.ReadString(72749)) Then
