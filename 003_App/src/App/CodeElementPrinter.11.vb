@@ -542,14 +542,14 @@ Partial Friend Class CodeElementPrinter
                                                                         ' The summary is a separate document that takes the
                                                                         ' Landscape preference, whereas the file document is
                                                                         ' created with False. It goes straight to
-                                                                        ' _multiDocument2 with False rather than through
+                                                                        ' _multiDocument with False rather than through
                                                                         ' AddDocument.
                                                                         objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Sheet.Landscape)
                                                                         AddProjectItemAnchor(objSummaryDocument, prjItem)
                                                                         ApplyPrinterSettings(objSummaryDocument)
                                                                         Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_indexBuilder.CreateRenderArea(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
                                                                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                                                        _multiDocument2.AddDocument(objSummaryDocument, False)
+                                                                        _multiDocument.AddDocument(objSummaryDocument, False)
                                                                         Logger.CurrentStatus = ""
                                                                     End If
                                                                 End If

@@ -73,7 +73,7 @@ Partial Friend Class CodeElementPrinter
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
-                            _multiDocument2.AddDocument(print_doc, False)
+                            _multiDocument.AddDocument(print_doc, False)
 
                             ' The status is cleared only after AddDocument returns.
                             Logger.CurrentStatus = ""
@@ -106,7 +106,7 @@ Partial Friend Class CodeElementPrinter
 
                             Dim i As Integer = DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_indexBuilder.CreateRenderArea(print_doc, _renderSource.getStyle(CType(70, enFonts))))
 
-                            _multiDocument2.AddDocument(print_doc, False)
+                            _multiDocument.AddDocument(print_doc, False)
 
                         End If
 
@@ -234,7 +234,7 @@ Partial Friend Class CodeElementPrinter
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
-                            _multiDocument2.AddDocument(_printDocument, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
+                            _multiDocument.AddDocument(_printDocument, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
 
                         End If
                     End If
@@ -317,7 +317,7 @@ Partial Friend Class CodeElementPrinter
 
                 builder.BuildProjectReport(prj, _printDocument, _nodeLocator)
 
-                _multiDocument2.AddDocument(_printDocument, False)
+                _multiDocument.AddDocument(_printDocument, False)
 
                 builder = Nothing
 

@@ -88,24 +88,24 @@ Partial Friend Class CodeElementPrinter
 
 #Region "Form Event handler"
 
-    Private Sub OnProgressFormClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument2.DocumentEnded
+    Private Sub OnProgressFormClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument.DocumentEnded
         _generateProgressForm.Dispose()
         _generateProgressForm = Nothing
         FormatCommand.IsBusy = True
     End Sub
-    Private Sub OnGenerationStarted(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument2.DocumentStarting
+    Private Sub OnGenerationStarted(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument.DocumentStarting
         _generateProgressForm = New VScodePrint.frmGenerateProgress
         _generateProgressForm.ProductVersionLabel.Text = FormatCommand.StatusMessage
         _generateProgressForm.Show()
         _generateProgressForm.BringToFront()
     End Sub
-    Private Sub OnLongOperationProgress(ByVal sender As Object, ByVal e As C1.C1Preview.LongOperationEventArgs) Handles _multiDocument2.LongOperation
-        If CType(_multiDocument2, C1MultiDocument).BusyState = BusyStateEnum.Generating Then
+    Private Sub OnLongOperationProgress(ByVal sender As Object, ByVal e As C1.C1Preview.LongOperationEventArgs) Handles _multiDocument.LongOperation
+        If CType(_multiDocument, C1MultiDocument).BusyState = BusyStateEnum.Generating Then
             If Not _generateProgressForm Is Nothing Then
                 FormatCommand.IsBusy = False
                 If Not FormatCommand.Messages Is Nothing Then _generateProgressForm.SetProgress(String.Format(_progressTextFormat, e.Complete), Convert.ToSingle(CDec(e.Complete)))
                 If _generateProgressForm.Cancelled Then
-                    CType(_multiDocument2, C1MultiDocument).Cancel = True
+                    CType(_multiDocument, C1MultiDocument).Cancel = True
                 End If
             End If
         End If
@@ -116,7 +116,7 @@ Partial Friend Class CodeElementPrinter
 
 #Region "Utilities"
 
-    Private Sub CompleteGeneration() Handles _multiDocument2.DocumentEnded
+    Private Sub CompleteGeneration() Handles _multiDocument.DocumentEnded
         FormatCommand.IsBusy = True
         Dim aboutForm As AboutBox
         If Not Logger Is Nothing Then

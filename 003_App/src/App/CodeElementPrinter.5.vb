@@ -90,9 +90,9 @@ Partial Friend Class CodeElementPrinter
             ' Create objects for preview forms
             Logger = New ProgressForm
             Preview = New PreviewForm
-            _multiDocument2 = New S1MultiDocument
-            _multiDocument2.ProductVersion = FormatCommand.StatusMessage
-            _multiDocument2.ShowProgress = True
+            _multiDocument = New S1MultiDocument
+            _multiDocument.ProductVersion = FormatCommand.StatusMessage
+            _multiDocument.ShowProgress = True
 
             ' Set the report printer name
             _previewControl = Preview.PreviewControl
@@ -197,7 +197,7 @@ Partial Friend Class CodeElementPrinter
 
                                 Logger.CurrentStatus = StringTable.ReadString(4976)
 
-                                _multiDocument2.AddDocument(_printDocument, False)
+                                _multiDocument.AddDocument(_printDocument, False)
                                 Logger.CurrentStatus = ""
 
                                 l_builder.Dispose()
@@ -229,7 +229,7 @@ Partial Friend Class CodeElementPrinter
 
                                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                         l_progress = StringTable.ReadString(5211)
-                                        _multiDocument2.AddDocument(_printDocument, False)
+                                        _multiDocument.AddDocument(_printDocument, False)
 
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4965), l_activeProject.Name))
                                         Logger.CurrentStatus = ""
@@ -688,7 +688,7 @@ Partial Friend Class CodeElementPrinter
                             objPrintDoc.Body.Children.Add(_indexBuilder.CreateRenderArea(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                            _multiDocument2.AddDocument(objPrintDoc, False)
+                            _multiDocument.AddDocument(objPrintDoc, False)
 
                         End If
 
@@ -709,7 +709,7 @@ Partial Friend Class CodeElementPrinter
                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
                         ' l_coverAdded records this so the TOC can be placed after it.
-                        _multiDocument2.AddDocument(_coverDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                        _multiDocument.AddDocument(_coverDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                         Logger.CurrentStatus = ""
                         l_coverAdded = True
                     End If
@@ -740,16 +740,16 @@ Partial Friend Class CodeElementPrinter
                                 ' created at the start of the run whether or not the TOC is
                                 ' enabled. UseSolutionView selects the live solution tree instead
                                 ' of the copied one.
-                                l_toc.BuildToc(_multiDocument2, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
+                                l_toc.BuildToc(_multiDocument, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
 
                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                 ' The TOC goes in at index 1 when a cover was inserted at index 0,
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.
                                 If l_coverAdded Then
-                                    _multiDocument2.AddDocument(_contentsDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                    _multiDocument.AddDocument(_contentsDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 Else
-                                    _multiDocument2.AddDocument(_contentsDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                    _multiDocument.AddDocument(_contentsDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 End If
 
                             End If
@@ -783,7 +783,7 @@ Partial Friend Class CodeElementPrinter
                     .ZoomFactor = FormatCommand.Options.Preview.Scale
                 End With
 
-                _previewControl.ShowDocument(_multiDocument2)
+                _previewControl.ShowDocument(_multiDocument)
 
                 ' Only Preview shows the form. Print and Export call Generate instead, so the
                 ' pages exist before Print or Save uses the document.
@@ -795,7 +795,7 @@ Partial Friend Class CodeElementPrinter
 
                     Preview.BringToFront()
 
-                    _multiDocument2.Generate()
+                    _multiDocument.Generate()
                 End If
                 Cursor.Current = Cursors.WaitCursor
 
@@ -805,7 +805,7 @@ Partial Friend Class CodeElementPrinter
                     FormatCommand.IsPreviewing = False
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Body
                     If FormatCommand.ProjectSettings = FormatCommand.Corner.Print Then
-                        _previewControl.Document = _multiDocument2
+                        _previewControl.Document = _multiDocument
                         ' After printing, the preview form is disposed straight away, because
                         ' Print mode never shows it.
                         _previewControl.Print(True)
@@ -814,7 +814,7 @@ Partial Friend Class CodeElementPrinter
                         Preview = Nothing
                     ElseIf FormatCommand.ProjectSettings = FormatCommand.Corner.Export Then
                         If Not FormatCommand.Dte.Solution Is Nothing Then
-                            _previewControl.Document = _multiDocument2
+                            _previewControl.Document = _multiDocument
                             ' Exports under the solution file name without its folder or
                             ' extension; for example, Shop.sln gives Shop. Nothing is saved when
                             ' no solution is loaded.

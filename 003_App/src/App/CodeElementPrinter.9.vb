@@ -471,7 +471,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' The document reaches the preview only when there is an active project item.
                 ' Otherwise nothing is rendered and the function returns False.
-                _multiDocument2.AddDocument(_printDocument, False)
+                _multiDocument.AddDocument(_printDocument, False)
 
                 Logger.HideProgressBars(FormatCommand.BorderSide.Main)
 

@@ -64,7 +64,7 @@ Partial Friend Class CodeElementPrinter
 	Private _savedPromptBeforeSave As Boolean = False
 	Private _documentCollection As Collection = New Collection
 	Private _nodeLocator As SolutionTreeLoader
-	Private WithEvents _multiDocument2 As BelveNex.PrintPreview.S1MultiDocument
+	Private WithEvents _multiDocument As BelveNex.PrintPreview.S1MultiDocument
 
 #Region " Printing is in Preview Property Variables and Events "
 	Private WithEvents Preview As PreviewForm
@@ -176,7 +176,7 @@ Partial Friend Class CodeElementPrinter
     Public Sub AddDocument(ByVal document As BelveNex.PrintPreview.S1PrintDocument, ByVal renderCodeFile As Boolean)
         ' The multi-document must already be assigned, because this call does not check it for
         ' Nothing.
-        Me._multiDocument2.AddDocument(document, renderCodeFile)
+        Me._multiDocument.AddDocument(document, renderCodeFile)
     End Sub
 
     Private Function CreateRenderObject(ByVal sText As String) As C1.C1Preview.RenderObject
