@@ -129,7 +129,7 @@ Partial Class CodeElementPrinter
                             FormatCommand.PageHeight = i + 1
                             FormatCommand.CurrentPage = FormatCommand.PageHeight
                             _previewRenderer.EmitLine(Defaults.MarkupKind.Code, FormatCommand.PageHeight, sourceLines(i) & StringTable.ReadString(3272), _
-                                    vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _pageCursor, collapseRegions, _lineTokens)
+                                    vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _sortOrder, collapseRegions, _lineTokens)
 
                             If i Mod 10 = 0 Then
                                 Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8455)), i, sourceLines.Length))

@@ -90,7 +90,7 @@ Partial Friend Class CodeElementPrinter
                 End If
 
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Source
-                _pageCursor = FormatCommand.SortOrder.None2
+                _sortOrder = FormatCommand.SortOrder.None2
 
                 StartLine = CurrentLine
                 If SelectedCodeElement IsNot Nothing Then
@@ -245,13 +245,13 @@ Partial Friend Class CodeElementPrinter
                             End If
                             Select Case PrintCodeElType
                                 Case vsCMElement.vsCMElementNamespace
-                                    _pageCursor = FormatCommand.SortOrder.NamespaceLevel
+                                    _sortOrder = FormatCommand.SortOrder.NamespaceLevel
                                 Case vsCMElement.vsCMElementClass, vsCMElement.vsCMElementModule
-                                    _pageCursor = FormatCommand.SortOrder.TypeLevel
+                                    _sortOrder = FormatCommand.SortOrder.TypeLevel
                                 Case vsCMElement.vsCMElementFunction
-                                    _pageCursor = FormatCommand.SortOrder.MethodLevel
+                                    _sortOrder = FormatCommand.SortOrder.MethodLevel
                                 Case vsCMElement.vsCMElementProperty
-                                    _pageCursor = FormatCommand.SortOrder.PropertyLevel
+                                    _sortOrder = FormatCommand.SortOrder.PropertyLevel
                                     If FormatCommand.Options.LineNumbering.Enabled Then
                                         If FormatCommand.Options.LineNumbering.RestartMode = FormatCommand.TextAlignment.PerMember Then
                                             ' With per-member numbering, line numbers restart at 1
@@ -304,25 +304,25 @@ Partial Friend Class CodeElementPrinter
                         _renderSource.IndentSize = FormatCommand.Options.BasicIndentSize
                         ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                         _basicRenderer.RenderLine(ThisLine, PrintCodeElType, "", InElement, True, False, False, ThisLine.EndsWith(StringTable.ReadString(8464)), CommentBlockBegin, _
-                                               _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                               _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                     Else
                         If FileLanguage = FormatCommand.ZoomLevel.CSharp Then
                             _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
                             ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                             _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
-                                                  _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                                  _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                         Else
                             If FileLanguage = FormatCommand.ZoomLevel.JSharp Then
                                 _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
                                 ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                                 _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
-                                                      _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                                      _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                             Else
                                 If FileLanguage = FormatCommand.ZoomLevel.Cpp Then
                                     _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
                                     ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                                     _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
-                                                                  _pageCursor, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                                                  _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                                 End If
                             End If
                         End If

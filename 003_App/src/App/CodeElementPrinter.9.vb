@@ -353,7 +353,7 @@ Partial Friend Class CodeElementPrinter
                                                                                         bShowCreateDate, _
                                                                                         False, False, _
                                                                                         False, False, _
-                                                                                        _pageCursor, _
+                                                                                        _sortOrder, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                                                                                         _lineTokens)
 
@@ -371,7 +371,7 @@ Partial Friend Class CodeElementPrinter
                                                                                          False, _
                                                                                                 False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor,
+                                                                                                _sortOrder,
   FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.JSHARP Then
@@ -388,7 +388,7 @@ Partial Friend Class CodeElementPrinter
                                                                                         False, _
                                                                                                         False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
+                                                                                                _sortOrder, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
 
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.CPP Then
@@ -405,7 +405,7 @@ Partial Friend Class CodeElementPrinter
                                                                                          False, _
                                                                                                 False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor, _
+                                                                                                _sortOrder, _
                                                                                                 FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.JAVASCRIPT Then
@@ -422,7 +422,7 @@ Partial Friend Class CodeElementPrinter
                                                                                         False, _
                                                                                                 False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
+                                                                                                _sortOrder, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
 
                         Else

@@ -29,7 +29,7 @@ Partial Friend Class CodeElementPrinter
 	Private _operationCount As Integer
 	Private _previewStyle As C1.C1Preview.Style
 	Private _isCompleted As Boolean
-	Private _pageCursor As FormatCommand.SortOrder
+	Private _sortOrder As FormatCommand.SortOrder
 	Private _documentsByName As Hashtable = New Hashtable()
 	Private _missingFiles As Hashtable = New Hashtable()
 	Private _generateProgressForm As VScodePrint.frmGenerateProgress
