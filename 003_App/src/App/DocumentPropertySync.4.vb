@@ -70,29 +70,29 @@ Namespace App
                                             FormatCommand.Options.Fonts.EditorFontItems.Clear()
                                             fontEnumerator = FormatCommand.Options.Fonts.CustomFontItems.GetEnumerator()
                                             Do While fontEnumerator.MoveNext()
-                                                Dim minfonts As clsFontItem = CType(fontEnumerator.Value, clsFontItem)
-                                                Dim objF As New clsFontItem
-                                                With objF
+                                                Dim customItem As clsFontItem = CType(fontEnumerator.Value, clsFontItem)
+                                                Dim editorItem As New clsFontItem
+                                                With editorItem
                                                     ' Code-font items are the ones shown disabled.
-                                                    If minfonts.isCodeFont = True Then
+                                                    If customItem.isCodeFont = True Then
                                                         .ShowDisabled = True
                                                     Else
                                                         .ShowDisabled = False
                                                     End If
-                                                    .AllowColorMaintenance = minfonts.AllowColorMaintenance
-                                                    .Background = minfonts.Background
-                                                    .Bold = minfonts.Bold
-                                                    .DisplayName = minfonts.DisplayName
-                                                    .FontFor = minfonts.FontFor
-                                                    .Foreground = minfonts.Foreground
-                                                    .ID = minfonts.ID
-                                                    .isCodeFont = minfonts.isCodeFont
-                                                    .Italic = minfonts.Italic
-                                                    .Name = minfonts.Name
-                                                    .Size = minfonts.Size
-                                                    .Underline = minfonts.Underline
+                                                    .AllowColorMaintenance = customItem.AllowColorMaintenance
+                                                    .Background = customItem.Background
+                                                    .Bold = customItem.Bold
+                                                    .DisplayName = customItem.DisplayName
+                                                    .FontFor = customItem.FontFor
+                                                    .Foreground = customItem.Foreground
+                                                    .ID = customItem.ID
+                                                    .isCodeFont = customItem.isCodeFont
+                                                    .Italic = customItem.Italic
+                                                    .Name = customItem.Name
+                                                    .Size = customItem.Size
+                                                    .Underline = customItem.Underline
                                                 End With
-                                                FormatCommand.Options.Fonts.EditorFontItems.Add(objF)
+                                                FormatCommand.Options.Fonts.EditorFontItems.Add(editorItem)
                                                 FormatCommand.ProcessMessages()
                                             Loop
 
