@@ -52,31 +52,31 @@ Partial Friend Class CodeElementPrinter
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3359), ""))
 
-            _bookmarkMap = New BasicRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
+            _basicRenderer = New BasicRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3416), ""))
 
-            _bodyWriter = New BasicSourceRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
+            _basicSourceRenderer = New BasicSourceRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3473), ""))
 
-            _anchorMap = New SourceCodeRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
+            _sourceCodeRenderer = New SourceCodeRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3534), ""))
 
-            _configurationStore = New PreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
+            _previewRenderer = New PreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3587), ""))
 
-            _appendixWriter = New RenderBasic(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
+            _renderBasic = New RenderBasic(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3664), ""))
 
-            _chunkRenderer = New CssPreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
+            _cssRenderer = New CssPreviewRenderer(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(3717), ""))
 
-            _closingWriter = New RenderTextBuilder(Logger, _renderSource, _projectItemMembers.Entries, _pageState, _nodeIndex)
+            _textBuilder = New RenderTextBuilder(Logger, _renderSource, _projectItemMembers.Entries, _indexBuilder, _outlinesByLine)
 
         Catch ex As Exception
             FormatCommand.LogError(ex, ErrorMsg)
@@ -88,24 +88,24 @@ Partial Friend Class CodeElementPrinter
 
 #Region "Form Event handler"
 
-    Private Sub OnProgressFormClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument2.DocumentEnded
+    Private Sub OnProgressFormClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument.DocumentEnded
         _generateProgressForm.Dispose()
         _generateProgressForm = Nothing
         FormatCommand.IsBusy = True
     End Sub
-    Private Sub OnGenerationStarted(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument2.DocumentStarting
+    Private Sub OnGenerationStarted(ByVal sender As Object, ByVal e As System.EventArgs) Handles _multiDocument.DocumentStarting
         _generateProgressForm = New VScodePrint.frmGenerateProgress
         _generateProgressForm.ProductVersionLabel.Text = FormatCommand.StatusMessage
         _generateProgressForm.Show()
         _generateProgressForm.BringToFront()
     End Sub
-    Private Sub OnLongOperationProgress(ByVal sender As Object, ByVal e As C1.C1Preview.LongOperationEventArgs) Handles _multiDocument2.LongOperation
-        If CType(_multiDocument2, C1MultiDocument).BusyState = BusyStateEnum.Generating Then
+    Private Sub OnLongOperationProgress(ByVal sender As Object, ByVal e As C1.C1Preview.LongOperationEventArgs) Handles _multiDocument.LongOperation
+        If CType(_multiDocument, C1MultiDocument).BusyState = BusyStateEnum.Generating Then
             If Not _generateProgressForm Is Nothing Then
                 FormatCommand.IsBusy = False
                 If Not FormatCommand.Messages Is Nothing Then _generateProgressForm.SetProgress(String.Format(_progressTextFormat, e.Complete), Convert.ToSingle(CDec(e.Complete)))
                 If _generateProgressForm.Cancelled Then
-                    CType(_multiDocument2, C1MultiDocument).Cancel = True
+                    CType(_multiDocument, C1MultiDocument).Cancel = True
                 End If
             End If
         End If
@@ -116,7 +116,7 @@ Partial Friend Class CodeElementPrinter
 
 #Region "Utilities"
 
-    Private Sub CompleteGeneration() Handles _multiDocument2.DocumentEnded
+    Private Sub CompleteGeneration() Handles _multiDocument.DocumentEnded
         FormatCommand.IsBusy = True
         Dim aboutForm As AboutBox
         If Not Logger Is Nothing Then

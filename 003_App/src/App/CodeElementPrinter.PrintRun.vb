@@ -22,8 +22,8 @@ Partial Friend Class CodeElementPrinter
 
         _progressTextFormat = FormatCommand.Messages.ResolveText(StringTable.ReadString(3827))
 
-        Dim l_tpPrintObj As FormatCommand.PrintTag
-        Dim l_DTEActive As Project
+        Dim l_printTarget As FormatCommand.PrintTag
+        Dim l_activeProject As Project
         Dim l_progress As String = ""
         Dim l_ErrNumber As Integer = 0
         Dim l_failed As Boolean
@@ -90,9 +90,9 @@ Partial Friend Class CodeElementPrinter
             ' Create objects for preview forms
             Logger = New ProgressForm
             Preview = New PreviewForm
-            _multiDocument2 = New S1MultiDocument
-            _multiDocument2.ProductVersion = FormatCommand.StatusMessage
-            _multiDocument2.ShowProgress = True
+            _multiDocument = New S1MultiDocument
+            _multiDocument.ProductVersion = FormatCommand.StatusMessage
+            _multiDocument.ShowProgress = True
 
             ' Set the report printer name
             _previewControl = Preview.PreviewControl
@@ -101,14 +101,14 @@ Partial Friend Class CodeElementPrinter
             ' The cover document exists only when HeaderText is enabled. It is filled and inserted
             ' later under the same test.
             If FormatCommand.Options.HeaderText.Enabled Then
-                _headerDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
-                ApplyPrinterSettings(_headerDocument)
+                _coverDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
+                ApplyPrinterSettings(_coverDocument)
             End If
 
             ' Always created, because it is the target for the table of contents. StartOnNewPage
             ' controls its page break.
-            _footerDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
-            ApplyPrinterSettings(_footerDocument)
+            _contentsDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+            ApplyPrinterSettings(_contentsDocument)
 
             FormatCommand.Logger.AppendLog(StringTable.ReadString(4567))
             FormatCommand.IsPrinting = False
@@ -128,7 +128,7 @@ Partial Friend Class CodeElementPrinter
             ' Only windows added during this run are closed in Finally.
             _documentCollection.Clear()
 
-            _pageState.Reset()
+            _indexBuilder.Reset()
 
             ' Maps the scope to an output action: None exports, SelectedProject prints,
             ' ActiveDocument previews. Any other scope leaves ProjectSettings as it was, and the
@@ -143,11 +143,11 @@ Partial Friend Class CodeElementPrinter
 
             ' The target is read once, so the Select below uses one value even if preferences
             ' change while printing.
-            l_tpPrintObj = FormatCommand.Options.CollapseSettings.PrintTarget
+            l_printTarget = FormatCommand.Options.CollapseSettings.PrintTarget
             ' PromptBeforeSave is turned off while documents are processed. The old value is kept
-            ' in _isInitializing and restored both after the Select and in Finally, so it comes
-            ' back even after an exception.
-            _isInitializing = PromptBeforeSave
+            ' in _savedPromptBeforeSave and restored both after the Select and in Finally, so it
+            ' comes back even after an exception.
+            _savedPromptBeforeSave = PromptBeforeSave
             PromptBeforeSave = False
 
             ' ProjectCount is the maximum passed to every StartProgress call below.
@@ -163,20 +163,20 @@ Partial Friend Class CodeElementPrinter
                 _lineTokens = New CodeWindowRtfParser
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(4672))
 
-                Select Case l_tpPrintObj
+                Select Case l_printTarget
                     Case FormatCommand.PrintTag.ActiveProject
-                        Dim l_db As Document = Nothing
+                        Dim l_doc As Document = Nothing
                         ' A failing read of ActiveDocument is treated the same as having no active
                         ' document. The same pattern is used in every later case.
                         Try
-                            l_db = FormatCommand.Dte.ActiveDocument
+                            l_doc = FormatCommand.Dte.ActiveDocument
                         Catch ex As Exception
                         End Try
-                        If (l_db Is Nothing) Then
+                        If (l_doc Is Nothing) Then
                             ' With no open document, the project selected in the solution is used
                             ' instead. When that is also missing, the run fails.
-                            l_DTEActive = FormatCommand.GetSelectedProject()
-                            If (l_DTEActive Is Nothing) Then
+                            l_activeProject = FormatCommand.GetSelectedProject()
+                            If (l_activeProject Is Nothing) Then
                                 If Not Logger Is Nothing Then
                                     Logger.Dispose()
                                     Logger = Nothing
@@ -191,13 +191,13 @@ Partial Friend Class CodeElementPrinter
                                 _printDocument = New S1PrintDocument(FormatCommand.Options.Fonts, False)
                                 ApplyPrinterSettings(_printDocument)
 
-                                WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
-                                l_builder.BuildProjectReport(l_DTEActive, _printDocument, _nodeLocator)
+                                WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_activeProject.Name))
+                                l_builder.BuildProjectReport(l_activeProject, _printDocument, _nodeLocator)
                                 WriteLog(StringTable.ReadString(3836), StringTable.ReadString(4965))
 
                                 Logger.CurrentStatus = StringTable.ReadString(4976)
 
-                                _multiDocument2.AddDocument(_printDocument, False)
+                                _multiDocument.AddDocument(_printDocument, False)
                                 Logger.CurrentStatus = ""
 
                                 l_builder.Dispose()
@@ -211,9 +211,9 @@ Partial Friend Class CodeElementPrinter
                                 Try
                                     l_progress = StringTable.ReadString(5007)
 
-                                    l_DTEActive = FormatCommand.GetContainingProject(FormatCommand.Dte.ActiveDocument.ProjectItem)
+                                    l_activeProject = FormatCommand.GetContainingProject(FormatCommand.Dte.ActiveDocument.ProjectItem)
 
-                                    If (l_DTEActive Is Nothing) Then
+                                    If (l_activeProject Is Nothing) Then
                                         FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(5098)), FormatCommand.Dte.ActiveDocument.ProjectItem.Name, FormatCommand.GetLanguageDisplayName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind).ToString(), FormatCommand.GetLanguageFromName(FormatCommand.Dte.ActiveDocument.ProjectItem.Kind)), MsgBoxStyle.Exclamation)
                                         l_failed = True
                                     Else
@@ -224,14 +224,14 @@ Partial Friend Class CodeElementPrinter
 
                                         l_progress = StringTable.ReadString(5107)
 
-                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_DTEActive.Name))
-                                        l_builder.BuildProjectReport(l_DTEActive, _printDocument, _nodeLocator)
+                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4908), l_activeProject.Name))
+                                        l_builder.BuildProjectReport(l_activeProject, _printDocument, _nodeLocator)
 
                                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                         l_progress = StringTable.ReadString(5211)
-                                        _multiDocument2.AddDocument(_printDocument, False)
+                                        _multiDocument.AddDocument(_printDocument, False)
 
-                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4965), l_DTEActive.Name))
+                                        WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4965), l_activeProject.Name))
                                         Logger.CurrentStatus = ""
                                         l_builder = Nothing
                                     End If
@@ -650,7 +650,7 @@ Partial Friend Class CodeElementPrinter
             End If
 
             FormatCommand.ProcessMessages()
-            PromptBeforeSave = _isInitializing
+            PromptBeforeSave = _savedPromptBeforeSave
             Cursor.Current = Cursors.Default
 
             ' Any branch that sets l_failed only needs to set the flag. The Logger is disposed
@@ -685,10 +685,10 @@ Partial Friend Class CodeElementPrinter
                             ' OutputMode tells the shared code which part of the document is being
                             ' produced: summary, cover, contents or body.
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Summary
-                            objPrintDoc.Body.Children.Add(_pageState.CreateRenderArea(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
+                            objPrintDoc.Body.Children.Add(_indexBuilder.CreateRenderArea(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                            _multiDocument2.AddDocument(objPrintDoc, False)
+                            _multiDocument.AddDocument(objPrintDoc, False)
 
                         End If
 
@@ -700,18 +700,18 @@ Partial Friend Class CodeElementPrinter
 
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
                 Cursor.Current = Cursors.Hand
-                Dim l_report_create As Boolean = False
+                Dim l_coverAdded As Boolean = False
                 If FormatCommand.Options.HeaderText.Enabled Then
                     Dim l_report As ReportBuilder
                     l_report = New ReportBuilder
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Cover
-                    If (l_report.BuildReport(_headerDocument)) Then
+                    If (l_report.BuildReport(_coverDocument)) Then
                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
-                        ' l_report_create records this so the TOC can be placed after it.
-                        _multiDocument2.AddDocument(_headerDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                        ' l_coverAdded records this so the TOC can be placed after it.
+                        _multiDocument.AddDocument(_coverDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                         Logger.CurrentStatus = ""
-                        l_report_create = True
+                        l_coverAdded = True
                     End If
                 End If
 
@@ -726,8 +726,8 @@ Partial Friend Class CodeElementPrinter
                             Logger.StartProgress(FormatCommand.BorderSide.Contents, 0, FormatCommand.Messages.ResolveText(StringTable.ReadString(8280)))
                             If FormatCommand.Options.TocSettings.Enabled Then
                                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
-                                Dim l_tp As TocBuilder
-                                l_tp = New TocBuilder
+                                Dim l_toc As TocBuilder
+                                l_toc = New TocBuilder
                                 Dim l_tree As TreeView = Nothing
 
                                 If FormatCommand.Options.TocSettings.UseSolutionView Then
@@ -736,20 +736,20 @@ Partial Friend Class CodeElementPrinter
                                     l_tree = _nodeLocator.CopyTree
                                 End If
 
-                                ' The TOC is rendered into _footerDocument, which is always
+                                ' The TOC is rendered into _contentsDocument, which is always
                                 ' created at the start of the run whether or not the TOC is
                                 ' enabled. UseSolutionView selects the live solution tree instead
                                 ' of the copied one.
-                                l_tp.BuildToc(_multiDocument2, _footerDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
+                                l_toc.BuildToc(_multiDocument, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
 
                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                 ' The TOC goes in at index 1 when a cover was inserted at index 0,
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.
-                                If l_report_create Then
-                                    _multiDocument2.AddDocument(_footerDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                If l_coverAdded Then
+                                    _multiDocument.AddDocument(_contentsDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 Else
-                                    _multiDocument2.AddDocument(_footerDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                    _multiDocument.AddDocument(_contentsDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
                                 End If
 
                             End If
@@ -783,7 +783,7 @@ Partial Friend Class CodeElementPrinter
                     .ZoomFactor = FormatCommand.Options.Preview.Scale
                 End With
 
-                _previewControl.ShowDocument(_multiDocument2)
+                _previewControl.ShowDocument(_multiDocument)
 
                 ' Only Preview shows the form. Print and Export call Generate instead, so the
                 ' pages exist before Print or Save uses the document.
@@ -795,7 +795,7 @@ Partial Friend Class CodeElementPrinter
 
                     Preview.BringToFront()
 
-                    _multiDocument2.Generate()
+                    _multiDocument.Generate()
                 End If
                 Cursor.Current = Cursors.WaitCursor
 
@@ -805,7 +805,7 @@ Partial Friend Class CodeElementPrinter
                     FormatCommand.IsPreviewing = False
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Body
                     If FormatCommand.ProjectSettings = FormatCommand.Corner.Print Then
-                        _previewControl.Document = _multiDocument2
+                        _previewControl.Document = _multiDocument
                         ' After printing, the preview form is disposed straight away, because
                         ' Print mode never shows it.
                         _previewControl.Print(True)
@@ -814,7 +814,7 @@ Partial Friend Class CodeElementPrinter
                         Preview = Nothing
                     ElseIf FormatCommand.ProjectSettings = FormatCommand.Corner.Export Then
                         If Not FormatCommand.Dte.Solution Is Nothing Then
-                            _previewControl.Document = _multiDocument2
+                            _previewControl.Document = _multiDocument
                             ' Exports under the solution file name without its folder or
                             ' extension; for example, Shop.sln gives Shop. Nothing is saved when
                             ' no solution is loaded.
@@ -849,9 +849,9 @@ Partial Friend Class CodeElementPrinter
 
             Cursor.Current = Cursors.Default
 
-            ' The node index is cleared on every exit, so the next run starts with an empty index.
-            _nodeIndex.Clear()
-            PromptBeforeSave = _isInitializing
+            ' The outline list is cleared on every exit, so the next run starts with an empty list.
+            _outlinesByLine.Clear()
+            PromptBeforeSave = _savedPromptBeforeSave
 
             FormatCommand.HelpTopic = ""
             FormatCommand.IsPreviewing = False

@@ -39,7 +39,7 @@ Partial Friend Class CodeElementPrinter
             Dim blWindowWasOpen As Boolean
             Dim wndDocument As EnvDTE.Window
             Dim strProjectFileExt As String
-            Dim strtmpName As String
+            Dim strMatchedPattern As String
             Dim strExtension As String
             Dim blNoIndentFound As Boolean
             Dim strFilePath As String
@@ -83,7 +83,7 @@ Partial Friend Class CodeElementPrinter
                 ' The outline index is per file. Clearing it here stops outlines from the previous
                 ' item from matching line numbers in this one; LoadOutlines refills it before
                 ' printing.
-                _nodeIndex.Clear()
+                _outlinesByLine.Clear()
 
                 If prjItem Is Nothing Then
                     Me.WriteLog(StringTable.ReadString(10927), String.Format(StringTable.ReadString(7202)))
@@ -129,16 +129,16 @@ Partial Friend Class CodeElementPrinter
                 End If
 
                 ' Exclude patterns are tested only for items that passed the checks above and have
-                ' at least one file. strtmpName is reset before the call and then used in the log
-                ' message.
+                ' at least one file. strMatchedPattern is reset before the call and then used in the
+                ' log message.
                 If blNoPrinting = False And prjItem.FileCount > 0 Then
                     '///////////////////////////////////////////
                     'PRINT A SINGLE FILE PRINT DOCUMENT
                     '///////////////////////////////////////////
                     strDocumentFilePath = FormatCommand.GetProjectItemFileName(prjItem)
-                    strtmpName = ""
-                    If FormatCommand.MatchesExcludePattern(strDocumentFilePath, strtmpName) = True Then
-                        Me.WriteLog(StringTable.ReadString(10927), String.Format(StringTable.ReadString(5695), prjItem.Name, strtmpName))
+                    strMatchedPattern = ""
+                    If FormatCommand.MatchesExcludePattern(strDocumentFilePath, strMatchedPattern) = True Then
+                        Me.WriteLog(StringTable.ReadString(10927), String.Format(StringTable.ReadString(5695), prjItem.Name, strMatchedPattern))
                         blNoPrinting = True
                     End If
                 End If
@@ -231,15 +231,15 @@ Partial Friend Class CodeElementPrinter
                                 If blNoIndentFound = False Then
 
                                     ' The outlines must be loaded before the index is handed to
-                                    ' the bookmark, configuration, anchor and body writers below,
-                                    ' so that each of them sees this file's entries.
-                                    Me.LoadOutlines(prjItem.Document, _nodeIndex)
+                                    ' the four line renderers below, so that each of them sees this
+                                    ' file's entries.
+                                    Me.LoadOutlines(prjItem.Document, _outlinesByLine)
                                     BuildDocument(_printDocument, _renderSource)
 
-                                    _bookmarkMap.OutlinesByEndLine = _nodeIndex
-                                    _configurationStore.OutlinesByEndLine = _nodeIndex
-                                    _anchorMap.OutlinesByEndLine = _nodeIndex
-                                    _bodyWriter.OutlinesByEndLine = _nodeIndex
+                                    _basicRenderer.OutlinesByEndLine = _outlinesByLine
+                                    _previewRenderer.OutlinesByEndLine = _outlinesByLine
+                                    _sourceCodeRenderer.OutlinesByEndLine = _outlinesByLine
+                                    _basicSourceRenderer.OutlinesByEndLine = _outlinesByLine
 
                                     ' PrintItemLines is recomputed only when bAllLines is True;
                                     ' otherwise it keeps its current value. Every printing branch
@@ -470,7 +470,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' so that the summary built after the loop covers
                                                                 ' this file only.
                                                                 If FormatCommand.Options.CollapseSettings.SummaryMode = FormatCommand.ContentAlignment2.Appended Then
-                                                                    _pageState.Reset()
+                                                                    _indexBuilder.Reset()
                                                                 End If
 
                                                                 objTextDocument = prjItem.Document.Object(StringTable.ReadString(12602))
@@ -502,10 +502,10 @@ Partial Friend Class CodeElementPrinter
                                                                     ' an outline entry. It is cleared on every other
                                                                     ' line so that the previous entry is never reapplied
                                                                     ' to later lines.
-                                                                    If _nodeIndex Is Nothing Then
+                                                                    If _outlinesByLine Is Nothing Then
                                                                         _outline = Nothing
-                                                                    ElseIf _nodeIndex.ContainsKey(intLine) Then
-                                                                        _outline = _nodeIndex(intLine)
+                                                                    ElseIf _outlinesByLine.ContainsKey(intLine) Then
+                                                                        _outline = _outlinesByLine(intLine)
                                                                         blCodeElementsFound = True
                                                                     Else
                                                                         _outline = Nothing
@@ -542,14 +542,14 @@ Partial Friend Class CodeElementPrinter
                                                                         ' The summary is a separate document that takes the
                                                                         ' Landscape preference, whereas the file document is
                                                                         ' created with False. It goes straight to
-                                                                        ' _multiDocument2 with False rather than through
+                                                                        ' _multiDocument with False rather than through
                                                                         ' AddDocument.
                                                                         objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Sheet.Landscape)
                                                                         AddProjectItemAnchor(objSummaryDocument, prjItem)
                                                                         ApplyPrinterSettings(objSummaryDocument)
-                                                                        Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_pageState.CreateRenderArea(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
+                                                                        Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_indexBuilder.CreateRenderArea(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))
                                                                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                                                        _multiDocument2.AddDocument(objSummaryDocument, False)
+                                                                        _multiDocument.AddDocument(objSummaryDocument, False)
                                                                         Logger.CurrentStatus = ""
                                                                     End If
                                                                 End If

@@ -20,7 +20,7 @@ Partial Friend Class CodeElementPrinter
 		Try
 			FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
 
-			Dim iBufferId As Integer = -1
+			Dim iCurrentLine As Integer = -1
 			Dim iSelectionLine As Integer = 0
 			Dim iLines As Integer = 0
 			Dim bWasAlreadyOpen As Boolean = False
@@ -95,16 +95,16 @@ Partial Friend Class CodeElementPrinter
 			' The shared outline list is cleared first so outlines from a previously printed item
 			' do not carry into this one. The same list object is then handed to the render
 			' source.
-			_nodeIndex.Clear()
-			Call LoadOutlines(pProjectItem.Document, _nodeIndex)
+			_outlinesByLine.Clear()
+			Call LoadOutlines(pProjectItem.Document, _outlinesByLine)
 
 			_renderSource.OutlinesByStartLineNumber = _
-				_nodeIndex
+				_outlinesByLine
 
 			_projectItemMembers.RebuildCache(pProjectItem, _nodeLocator, Logger)
 
-			' A buffer id of -1 is passed because no buffer has been chosen at this point.
-			Call PrintCodeElement(pCodeElement, iBufferId, _
+			' A current line of -1 makes printing start at the element's first line.
+			Call PrintCodeElement(pCodeElement, iCurrentLine, _
 			  FormatCommand.Options.CollapseSettings.Enabled, Nothing, True)
 			If bDisplay = True Then
 
@@ -115,7 +115,7 @@ Partial Friend Class CodeElementPrinter
 				Call AddWatermark(_printDocument)
 				Call AddReservedNotice(_printDocument)
 
-				_multiDocument2.AddDocument(_printDocument, FormatCommand.Options.Watermark.Document.PageSize)
+				_multiDocument.AddDocument(_printDocument, FormatCommand.Options.Watermark.Document.PageSize)
 
 			End If
 
@@ -289,7 +289,7 @@ Partial Friend Class CodeElementPrinter
 					bHasErrorOrAlert = True
 
 				Else
-					Dim iBufferId As Integer = -1
+					Dim iCurrentLine As Integer = -1
 					Dim iSelectionLine As Integer = 0
 					Dim iLines As Integer = 0
 					FormatCommand.PageNumber = 1

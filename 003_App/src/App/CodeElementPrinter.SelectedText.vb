@@ -108,8 +108,8 @@ Partial Friend Class CodeElementPrinter
                     _renderSource.IndentSize = FormatCommand.Options.XmlIndentSize
                 End If
 
-                ' _nodeIndex must be filled here, before the render loop looks up outlines in it.
-                LoadOutlines(FormatCommand.ActiveProjectItem.Document, _nodeIndex)
+                ' _outlinesByLine must be filled here, before the render loop looks up outlines in it.
+                LoadOutlines(FormatCommand.ActiveProjectItem.Document, _outlinesByLine)
 
                 BuildDocument(_printDocument, _renderSource)
 
@@ -126,7 +126,7 @@ Partial Friend Class CodeElementPrinter
                 ' by the replacements above stays in the pieces.
                 Dim sLines() As String = sSourceCode.Split(ControlChars.Cr)
                 Dim nMaxLines As Integer = sLines.Length
-                Dim nThisLine As String
+                Dim sThisLine As String
                 Dim sTrimLine As String
 
                 Logger.StartProgress(FormatCommand.BorderSide.Main, nMaxLines, FormatCommand.ActiveProjectItem.Name)
@@ -138,10 +138,10 @@ Partial Friend Class CodeElementPrinter
                 nMinIndent = Integer.MaxValue
 
                 For s As Integer = 0 To nMaxLines - 1
-                    nThisLine = sLines(s)
-                    sTrimLine = LTrim(nThisLine)
-                    If nThisLine.Length > 0 AndAlso nThisLine.Length - sTrimLine.Length < nMinIndent Then
-                        nMinIndent = nThisLine.Length - sTrimLine.Length
+                    sThisLine = sLines(s)
+                    sTrimLine = LTrim(sThisLine)
+                    If sThisLine.Length > 0 AndAlso sThisLine.Length - sTrimLine.Length < nMinIndent Then
+                        nMinIndent = sThisLine.Length - sTrimLine.Length
                     End If
                 Next
 
@@ -167,7 +167,7 @@ Partial Friend Class CodeElementPrinter
                 Dim chSource As Integer = 0
 
                 ' PageHeight is seeded with the first selected line's number and advanced as lines
-                ' are printed. It is the document line number used as the key into _nodeIndex.
+                ' are printed. It is the document line number used as the key into _outlinesByLine.
                 ' CurrentPage is kept equal to it throughout.
                 FormatCommand.PageHeight = nStartingLineNumber
                 FormatCommand.CurrentPage = FormatCommand.PageHeight
@@ -182,7 +182,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderProjectItem( _
+                        _renderBasic.RenderProjectItem( _
                                         FormatCommand.ActiveProjectItem, _
                                         chSource, _
                                         sLineNumbers, oConnectionMode, True, aSubNodes, _
@@ -198,7 +198,7 @@ Partial Friend Class CodeElementPrinter
                         ' RenderLine moves chSource forward past the end of the array.
                         While chSource < pchSourceArray.Length
 
-                            _appendixWriter.RenderLine( _
+                            _renderBasic.RenderLine( _
                                 pchSourceArray, _
                                 chSource, _
                                 sLineNumbers, oConnectionMode, True, aSubNodes, _
@@ -218,7 +218,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderProjectItem(FormatCommand.ActiveProjectItem, _
+                        _renderBasic.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                chSource, _
                                sLineNumbers, oConnectionMode, True, aSubNodes, _
                                Defaults.MarkupKind.Xaml, _
@@ -234,7 +234,7 @@ Partial Friend Class CodeElementPrinter
                         ' RenderLine moves chSource forward past the end of the array.
                         While chSource < pchSourceArray.Length
 
-                            _appendixWriter.RenderLine( _
+                            _renderBasic.RenderLine( _
                                 pchSourceArray, _
                                 chSource, _
                                 sLineNumbers, oConnectionMode, True, aSubNodes, _
@@ -253,7 +253,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _appendixWriter.RenderProjectItem(FormatCommand.ActiveProjectItem, _
+                        _renderBasic.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                                                                         chSource, _
                                                                                         sLineNumbers, _
                                                                                         oConnectionMode, _
@@ -273,7 +273,7 @@ Partial Friend Class CodeElementPrinter
                         ' RenderLine moves chSource forward past the end of the array.
                         While chSource < pchSourceArray.Length
 
-                            _appendixWriter.RenderLine(pchSourceArray, _
+                            _renderBasic.RenderLine(pchSourceArray, _
                                                                                                 chSource, _
                                                                                                 sLineNumbers, _
                                                                                                 oConnectionMode, _
@@ -292,7 +292,7 @@ Partial Friend Class CodeElementPrinter
 
                     If FormatCommand.UseOutlining = True Then
 
-                        _chunkRenderer.RenderProjectItem(FormatCommand.ActiveProjectItem, _
+                        _cssRenderer.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                                                                                         _lineTokens, _
                                                                                         nStartingLineNumber, _
@@ -305,7 +305,7 @@ Partial Friend Class CodeElementPrinter
 
                         For chSource = 0 To pchSourceArray.Length
 
-                            _chunkRenderer.RenderTokens( _
+                            _cssRenderer.RenderTokens( _
                                 pchSourceArray, _
                                 chSource, _
                                 aCSSNodes, _
@@ -320,7 +320,7 @@ Partial Friend Class CodeElementPrinter
                     ' Plain text is written line by line with no collapsing. PageHeight still
                     ' advances once per line so numbering stays aligned.
                     For nTextIndex As Integer = 0 To sLines.Length - 1
-                        _closingWriter.RenderPage(sLines(nTextIndex), False, _lineTokens)
+                        _textBuilder.RenderPage(sLines(nTextIndex), False, _lineTokens)
                         FormatCommand.PageHeight += 1
                     Next
 
@@ -346,14 +346,14 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.BasicIndentSize
 
-                            _bookmarkMap.RenderLine(sSourceCode, _
+                            _basicRenderer.RenderLine(sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
                                                                                         "", _
                                                                                         False, _
                                                                                         bShowCreateDate, _
                                                                                         False, False, _
                                                                                         False, False, _
-                                                                                        _pageCursor, _
+                                                                                        _sortOrder, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                                                                                         _lineTokens)
 
@@ -361,7 +361,7 @@ Partial Friend Class CodeElementPrinter
 
                             _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
 
-                            _bodyWriter.RenderLine(Defaults.MarkupKind.CSharp, _
+                            _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, _
                                                                     FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -371,14 +371,14 @@ Partial Friend Class CodeElementPrinter
                                                                                          False, _
                                                                                                 False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor,
+                                                                                                _sortOrder,
   FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.JSHARP Then
 
                             _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
 
-                            _bodyWriter.RenderLine(Defaults.MarkupKind.JSharp, _
+                            _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, _
                                                                     FormatCommand.PageHeight, _
                                                                                     sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -388,14 +388,14 @@ Partial Friend Class CodeElementPrinter
                                                                                         False, _
                                                                                                         False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
+                                                                                                _sortOrder, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
 
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.CPP Then
 
                             _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
 
-                            _configurationStore.EmitLine(Defaults.MarkupKind.Cpp, _
+                            _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, _
                                                                  FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -405,14 +405,14 @@ Partial Friend Class CodeElementPrinter
                                                                                          False, _
                                                                                                 False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor, _
+                                                                                                _sortOrder, _
                                                                                                 FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.JAVASCRIPT Then
 
                             _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndentSize
 
-                            _anchorMap.EmitLine(Defaults.MarkupKind.Opening, _
+                            _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, _
                                                                  FormatCommand.PageHeight, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
@@ -422,22 +422,22 @@ Partial Friend Class CodeElementPrinter
                                                                                         False, _
                                                                                                 False, _
                                                                                                 bShowCreateDate, _
-                                                                                                _pageCursor, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
+                                                                                                _sortOrder, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
                _lineTokens)
 
                         Else
                             'Just write out the text.
-                            _closingWriter.RenderPage(sSourceCode, False, _lineTokens)
+                            _textBuilder.RenderPage(sSourceCode, False, _lineTokens)
                         End If
 
                         ' _outline is cleared whenever no outline is indexed at the current
                         ' document line. A region found on an earlier line therefore never carries
                         ' over to a later one.
-                        If _nodeIndex Is Nothing Then
+                        If _outlinesByLine Is Nothing Then
                             _outline = Nothing
                         Else
-                            If _nodeIndex.ContainsKey(FormatCommand.PageHeight) Then
-                                _outline = DirectCast(_nodeIndex(FormatCommand.PageHeight), BelveNex.Outlines.Outline)
+                            If _outlinesByLine.ContainsKey(FormatCommand.PageHeight) Then
+                                _outline = DirectCast(_outlinesByLine(FormatCommand.PageHeight), BelveNex.Outlines.Outline)
                             Else
                                 _outline = Nothing
                             End If
@@ -471,7 +471,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' The document reaches the preview only when there is an active project item.
                 ' Otherwise nothing is rendered and the function returns False.
-                _multiDocument2.AddDocument(_printDocument, False)
+                _multiDocument.AddDocument(_printDocument, False)
 
                 Logger.HideProgressBars(FormatCommand.BorderSide.Main)
 

@@ -96,7 +96,7 @@ Namespace App
                     End If
                 End If
 
-                Dim lIsLoadSucess As Boolean = True
+                Dim lIsLoadSuccess As Boolean = True
 
                 ' Reached only when no editor text was obtained. A missing file is not an error,
                 ' so the message below renders in place of the code.
@@ -107,11 +107,11 @@ Namespace App
                         lsString = sr.ReadToEnd()
                         sr.Close()
                     Else
-                        lIsLoadSucess = False
+                        lIsLoadSuccess = False
                     End If
                 End If
 
-                If lIsLoadSucess Then
+                If lIsLoadSuccess Then
                     ' Two different sequences are mapped to the same replacement, and one more
                     ' copy is appended so the text always ends with it.
                     lsString = FormatCommand.WrapText(lsString, 0, Defaults.MarkupKind.Text2).Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272)) & StringTable.ReadString(3272)
@@ -121,7 +121,7 @@ Namespace App
                     _renderSource.IndentSize = FormatCommand.Options.IndentSize
                     _renderSource.ProcessingMarkupLanguage = True
 
-                    Call LoadOutlines(FormatCommand.ActiveProjectItem.Document, _nodeIndex)
+                    Call LoadOutlines(FormatCommand.ActiveProjectItem.Document, _outlinesByLine)
                     Call BuildDocument(_printDocument, _renderSource)
 
                     Call ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
@@ -159,7 +159,7 @@ Namespace App
                     End If
 
                     If FormatCommand.IsOutlineView Then ' outliner view
-                        _appendixWriter.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _lineTokens, FormatCommand.CurrentPage, _lineTokens.LineCount)
+                        _renderBasic.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _lineTokens, FormatCommand.CurrentPage, _lineTokens.LineCount)
 
                         Call UpdateClosedOutline()
                         Logger.UpdateProgress(FormatCommand.BorderSide.Detail, lRowCount, "")
@@ -176,7 +176,7 @@ Namespace App
                         ' This loop ends only when RenderChars moves lLineStart to the end of
                         ' lChars, because nothing else in the body changes it.
                         Do While lLineStart < lChars.Length
-                            _appendixWriter.RenderLine(lChars, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions)
+                            _renderBasic.RenderLine(lChars, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions)
 
                             ' Show feed back
                             If lLineStart Mod 50 = 0 Then ' Mỗi 50 dòng mới show thông tin progess ra để tăng hiệu suất.
@@ -270,7 +270,7 @@ Namespace App
                 If FormatCommand.IsOutlineView Then
                     ' The outline path does not check that the file exists and applies no header
                     ' or footer here.
-                    _closingWriter.RenderItem(pProjectItem, _lineTokens)
+                    _textBuilder.RenderItem(pProjectItem, _lineTokens)
                 Else
                     lsTempfile = FormatCommand.GetProjectItemFileName(pProjectItem)
 
@@ -308,7 +308,7 @@ Namespace App
                         Dim lIntCount As Integer
                         For lIntCount = 0 To lLines.Length - 1 Step 1
                             Dim lLine As String = lLines(lIntCount)
-                            _closingWriter.RenderPage(lLine, False, _lineTokens)
+                            _textBuilder.RenderPage(lLine, False, _lineTokens)
 
                             ' Show progress
                             FormatCommand.PageHeight = FormatCommand.PageHeight + 1

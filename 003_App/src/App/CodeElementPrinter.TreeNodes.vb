@@ -65,7 +65,7 @@ Partial Friend Class CodeElementPrinter
 
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.NoLineNumbers
 
-                            DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_pageState.CreateRenderArea(print_doc, _renderSource.getStyle(CType(70, enFonts))))
+                            DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_indexBuilder.CreateRenderArea(print_doc, _renderSource.getStyle(CType(70, enFonts))))
 
                             AddWatermark(print_doc)
 
@@ -73,7 +73,7 @@ Partial Friend Class CodeElementPrinter
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
-                            _multiDocument2.AddDocument(print_doc, False)
+                            _multiDocument.AddDocument(print_doc, False)
 
                             ' The status is cleared only after AddDocument returns.
                             Logger.CurrentStatus = ""
@@ -104,9 +104,9 @@ Partial Friend Class CodeElementPrinter
 
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.NoLineNumbers
 
-                            Dim i As Integer = DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_pageState.CreateRenderArea(print_doc, _renderSource.getStyle(CType(70, enFonts))))
+                            Dim i As Integer = DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_indexBuilder.CreateRenderArea(print_doc, _renderSource.getStyle(CType(70, enFonts))))
 
-                            _multiDocument2.AddDocument(print_doc, False)
+                            _multiDocument.AddDocument(print_doc, False)
 
                         End If
 
@@ -178,16 +178,16 @@ Partial Friend Class CodeElementPrinter
 
                             ' The outline list must be loaded before it is handed to the renderers
                             ' below.
-                            Me.LoadOutlines(FormatCommand.ActiveProjectItem.Document, _nodeIndex)
+                            Me.LoadOutlines(FormatCommand.ActiveProjectItem.Document, _outlinesByLine)
 
                             BuildDocument(_printDocument, _renderSource)
 
                             ' All four renderers share the one outline list rather than separate
                             ' copies.
-                            _bookmarkMap.OutlinesByEndLine = _nodeIndex
-                            _configurationStore.OutlinesByEndLine = _nodeIndex
-                            _anchorMap.OutlinesByEndLine = _nodeIndex
-                            _bodyWriter.OutlinesByEndLine = _nodeIndex
+                            _basicRenderer.OutlinesByEndLine = _outlinesByLine
+                            _previewRenderer.OutlinesByEndLine = _outlinesByLine
+                            _sourceCodeRenderer.OutlinesByEndLine = _outlinesByLine
+                            _basicSourceRenderer.OutlinesByEndLine = _outlinesByLine
 
                             _renderSource.ProcessingMarkupLanguage = False
                             _renderSource.Trace = FormatCommand.Options.Diagnostics.HasEnd
@@ -204,21 +204,21 @@ Partial Friend Class CodeElementPrinter
 
                             Dim index As Integer
                             Dim n As TreeNode
-                            Dim fp2 As FormatCommand.ControlProperties
-                            Dim ce As CodeElement
+                            Dim fpSibling As FormatCommand.ControlProperties
+                            Dim siblingElement As CodeElement
 
                             For index = 0 To nodesByLine.Count - 1
 
                                 n = DirectCast(nodesByLine.GetByIndex(index), TreeNode)
 
-                                fp2 = n.Tag
+                                fpSibling = n.Tag
                                 ' Flagging each sibling here makes its own later visit skip it, so
                                 ' it is not printed a second time.
-                                fp2.IsSelected = True
-                                n.Tag = fp2
+                                fpSibling.IsSelected = True
+                                n.Tag = fpSibling
 
-                                ce = DirectCast(fp2.DTE2Object, CodeElement)
-                                PrintCodeElement(ce, False)
+                                siblingElement = DirectCast(fpSibling.DTE2Object, CodeElement)
+                                PrintCodeElement(siblingElement, False)
 
                             Next index
 
@@ -234,7 +234,7 @@ Partial Friend Class CodeElementPrinter
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
-                            _multiDocument2.AddDocument(_printDocument, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
+                            _multiDocument.AddDocument(_printDocument, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
 
                         End If
                     End If
@@ -317,7 +317,7 @@ Partial Friend Class CodeElementPrinter
 
                 builder.BuildProjectReport(prj, _printDocument, _nodeLocator)
 
-                _multiDocument2.AddDocument(_printDocument, False)
+                _multiDocument.AddDocument(_printDocument, False)
 
                 builder = Nothing
 

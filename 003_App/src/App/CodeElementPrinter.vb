@@ -29,7 +29,7 @@ Partial Friend Class CodeElementPrinter
 	Private _operationCount As Integer
 	Private _previewStyle As C1.C1Preview.Style
 	Private _isCompleted As Boolean
-	Private _pageCursor As FormatCommand.SortOrder
+	Private _sortOrder As FormatCommand.SortOrder
 	Private _documentsByName As Hashtable = New Hashtable()
 	Private _missingFiles As Hashtable = New Hashtable()
 	Private _generateProgressForm As VScodePrint.frmGenerateProgress
@@ -38,18 +38,18 @@ Partial Friend Class CodeElementPrinter
 
 	Private _pendingDocuments As Collection
 	Private _lineTokens As CodeWindowRtfParser
-	Private _pageState As IndexBuilder = New IndexBuilder()
+	Private _indexBuilder As IndexBuilder = New IndexBuilder()
 	Private _projectItemMembers As VScodePrint.clsProjectItemMembers
 
-	Private _bookmarkMap As BasicRenderer
-	Private _configurationStore As PreviewRenderer
-	Private _chunkRenderer As CssPreviewRenderer
-	Private _anchorMap As SourceCodeRenderer
-	Private _appendixWriter As RenderBasic
-	Private _bodyWriter As BasicSourceRenderer
-	Private _closingWriter As RenderTextBuilder
+	Private _basicRenderer As BasicRenderer
+	Private _previewRenderer As PreviewRenderer
+	Private _cssRenderer As CssPreviewRenderer
+	Private _sourceCodeRenderer As SourceCodeRenderer
+	Private _renderBasic As RenderBasic
+	Private _basicSourceRenderer As BasicSourceRenderer
+	Private _textBuilder As RenderTextBuilder
 
-	Private _nodeIndex As SortedList = New SortedList
+	Private _outlinesByLine As SortedList = New SortedList
 	Private _paperSizes As Collection
 	Private _isDisposed2 As Boolean
 	Private _licenseState As ValidationConstants.ResultCode
@@ -59,12 +59,12 @@ Partial Friend Class CodeElementPrinter
 	Private _scale As Double
 	Private _renderSource As BelveNex.PrintPreview.S1RenderSourceCode
 	Private _printDocument As BelveNex.PrintPreview.S1PrintDocument
-	Private _headerDocument As BelveNex.PrintPreview.S1PrintDocument
-	Private _footerDocument As BelveNex.PrintPreview.S1PrintDocument
-	Private _isInitializing As Boolean = False
+	Private _coverDocument As BelveNex.PrintPreview.S1PrintDocument
+	Private _contentsDocument As BelveNex.PrintPreview.S1PrintDocument
+	Private _savedPromptBeforeSave As Boolean = False
 	Private _documentCollection As Collection = New Collection
 	Private _nodeLocator As SolutionTreeLoader
-	Private WithEvents _multiDocument2 As BelveNex.PrintPreview.S1MultiDocument
+	Private WithEvents _multiDocument As BelveNex.PrintPreview.S1MultiDocument
 
 #Region " Printing is in Preview Property Variables and Events "
 	Private WithEvents Preview As PreviewForm
@@ -75,43 +75,43 @@ Partial Friend Class CodeElementPrinter
 
     Friend ReadOnly Property ClassWriter() As BasicRenderer
         Get
-            Return _bookmarkMap
+            Return _basicRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Configuration() As PreviewRenderer
         Get
-            Return _configurationStore
+            Return _previewRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Templates() As CssPreviewRenderer
         Get
-            Return _chunkRenderer
+            Return _cssRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Output() As SourceCodeRenderer
         Get
-            Return _anchorMap
+            Return _sourceCodeRenderer
         End Get
     End Property
 
     Friend ReadOnly Property Formats() As RenderBasic
         Get
-            Return _appendixWriter
+            Return _renderBasic
         End Get
     End Property
 
     Friend ReadOnly Property AttributeWriter() As BasicSourceRenderer
         Get
-            Return _bodyWriter
+            Return _basicSourceRenderer
         End Get
     End Property
 
     Friend ReadOnly Property View() As RenderTextBuilder
         Get
-            Return _closingWriter
+            Return _textBuilder
         End Get
     End Property
 
@@ -176,7 +176,7 @@ Partial Friend Class CodeElementPrinter
     Public Sub AddDocument(ByVal document As BelveNex.PrintPreview.S1PrintDocument, ByVal renderCodeFile As Boolean)
         ' The multi-document must already be assigned, because this call does not check it for
         ' Nothing.
-        Me._multiDocument2.AddDocument(document, renderCodeFile)
+        Me._multiDocument.AddDocument(document, renderCodeFile)
     End Sub
 
     Private Function CreateRenderObject(ByVal sText As String) As C1.C1Preview.RenderObject
