@@ -86,6 +86,23 @@ Public Class PrintPathTests
         Assert.Equal(0, regions.Count)
     End Sub
 
+    ' The print path parses the rich text a code window copies: the font table is skipped, colours come from the colour
+    ' table by \cf, and each \par ends a line.
+    <Fact>
+    Public Sub TheRtfParserReadsTheLinesAndColoursOfTheCopiedRichText()
+        Dim rtf As String = "{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\fnil\fcharset0 Consolas;}}{\colortbl ;\red0\green0\blue255;}" &
+            "\pard\f0\fs20 \cf1 Module\cf0  A\par" & vbCrLf & "End Module\par" & vbCrLf & "}"
+        Dim parser As New CodeWindowRtfParser()
+        parser.ParseRtfText(rtf)
+        Dim lines As New List(Of String)
+        For Each line As VScodePrint.clsLine In parser.TokenLines.Lines
+            lines.Add(String.Concat(line.LineTokens.Cast(Of VScodePrint.clsLineToken).Select(Function(token) token.GetContent(True, 0))))
+        Next
+        Assert.Equal({"Module A", "End Module"}, lines.Where(Function(line) line <> "").Select(Function(line) line.Trim()))
+        Dim first As VScodePrint.clsLineToken = CType(parser.TokenLines.Lines(0), VScodePrint.clsLine).LineTokens.Cast(Of VScodePrint.clsLineToken).First(Function(token) token.HasContent)
+        Assert.Equal(New RgbColor(0, 0, 255).ToString(), parser.GetColorTable().GetColor(first.ForegroundColor).ToString())
+    End Sub
+
     ' The host with a document table that holds no document.
     Private Class DocumentTableHost
         Inherits VsHost.HostDte

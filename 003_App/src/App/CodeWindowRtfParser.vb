@@ -26,10 +26,10 @@ Friend Class CodeWindowRtfParser
     Private mnOffsetY As Integer
     Private mnOffsetX As Integer
     ''' <summary>
-    ''' Shared and compiled across instances. ExplicitCapture keeps only the named groups. The first
-    ''' group accepts a single digit from 0 to 3, and the other two accept any run of digits.
+    ''' Shared and compiled across instances. ExplicitCapture keeps only the named groups: the red,
+    ''' green and blue parts of one colour table entry.
     ''' </summary>
-    Private Shared mrColourEntry As New Regex("(?<Level>[0-3])\:(?<Begin>[0-9]+)\,(?<Finish>[0-9]+)", RegexOptions.ExplicitCapture Or RegexOptions.Compiled)
+    Private Shared mrColourEntry As New Regex("\\red(?<Red>[0-9]+)\\green(?<Green>[0-9]+)\\blue(?<Blue>[0-9]+)", RegexOptions.ExplicitCapture Or RegexOptions.Compiled)
 
     Friend Sub New()
         moPreferences = New VScodePrint.clsPreferences()
@@ -95,17 +95,17 @@ Friend Class CodeWindowRtfParser
                 If rtf(nPos) = ";"c Then
                     oMatch = mrColourEntry.Match(rtf.Substring(nFrom, nPos - nFrom))
                     If oMatch.Success Then
-                        nRed = System.Convert.ToInt32(oMatch.Groups("Level").Value)
-                        nGreen = System.Convert.ToInt32(oMatch.Groups("Begin").Value)
-                        nBlue = System.Convert.ToInt32(oMatch.Groups("Finish").Value)
+                        nRed = System.Convert.ToInt32(oMatch.Groups("Red").Value)
+                        nGreen = System.Convert.ToInt32(oMatch.Groups("Green").Value)
+                        nBlue = System.Convert.ToInt32(oMatch.Groups("Blue").Value)
                         ' The three captured groups are used as the red, green and blue parts of a
                         ' colour at the current table index.
                         Me.moStyleTable.SetColor(nIndex, New RgbColor(nRed, nGreen, nBlue))
                     End If
 
                     ' The index advances for every ';', including entries the pattern does not
-                    ' match. For example, "1:2,3;;4:5,6;" sets index 0 and index 2, and leaves
-                    ' index 1 empty.
+                    ' match. For example, "\red1\green2\blue3;;\red4\green5\blue6;" sets index 0
+                    ' and index 2, and leaves index 1 empty.
                     nIndex += 1
                     nFrom = nPos + 1
                 End If
@@ -856,15 +856,13 @@ Friend Class CodeWindowRtfParser
                     End If
                     Return 0
 
-                ' cf words skip to the end of the current group, and fs words read the colour
-                ' table that follows. Colour indices come from fcolor and bgcolor instead.
-                Case "cf"
+                Case "fonttbl"
                     Return SkipGroup(rtf, [next])
 
-                Case "fs"
+                Case "colortbl"
                     Return ParseColourTable(rtf, [next])
 
-                Case "line"
+                Case "par"
                     moTokens.NewLine()
                     Return 0
 
@@ -872,7 +870,7 @@ Friend Class CodeWindowRtfParser
                     AppendTab()
                     Return 0
 
-                Case "tx"
+                Case "u"
                     If hasParameter Then
                         c = ChrW(CInt(parameter))
                         If c = ControlChars.Tab Then
@@ -880,16 +878,16 @@ Friend Class CodeWindowRtfParser
                         Else : moTokens.AppendEncoded(c)
                         End If
                     End If
-                    ' Reports one extra character consumed after the tx word.
+                    ' Reports one extra character consumed after the u word.
                     Return 1
 
-                Case "fcolor"
+                Case "cf"
                     If hasParameter Then
                         moTokens.ForegroundColor = CInt(parameter)
                     End If
                     Return 0
 
-                Case "bgcolor"
+                Case "cb"
                     If hasParameter Then
                         moTokens.BackgroundColor = CInt(parameter)
                     End If
