@@ -177,15 +177,15 @@ Namespace App
             Dim _xmlDoc As New Xml.XmlDocument
             Try
                 FormatCommand.Logger.BeginAction(StringTable.ReadString(20050), StringTable.ReadString(20067), "")
-                Dim _qryNode As Xml.XmlNode
-                Dim _nodesV3 As Xml.XmlNodeList
+                Dim rowNode As Xml.XmlNode
+                Dim rowNodes As Xml.XmlNodeList
 
-                Dim _fSart As String
-                Dim _fEnd As String
-                Dim _it As String
-                Dim _d As String
-                Dim _t As String
-                Dim _p As String
+                Dim startText As String
+                Dim endText As String
+                Dim flagsText As String
+                Dim titleFlag As String
+                Dim endPart As String
+                Dim startPart As String
 
                 Dim _xmlFName As String = FormatCommand.GetAssemblyDirectory
                 Select Case kind
@@ -207,40 +207,40 @@ Namespace App
 
                     ' Each selected node must carry all four attributes. A missing one raises
                     ' inside the per-row Try, and only that row is skipped.
-                    _nodesV3 = _xmlDoc.SelectNodes(StringTable.ReadString(20367))
-                    For Each _qryNode In _nodesV3
+                    rowNodes = _xmlDoc.SelectNodes(StringTable.ReadString(20367))
+                    For Each rowNode In rowNodes
                         Try
-                            Dim _ccx As New KeywordEntry
+                            Dim entry As New KeywordEntry
                             ' The key is lower-cased, has one fixed substring removed, and is then
                             ' trimmed, in that order. Spaces left at the ends by the removal are
                             ' trimmed away too.
-                            Dim _cleanedKey As String = _qryNode.Attributes(StringTable.ReadString(20386)).Value.ToLower
+                            Dim _cleanedKey As String = rowNode.Attributes(StringTable.ReadString(20386)).Value.ToLower
                             _cleanedKey = _cleanedKey.Replace(StringTable.ReadString(10785), "").Trim
-                            _fSart = Trim(_qryNode.Attributes(StringTable.ReadString(20395)).Value)
-                            _it = Trim(_qryNode.Attributes(StringTable.ReadString(20408)).Value)
-                            _fEnd = Trim(_qryNode.Attributes(StringTable.ReadString(20423)).Value)
+                            startText = Trim(rowNode.Attributes(StringTable.ReadString(20395)).Value)
+                            flagsText = Trim(rowNode.Attributes(StringTable.ReadString(20408)).Value)
+                            endText = Trim(rowNode.Attributes(StringTable.ReadString(20423)).Value)
 
                             ' The start attribute must hold exactly two comma-separated numbers.
                             ' For example, "10, 20" gives StartValue 10 and EndValue 20. Any other
                             ' shape leaves the row out.
-                            Dim _arrCaracts() As String = _fSart.Split(",")
-                            If _arrCaracts.Length <> 2 Then
+                            Dim startParts() As String = startText.Split(",")
+                            If startParts.Length <> 2 Then
                                 Debugger.Break()
                             Else
-                                _p = Trim(_arrCaracts(0))
-                                _t = Trim(_arrCaracts(1))
-                                If FormatCommand.IsNumeric(_p) = False Then
+                                startPart = Trim(startParts(0))
+                                endPart = Trim(startParts(1))
+                                If FormatCommand.IsNumeric(startPart) = False Then
                                     Debugger.Break()
-                                ElseIf FormatCommand.IsNumeric(_t) = False Then
+                                ElseIf FormatCommand.IsNumeric(endPart) = False Then
                                     Debugger.Break()
                                 Else
-                                    With _ccx
+                                    With entry
                                         .Key = _cleanedKey
                                         ' The String parts convert implicitly to Integer. Numeric
                                         ' text outside the Integer range throws here, and the row
                                         ' is dropped.
-                                        .StartValue = _p
-                                        .EndValue = _t
+                                        .StartValue = startPart
+                                        .EndValue = endPart
                                         ' IsPage depends only on the key text, not on any
                                         ' attribute.
                                         .IsPage = (InStr(_cleanedKey, StringTable.ReadString(465)) > 0)
@@ -248,26 +248,26 @@ Namespace App
 
                                     ' The second attribute must hold exactly three numeric parts,
                                     ' read in order as the title, date and time flags.
-                                    Dim _arrCaractsIndex() As String = _it.Split(",")
-                                    If _arrCaractsIndex.Length <> 3 Then
+                                    Dim flagParts() As String = flagsText.Split(",")
+                                    If flagParts.Length <> 3 Then
                                         Debugger.Break()
                                     Else
-                                        Dim _d1 As String
-                                        Dim _m As String
-                                        _d = Trim(_arrCaractsIndex(0))
-                                        _m = Trim(_arrCaractsIndex(1))
-                                        _d1 = Trim(_arrCaractsIndex(2))
-                                        If FormatCommand.IsNumeric(_d) = False Then
+                                        Dim timeFlag As String
+                                        Dim dateFlag As String
+                                        titleFlag = Trim(flagParts(0))
+                                        dateFlag = Trim(flagParts(1))
+                                        timeFlag = Trim(flagParts(2))
+                                        If FormatCommand.IsNumeric(titleFlag) = False Then
                                             Debugger.Break()
-                                        ElseIf FormatCommand.IsNumeric(_m) = False Then
+                                        ElseIf FormatCommand.IsNumeric(dateFlag) = False Then
                                             Debugger.Break()
-                                        ElseIf FormatCommand.IsNumeric(_d1) = False Then
+                                        ElseIf FormatCommand.IsNumeric(timeFlag) = False Then
                                             Debugger.Break()
                                         Else
-                                            With _ccx
+                                            With entry
                                                 .Key = _cleanedKey
-                                                .StartValue = _p
-                                                .EndValue = _t
+                                                .StartValue = startPart
+                                                .EndValue = endPart
                                                 .IsPage = (InStr(_cleanedKey, StringTable.ReadString(465)) > 0)
 
                                                 ' Flags come from a text comparison against one
@@ -276,10 +276,10 @@ Namespace App
                                                 ' zero, does not set the flag. IsPercentPage
                                                 ' compares the whole trimmed end attribute the same
                                                 ' way and never requires it to be numeric.
-                                                .IsTitle = (_d = StringTable.ReadString(15875))
-                                                .IsDate = (_m = StringTable.ReadString(15875))
-                                                .IsTime = (_d1 = StringTable.ReadString(15875))
-                                                .IsPercentPage = (_fEnd = StringTable.ReadString(15875))
+                                                .IsTitle = (titleFlag = StringTable.ReadString(15875))
+                                                .IsDate = (dateFlag = StringTable.ReadString(15875))
+                                                .IsTime = (timeFlag = StringTable.ReadString(15875))
+                                                .IsPercentPage = (endText = StringTable.ReadString(15875))
                                             End With
 
                                             Select Case kind
@@ -287,15 +287,15 @@ Namespace App
                                                     ' Hashtable.Add throws when the key is already
                                                     ' present. The per-row Catch absorbs that, so the
                                                     ' first row for a normalized key is the one kept.
-                                                    _reportsTable.Add(_cleanedKey, _ccx)
+                                                    _reportsTable.Add(_cleanedKey, entry)
                                                 Case Defaults.MarkupKind.Views
-                                                    _viewsTable.Add(_cleanedKey, _ccx)
+                                                    _viewsTable.Add(_cleanedKey, entry)
                                                 Case Defaults.MarkupKind.Schedules
-                                                    _schedulesTable.Add(_cleanedKey, _ccx)
+                                                    _schedulesTable.Add(_cleanedKey, entry)
                                                 Case Defaults.MarkupKind.Opening
-                                                    _openingTable.Add(_cleanedKey, _ccx)
+                                                    _openingTable.Add(_cleanedKey, entry)
                                                 Case Defaults.MarkupKind.Sequences
-                                                    _sequencesTable.Add(_cleanedKey, _ccx)
+                                                    _sequencesTable.Add(_cleanedKey, entry)
                                             End Select
                                         End If
                                     End If
