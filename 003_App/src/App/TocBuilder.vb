@@ -32,26 +32,26 @@ Friend Class TocBuilder
             Dim sbDspNm As New Text.StringBuilder, i As Integer = 1
             Dim sCurItmId As String = "", curElement As EnvDTE.CodeElement = Nothing
             Dim ciParent As TreeNode = Nothing
-            Dim _ns As C1.C1Preview.OutlineNode = Nothing
-            Dim _Otlnstchd As FormatCommand.ControlProperties = Nothing
+            Dim parentOutlineNode As C1.C1Preview.OutlineNode = Nothing
+            Dim parentProperties As FormatCommand.ControlProperties = Nothing
             ' Every tree node's Tag must hold a ControlProperties. A missing Tag throws, and the
             ' Catch then skips this node and its whole subtree.
             Dim otcur As FormatCommand.ControlProperties = CType(_tvPnode.Tag, FormatCommand.ControlProperties)
 
             ' The bookmark parent comes from the tree parent's OutlineEntry. The root has no
-            ' parent, so _ns stays Nothing, and only the Solution branch works there.
+            ' parent, so parentOutlineNode stays Nothing, and only the Solution branch works there.
             ciParent = _tvPnode.Parent
             If ciParent IsNot Nothing Then
-                _Otlnstchd = CType(ciParent.Tag, FormatCommand.ControlProperties)
-                _ns = _Otlnstchd.Node
+                parentProperties = CType(ciParent.Tag, FormatCommand.ControlProperties)
+                parentOutlineNode = parentProperties.Node
             End If
             ' A node with no anchor of its own borrows the first anchor found depth-first in its
             ' subtree. Its link then jumps to where that descendant is printed.
             If otcur.Anchor Is Nothing Then
-                Dim ciItm As TreeNode = FindNodeWithAnchor(_tvPnode)
-                If ciItm IsNot Nothing Then
-                    Dim _OtParNode As FormatCommand.ControlProperties = CType(ciItm.Tag, FormatCommand.ControlProperties)
-                    otcur.Anchor = _OtParNode.Anchor
+                Dim anchoredNode As TreeNode = FindNodeWithAnchor(_tvPnode)
+                If anchoredNode IsNot Nothing Then
+                    Dim anchorProperties As FormatCommand.ControlProperties = CType(anchoredNode.Tag, FormatCommand.ControlProperties)
+                    otcur.Anchor = anchorProperties.Anchor
                 End If
             End If
             ' With no anchor anywhere below, only a message is shown. The children are still
@@ -67,8 +67,8 @@ Friend Class TocBuilder
                         If _tvPnode.FirstNode IsNot Nothing AndAlso otcur.Anchor IsNot Nothing Then
                             Dim rt As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                      New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                            Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                            otcur.Node = _ns.Children(ci)
+                            Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                            otcur.Node = parentOutlineNode.Children(ci)
                             ' Children read OutlineEntry back from this Tag, so the Tag must be
                             ' stored before recursing.
                             _tvPnode.Tag = otcur
@@ -77,32 +77,32 @@ Friend Class TocBuilder
                         Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                   New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
 
-                        Dim _nitmPart As New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name))
-                        otcur.Node = PD.Outlines(PD.Outlines.Add(_nitmPart))
+                        Dim solutionOutlineNode As New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name))
+                        otcur.Node = PD.Outlines(PD.Outlines.Add(solutionOutlineNode))
                         _tvPnode.Tag = otcur
-                        Dim _lvlLastPage As Integer
+                        Dim totalIndex As Integer
                         ' Adds a bookmark back to the anchor that BuildToc placed at the start of
                         ' the body.
-                        _nitmPart.Children.Add(New C1.C1Preview.OutlineNode(Me._C1Anchor.Name, New C1.C1Preview.C1LinkTargetAnchor(Me._C1Anchor.Name)))
+                        solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(Me._C1Anchor.Name, New C1.C1Preview.C1LinkTargetAnchor(Me._C1Anchor.Name)))
                         ' The totals bookmark exists only when a TotalAnchor was set, and it nests
                         ' under the solution node.
                         If Not otcur.TotalAnchor Is Nothing Then
                             Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
-                            _lvlLastPage = _nitmPart.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
+                            totalIndex = solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
                                                                               New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
                         End If
                     ElseIf TypeOf otcur.Element Is EnvDTE.Project Then
                         Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                            New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                        Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.Node = _ns.Children(ci)
+                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                        otcur.Node = parentOutlineNode.Children(ci)
                         _tvPnode.Tag = otcur
 
                         If Not otcur.TotalAnchor Is Nothing Then
                             Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
                             ' A project's totals bookmark is added as a sibling after the
                             ' project's own entry, not as its child.
-                            _ns.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
+                            parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
                                                                           New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
                         End If
                     ElseIf TypeOf otcur.Element Is EnvDTE.ProjectItem AndAlso (FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(12999) _
@@ -114,21 +114,21 @@ Friend Class TocBuilder
                             If Not otcur.Anchor Is Nothing Then
                                 Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                                Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                                otcur.Node = _ns.Children(ci)
+                                Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                                otcur.Node = parentOutlineNode.Children(ci)
                                 _tvPnode.Tag = otcur
                             End If
                         End If
                     ElseIf TypeOf otcur.Element Is EnvDTE.ProjectItem Then
                         Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                           New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                        Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.Node = _ns.Children(ci)
+                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                        otcur.Node = parentOutlineNode.Children(ci)
                         _tvPnode.Tag = otcur
 
                         If Not otcur.TotalAnchor Is Nothing Then
                             Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
-                            _ns.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
+                            parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
                                                                           New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
                         End If
 
@@ -139,15 +139,15 @@ Friend Class TocBuilder
                         ' OutlineEntry is left as it was, and children use that value as their
                         ' parent.
                         If blMustToc And TypeOf otcur.Element Is EnvDTE.CodeProperty Or blSkipfunction And TypeOf otcur.Element Is EnvDTE.CodeFunction Then
-                            Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                            otcur.Node = _ns.Children(ci)
+                            Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                            otcur.Node = parentOutlineNode.Children(ci)
                             Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                             _tvPnode.Tag = otcur
                         End If
                     Else
-                        Dim ci As Int32 = _ns.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.Node = _ns.Children(ci)
+                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
+                        otcur.Node = parentOutlineNode.Children(ci)
                         Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
                                                   New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
                         _tvPnode.Tag = otcur
@@ -187,16 +187,16 @@ Friend Class TocBuilder
             Return Nothing
         End If
     End Function
-    Friend Sub WriteIndentedNode(ByVal _nd As TreeNode, ByVal Level As Integer)
-        Dim otcur As FormatCommand.ControlProperties = CType(_nd.Tag, FormatCommand.ControlProperties)
+    Friend Sub WriteIndentedNode(ByVal node As TreeNode, ByVal Level As Integer)
+        Dim otcur As FormatCommand.ControlProperties = CType(node.Tag, FormatCommand.ControlProperties)
         ' Indents three spaces per level, so Level 2 gives six spaces ahead of the node text and
         ' its suffix.
-        Dim rtd As New C1.C1Preview.RenderText(String.Format(StringTable.ReadString(37345), New String(" "c, Level * 3), _nd.Text, otcur.Suffix))
+        Dim rtd As New C1.C1Preview.RenderText(String.Format(StringTable.ReadString(37345), New String(" "c, Level * 3), node.Text, otcur.Suffix))
         Dim ci = _docPrint.Body.Children.Add(rtd)
-        If _nd.Nodes.Count > 0 Then
+        If node.Nodes.Count > 0 Then
             Level += 1
-            For Each cinode As TreeNode In _nd.Nodes
-                WriteIndentedNode(cinode, Level)
+            For Each childNode As TreeNode In node.Nodes
+                WriteIndentedNode(childNode, Level)
             Next
         End If
         Level -= 1
@@ -205,15 +205,15 @@ Friend Class TocBuilder
     ''' Any exception is logged and swallowed, so the document may be left with a partly built
     ''' contents page.
     ''' </summary>
-    Friend Sub BuildToc(ByVal PD As S1MultiDocument, ByVal _cu As S1PrintDocument, ByVal _ts As TreeView,
+    Friend Sub BuildToc(ByVal PD As S1MultiDocument, ByVal document As S1PrintDocument, ByVal sourceTree As TreeView,
                               ByVal frmPreview As PreviewForm,
                               ByVal blSkipnonMustToc As Boolean, ByVal blSkipfunction As Boolean)
         Const cFncNm As String = ""
         Try
             FormatCommand.Logger.BeginAction(_Rpt, StringTable.ReadString(3836), "")
             Dim _strTxt As String = "", _nodeParentOutline As New C1.C1Preview.OutlineNode()
-            _tvView = _ts
-            _docPrint = _cu
+            _tvView = sourceTree
+            _docPrint = document
             ' This empty element is inserted at index 0 so its anchor marks the very start of the
             ' body. The solution bookmark links back to it.
             Dim reBegin As New C1.C1Preview.RenderEmpty()
@@ -226,19 +226,19 @@ Friend Class TocBuilder
                     FormatCommand.Messages.ResolveText(StringTable.ReadString(35268))), FormatCommand.BuildHeader(), 0, False, True)
                 ' Only the first root node is walked, and any further roots are ignored.
                 If _tvView.Nodes.Count > 0 Then
-                    Dim _stvRoot As TreeNode = _tvView.Nodes(0)
+                    Dim rootNode As TreeNode = _tvView.Nodes(0)
                     ' Units are set to twips before the contents element is created and styled.
                     .DefaultUnit = C1.C1Preview.UnitTypeEnum.Twip
                     .ResolvedUnit = C1.C1Preview.UnitTypeEnum.Twip
-                    Dim s1 As C1.C1Preview.Style = .getStyle(BelveNex.PrintPreview.enFonts.foArialB10)
+                    Dim tocStyle As C1.C1Preview.Style = .getStyle(BelveNex.PrintPreview.enFonts.foArialB10)
                     _rendertoc = New C1.C1Preview.RenderToc()
-                    _rendertoc.Style.Parent = s1
-                    _rendertoc.Style.AmbientParent = s1
+                    _rendertoc.Style.Parent = tocStyle
+                    _rendertoc.Style.AmbientParent = tocStyle
                     ' The spacing text must convert to a C1Preview Unit. If it doesn't, the cast
                     ' throws before the contents element is added.
                     _rendertoc.LevelSpacing = CType(StringTable.ReadString(39011), C1.C1Preview.Unit)
                     ci = .Body.Children.Add(_rendertoc)
-                    Load_PDoc_to_View_Recursively(PD, _stvRoot, _stvRoot.Checked, blSkipfunction, blSkipnonMustToc)
+                    Load_PDoc_to_View_Recursively(PD, rootNode, rootNode.Checked, blSkipfunction, blSkipnonMustToc)
                 End If
             End With
         Catch ex As Exception
