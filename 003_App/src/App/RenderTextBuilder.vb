@@ -19,7 +19,7 @@ Friend Class RenderTextBuilder
     Private Const C_MODULE = "clsRenderText"
 
     'Reference to the progress form
-    Private _rc As ProgressForm
+    Private _progressForm As ProgressForm
 
     'Reference to RTF collection and Debug collection. Used in RTF Only
     Private _DbgObjs As New ArrayList
@@ -39,13 +39,13 @@ Friend Class RenderTextBuilder
     Private _FontStyle As C1.C1Preview.Style
 
     'A reference to the index builder
-    Private _pDoc As IndexBuilder
+    Private _indexBuilder As IndexBuilder
 
     'Source code renderer
     Private _renderSource As BelveNex.PrintPreview.S1RenderSourceCode
 
     'Code parser
-    Private _WWControl As BasicCodeParser
+    Private _codeParser As BasicCodeParser
 
     'A reference to the Print Opt collection
     Private _VSCodeOptsObjs As SortedList
@@ -53,7 +53,7 @@ Friend Class RenderTextBuilder
     'A reference to the Last RTF word node
     Private _LastWordFont As FormatCommand.PrintNode
 
-    Private _LastColor As ConnectionAnalyser
+    Private _connectionAnalyser As ConnectionAnalyser
 
     Private _disposedValue As Boolean        ' To detect redundant calls
 
@@ -61,26 +61,26 @@ Friend Class RenderTextBuilder
 
 #Region "Private and Friend Functions"
 
-    Friend Sub New(ByVal rc As ProgressForm, _
+    Friend Sub New(ByVal progressForm As ProgressForm, _
                    ByRef RenderSource As BelveNex.PrintPreview.S1RenderSourceCode, _
                    ByRef VsCodeObjs As SortedList, _
-                   ByRef pDoc As IndexBuilder, _
+                   ByRef indexBuilder As IndexBuilder, _
                    ByRef VsCodeOptsObjs As SortedList)
-        MyBase.New(RenderSource, rc, VsCodeOptsObjs)
-        _rc = rc
+        MyBase.New(RenderSource, progressForm, VsCodeOptsObjs)
+        _progressForm = progressForm
         _renderSource = RenderSource
         _VsCodeObjs = VsCodeObjs
-        _pDoc = pDoc
+        _indexBuilder = indexBuilder
         _VSCodeOptsObjs = VsCodeOptsObjs
         'Reset the processing flags
         _LastRTF = False
         _GenEvns = False
-        _WWControl = New BasicCodeParser()
-        _LastColor = New ConnectionAnalyser()
+        _codeParser = New BasicCodeParser()
+        _connectionAnalyser = New ConnectionAnalyser()
     End Sub
 
-    Friend Function HasFont(ByVal extension As String) As Boolean
-        Return _WWControl.IsKeyword(extension)
+    Friend Function IsKeyword(ByVal word As String) As Boolean
+        Return _codeParser.IsKeyword(word)
     End Function
 
     '/ <summary>
@@ -102,7 +102,7 @@ Friend Class RenderTextBuilder
         FormatCommand.CurrentPage = 1
         cRTF = ""
 
-        _rc.StartProgress(FormatCommand.BorderSide.Lines, parser.LineCount, item.Name)
+        _progressForm.StartProgress(FormatCommand.BorderSide.Lines, parser.LineCount, item.Name)
         If parser.ConvertProjectItem(item, Nothing) Then
             Font = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
             ' Each pass handles one source line. CurrentPage is the 1-based line counter here, and
@@ -130,7 +130,7 @@ Friend Class RenderTextBuilder
                     Pos = Pos + 1
                 End While
                 WriteHeaderLine(True)
-                _rc.UpdateProgress(FormatCommand.BorderSide.Lines, FormatCommand.CurrentPage, "")
+                _progressForm.UpdateProgress(FormatCommand.BorderSide.Lines, FormatCommand.CurrentPage, "")
                 ' Rendering stops after the current line once IsPreviewing is set, and the
                 ' remaining lines are not rendered.
                 If FormatCommand.IsPreviewing Then Exit While
@@ -212,13 +212,13 @@ Friend Class RenderTextBuilder
     Protected Overridable Sub DisposeResources(ByVal disposing As Boolean)
         If Not Me._disposedValue Then
             If disposing Then
-                If Not (_LastColor Is Nothing) Then
-                    _LastColor.Dispose()
-                    _LastColor = Nothing
+                If Not (_connectionAnalyser Is Nothing) Then
+                    _connectionAnalyser.Dispose()
+                    _connectionAnalyser = Nothing
                 End If
-                If Not (_WWControl Is Nothing) Then
-                    _WWControl.Dispose()
-                    _WWControl = Nothing
+                If Not (_codeParser Is Nothing) Then
+                    _codeParser.Dispose()
+                    _codeParser = Nothing
                 End If
             End If
         End If
