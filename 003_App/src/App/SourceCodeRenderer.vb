@@ -20,7 +20,7 @@ Namespace App
         Dim mcolCodeCommands As New ArrayList
         Dim mblnCurrentAreaIsComment As Boolean
         Dim mblnCurrentAreaIsCode As Boolean
-        Dim ms As New SortedList
+        Dim mFontMap As New SortedList
 
         ''' <summary>
         ''' 1-based column of the first character after the leading run of
@@ -37,7 +37,7 @@ Namespace App
         Dim LineWriter As OutlineParser
 
         Dim mLocalRenderSourceCode As S1RenderSourceCode
-        Dim mColApisOutline1 As SortedList
+        Dim mOutlinesByLine As SortedList
 
         Private mclsCurrentMethodReturnValue As FormatCommand.PrintNode
 
@@ -48,26 +48,26 @@ Namespace App
         Private disposedValue As Boolean
 
         ''' <summary>
-        ''' Only references are kept. ms becomes colFonts itself, replacing the list created at its
-        ''' declaration, and the index, renderer and outline list are the caller's objects.
+        ''' Only references are kept. mFontMap becomes colFonts itself, replacing the list created at
+        ''' its declaration, and the index, renderer and outline list are the caller's objects.
         ''' </summary>
         Friend Sub New(ByVal frmProgress As ProgressForm, _
-            ByRef rs As S1RenderSourceCode, _
+            ByRef renderSource As S1RenderSourceCode, _
             ByRef colFonts As SortedList, _
             ByRef clsIndex As IndexBuilder, _
-            ByRef ColApisOutline1 As SortedList)
+            ByRef outlinesByLine As SortedList)
 
-            MyBase.New(rs, frmProgress, ColApisOutline1)
+            MyBase.New(renderSource, frmProgress, outlinesByLine)
 
             PrintState = frmProgress
 
-            mLocalRenderSourceCode = rs
+            mLocalRenderSourceCode = renderSource
 
-            ms = colFonts
+            mFontMap = colFonts
 
             RenderHelper = clsIndex
 
-            mColApisOutline1 = ColApisOutline1
+            mOutlinesByLine = outlinesByLine
 
             mblnCurrentAreaIsCode = False
             mblnCurrentAreaIsComment = False
@@ -91,32 +91,32 @@ Namespace App
 
             Dim strWork As String = strTextLine.Replace(StringTable.ReadString(465), "").Replace(StringTable.ReadString(3822), "").Replace(StringTable.ReadString(3272), "").Replace(StringTable.ReadString(10511), "")
 
-            Dim sc As Char() = strTextLine.ToCharArray()
+            Dim chars As Char() = strTextLine.ToCharArray()
 
             Dim p As Integer
 
             Dim mintPareStack As Integer
             mintPareStack = 0
             mblnFunctionBlock = True
-            Dim NextStartBracePos As Integer
+            Dim lastCloserPos As Integer
 
             If strTextLine.StartsWith(StringTable.ReadString(72826)) Then
 
-                For p = 0 To sc.Length - 1
+                For p = 0 To chars.Length - 1
                     ' Option Compare Text makes this comparison case-insensitive.
-                    If CStr(sc(p)) = StringTable.ReadString(462) Then
+                    If CStr(chars(p)) = StringTable.ReadString(462) Then
                         mintPareStack = mintPareStack + 1
                     Else
-                        If CStr(sc(p)) = StringTable.ReadString(33077) Then
+                        If CStr(chars(p)) = StringTable.ReadString(33077) Then
                             mintPareStack = mintPareStack - 1
                         End If
                     End If
                 Next
                 If mintPareStack = 0 Then
-                    NextStartBracePos = strWork.LastIndexOf(StringTable.ReadString(33077))
-                    If (NextStartBracePos > 0) Then
-                        If (NextStartBracePos + 1) < strWork.Length Then
-                            strPartialTextLine = strWork.Substring(NextStartBracePos + 1)
+                    lastCloserPos = strWork.LastIndexOf(StringTable.ReadString(33077))
+                    If (lastCloserPos > 0) Then
+                        If (lastCloserPos + 1) < strWork.Length Then
+                            strPartialTextLine = strWork.Substring(lastCloserPos + 1)
                         Else
                             strPartialTextLine = ""
                         End If
@@ -133,7 +133,7 @@ Namespace App
         End Function
 
         Private Sub BufferOutLineCommand(ByVal bPrintCodeBeforeLine As Boolean, _
-            ByRef sc As ArrayList, _
+            ByRef bufferedLines As ArrayList, _
             ByRef cmdNEW As FormatCommand.SortOrder, _
             ByVal bPrintCodeAfterLine As Boolean, _
             ByVal clsParser As CodeWindowRtfParser)
@@ -150,7 +150,7 @@ Namespace App
                 Dim blnIsConstant As Boolean
 
                 Dim strImageCodeText() As String
-                Dim fightType As vsCMElement
+                Dim elementKind As vsCMElement
                 Dim markup As Defaults.MarkupKind
                 Dim strPartText As String
 
@@ -166,13 +166,13 @@ Namespace App
 
                 If bPrintCodeAfterLine Then
 
-                    If sc.Count > 0 Then
+                    If bufferedLines.Count > 0 Then
 
-                        For i As Integer = 0 To sc.Count - 1
-                            strImageCodeText = Split(sc.Item(i).ToString(), StringTable.ReadString(3272))
+                        For i As Integer = 0 To bufferedLines.Count - 1
+                            strImageCodeText = Split(bufferedLines.Item(i).ToString(), StringTable.ReadString(3272))
                             ' CInt throws on a non-numeric field; the handler logs it and the
                             ' remaining lines are not replayed.
-                            fightType = CType(CInt(strImageCodeText(1)), vsCMElement)
+                            elementKind = CType(CInt(strImageCodeText(1)), vsCMElement)
                             markup = CType(CInt(strImageCodeText(2)), Defaults.MarkupKind)
                             strPartText = strImageCodeText(3) & StringTable.ReadString(3272)
 
@@ -185,7 +185,7 @@ Namespace App
                             ' blnReplaying is True here, so EmitLine neither rebuffers the line
                             ' nor adds index entries for it. The ByRef flags are shared by all
                             ' replayed lines, so state left by one line carries into the next.
-                            Call EmitLine(markup, intLineNumber, strPartText, fightType, "", blnPrintIntoOutline, blnPrintAtStartOfLine, blnIsConstant, blnFoundStaticFunction, True, cmdNEW, bPrintCodeAfterLine, clsParser)
+                            Call EmitLine(markup, intLineNumber, strPartText, elementKind, "", blnPrintIntoOutline, blnPrintAtStartOfLine, blnIsConstant, blnFoundStaticFunction, True, cmdNEW, bPrintCodeAfterLine, clsParser)
                         Next
                         FormatCommand.PageHeight = SaveintLineNumber
                         FormatCommand.CurrentPage = SaveintLineNumber
@@ -195,12 +195,12 @@ Namespace App
                 ' cmdNEW is the caller's sortOrder. When lines were replayed, the first replayed
                 ' line has already drawn any pending divider. When they were not, the divider is
                 ' dropped, so the current line never draws it.
-                If (sc.Count > 0) Then
+                If (bufferedLines.Count > 0) Then
                     cmdNEW = FormatCommand.SortOrder.None2
                 End If
                 ' Buffered lines are discarded whether or not they were replayed. If the loop
                 ' throws, this is skipped and the lines stay buffered for the next call.
-                sc.Clear()
+                bufferedLines.Clear()
 
             Catch ex As Exception
 
@@ -259,12 +259,12 @@ Namespace App
             Set(ByVal Value As SortedList)
                 Dim p As Integer
 
-                ' After construction ms is the very list passed in as colFonts, so this clears and
-                ' refills the caller's list. Passing that same list leaves it empty, since it is
+                ' After construction mFontMap is the very list passed in as colFonts, so this clears
+                ' and refills the caller's list. Passing that same list leaves it empty, since it is
                 ' cleared before the copy.
-                ms.Clear()
+                mFontMap.Clear()
                 For p = 0 To Value.Count - 1
-                    ms.Add(Value.GetKey(p), Value.GetByIndex(p))
+                    mFontMap.Add(Value.GetKey(p), Value.GetByIndex(p))
                 Next
 
             End Set
@@ -391,13 +391,13 @@ Namespace App
                         mintLineNumber = mintLineNumber + 1
                     Loop
 
-                    If mColApisOutline1 Is Nothing Then
+                    If mOutlinesByLine Is Nothing Then
                         mOutLine = Nothing
                     Else
                         ' Keys are compared as Integer line numbers. A key of another type makes
                         ' the lookup throw, which the outer handler logs.
-                        If mColApisOutline1.ContainsKey(lineNumber) Then
-                            mOutLine = CType(mColApisOutline1.Item(lineNumber), Outline)
+                        If mOutlinesByLine.ContainsKey(lineNumber) Then
+                            mOutLine = CType(mOutlinesByLine.Item(lineNumber), Outline)
                         Else
                             mOutLine = Nothing
                         End If
@@ -603,7 +603,7 @@ Namespace App
                     Else
 
                         intIndex = -1
-                        ' A new node on every line, so the checks in case 19 never see a title
+                        ' A new node on every line, so the Operator case never sees a title
                         ' from an earlier line.
                         mclsCurrentMethodReturnValue = New FormatCommand.PrintNode
 
@@ -630,11 +630,11 @@ Namespace App
 
                             Select Case q.ItemKind
 
-                                Case CType(63, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Directive
                                     ' This kind ends the walk without writing a line end.
                                     Exit Do
 
-                                Case CType(61, FormatCommand.ItemKind), CType(62, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.EndBlock, FormatCommand.ItemKind.Tab
                                     ' Of these two kinds only EndBlock writes the line end.
                                     If q.ItemKind = FormatCommand.ItemKind.EndBlock Then
                                         WriteHeaderLine(True)
@@ -650,11 +650,11 @@ Namespace App
                                     End If
                                     Exit Do
 
-                                Case CType(0, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Assignment
                                     m_fnt = GetStyle3(CType(57, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
 
-                                Case CType(26, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Comment
                                     m_fnt = GetStyle3(CType(26, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
                                     m_fnt = GetStyle3(CType(1, enFonts))
@@ -669,14 +669,14 @@ Namespace App
                                         objRender = RenderText(q.Title, m_fnt)
                                     Loop
 
-                                Case CType(33, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.EndOfItems
                                     objRender = RenderText(q.Title, m_fnt)
 
-                                Case CType(9, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Token9
                                     m_fnt = GetStyle3(CType(26, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
 
-                                Case CType(1, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.EndOfInput
                                     strTitle = ""
                                     If blnCollapse Then
                                         strTitle = q.Title
@@ -738,15 +738,15 @@ Namespace App
                                         End If
                                     End If
 
-                                Case CType(29, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Label2
                                     m_fnt = GetStyle3(CType(28, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
 
-                                Case CType(21, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Other
                                     m_fnt = GetStyle3(CType(24, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
 
-                                Case CType(19, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Operator
                                     ' A keyword gets style 23 and no index entry unless the
                                     ' current return-value title is one of these two strings.
                                     ' Every other identifier is indexed.
@@ -759,16 +759,16 @@ Namespace App
                                         RenderHelper.AddEntry(q.Title, objRender)
                                     End If
 
-                                Case CType(18, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Link2
                                     m_fnt = GetStyle3(CType(22, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
                                     RenderHelper.AddEntry(q.Title, objRender)
 
-                                Case CType(22, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Keyword
                                     m_fnt = GetStyle3(CType(25, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
 
-                                Case CType(25, FormatCommand.ItemKind)
+                                Case FormatCommand.ItemKind.Whitespace
                                     m_fnt = GetStyle3(CType(1, enFonts))
                                     objRender = RenderText(q.Title, m_fnt)
 
