@@ -191,7 +191,7 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32469)
-                    WriteAttribute(sSection, StringTable.ReadString(32500), .Preview.FontName)
+                    WriteAttribute(sSection, StringTable.ReadString(32500), .Preview.WindowBounds)
                     WriteAttribute(sSection, StringTable.ReadString(32558), .Preview.ZoomMode)
                     WriteAttribute(sSection, StringTable.ReadString(32575), .Preview.Scale)
                 End With

@@ -469,7 +469,7 @@ Partial Module FormatCommand
     End Enum
     Friend Structure PreviewSettings
         Friend Wrapping As Defaults.MarkupKind
-        Friend FontName As String
+        Friend WindowBounds As String
         Friend Scale As Double
         Friend ZoomMode As C1.Win.C1Preview.ZoomModeEnum
     End Structure

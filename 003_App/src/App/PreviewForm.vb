@@ -39,7 +39,7 @@ Partial Class PreviewForm
             ' Appending the separator before splitting means an empty setting still yields
             ' elements, so restoring needs at least four parsed values. A non-numeric part makes
             ' Integer.Parse throw, which is logged, and the form keeps its designer bounds.
-            Dim bounds() As String = Split(FormatCommand.Options.Preview.FontName & StringTable.ReadString(29824), StringTable.ReadString(29824))
+            Dim bounds() As String = Split(FormatCommand.Options.Preview.WindowBounds & StringTable.ReadString(29824), StringTable.ReadString(29824))
             If bounds.Length > 3 Then
                 With Me
                     .Left = Integer.Parse(bounds(0))
@@ -69,7 +69,7 @@ Partial Class PreviewForm
             'save window position and zoom
             With FormatCommand.Options.Preview
                 ' Order must stay Left, Top, Height, Width to match the parse in PreviewForm_Load.
-                .FontName = CStr(Me.Left) & StringTable.ReadString(29824) & CStr(Me.Top) & StringTable.ReadString(29824) & CStr(Me.Height) & StringTable.ReadString(29824) & CStr(Me.Width)
+                .WindowBounds = CStr(Me.Left) & StringTable.ReadString(29824) & CStr(Me.Top) & StringTable.ReadString(29824) & CStr(Me.Height) & StringTable.ReadString(29824) & CStr(Me.Width)
 
                 .ZoomMode = PreviewControl.ZoomMode
                 .Scale = PreviewControl.ZoomFactor
