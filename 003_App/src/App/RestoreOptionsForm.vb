@@ -188,12 +188,12 @@ Partial Class RestoreOptionsForm
     ''' <summary>
     ''' Log the attribute changes reported by the options synchroniser
     ''' </summary>
-    Private Sub APO_SendToOutput(ByVal strValue1 As String, ByVal strValue2 As String, ByVal strValue3 As String, ByVal strValue4 As String) Handles _objRestoreOptions.AttributeChanged
+    Private Sub APO_SendToOutput(ByVal nodePath As String, ByVal attributeName As String, ByVal oldValue As String, ByVal newValue As String) Handles _objRestoreOptions.AttributeChanged
 
         ' Raised once for each changed attribute, so each change gives one log line.
         Call FormatCommand.Logger.BeginAction(FormName, "APO_SendToOutput", "")
         'Write the output to the logging file
-        Call FormatCommand.Logger.AppendLog(String.Format("RESTORE : {0} - {1} - {2} - {3}", strValue1, strValue2, strValue3, strValue4))
+        Call FormatCommand.Logger.AppendLog(String.Format("RESTORE : {0} - {1} - {2} - {3}", nodePath, attributeName, oldValue, newValue))
 
     End Sub
 

@@ -306,9 +306,9 @@ Namespace App
 #End Region
 
         ''' <summary>
-        ''' Name receives the master node path, not the element name.
+        ''' NodePath is the master node's path of names, not the element name.
         ''' </summary>
-        Friend Delegate Sub AttributeChangedHandler(ByVal Name As String, ByVal AttributeName As String, ByVal OldVAlue As String, ByVal NewValue As String)
+        Friend Delegate Sub AttributeChangedHandler(ByVal NodePath As String, ByVal AttributeName As String, ByVal OldValue As String, ByVal NewValue As String)
 
     End Class
 
