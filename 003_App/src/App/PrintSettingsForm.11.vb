@@ -143,7 +143,7 @@ Partial Class PrintSettingsForm
 
     End Sub
 
-    Private Sub OnZoomChanged( _
+    Private Sub OnAlphaBlendChanged( _
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
@@ -169,10 +169,10 @@ Partial Class PrintSettingsForm
 
 #Region " Settings Handlers "
 
-    Private Sub OnWatermarkChanged( _
+    Private Sub OnImageFolderChanged( _
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
-        ' This stores the value only, with no guard or refresh. The watermark shows at the next
+        ' This stores the value only, with no guard or refresh. The folder is read at the next
         ' render.
         FormatCommand.Options.PrintOptions.ImageFolder = FilePathTextBox.Text
     End Sub
@@ -247,15 +247,15 @@ Partial Class PrintSettingsForm
     End Sub
 #End Region
 
-#Region " Line Spacing "
+#Region " Line Number Interval "
 
-    Private Sub OnLineSpacingChanged( _
+    Private Sub OnLineNumberIntervalChanged( _
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = LineSpacingInput.Value
-            ' Unlike the margins, line spacing re-renders even when the value is unchanged.
+            ' Unlike the margins, this re-renders even when the value is unchanged.
             FormatCommand.Options.LineNumbering.Interval = v
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If

@@ -128,7 +128,7 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnFontFamilyChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnMeasureUnitChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             Dim itm As ColorItem
@@ -213,7 +213,7 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnOptionOneChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShowHeaderChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' This handler saves the option without redrawing, so the preview shows the change
@@ -222,7 +222,7 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnOptionTwoChecked(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShowPreviewCheckBox.CheckedChanged
+    Private Sub OnShowPreviewChecked(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShowPreviewCheckBox.CheckedChanged
 
         If FormatCommand.IsAddInLoaded2 = False Then
             FormatCommand.Options.CollapseSettings.ShowPreview = ShowPreviewCheckBox.Checked
@@ -230,7 +230,7 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnOptionThreeChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnDebugLoggingChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' Both the saved option and the running logger are set, so debug logging switches at
@@ -240,7 +240,7 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnPageLayoutChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnConnectingLinesChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' The line colour and width controls are usable only while connecting lines are on.
@@ -253,14 +253,14 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnOptionFourChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnPrintBackgroundChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             FormatCommand.Options.CollapseSettings.PrintBackground = PrintBackgroundCheckBox.Checked
         End If
     End Sub
 
-    Private Sub OnHeaderEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnLineNumberingEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' The line spacing and range controls are usable only while line numbering is on.
@@ -272,7 +272,7 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnFooterOptionOneChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnBoldStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' Title font settings are saved without a redraw and appear at the next PrintReport.
@@ -280,42 +280,42 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnFooterOptionTwoChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnStrikeoutStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             FormatCommand.Options.Orientation.IsStrikeout = StrikeoutCheckBox.Checked
         End If
     End Sub
 
-    Private Sub OnFooterOptionThreeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnUnderlineStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             FormatCommand.Options.Orientation.IsUnderline = UnderlineCheckBox.Checked
         End If
     End Sub
 
-    Private Sub OnFooterOptionFourChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnItalicStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             FormatCommand.Options.Orientation.IsItalic = ItalicCheckBox.Checked
         End If
     End Sub
 
-    Private Sub OnMarginOptionChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnHeaderTextEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             FormatCommand.Options.HeaderText.Enabled = FitWidthCheckBox.Checked
         End If
     End Sub
 
-    Private Sub OnPageNumberOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnFooterTextEnabledChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
             FormatCommand.Options.FooterText.Enabled = DuplexCheckBox.Checked
         End If
     End Sub
 
-    Private Sub OnPageNumberEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EnableCheckBox.CheckedChanged
+    Private Sub OnAlternateLinesEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EnableCheckBox.CheckedChanged
         Dim ErrLoc As String = ""
         If FormatCommand.IsAddInLoaded2 = False Then
             Try

@@ -130,22 +130,22 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.ColorLevelCombo.SelectedIndexChanged, AddressOf SaveSelectedFonts
 				AddHandler Me.EncodingComboBox.SelectedIndexChanged, AddressOf UpdateFontItems
 				AddHandler Me.FontSizeBox.SelectedIndexChanged, AddressOf ApplyFontSize
-				AddHandler Me.ColorNameCombo.SelectedIndexChanged, AddressOf OnFontFamilyChanged
+				AddHandler Me.ColorNameCombo.SelectedIndexChanged, AddressOf OnMeasureUnitChanged
 				AddHandler Me.PrinterComboBox.SelectedIndexChanged, AddressOf OnPageModeChanged
 				AddHandler Me.OptionCheckBox.CheckedChanged, AddressOf OnPrintFlagChecked
 				AddHandler Me.BoldCheck.CheckedChanged, AddressOf ApplyBoldStyle
 				AddHandler Me.EmbedFontsCheckBox.CheckedChanged, AddressOf OnColorModeChanged
-				AddHandler Me.ShowHeaderCheckBox.CheckedChanged, AddressOf OnOptionOneChecked
-				AddHandler Me.GrayscaleCheckBox.CheckedChanged, AddressOf OnOptionThreeChecked
-				AddHandler Me.AutoPreviewCheckBox.CheckedChanged, AddressOf OnPageLayoutChecked
-				AddHandler Me.PrintBackgroundCheckBox.CheckedChanged, AddressOf OnOptionFourChecked
-				AddHandler Me.IncludeHeadersCheckBox.CheckedChanged, AddressOf OnHeaderEnabledChanged
-				AddHandler Me.BoldCheckBox.CheckedChanged, AddressOf OnFooterOptionOneChanged
-				AddHandler Me.UnderlineCheckBox.CheckedChanged, AddressOf OnFooterOptionThreeChanged
-				AddHandler Me.StrikeoutCheckBox.CheckedChanged, AddressOf OnFooterOptionTwoChanged
-				AddHandler Me.ItalicCheckBox.CheckedChanged, AddressOf OnFooterOptionFourChanged
-				AddHandler Me.FitWidthCheckBox.CheckedChanged, AddressOf OnMarginOptionChanged
-				AddHandler Me.DuplexCheckBox.CheckedChanged, AddressOf OnPageNumberOptionChanged
+				AddHandler Me.ShowHeaderCheckBox.CheckedChanged, AddressOf OnShowHeaderChecked
+				AddHandler Me.GrayscaleCheckBox.CheckedChanged, AddressOf OnDebugLoggingChecked
+				AddHandler Me.AutoPreviewCheckBox.CheckedChanged, AddressOf OnConnectingLinesChecked
+				AddHandler Me.PrintBackgroundCheckBox.CheckedChanged, AddressOf OnPrintBackgroundChecked
+				AddHandler Me.IncludeHeadersCheckBox.CheckedChanged, AddressOf OnLineNumberingEnabledChanged
+				AddHandler Me.BoldCheckBox.CheckedChanged, AddressOf OnBoldStyleChanged
+				AddHandler Me.UnderlineCheckBox.CheckedChanged, AddressOf OnUnderlineStyleChanged
+				AddHandler Me.StrikeoutCheckBox.CheckedChanged, AddressOf OnStrikeoutStyleChanged
+				AddHandler Me.ItalicCheckBox.CheckedChanged, AddressOf OnItalicStyleChanged
+				AddHandler Me.FitWidthCheckBox.CheckedChanged, AddressOf OnHeaderTextEnabledChanged
+				AddHandler Me.DuplexCheckBox.CheckedChanged, AddressOf OnFooterTextEnabledChanged
 				AddHandler Me.BackColorPicker.ColorChanged, AddressOf ApplyColorChanged
 				AddHandler Me.HeaderColorPicker.ColorChanged, AddressOf RefreshColorPreview
 				AddHandler Me.ElementColorPicker.ColorChanged, AddressOf ApplyElementColors
@@ -184,16 +184,16 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.AlignmentToolBar.ButtonClick, AddressOf OnAlignmentButtonClick
 				AddHandler Me.NavigationTree.AfterExpand, AddressOf SelectFirstLeaf
 				AddHandler Me.NavigationTree.AfterSelect, AddressOf OnNodeSelected
-				AddHandler Me.ScaleNumeric.ValueChanged, AddressOf OnZoomChanged
+				AddHandler Me.ScaleNumeric.ValueChanged, AddressOf OnAlphaBlendChanged
 				AddHandler Me.PointSizeNumeric.ValueChanged, AddressOf OnTopMarginChanged
 				AddHandler Me.HeaderInput.Leave, AddressOf OnHeaderChanged
 				AddHandler Me.FooterTextBox.TextChanged, AddressOf OnTitleChanged
 				AddHandler Me.RightMarginInput.ValueChanged, AddressOf OnRightMarginChanged
-				AddHandler Me.LineSpacingInput.ValueChanged, AddressOf OnLineSpacingChanged
+				AddHandler Me.LineSpacingInput.ValueChanged, AddressOf OnLineNumberIntervalChanged
 				AddHandler Me.BottomMarginUpDown.ValueChanged, AddressOf OnLeftMarginChanged
 				AddHandler Me.BottomMarginInput.ValueChanged, AddressOf OnBottomMarginChanged
 				AddHandler Me.DataPathBox.Leave, AddressOf OnFooterChanged
-				AddHandler Me.FilePathTextBox.TextChanged, AddressOf OnWatermarkChanged
+				AddHandler Me.FilePathTextBox.TextChanged, AddressOf OnImageFolderChanged
 
 			End If
 
