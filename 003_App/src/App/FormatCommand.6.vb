@@ -121,7 +121,7 @@ Partial Module FormatCommand
                 End If
         End Select
 
-        If Not Options.Fonts.ColorUsing = 1 Then
+        If Not Options.Fonts.ColorUsing = BelveNex.PrintPreview.enColorUsing.CUSTOM_FONTS_AND_COLORS Then
             DoNotPrint = False
         End If
         Return False

@@ -161,9 +161,9 @@ Partial Class PrintSettingsForm
             FilePathTextBox.Text = FormatCommand.Options.PrintOptions.ImageFolder
             ' At most one button ends up pushed. If Alignment matches none of the three kinds, no
             ' button is pushed.
-            AlignmentToolBar.Buttons(0).Pushed = FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Project
-            AlignmentToolBar.Buttons(1).Pushed = FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Assembly
-            AlignmentToolBar.Buttons(2).Pushed = FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Com
+            AlignmentToolBar.Buttons(0).Pushed = FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Left
+            AlignmentToolBar.Buttons(1).Pushed = FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Center
+            AlignmentToolBar.Buttons(2).Pushed = FormatCommand.Options.PrintOptions.Alignment = FormatCommand.ReferenceKind.Right
             item = CType(ElementList.Items(0), ColorItem)
             ' The item's Value is converted through CInt before it is cast to SortOrder.
             LoadColorSetting(CType(CInt(item.Value), FormatCommand.SortOrder))

@@ -146,9 +146,9 @@ Partial Friend Class PrintSettingsForm
         If FormatCommand.IsAddInLoaded2 = False Then
             If FormatCommand.IsLoading = False Then
 
-                ' For any ColorUsing other than 2, only the single selected item changes, and both
+                ' For any ColorUsing other than Log, only the single selected item changes, and both
                 ' its editor and custom font are renamed.
-                If FormatCommand.Options.Fonts.ColorUsing <> CType(2, BelveNex.PrintPreview.enColorUsing) Then
+                If FormatCommand.Options.Fonts.ColorUsing <> BelveNex.PrintPreview.enColorUsing.Log Then
 
                     Dim item As ColorItem = FontItemList.SelectedItem
 
