@@ -137,8 +137,7 @@ Partial Class PrintSettingsForm
         ' The node is stored as the current page, which the next selection compares against.
         _optionsTreeNode = otree
         If Not otree.Parent Is Nothing Then
-            Dim s As PrintSettingsForm = Me
-            s.ResetNodeImages(otree.Parent)
+            ResetNodeImages(otree.Parent)
         End If
 
     End Sub
