@@ -188,11 +188,11 @@ Friend Class TextScanner
     ''' <summary>クオートやコメントの中を除いて、指定された文字列(String)が最初に出現する場所を返す</summary>
     Friend Function IndexOfInMode(Target As String, findMode As ScanMode) As Integer
         Dim EndPoint As Integer = Me.TextLength ' 終端時の値を保存
-        Dim Q As Boolean = False ' コメント中かどうか
+        Dim inComment As Boolean = False ' コメント中かどうか
         Dim ComentMode As String = "" ' コメントでどのようになったか
         Dim ArrayLength As Integer = Me.TextArray.Length
-        Dim lastQ As Boolean = False ' クオート中かどうか
-        Dim lastQc As Char = Chr(0) ' クオートの文字
+        Dim inQuote As Boolean = False ' クオート中かどうか
+        Dim quoteChar As Char = Chr(0) ' クオートの文字
         Dim c As Char ' 現在の処理相手（文字）
         ' The mode is stored, so later IndexOfUnquoted, ReadUntil and SkipPast calls keep using
         ' it.
@@ -201,34 +201,34 @@ Friend Class TextScanner
             c = Me.TextArray(p)
             Select Case c
                 Case ControlChars.Cr, ChrW(15)
-                    If Q Then ' コメント中なら、
+                    If inComment Then ' コメント中なら、
                         Select Case Me.CurrentMode ' モードに応じて、
                             Case ScanMode.BlockComment
-                                If ComentMode = ", """ Then Q = False ' コメントを解除する。
+                                If ComentMode = ", """ Then inComment = False ' コメントを解除する。
                             Case ScanMode.SingleQuoted
-                                If ComentMode = ", """ Then Q = False ' コメントを解除する。
+                                If ComentMode = ", """ Then inComment = False ' コメントを解除する。
                             Case ScanMode.Code
-                                If ComentMode = """" Then Q = False ' コメントを解除する。
+                                If ComentMode = """" Then inComment = False ' コメントを解除する。
                         End Select
                     End If
                 Case "/"c
-                    If Not Q Then
+                    If Not inComment Then
                         If p + 1 < ArrayLength AndAlso Me.TextArray(p + 1) = "*"c Then
                             Select Case Me.CurrentMode ' モードに応じて、
                                 Case ScanMode.BlockComment
-                                    Q = True ' コメント中とする
+                                    inComment = True ' コメント中とする
                                 Case ScanMode.SingleQuoted
-                                    Q = True ' コメント中とする
+                                    inComment = True ' コメント中とする
                                 Case ScanMode.Code
-                                    Q = True ' コメント中とする
+                                    inComment = True ' コメント中とする
                             End Select
                             ComentMode = Chr(34)
                         ElseIf p + 1 < ArrayLength AndAlso Me.TextArray(p + 1) = "/"c Then
                             Select Case Me.CurrentMode ' モードに応じて、
                                 Case ScanMode.BlockComment
-                                    Q = True ' コメント中とする
+                                    inComment = True ' コメント中とする
                                 Case ScanMode.SingleQuoted
-                                    Q = True ' コメント中とする
+                                    inComment = True ' コメント中とする
                             End Select
                             ComentMode = ", """
                         End If
@@ -238,45 +238,45 @@ Friend Class TextScanner
                         ComentMode = "" ' コメントモードをクリアする
                         Select Case Me.CurrentMode ' モードに応じて、
                             Case ScanMode.BlockComment
-                                Q = False ' コメントを解除する。
+                                inComment = False ' コメントを解除する。
                             Case ScanMode.SingleQuoted
-                                Q = False ' コメントを解除する。
+                                inComment = False ' コメントを解除する。
                             Case ScanMode.Code
-                                Q = False ' コメントを解除する。
+                                inComment = False ' コメントを解除する。
                         End Select
                     End If
                 Case Chr(34) ' ダブルクオートの判定
-                    If Not Q Then
+                    If Not inComment Then
                         ' Once a quote is open, only the same quote character closes it, so an
-                        ' apostrophe inside "..." is not treated as a quote. While Q is set, quote
-                        ' characters are ignored.
-                        If lastQ Then
-                            If c = lastQc Then lastQ = Not lastQ
+                        ' apostrophe inside "..." is not treated as a quote. While inComment is set,
+                        ' quote characters are ignored.
+                        If inQuote Then
+                            If c = quoteChar Then inQuote = Not inQuote
                         Else
-                            lastQ = Not lastQ
-                            lastQc = c
+                            inQuote = Not inQuote
+                            quoteChar = c
                         End If
                     End If
                 Case "'"c
                     ' Any apostrophe ends an open comment, whatever opened it.
-                    If Q Then
-                        Q = False
+                    If inComment Then
+                        inComment = False
                     Else
                         If Me.CurrentMode = ScanMode.Code Then
                             ComentMode = CStr(c)
-                            Q = True
+                            inComment = True
                         Else
-                            If lastQ Then
-                                If c = lastQc Then lastQ = Not lastQ
+                            If inQuote Then
+                                If c = quoteChar Then inQuote = Not inQuote
                             Else
-                                lastQ = Not lastQ
-                                lastQc = c
+                                inQuote = Not inQuote
+                                quoteChar = c
                             End If
                         End If
                     End If
             End Select
             ' クオート・コメント中は比較しない
-            If lastQ Or Q Then Continue For
+            If inQuote Or inComment Then Continue For
             ' The match is case-insensitive under the current culture.
             If Me.MatchesAt(Target, p) Then Return p
         Next
