@@ -274,12 +274,12 @@ Namespace App
 
 #Region "    Form Event Handlers   "
 
-		Private Sub cBinProgress_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+		Private Sub ProgressForm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 			FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.Form, Me, True)
 			ProductVersionLabel.Text = FormatCommand.StatusMessage
 		End Sub
 
-		Private Sub cBinProgress_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+		Private Sub ProgressForm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 			InitiateFormMove(Me, e)
 		End Sub
 
