@@ -231,7 +231,6 @@ Partial Module FormatCommand
         Dim intCount As Integer
         Dim sChar As String
         Dim intCounter As Integer
-        Dim sNewValue As String = ""
 
         If InStr(sValue, StringTable.ReadString(10785)) > 0 Then
             Dim intTabNo As Integer

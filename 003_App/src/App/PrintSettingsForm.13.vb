@@ -120,7 +120,6 @@ Namespace App
         Private Sub OnDrawItem(ByVal sender As Object, ByVal e As DrawItemEventArgs) Handles FontItemList.DrawItem
 
             Dim y As BelveNex.PrintPreview.clsFontItem = Nothing
-            Dim CurrentFontStyle As System.Drawing.FontStyle = New System.Drawing.FontStyle()
             Dim c As ColorItem
 
             ' Nothing is drawn while FormatCommand is loading.

@@ -13,8 +13,6 @@ Partial Friend Class PrintSettingsForm
 		Try
 			FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(49074), "")
 
-			Dim culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-
 			' Set True for the whole fill and reset to False after the last selection below.
 			FormatCommand.IsAddInLoaded2 = True
 			_isInitializing = False

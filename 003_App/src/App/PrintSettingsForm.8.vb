@@ -136,7 +136,6 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub SelectTabForNode(node As TreeNode)
 
-        Dim le As FormatCommand.FontSizeOption
         If Not FormatCommand.IsLoading Then
             ' A Tag matching no case leaves the current tab unchanged.
             Select Case CType(node.Tag, FormatCommand.FontSizeOption)

@@ -135,12 +135,10 @@ Namespace App
 		Friend Sub UpdateProgress(ByVal ControlType As FormatCommand.BorderSide, ByVal newItemCount As Integer, ByVal Item As String)
 			Dim cPBar As ProgressBar = Nothing
 			Dim txtTextBox As TextBox = Nothing
-			Dim cstatus As String = ""
 
 			Try
 				Select Case ControlType
 					Case FormatCommand.BorderSide.projectItem
-						cstatus = ""
 						cPBar = ProjectProgressBar 'progressbar control object
 						txtTextBox = ProjectTextBox
 					Case FormatCommand.BorderSide.Member
@@ -178,7 +176,6 @@ Namespace App
 		End Sub ' UpdateProgress
 
 		Friend Sub HideProgressBars(ByVal ControlType As FormatCommand.BorderSide)
-			Dim cPBar As ProgressBar = Nothing
 
 			Try
 				Select Case ControlType
@@ -213,7 +210,6 @@ Namespace App
 		End Sub ' HideProgressBars 
 
 		Friend Sub ShowProgressBars(ByVal ControlType As FormatCommand.BorderSide)
-			Dim cPBar As ProgressBar = Nothing
 
 			Try
 				Select Case ControlType
@@ -250,7 +246,6 @@ Namespace App
 		End Sub ' ShowProgressBars 
 
 		Friend Sub SetItemText(ByVal ControlType As FormatCommand.BorderSide, ByVal Item As String)
-			Dim txtTextBox As TextBox = Nothing
 
 			Try
 

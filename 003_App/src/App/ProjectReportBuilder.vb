@@ -205,7 +205,6 @@ Friend Class ProjectReportBuilder : Implements IDisposable
 
             Dim treeNodeTag As FormatCommand.ControlProperties
             Dim content As New System.Text.StringBuilder
-            Dim lineText As String = ""
             Dim createInstanceAction As Boolean = False
             FormatCommand.ActiveProjectItem = Nothing
 

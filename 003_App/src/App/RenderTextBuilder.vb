@@ -147,11 +147,8 @@ Friend Class RenderTextBuilder
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(74569), StringTable.ReadString(3836), "")
             Dim FgColor As String = ""
-            Dim firsLine As Boolean = True
             Dim LastWord As C1.C1Preview.RenderObject = Nothing
             Dim outText As String = "", TextStyle As String = ""
-            Dim textBuffer As FormatCommand.PrintNode = Nothing
-            Dim debugWords As New ArrayList
             ' Pending window messages are handled before IsPreviewing is checked, so a change made
             ' by the UI is seen here.
             ProcessMessages()
@@ -162,7 +159,6 @@ Friend Class RenderTextBuilder
             outText = FormatCommand.WrapText(text, FormatCommand.Options.MaxLineLength, Defaults.MarkupKind.Text2)
 
             If Not (noLineNumber) Then RenderLineNumber(True)
-            Dim n As Integer = -1
             _LastWordFont = Nothing
             'Renders using rich text functions
             If FormatCommand.UseRichText Then

@@ -49,7 +49,6 @@ Partial Class RestoreOptionsForm
 
         Const _strTHIS_PROCEDURE As String = "btnBrowse_Click"
         Dim _strDetailedError As String = ""
-        Dim _strProcedureParameters As String = ""
 
         Try
 

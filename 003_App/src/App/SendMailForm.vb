@@ -17,7 +17,6 @@ Partial Friend Class SendMailForm
 
         Dim result As Integer
         Dim body As String = ""
-        Dim errMsg As String = ""
 
         Try
             ' Each part is encoded separately so that "?", "&" and "=" in the user's text cannot
@@ -73,7 +72,6 @@ Partial Friend Class SendMailForm
 
         Dim assemblyInfo As ApplicationServices.AssemblyInfo
         Dim strEmail As String = ""
-        Dim msg As String = ""
         Dim tmpText As String = ""
 
         assemblyInfo = New ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())

@@ -152,7 +152,6 @@ Namespace App
             Try
                 Logger.BeginAction("clear formatted file list", "solution-level", "")
 
-                Dim projectTable As New SortedList
                 ' The EnvDTE Projects collection is indexed from 1.
                 For i As Integer = 1 To solutionProjects.Count
                     Dim solutionProject As EnvDTE.Project = solutionProjects.Item(i)
@@ -189,7 +188,6 @@ Namespace App
                         If GetItemKind(item) = ProjectItemKindPhysicalFile Then
                             Dim wasOpen As Boolean = False
                             Dim itemWindow As EnvDTE.Window = Nothing
-                            Dim itemTextDocument As EnvDTE.TextDocument = Nothing
 
                             Logger.AppendLog(String.Format("open projectitem & it's document {0}", item.Name))
                             Try
@@ -233,7 +231,6 @@ Namespace App
                                     End If
                                 End If
                                 If canFormat Then
-                                    Dim formatFailed As Boolean = False
                                     Try
                                         progressForm.ProjectName = GetContainingProject(item).Name
                                         progressForm.ProjectItemName = item.Name

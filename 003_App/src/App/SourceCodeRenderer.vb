@@ -17,7 +17,6 @@ Namespace App
         ''' fields 0 to 3.
         ''' </summary>
         Dim mcolComment As New ArrayList
-        Dim mcolCodeCommands As New ArrayList
         Dim mblnCurrentAreaIsComment As Boolean
         Dim mblnCurrentAreaIsCode As Boolean
         Dim mFontMap As New SortedList

@@ -313,8 +313,6 @@ Friend Class TranslationDictionary
         Dim AccessDbCmd As OleDb.OleDbCommand
         Dim AccessDBDataSet As DataSet
         Dim RlmDbPath As String = ""
-        Dim CurrDat As String = ""
-        Dim ConnStrg As String = ""
         Dim CmptName As DataTable
         LoadFromDatabase = True
         Dim CmdText As String = ""
