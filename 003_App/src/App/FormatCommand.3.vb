@@ -331,7 +331,7 @@ End Function
 #Region "Storage Directory"
 
     Friend Function GetAppDataFolder() As String
-        Dim executingAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly 'task 3022
+        Dim executingAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
         Return BuildAppDataFolderPath()
     End Function
 
@@ -343,7 +343,7 @@ End Function
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining Or System.Runtime.CompilerServices.MethodImplOptions.NoOptimization)>
     Friend Function BuildAppDataFolderPath() As String
 
-        Dim executingAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly 'task 3022
+        Dim executingAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
         ' The string table entry is a format with {0} the roaming ApplicationData folder of the
         ' current user and {1} the product name.
         Return String.Format(StringTable.ReadString(66938), Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), My.Application.Info.ProductName)
