@@ -56,23 +56,23 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.Windows.Forms.TreeViewEventArgs)
 
-        Dim oTree As TreeNode = e.Node
+        Dim node As TreeNode = e.Node
 
         While True
 
             ' GetNodeCount(True) counts all descendants, so zero means a leaf. A node with
             ' children always has a FirstNode, so the descent ends.
-            If oTree.GetNodeCount(True) = 0 Then
+            If node.GetNodeCount(True) = 0 Then
                 If _optionsTreeNode Is Nothing Then
-                    NavigationTree.SelectedNode = oTree
-                ElseIf oTree.Parent Is _optionsTreeNode.Parent Then
+                    NavigationTree.SelectedNode = node
+                ElseIf node.Parent Is _optionsTreeNode.Parent Then
                     NavigationTree.SelectedNode = _optionsTreeNode
                 Else
-                    NavigationTree.SelectedNode = oTree
+                    NavigationTree.SelectedNode = node
                 End If
                 Exit While
             Else
-                oTree = oTree.FirstNode
+                node = node.FirstNode
             End If
 
         End While
@@ -83,61 +83,60 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.Windows.Forms.TreeViewEventArgs)
 
-        ' The selected node is kept in otree; ot climbs to its root.
-        Dim otree As TreeNode = e.Node
-        Dim ot As TreeNode = otree
+        Dim selectedNode As TreeNode = e.Node
+        Dim rootNode As TreeNode = selectedNode
 
         ' Go to the root
         '-----------------
         While True
-            If ot.Parent Is Nothing Then
+            If rootNode.Parent Is Nothing Then
                 Exit While
             Else
-                ot = ot.Parent
+                rootNode = rootNode.Parent
             End If
         End While
 
         ' If the previous page sits under another root, that root is collapsed and shown with the
         ' closed icon (1). A root without children keeps its icon.
         If Not _optionsTreeNode Is Nothing Then
-            Dim p As TreeNode = _optionsTreeNode
+            Dim previousRoot As TreeNode = _optionsTreeNode
             While True
-                If p.Parent Is Nothing Then
-                    If Not ot Is p Then
-                        If p.GetNodeCount(True) > 0 Then
-                            p.Collapse()
-                            p.ImageIndex = 1
+                If previousRoot.Parent Is Nothing Then
+                    If Not rootNode Is previousRoot Then
+                        If previousRoot.GetNodeCount(True) > 0 Then
+                            previousRoot.Collapse()
+                            previousRoot.ImageIndex = 1
                         End If
                     End If
 
                     Exit While
                 Else
-                    p = p.Parent
+                    previousRoot = previousRoot.Parent
                 End If
             End While
         End If
 
-        If Not otree.IsExpanded Then
-            otree.Expand()
+        If Not selectedNode.IsExpanded Then
+            selectedNode.Expand()
         End If
 
-        SelectTabForNode(otree)
+        SelectTabForNode(selectedNode)
 
         ' Only nodes using the folder icons 0 (open) and 1 (closed) are updated here. Other image
         ' indices are left as they are.
-        Select Case otree.ImageIndex
+        Select Case selectedNode.ImageIndex
             Case 0, 1
-                If otree.IsExpanded Then
-                    otree.ImageIndex = 0
+                If selectedNode.IsExpanded Then
+                    selectedNode.ImageIndex = 0
                 Else
-                    otree.ImageIndex = 1
+                    selectedNode.ImageIndex = 1
                 End If
         End Select
 
         ' The node is stored as the current page, which the next selection compares against.
-        _optionsTreeNode = otree
-        If Not otree.Parent Is Nothing Then
-            ResetNodeImages(otree.Parent)
+        _optionsTreeNode = selectedNode
+        If Not selectedNode.Parent Is Nothing Then
+            ResetNodeImages(selectedNode.Parent)
         End If
 
     End Sub
