@@ -37,7 +37,7 @@ Friend Class PreviewRenderer
     ''' Counts the leading copies of string entry 465 on the current line. The count is recomputed
     ''' for every line that gets past the buffering step.
     ''' </summary>
-    Private miAutoNumber As Integer
+    Private miIndentCount As Integer
     Private moOutline As Outline
     Private moSyntaxStyle As Style
     Private moProgressForm As ProgressForm
@@ -381,12 +381,12 @@ Friend Class PreviewRenderer
                 End If
                 mbInCPPComment = False
 
-                miAutoNumber = 0
+                miIndentCount = 0
                 ' Mid is one-based, hence the + 1. Past the end it returns an empty string, which
                 ' stops the loop. For example, four leading copies followed by text give a count
                 ' of 4.
-                Do While Mid(strLine, miAutoNumber + 1, 1) = StringTable.ReadString(465) And strLine.Length > 0
-                    miAutoNumber += 1
+                Do While Mid(strLine, miIndentCount + 1, 1) = StringTable.ReadString(465) And strLine.Length > 0
+                    miIndentCount += 1
                 Loop
 
                 ' Outlines are keyed by line number. A missing table or a missing key both mean
@@ -412,7 +412,7 @@ Friend Class PreviewRenderer
                 End If
 
                 If eSortOrder <> FormatCommand.SortOrder.None2 Then
-                    DrawOutlineDivider(eSortOrder, miAutoNumber, moOutline)
+                    DrawOutlineDivider(eSortOrder, miIndentCount, moOutline)
                     ' Reset through ByRef so the divider is drawn once, not again on the caller's
                     ' next line.
                     eSortOrder = FormatCommand.SortOrder.None2
@@ -429,10 +429,10 @@ Friend Class PreviewRenderer
                         iBannerIndex = 0
                         moParser.ParseLines(oItemType, aBannerChars, iBannerIndex, colNodes, bInCPPComment, bInHTMLBlock, iFunctionType, bGenerateSimpleHyperlink, moOutline, moCurrentRenderer.CurrentIndentLevel, moCurrentRenderer.IndentSize)
                     Else
-                        If miAutoNumber > 1 Then
+                        If miIndentCount > 1 Then
                             ' Keeps one character less than the line's own indent. For example, 5
                             ' leading copies give 4 spaces before the banner.
-                            strLine = Space(miAutoNumber - 1) & strBannerText
+                            strLine = Space(miIndentCount - 1) & strBannerText
                         Else
                             strLine = strBannerText
                         End If

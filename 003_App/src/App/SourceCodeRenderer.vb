@@ -25,7 +25,7 @@ Namespace App
         ''' 1-based column of the first character after the leading run of
         ''' StringTable.ReadString(465) in the current line; three leading copies give 4.
         ''' </summary>
-        Dim mintLineNumber As Integer
+        Dim mintFirstTextColumn As Integer
 
         Dim mOutLine As Outline
         Dim m_fnt As Style
@@ -385,9 +385,9 @@ Namespace App
 
                     ' Measured before any banner replaces the line, so a banner keeps the original
                     ' indentation.
-                    mintLineNumber = 1
-                    Do While Mid(strLine, mintLineNumber, 1) = StringTable.ReadString(465) And strLine.Length > 0
-                        mintLineNumber = mintLineNumber + 1
+                    mintFirstTextColumn = 1
+                    Do While Mid(strLine, mintFirstTextColumn, 1) = StringTable.ReadString(465) And strLine.Length > 0
+                        mintFirstTextColumn = mintFirstTextColumn + 1
                     Loop
 
                     If mOutlinesByLine Is Nothing Then
@@ -416,7 +416,7 @@ Namespace App
                     ' sortOrder is ByRef, so clearing it stops the caller from drawing the same
                     ' divider again.
                     If sortOrder <> FormatCommand.SortOrder.None2 Then
-                        DrawOutlineDivider(sortOrder, mintLineNumber, mOutLine)
+                        DrawOutlineDivider(sortOrder, mintFirstTextColumn, mOutLine)
                         sortOrder = FormatCommand.SortOrder.None2
                     End If
 
@@ -432,10 +432,10 @@ Namespace App
                             intBannerPos = 0
                             LineWriter.Parse(kind, chrBanner, intBannerPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
                         Else
-                            If mintLineNumber > 1 Then
+                            If mintFirstTextColumn > 1 Then
                                 ' Example: code starting in column 5 puts four spaces before the
                                 ' banner.
-                                strLine = Space(mintLineNumber - 1) & strBanner
+                                strLine = Space(mintFirstTextColumn - 1) & strBanner
                             Else
                                 strLine = strBanner
                             End If
