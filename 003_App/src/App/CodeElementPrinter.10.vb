@@ -38,7 +38,7 @@ Partial Class CodeElementPrinter
             Dim processItems As Boolean = True
             FormatCommand.CurrentProject = project
             FormatCommand.ActiveSolution = CType(project.DTE, EnvDTE._DTE).Solution
-            Dim projectKind As String = FormatCommand.ResolveFileKind(project.Kind)
+            Dim projectKind As String = FormatCommand.GetProjectKindName(project.Kind)
             ' This counter goes up before any early return, so the Finally block reports this
             ' project's progress even when it fails or has no tree node.
             Me._operationCount += 1

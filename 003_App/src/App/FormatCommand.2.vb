@@ -66,10 +66,10 @@ Namespace App
         ''' Unknown kinds give an empty string. Keys not passed through ToUpper match only if the
         ''' table entry is already uppercase.
         ''' </summary>
-        Friend Function ResolveFileKind(ByVal sPF As String) As String
+        Friend Function GetProjectKindName(ByVal projectKind As String) As String
 
             ' Uppercase
-            Dim sVALUE As String = sPF.ToUpper
+            Dim sVALUE As String = projectKind.ToUpper
 
             Select Case sVALUE
                 Case StringTable.ReadString(64956).ToUpper

@@ -497,9 +497,9 @@ Partial Module FormatCommand
         End Try
 
         If parentItem IsNot Nothing Then
-            Debug.WriteLine(String.Format(StringTable.ReadString(68332), ResolveFileKind(vsProj.Kind), vsProj.Name, parentItem.Name))
+            Debug.WriteLine(String.Format(StringTable.ReadString(68332), GetProjectKindName(vsProj.Kind), vsProj.Name, parentItem.Name))
         Else
-            Debug.WriteLine(String.Format(StringTable.ReadString(68332), ResolveFileKind(vsProj.Kind), vsProj.Name, StringTable.ReadString(68445)))
+            Debug.WriteLine(String.Format(StringTable.ReadString(68332), GetProjectKindName(vsProj.Kind), vsProj.Name, StringTable.ReadString(68445)))
         End If
 
         LogProjectItems(vsProj.ProjectItems)
