@@ -197,7 +197,7 @@ Friend Class PreviewRenderer
         Dim strLeftOverData As String = ""
 
         strData = strData.Trim(FormatCommand.Separators).Replace(StringTable.ReadString(465), "").Replace(StringTable.ReadString(10785), "").Replace(StringTable.ReadString(3822), "").ToLower()
-        Dim oPC As RenderObject
+        Dim oRendered As RenderObject
 
         If mstrCurrentCodeBlock = "" Then
 
@@ -214,7 +214,7 @@ Friend Class PreviewRenderer
                     If strLeftOverData = "" Then
                         ' Padding of TabSize copies of entry 465 is rendered only when nothing
                         ' follows the last closer.
-                        oPC = RenderText(StrDup(FormatCommand.Options.TabSize, StringTable.ReadString(465)), moSyntaxStyle)
+                        oRendered = RenderText(StrDup(FormatCommand.Options.TabSize, StringTable.ReadString(465)), moSyntaxStyle)
                     End If
                     mstrCurrentCodeBlock = ""
                 Else
@@ -243,7 +243,7 @@ Friend Class PreviewRenderer
                                        ByVal iCodeBlockCutOff As Integer)
 
         If iCurrentTickCount > iLastActiveCodeBlockLength * iCodeBlockCutOff Then
-            Dim oPC As RenderObject = RenderText(StrDup(iCurrentTickCount - (iLastActiveCodeBlockLength * iCodeBlockCutOff), StringTable.ReadString(465)), moSyntaxStyle)
+            Dim oRendered As RenderObject = RenderText(StrDup(iCurrentTickCount - (iLastActiveCodeBlockLength * iCodeBlockCutOff), StringTable.ReadString(465)), moSyntaxStyle)
         End If
 
     End Sub
@@ -296,7 +296,7 @@ Friend Class PreviewRenderer
         Dim bSkipRender As Boolean
         Dim bLineDone As Boolean
         Dim oRenderOptions As RenderOptions
-        Dim oPC As RenderObject
+        Dim oRendered As RenderObject
         Dim strLine As String
         Dim strTemp As String
         Dim oNode As FormatCommand.PrintNode
@@ -332,7 +332,7 @@ Friend Class PreviewRenderer
             colNodes = New ArrayList
             strBannerText = ""
             oRenderOptions = Nothing
-            oPC = Nothing
+            oRendered = Nothing
             strLine = ""
             strTemp = ""
             ProcessMessages()
@@ -536,7 +536,7 @@ Friend Class PreviewRenderer
                         If ShouldHideOutline(moOutline) Then
                             strSegment = strLine.Replace(StringTable.ReadString(3272), "").Trim()
                             moSyntaxStyle = GetStyle3(CType(4, enFonts))
-                            oPC = RenderText(strSegment, moSyntaxStyle)
+                            oRendered = RenderText(strSegment, moSyntaxStyle)
                         Else
                             ' Segments come from the code window's own formatting for the line
                             ' numbered PageHeight. During a replay that is the buffered line's
@@ -598,10 +598,10 @@ Friend Class PreviewRenderer
                                 Do While True
                                     Select Case oNode.ItemKind
                                         Case FormatCommand.ItemKind.Directive
-                                            oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                            oRendered = RenderText(oNode.Title, moSyntaxStyle)
                                             Exit Do
                                     End Select
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
                                     oNode = FetchNextItem(colSegmentNodes, iItemIndex)
                                 Loop
 
@@ -616,7 +616,7 @@ Friend Class PreviewRenderer
                                             Case FormatCommand.ItemKind.Directive, FormatCommand.ItemKind.EndBlock, FormatCommand.ItemKind.Tab
                                                 Exit Do
                                             Case FormatCommand.ItemKind.Link2
-                                                moIndexBuilder.AddEntry(oNode.Title, oPC)
+                                                moIndexBuilder.AddEntry(oNode.Title, oRendered)
                                         End Select
                                         oNode = FetchNextItem(colNodes, iItemIndex)
                                     Loop
@@ -682,11 +682,11 @@ Friend Class PreviewRenderer
 
                                 Case FormatCommand.ItemKind.Keyword
                                     moSyntaxStyle = GetStyle3(CType(57, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
 
                                 Case FormatCommand.ItemKind.LineComment
                                     moSyntaxStyle = GetStyle3(CType(26, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
                                     moSyntaxStyle = GetStyle3(CType(1, enFonts))
                                     ' The marker is drawn in style 26 and the rest of the comment
                                     ' in style 1 up to the next terminator. Exit Do leaves only
@@ -698,15 +698,15 @@ Friend Class PreviewRenderer
                                             WriteHeaderLine(oNode.ItemKind = FormatCommand.ItemKind.EndBlock)
                                             Exit Do
                                         End If
-                                        oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                        oRendered = RenderText(oNode.Title, moSyntaxStyle)
                                     Loop
 
                                 Case FormatCommand.ItemKind.Assignment
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
 
                                 Case FormatCommand.ItemKind.CommentMarker
                                     moSyntaxStyle = GetStyle3(CType(26, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
 
                                 Case FormatCommand.ItemKind.Comment
                                     strCommentText = ""
@@ -724,7 +724,7 @@ Friend Class PreviewRenderer
                                         If oNode.Title <> "" Then
                                             aChars = oNode.Title.ToCharArray()
                                             For iChar = 0 To aChars.Length - 1
-                                                oPC = RenderText(CStr(aChars(iChar)), moSyntaxStyle)
+                                                oRendered = RenderText(CStr(aChars(iChar)), moSyntaxStyle)
                                             Next iChar
                                         End If
                                     End If
@@ -774,11 +774,11 @@ Friend Class PreviewRenderer
 
                                 Case FormatCommand.ItemKind.StringLiteral
                                     moSyntaxStyle = GetStyle3(CType(28, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
 
                                 Case FormatCommand.ItemKind.NumberLiteral
                                     moSyntaxStyle = GetStyle3(CType(24, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
 
                                 Case FormatCommand.ItemKind.Identifier
                                     bIsKeyword = False
@@ -787,31 +787,31 @@ Friend Class PreviewRenderer
                                     ' are indexed.
                                     If FormatCommand.Settings.Find(oNode.Title, oItemType) And moPreviousNode.Title <> StringTable.ReadString(1239) And moPreviousNode.Title <> StringTable.ReadString(71017) Then
                                         moSyntaxStyle = GetStyle3(CType(23, enFonts))
-                                        oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                        oRendered = RenderText(oNode.Title, moSyntaxStyle)
                                     Else
                                         moSyntaxStyle = GetStyle3(CType(22, enFonts))
-                                        oPC = RenderText(oNode.Title, moSyntaxStyle)
-                                        moIndexBuilder.AddEntry(oNode.Title, oPC)
+                                        oRendered = RenderText(oNode.Title, moSyntaxStyle)
+                                        moIndexBuilder.AddEntry(oNode.Title, oRendered)
                                     End If
 
                                 Case FormatCommand.ItemKind.Link2
                                     moSyntaxStyle = GetStyle3(CType(22, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
-                                    moIndexBuilder.AddEntry(oNode.Title, oPC)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
+                                    moIndexBuilder.AddEntry(oNode.Title, oRendered)
 
                                 Case FormatCommand.ItemKind.Symbol
                                     moSyntaxStyle = GetStyle3(CType(25, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
 
                                 Case FormatCommand.ItemKind.CommentText
                                     moSyntaxStyle = GetStyle3(CType(1, enFonts))
-                                    oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                    oRendered = RenderText(oNode.Title, moSyntaxStyle)
 
                                 Case Else
                                     moSyntaxStyle = GetStyle3(CType(22, enFonts))
                                     ' Nodes with an empty title in the default case are not drawn.
                                     If oNode.Title <> "" Then
-                                        oPC = RenderText(oNode.Title, moSyntaxStyle)
+                                        oRendered = RenderText(oNode.Title, moSyntaxStyle)
                                     End If
                             End Select
 
