@@ -24,7 +24,7 @@ Namespace App
         End Sub
 
         'Cancel
-        Private Sub OnExportClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub OnCancelClick(ByVal sender As Object, ByVal e As System.EventArgs)
 
             ' The saved settings are synced between this temp file and the app data folder, and
             ' then reloaded. This puts back the stored settings in place of any edits made in the
@@ -51,12 +51,12 @@ Namespace App
             Me.DialogResult = DialogResult.Cancel
         End Sub
 
-        Private Sub OnApplyClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub OnColorUsingChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
             Dim c As ColorItem
             Dim Item As ColorItem
-            Dim UiniqueBackItems As Integer
-            Dim r As BelveNex.PrintPreview.clsFontItem
+            Dim customBackgroundCount As Integer
+            Dim fontItem As BelveNex.PrintPreview.clsFontItem
             Dim Enumerator As IDictionaryEnumerator
             ' Apply only acts when the add-in is not loaded. Otherwise nothing changes.
             If Not FormatCommand.IsAddInLoaded Then
@@ -77,13 +77,13 @@ Namespace App
                         ' table values. A warning is shown only when more than one such item
                         ' exists.
                         Enumerator = CType(FormatCommand.Options.Fonts.EditorFontItems, DictionaryBase).GetEnumerator()
-                        UiniqueBackItems = 0
+                        customBackgroundCount = 0
                         While Enumerator.MoveNext()
-                            r = CType(Enumerator.Value, BelveNex.PrintPreview.clsFontItem)
-                            If Not (r.Background = StringTable.ReadString(61039) Or r.Background = StringTable.ReadString(61062)) Then UiniqueBackItems += 1
+                            fontItem = CType(Enumerator.Value, BelveNex.PrintPreview.clsFontItem)
+                            If Not (fontItem.Background = StringTable.ReadString(61039) Or fontItem.Background = StringTable.ReadString(61062)) Then customBackgroundCount += 1
                             FormatCommand.ProcessMessages()
                         End While
-                        If UiniqueBackItems > 1 Then FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(61073)), UiniqueBackItems), "", MsgBoxStyle.Information)
+                        If customBackgroundCount > 1 Then FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(61073)), customBackgroundCount), "", MsgBoxStyle.Information)
                         Exit Select
 
                     Case BelveNex.PrintPreview.enColorUsing.GrayScale
@@ -119,19 +119,19 @@ Namespace App
 
         Private Sub OnDrawItem(ByVal sender As Object, ByVal e As DrawItemEventArgs) Handles FontItemList.DrawItem
 
-            Dim y As BelveNex.PrintPreview.clsFontItem = Nothing
+            Dim fontItem As BelveNex.PrintPreview.clsFontItem = Nothing
             Dim c As ColorItem
 
             ' Nothing is drawn while FormatCommand is loading.
             If Not FormatCommand.IsLoading Then
 
                 c = CType(FontItemList.Items.Item(e.Index), ColorItem)
-                y = FormatCommand.Options.Fonts.CurrentFontItems.Font(c.Value)
+                fontItem = FormatCommand.Options.Fonts.CurrentFontItems.Font(c.Value)
 
                 e.DrawBackground()
 
                 ' Items marked ShowDisabled are drawn in dark grey, and all others in black.
-                If y.ShowDisabled Then
+                If fontItem.ShowDisabled Then
                     e.Graphics.DrawString(FontItemList.Items.Item(e.Index).ToString, e.Font, System.Drawing.Brushes.DarkGray, e.Bounds.X, e.Bounds.Y)
                 Else
                     e.Graphics.DrawString(FontItemList.Items.Item(e.Index).ToString, e.Font, System.Drawing.Brushes.Black, e.Bounds.X, e.Bounds.Y)

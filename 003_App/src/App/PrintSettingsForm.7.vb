@@ -117,9 +117,9 @@ Partial Friend Class PrintSettingsForm
 
 			If Not blnToggleStatusOnly Then 'alleen eerste keer
 
-				AddHandler Me.ColorUsingCombo.SelectedIndexChanged, AddressOf OnApplyClick
+				AddHandler Me.ColorUsingCombo.SelectedIndexChanged, AddressOf OnColorUsingChanged
 				AddHandler Me.CloseButton.Click, AddressOf ApplySettingsClick
-				AddHandler Me.ApplyButton.Click, AddressOf OnExportClick
+				AddHandler Me.ApplyButton.Click, AddressOf OnCancelClick
 				AddHandler Me.SaveButton.Click, AddressOf ExportToFile
 				AddHandler Me.BrowseButton2.Click, AddressOf RestoreOptions
 				AddHandler Me.ColorTargetBox.DrawItem, AddressOf DrawFontItem
@@ -305,7 +305,7 @@ Partial Friend Class PrintSettingsForm
 				.SelectedIndex = 0
 			End With
 
-			' Index 2 is the item with id "2". Selecting it runs OnApplyClick.
+			' Index 2 is the item with id "2". Selecting it runs OnColorUsingChanged.
 			With Me.ColorUsingCombo
 				.Items.Clear()
 				FormatCommand.ProcessMessages()
