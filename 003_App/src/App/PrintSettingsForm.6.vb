@@ -15,23 +15,23 @@ Partial Friend Class PrintSettingsForm
         If Not FormatCommand.IsAddInLoaded2 And (Not _suppressRefresh) Then
             If ElementList.SelectedItems.Count = 1 Then
                 Dim item As ColorItem = ElementList.SelectedItem
-                Dim header As FormatCommand.SortOrder = CInt(item.Value)
+                Dim entryKey As FormatCommand.SortOrder = CInt(item.Value)
 
                 ' Each radio change also fires for the button being unchecked. The Checked tests
                 ' mean only the newly checked button writes its kind.
                 If sender Is MonochromeRadio Then
                     If MonochromeRadio.Checked Then
-                        FormatCommand.Options.Entries(header).Alignment = FormatCommand.PageAlignment.Top
+                        FormatCommand.Options.Entries(entryKey).Alignment = FormatCommand.PageAlignment.Top
                         ColorGroupBox3.Visible = False
                         If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
                     End If
                 ElseIf sender Is AllPagesRadio Then
                     If AllPagesRadio.Checked Then
-                        FormatCommand.Options.Entries(header).Alignment = FormatCommand.PageAlignment.Left
+                        FormatCommand.Options.Entries(entryKey).Alignment = FormatCommand.PageAlignment.Left
                         ColorGroupBox3.Visible = True
                         ' Loads the entry's current font size and color into the now visible
                         ' group, so the group never shows values left from another element.
-                        With FormatCommand.Options.Entries(header)
+                        With FormatCommand.Options.Entries(entryKey)
                             ColorLevelCombo.Text = .Pen.Width 'fontsize
                             ElementColorPicker.Color = .Pen.Color 'fontcolor
                             ColorLevelCombo.Refresh()
@@ -40,7 +40,7 @@ Partial Friend Class PrintSettingsForm
                     End If
                 ElseIf sender Is GrayscaleRadio Then
                     If GrayscaleRadio.Checked Then
-                        FormatCommand.Options.Entries(header).Alignment = FormatCommand.PageAlignment.Right
+                        FormatCommand.Options.Entries(entryKey).Alignment = FormatCommand.PageAlignment.Right
                         ColorGroupBox3.Visible = False
                         ColorLevelCombo.Refresh()
                         If Not _suppressRefresh Then Call PrintReport(False, Defaults.MarkupKind.Standard)
@@ -89,7 +89,7 @@ Partial Friend Class PrintSettingsForm
         End If
     End Sub
 
-    Private Sub OnRefreshClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnFormResize(ByVal sender As Object, ByVal e As System.EventArgs)
         Call RefreshDisplay()
     End Sub
 

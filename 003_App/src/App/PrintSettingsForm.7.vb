@@ -163,7 +163,7 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.BrowseButton.Click, AddressOf ConfirmSettings
 				AddHandler Me.ResetButton.Click, AddressOf BrowseDataFile
 				AddHandler Me.PrintButton.Click, AddressOf BrowseFolder
-				AddHandler Me.Resize, AddressOf OnRefreshClick
+				AddHandler Me.Resize, AddressOf OnFormResize
 				AddHandler Me.Shown, AddressOf Me.OnFormLoad
 				AddHandler Me.ElementList.SelectedIndexChanged, AddressOf ElementList_SelectedIndexChanged
 				AddHandler Me.FontItemList.SelectedIndexChanged, AddressOf FontItemList_SelectedIndexChanged
