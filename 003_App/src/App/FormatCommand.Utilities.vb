@@ -121,7 +121,7 @@ Partial Module FormatCommand
                 End If
         End Select
 
-        If Not Options.Fonts.ColorUsing = 1 Then
+        If Not Options.Fonts.ColorUsing = BelveNex.PrintPreview.enColorUsing.CUSTOM_FONTS_AND_COLORS Then
             DoNotPrint = False
         End If
         Return False
@@ -231,7 +231,6 @@ Partial Module FormatCommand
         Dim intCount As Integer
         Dim sChar As String
         Dim intCounter As Integer
-        Dim sNewValue As String = ""
 
         If InStr(sValue, StringTable.ReadString(10785)) > 0 Then
             Dim intTabNo As Integer
@@ -469,7 +468,7 @@ Partial Module FormatCommand
     End Enum
     Friend Structure PreviewSettings
         Friend Wrapping As Defaults.MarkupKind
-        Friend FontName As String
+        Friend WindowBounds As String
         Friend Scale As Double
         Friend ZoomMode As C1.Win.C1Preview.ZoomModeEnum
     End Structure

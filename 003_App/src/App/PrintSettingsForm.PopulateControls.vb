@@ -13,8 +13,6 @@ Partial Friend Class PrintSettingsForm
 		Try
 			FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(49074), "")
 
-			Dim culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-
 			' Set True for the whole fill and reset to False after the last selection below.
 			FormatCommand.IsAddInLoaded2 = True
 			_isInitializing = False
@@ -119,9 +117,9 @@ Partial Friend Class PrintSettingsForm
 
 			If Not blnToggleStatusOnly Then 'alleen eerste keer
 
-				AddHandler Me.ColorUsingCombo.SelectedIndexChanged, AddressOf OnApplyClick
+				AddHandler Me.ColorUsingCombo.SelectedIndexChanged, AddressOf OnColorUsingChanged
 				AddHandler Me.CloseButton.Click, AddressOf ApplySettingsClick
-				AddHandler Me.ApplyButton.Click, AddressOf OnExportClick
+				AddHandler Me.ApplyButton.Click, AddressOf OnCancelClick
 				AddHandler Me.SaveButton.Click, AddressOf ExportToFile
 				AddHandler Me.BrowseButton2.Click, AddressOf RestoreOptions
 				AddHandler Me.ColorTargetBox.DrawItem, AddressOf DrawFontItem
@@ -130,22 +128,22 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.ColorLevelCombo.SelectedIndexChanged, AddressOf SaveSelectedFonts
 				AddHandler Me.EncodingComboBox.SelectedIndexChanged, AddressOf UpdateFontItems
 				AddHandler Me.FontSizeBox.SelectedIndexChanged, AddressOf ApplyFontSize
-				AddHandler Me.ColorNameCombo.SelectedIndexChanged, AddressOf OnFontFamilyChanged
+				AddHandler Me.ColorNameCombo.SelectedIndexChanged, AddressOf OnMeasureUnitChanged
 				AddHandler Me.PrinterComboBox.SelectedIndexChanged, AddressOf OnPageModeChanged
 				AddHandler Me.OptionCheckBox.CheckedChanged, AddressOf OnPrintFlagChecked
 				AddHandler Me.BoldCheck.CheckedChanged, AddressOf ApplyBoldStyle
 				AddHandler Me.EmbedFontsCheckBox.CheckedChanged, AddressOf OnColorModeChanged
-				AddHandler Me.ShowHeaderCheckBox.CheckedChanged, AddressOf OnOptionOneChecked
-				AddHandler Me.GrayscaleCheckBox.CheckedChanged, AddressOf OnOptionThreeChecked
-				AddHandler Me.AutoPreviewCheckBox.CheckedChanged, AddressOf OnPageLayoutChecked
-				AddHandler Me.PrintBackgroundCheckBox.CheckedChanged, AddressOf OnOptionFourChecked
-				AddHandler Me.IncludeHeadersCheckBox.CheckedChanged, AddressOf OnHeaderEnabledChanged
-				AddHandler Me.BoldCheckBox.CheckedChanged, AddressOf OnFooterOptionOneChanged
-				AddHandler Me.UnderlineCheckBox.CheckedChanged, AddressOf OnFooterOptionThreeChanged
-				AddHandler Me.StrikeoutCheckBox.CheckedChanged, AddressOf OnFooterOptionTwoChanged
-				AddHandler Me.ItalicCheckBox.CheckedChanged, AddressOf OnFooterOptionFourChanged
-				AddHandler Me.FitWidthCheckBox.CheckedChanged, AddressOf OnMarginOptionChanged
-				AddHandler Me.DuplexCheckBox.CheckedChanged, AddressOf OnPageNumberOptionChanged
+				AddHandler Me.ShowHeaderCheckBox.CheckedChanged, AddressOf OnShowHeaderChecked
+				AddHandler Me.GrayscaleCheckBox.CheckedChanged, AddressOf OnDebugLoggingChecked
+				AddHandler Me.AutoPreviewCheckBox.CheckedChanged, AddressOf OnConnectingLinesChecked
+				AddHandler Me.PrintBackgroundCheckBox.CheckedChanged, AddressOf OnPrintBackgroundChecked
+				AddHandler Me.IncludeHeadersCheckBox.CheckedChanged, AddressOf OnLineNumberingEnabledChanged
+				AddHandler Me.BoldCheckBox.CheckedChanged, AddressOf OnBoldStyleChanged
+				AddHandler Me.UnderlineCheckBox.CheckedChanged, AddressOf OnUnderlineStyleChanged
+				AddHandler Me.StrikeoutCheckBox.CheckedChanged, AddressOf OnStrikeoutStyleChanged
+				AddHandler Me.ItalicCheckBox.CheckedChanged, AddressOf OnItalicStyleChanged
+				AddHandler Me.FitWidthCheckBox.CheckedChanged, AddressOf OnHeaderTextEnabledChanged
+				AddHandler Me.DuplexCheckBox.CheckedChanged, AddressOf OnFooterTextEnabledChanged
 				AddHandler Me.BackColorPicker.ColorChanged, AddressOf ApplyColorChanged
 				AddHandler Me.HeaderColorPicker.ColorChanged, AddressOf RefreshColorPreview
 				AddHandler Me.ElementColorPicker.ColorChanged, AddressOf ApplyElementColors
@@ -165,7 +163,7 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.BrowseButton.Click, AddressOf ConfirmSettings
 				AddHandler Me.ResetButton.Click, AddressOf BrowseDataFile
 				AddHandler Me.PrintButton.Click, AddressOf BrowseFolder
-				AddHandler Me.Resize, AddressOf OnRefreshClick
+				AddHandler Me.Resize, AddressOf OnFormResize
 				AddHandler Me.Shown, AddressOf Me.OnFormLoad
 				AddHandler Me.ElementList.SelectedIndexChanged, AddressOf ElementList_SelectedIndexChanged
 				AddHandler Me.FontItemList.SelectedIndexChanged, AddressOf FontItemList_SelectedIndexChanged
@@ -184,16 +182,16 @@ Partial Friend Class PrintSettingsForm
 				AddHandler Me.AlignmentToolBar.ButtonClick, AddressOf OnAlignmentButtonClick
 				AddHandler Me.NavigationTree.AfterExpand, AddressOf SelectFirstLeaf
 				AddHandler Me.NavigationTree.AfterSelect, AddressOf OnNodeSelected
-				AddHandler Me.ScaleNumeric.ValueChanged, AddressOf OnZoomChanged
+				AddHandler Me.ScaleNumeric.ValueChanged, AddressOf OnAlphaBlendChanged
 				AddHandler Me.PointSizeNumeric.ValueChanged, AddressOf OnTopMarginChanged
 				AddHandler Me.HeaderInput.Leave, AddressOf OnHeaderChanged
 				AddHandler Me.FooterTextBox.TextChanged, AddressOf OnTitleChanged
 				AddHandler Me.RightMarginInput.ValueChanged, AddressOf OnRightMarginChanged
-				AddHandler Me.LineSpacingInput.ValueChanged, AddressOf OnLineSpacingChanged
+				AddHandler Me.LineSpacingInput.ValueChanged, AddressOf OnLineNumberIntervalChanged
 				AddHandler Me.BottomMarginUpDown.ValueChanged, AddressOf OnLeftMarginChanged
 				AddHandler Me.BottomMarginInput.ValueChanged, AddressOf OnBottomMarginChanged
 				AddHandler Me.DataPathBox.Leave, AddressOf OnFooterChanged
-				AddHandler Me.FilePathTextBox.TextChanged, AddressOf OnWatermarkChanged
+				AddHandler Me.FilePathTextBox.TextChanged, AddressOf OnImageFolderChanged
 
 			End If
 
@@ -307,7 +305,7 @@ Partial Friend Class PrintSettingsForm
 				.SelectedIndex = 0
 			End With
 
-			' Index 2 is the item with id "2". Selecting it runs OnApplyClick.
+			' Index 2 is the item with id "2". Selecting it runs OnColorUsingChanged.
 			With Me.ColorUsingCombo
 				.Items.Clear()
 				FormatCommand.ProcessMessages()
