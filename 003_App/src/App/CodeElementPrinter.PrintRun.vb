@@ -107,7 +107,7 @@ Partial Friend Class CodeElementPrinter
 
             ' Always created, because it is the target for the table of contents. StartOnNewPage
             ' controls its page break.
-            _contentsDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+            _contentsDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.PageSetup.PageBreaks.StartOnNewPage)
             ApplyPrinterSettings(_contentsDocument)
 
             FormatCommand.Logger.AppendLog(StringTable.ReadString(4567))
@@ -679,7 +679,7 @@ Partial Friend Class CodeElementPrinter
                         If Not _renderSource Is Nothing Then
                             Dim objPrintDoc As S1PrintDocument
                             ' SummaryOnNewPage decides whether the summary starts on a fresh page.
-                            objPrintDoc = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.PageBreaks.SummaryOnNewPage)
+                            objPrintDoc = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.PageSetup.PageBreaks.SummaryOnNewPage)
                             ApplyPrinterSettings(objPrintDoc)
 
                             ' OutputMode tells the shared code which part of the document is being
@@ -709,7 +709,7 @@ Partial Friend Class CodeElementPrinter
                         Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                         ' Index 0 puts the cover ahead of every body document already added.
                         ' l_coverAdded records this so the TOC can be placed after it.
-                        _multiDocument.AddDocument(_coverDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                        _multiDocument.AddDocument(_coverDocument, 0, FormatCommand.Options.PageSetup.PageBreaks.StartOnNewPage)
                         Logger.CurrentStatus = ""
                         l_coverAdded = True
                     End If
@@ -747,9 +747,9 @@ Partial Friend Class CodeElementPrinter
                                 ' and at index 0 otherwise. This keeps the order cover, contents,
                                 ' body.
                                 If l_coverAdded Then
-                                    _multiDocument.AddDocument(_contentsDocument, 1, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                    _multiDocument.AddDocument(_contentsDocument, 1, FormatCommand.Options.PageSetup.PageBreaks.StartOnNewPage)
                                 Else
-                                    _multiDocument.AddDocument(_contentsDocument, 0, FormatCommand.Options.Watermark.PageBreaks.StartOnNewPage)
+                                    _multiDocument.AddDocument(_contentsDocument, 0, FormatCommand.Options.PageSetup.PageBreaks.StartOnNewPage)
                                 End If
 
                             End If
@@ -776,8 +776,8 @@ Partial Friend Class CodeElementPrinter
                     .ExportFileName = StringTable.ReadString(8289)
                     ' The preview copies orientation, paper size, printer and zoom from the saved
                     ' preferences, so printing from the preview uses the same page setup.
-                    .Landscape = FormatCommand.Options.Watermark.Orientation = FormatCommand.MeasureUnit.Landscape
-                    .PaperKInd = FormatCommand.Options.Watermark.PaperSize
+                    .Landscape = FormatCommand.Options.PageSetup.Orientation = FormatCommand.MeasureUnit.Landscape
+                    .PaperKInd = FormatCommand.Options.PageSetup.PaperSize
                     .PrinterName = FormatCommand.Options.Borders.Caption
                     .ZoomMode = FormatCommand.Options.Preview.ZoomMode
                     .ZoomFactor = FormatCommand.Options.Preview.Scale

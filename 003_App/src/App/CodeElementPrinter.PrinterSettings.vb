@@ -45,7 +45,7 @@ Partial Friend Class CodeElementPrinter
                 For Each P In _paperSizes
                     ' The match is on RawKind, and the first match wins. If nothing matches,
                     ' PaperKind keeps its previous value and only a message is logged.
-                    If P.RawKind = FormatCommand.Options.Watermark.PaperSize Then
+                    If P.RawKind = FormatCommand.Options.PageSetup.PaperSize Then
                         PaperFound = True
                         If P.Kind = System.Drawing.Printing.PaperKind.Custom Then
 
@@ -60,7 +60,7 @@ Partial Friend Class CodeElementPrinter
                         Else
                             Try
                                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1714), P.PaperName), True)
-                                .PaperKind = FormatCommand.Options.Watermark.PaperSize
+                                .PaperKind = FormatCommand.Options.PageSetup.PaperSize
                                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1753), .PaperKind.ToString), True)
                             Catch ex As Exception
 
@@ -78,21 +78,21 @@ Partial Friend Class CodeElementPrinter
                 Next
 
                 If Not PaperFound Then
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.Watermark.PaperSize, .Printer), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(1937), FormatCommand.Options.PageSetup.PaperSize, .Printer), True)
                 End If
 
                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2036), .PaperKind.ToString, _
                                         .PageLayout.PageSettings.Height, .PageLayout.PageSettings.Width), True)
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2135) & CInt(FormatCommand.Options.Watermark.Orientation), True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2135) & CInt(FormatCommand.Options.PageSetup.Orientation), True)
 
                 ' Any orientation other than Landscape gives portrait.
-                .Landscape = (FormatCommand.Options.Watermark.Orientation = FormatCommand.MeasureUnit.Landscape)
+                .Landscape = (FormatCommand.Options.PageSetup.Orientation = FormatCommand.MeasureUnit.Landscape)
                 FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2164), .Landscape), True)
 
-                MarginUnit = FormatCommand.Options.Watermark.PageMargins.Unit
+                MarginUnit = FormatCommand.Options.PageSetup.PageMargins.Unit
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2189) & FormatCommand.Options.Watermark.PageMargins.Top & MarginUnit, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2189) & FormatCommand.Options.PageSetup.PageMargins.Top & MarginUnit, True)
 
                 Try
 
@@ -100,55 +100,55 @@ Partial Friend Class CodeElementPrinter
                     ' including an empty one, is read as centimetres. Option Compare Text makes
                     ' the match case-insensitive.
                     If MarginUnit = StringTable.ReadString(2214) Then
-                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginTop = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Top), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.Watermark.PageMargins.Top & MarginUnit, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2219), FormatCommand.Options.PageSetup.PageMargins.Top & MarginUnit, ex.ToString), True)
                     document.MarginTop = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2314) & FormatCommand.Options.Watermark.PageMargins.Bottom & MarginUnit, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2314) & FormatCommand.Options.PageSetup.PageMargins.Bottom & MarginUnit, True)
 
                 Try
 
                     If MarginUnit = StringTable.ReadString(2214) Then
-                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginBottom = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Bottom), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.Watermark.PageMargins.Bottom & MarginUnit, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2345), FormatCommand.Options.PageSetup.PageMargins.Bottom & MarginUnit, ex.ToString), True)
                     document.MarginBottom = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2446) & FormatCommand.Options.Watermark.PageMargins.Left & MarginUnit, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2446) & FormatCommand.Options.PageSetup.PageMargins.Left & MarginUnit, True)
                 Try
 
                     If MarginUnit = StringTable.ReadString(2214) Then
 
-                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginLeft = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Left), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As System.Exception
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.Watermark.PageMargins.Left & MarginUnit, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2473), FormatCommand.Options.PageSetup.PageMargins.Left & MarginUnit, ex.ToString), True)
                     document.MarginLeft = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
                 End Try
 
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(2570) & FormatCommand.Options.Watermark.PageMargins.Right & MarginUnit, True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(2570) & FormatCommand.Options.PageSetup.PageMargins.Right & MarginUnit, True)
 
                 Try
 
                     If MarginUnit = StringTable.ReadString(2214) Then
-                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Inch)
+                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Inch)
                     Else
-                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.Watermark.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Cm)
+                        document.MarginRight = New C1.C1Preview.Unit(Convert.ToDouble(FormatCommand.Options.PageSetup.PageMargins.Right), C1.C1Preview.UnitTypeEnum.Cm)
                     End If
                 Catch ex As Exception
                     document.MarginRight = New C1.C1Preview.Unit(0, C1.C1Preview.UnitTypeEnum.Point)
-                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.Watermark.PageMargins.Right & MarginUnit, ex.ToString), True)
+                    FormatCommand.Logger.LogMessage(String.Format(StringTable.ReadString(2599), FormatCommand.Options.PageSetup.PageMargins.Right & MarginUnit, ex.ToString), True)
                 End Try
 
                 ' This must run before Reserved is set, because the next line reads

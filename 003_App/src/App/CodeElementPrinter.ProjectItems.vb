@@ -286,7 +286,7 @@ Partial Friend Class CodeElementPrinter
                                             ' InvalidCastException, which the outer handler logs.
                                             ' UserData carries the file path with the document.
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             ' The reference is dropped once the document is added,
                                             ' so the next item must build a new one.
                                             _printDocument = Nothing
@@ -316,7 +316,7 @@ Partial Friend Class CodeElementPrinter
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
@@ -374,7 +374,7 @@ Partial Friend Class CodeElementPrinter
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
                                             Me.WriteLog(StringTable.ReadString(10067))
@@ -399,7 +399,7 @@ Partial Friend Class CodeElementPrinter
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                             DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
-                                            AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
+                                            AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Me.WriteLog(StringTable.ReadString(10067))
                                             Logger.CurrentStatus = ""
@@ -528,7 +528,7 @@ Partial Friend Class CodeElementPrinter
                                                                 AddReservedNotice(_printDocument)
                                                                 DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                                                AddDocument(_printDocument, FormatCommand.Options.Watermark.Sheet.StartOnNewPage)
+                                                                AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                                                 _printDocument = Nothing
                                                                 Logger.CurrentStatus = ""
                                                                 Logger.HideProgressBars(FormatCommand.BorderSide.Lines)
@@ -544,7 +544,7 @@ Partial Friend Class CodeElementPrinter
                                                                         ' created with False. It goes straight to
                                                                         ' _multiDocument with False rather than through
                                                                         ' AddDocument.
-                                                                        objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Sheet.Landscape)
+                                                                        objSummaryDocument = New BelveNex.PrintPreview.S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.PageSetup.Sheet.Landscape)
                                                                         AddProjectItemAnchor(objSummaryDocument, prjItem)
                                                                         ApplyPrinterSettings(objSummaryDocument)
                                                                         Dim intIndex As Integer = objSummaryDocument.Body.Children.Add(_indexBuilder.CreateRenderArea(objSummaryDocument, _renderSource.getStyle(BelveNex.PrintPreview.enFonts.Summary)))

@@ -115,7 +115,7 @@ Partial Friend Class CodeElementPrinter
 				Call AddWatermark(_printDocument)
 				Call AddReservedNotice(_printDocument)
 
-				_multiDocument.AddDocument(_printDocument, FormatCommand.Options.Watermark.Document.PageSize)
+				_multiDocument.AddDocument(_printDocument, FormatCommand.Options.PageSetup.Document.PageSize)
 
 			End If
 

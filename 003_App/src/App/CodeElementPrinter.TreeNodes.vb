@@ -53,7 +53,7 @@ Partial Friend Class CodeElementPrinter
 
                         If FormatCommand.Options.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Solution Then
 
-                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
+                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.PageSetup.Grouping.GroupDocuments)
 
                             Me.AddSolutionAnchor(print_doc, FormatCommand.Dte.Solution)
 
@@ -94,7 +94,7 @@ Partial Friend Class CodeElementPrinter
                         If FormatCommand.Options.CollapseSettings.RootMarker = FormatCommand.ContentAlignment2.Project Then
 
                             ' Print the project to the print document
-                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
+                            Dim print_doc As S1PrintDocument = New S1PrintDocument(FormatCommand.Options.Fonts, FormatCommand.Options.PageSetup.Grouping.GroupDocuments)
 
                             AddProjectAnchor(print_doc, FormatCommand.CurrentProject)
 
@@ -234,7 +234,7 @@ Partial Friend Class CodeElementPrinter
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
 
-                            _multiDocument.AddDocument(_printDocument, FormatCommand.Options.Watermark.Grouping.GroupDocuments)
+                            _multiDocument.AddDocument(_printDocument, FormatCommand.Options.PageSetup.Grouping.GroupDocuments)
 
                         End If
                     End If

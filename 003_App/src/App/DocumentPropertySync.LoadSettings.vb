@@ -349,28 +349,28 @@ Partial Friend Class DocumentPropertySync
                 ' value is stored, it is used as read.
                 If strPaperSize = "" Then
                     If objCulture.EnglishName = StringTable.ReadString(32155) Then
-                        .Watermark.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A3, -1, -1), PaperKind)
+                        .PageSetup.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A3, -1, -1), PaperKind)
                     Else
-                        .Watermark.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
+                        .PageSetup.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
                     End If
                 Else
-                    .Watermark.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
+                    .PageSetup.PaperSize = CType(ReadAttributeValue(strSection, StringTable.ReadString(32136), PaperKind.A4, -1, -1), PaperKind)
                 End If
 
                 intUnit = CInt(ReadAttributeValue(strSection, StringTable.ReadString(32166), FormatCommand.MeasureUnit.Inch, 0, 1))
                 ' Only 0 selects inches; every other value selects millimetres.
                 If intUnit = 0 Then
-                    .Watermark.Unit = FormatCommand.MeasureUnit.Inch
+                    .PageSetup.Unit = FormatCommand.MeasureUnit.Inch
                 Else
-                    .Watermark.Unit = FormatCommand.MeasureUnit.Millimeter
+                    .PageSetup.Unit = FormatCommand.MeasureUnit.Millimeter
                 End If
 
                 strSection = StringTable.ReadString(32189)
-                .Watermark.Flags.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32258), False, -1, -1))
-                .Watermark.Flags.Inverted = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32289), False, -1, -1))
+                .PageSetup.Flags.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32258), False, -1, -1))
+                .PageSetup.Flags.Inverted = CBool(ReadAttributeValue(strSection, StringTable.ReadString(32289), False, -1, -1))
                 ' Odd and even pages are not stored separately and always follow the enabled flag.
-                .Watermark.Flags.OddPages = .Watermark.Flags.Enabled
-                .Watermark.Flags.EvenPages = .Watermark.Flags.Enabled
+                .PageSetup.Flags.OddPages = .PageSetup.Flags.Enabled
+                .PageSetup.Flags.EvenPages = .PageSetup.Flags.Enabled
             End With
 
             '-----------------------------------
@@ -381,19 +381,19 @@ Partial Friend Class DocumentPropertySync
                 ' The defaults are chosen from the unit already held in memory, because Unit is
                 ' read from the file only on the next lines. With the table unit, the default is 1
                 ' and the minimum 5; otherwise the default is 0.5 and the minimum 3.
-                If .Watermark.PageMargins.Unit = StringTable.ReadString(32393) Then
+                If .PageSetup.PageMargins.Unit = StringTable.ReadString(32393) Then
                     decDefault = 1D
                     decMinimum = 5D
                 Else
                     decDefault = 0.5D
                     decMinimum = 3D
                 End If
-                .Watermark.PageMargins.Unit = CStr(ReadAttributeValue(strSection, StringTable.ReadString(32398), StringTable.ReadString(2214), -1, -1))
+                .PageSetup.PageMargins.Unit = CStr(ReadAttributeValue(strSection, StringTable.ReadString(32398), StringTable.ReadString(2214), -1, -1))
                 ' The minimum is passed as a whole number, so CLng of 5D or 3D gives 5 or 3.
-                .Watermark.PageMargins.Top = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32429), decDefault, CLng(decMinimum), -1))
-                .Watermark.PageMargins.Left = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32442), decDefault, CLng(decMinimum), -1))
-                .Watermark.PageMargins.Bottom = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32451), decDefault, CLng(decMinimum), -1))
-                .Watermark.PageMargins.Right = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32458), decDefault, CLng(decMinimum), -1))
+                .PageSetup.PageMargins.Top = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32429), decDefault, CLng(decMinimum), -1))
+                .PageSetup.PageMargins.Left = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32442), decDefault, CLng(decMinimum), -1))
+                .PageSetup.PageMargins.Bottom = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32451), decDefault, CLng(decMinimum), -1))
+                .PageSetup.PageMargins.Right = CDec(ReadAttributeValue(strSection, StringTable.ReadString(32458), decDefault, CLng(decMinimum), -1))
             End With
 
             '-----------------------------------

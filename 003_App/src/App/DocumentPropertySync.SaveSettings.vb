@@ -171,22 +171,22 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32099)
-                    WriteAttribute(sSection, StringTable.ReadString(32166), .Watermark.Unit)
-                    WriteAttribute(sSection, StringTable.ReadString(32136), .Watermark.PaperSize)
+                    WriteAttribute(sSection, StringTable.ReadString(32166), .PageSetup.Unit)
+                    WriteAttribute(sSection, StringTable.ReadString(32136), .PageSetup.PaperSize)
                     sSection = StringTable.ReadString(32189)
-                    WriteAttribute(sSection, StringTable.ReadString(32258), .Watermark.Flags.Enabled)
-                    WriteAttribute(sSection, StringTable.ReadString(36015), .Watermark.Flags.FoldLeft)
-                    WriteAttribute(sSection, StringTable.ReadString(32289), .Watermark.Flags.Inverted)
-                    WriteAttribute(sSection, StringTable.ReadString(36050), .Watermark.Flags.Stapled)
+                    WriteAttribute(sSection, StringTable.ReadString(32258), .PageSetup.Flags.Enabled)
+                    WriteAttribute(sSection, StringTable.ReadString(36015), .PageSetup.Flags.FoldLeft)
+                    WriteAttribute(sSection, StringTable.ReadString(32289), .PageSetup.Flags.Inverted)
+                    WriteAttribute(sSection, StringTable.ReadString(36050), .PageSetup.Flags.Stapled)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32340)
-                    WriteAttribute(sSection, StringTable.ReadString(32398), .Watermark.PageMargins.Unit)
-                    WriteAttribute(sSection, StringTable.ReadString(32429), .Watermark.PageMargins.Top)
-                    WriteAttribute(sSection, StringTable.ReadString(32442), .Watermark.PageMargins.Left)
-                    WriteAttribute(sSection, StringTable.ReadString(32458), .Watermark.PageMargins.Right)
-                    WriteAttribute(sSection, StringTable.ReadString(32451), .Watermark.PageMargins.Bottom)
+                    WriteAttribute(sSection, StringTable.ReadString(32398), .PageSetup.PageMargins.Unit)
+                    WriteAttribute(sSection, StringTable.ReadString(32429), .PageSetup.PageMargins.Top)
+                    WriteAttribute(sSection, StringTable.ReadString(32442), .PageSetup.PageMargins.Left)
+                    WriteAttribute(sSection, StringTable.ReadString(32458), .PageSetup.PageMargins.Right)
+                    WriteAttribute(sSection, StringTable.ReadString(32451), .PageSetup.PageMargins.Bottom)
                 End With
 
                 With FormatCommand.Options

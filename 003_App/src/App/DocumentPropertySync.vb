@@ -46,7 +46,7 @@ Partial Friend Class DocumentPropertySync
     Friend Alignment As FormatCommand.ColumnFormat
     Friend Orientation As FormatCommand.CellStyle
     Friend Scaling As FormatCommand.LayoutOptions
-    Friend Watermark As FormatCommand.PrintSettings
+    Friend PageSetup As FormatCommand.PrintSettings
     Friend Preview As FormatCommand.PreviewSettings
     Friend Borders As FormatCommand.FieldLabel
     Friend Shading As FormatCommand.NameSet

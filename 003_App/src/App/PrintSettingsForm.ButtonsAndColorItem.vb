@@ -13,14 +13,14 @@ Namespace App
         ''' </summary>
         Private Sub ClampMargins()
 
-            If FormatCommand.Options.Watermark.PageMargins.Left < BottomMarginInput.Minimum Or FormatCommand.Options.Watermark.PageMargins.Left > BottomMarginInput.Maximum Then _
-                FormatCommand.Options.Watermark.PageMargins.Left = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
-            If FormatCommand.Options.Watermark.PageMargins.Top < PointSizeNumeric.Minimum Or FormatCommand.Options.Watermark.PageMargins.Top > PointSizeNumeric.Maximum Then _
-                FormatCommand.Options.Watermark.PageMargins.Top = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
-            If FormatCommand.Options.Watermark.PageMargins.Right < RightMarginInput.Minimum Or FormatCommand.Options.Watermark.PageMargins.Right > RightMarginInput.Maximum Then _
-                FormatCommand.Options.Watermark.PageMargins.Right = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
-            If FormatCommand.Options.Watermark.PageMargins.Bottom < BottomMarginUpDown.Minimum Or FormatCommand.Options.Watermark.PageMargins.Bottom > BottomMarginUpDown.Maximum Then _
-                FormatCommand.Options.Watermark.PageMargins.Bottom = CDec(IIf(FormatCommand.Options.Watermark.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.PageSetup.PageMargins.Left < BottomMarginInput.Minimum Or FormatCommand.Options.PageSetup.PageMargins.Left > BottomMarginInput.Maximum Then _
+                FormatCommand.Options.PageSetup.PageMargins.Left = CDec(IIf(FormatCommand.Options.PageSetup.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.PageSetup.PageMargins.Top < PointSizeNumeric.Minimum Or FormatCommand.Options.PageSetup.PageMargins.Top > PointSizeNumeric.Maximum Then _
+                FormatCommand.Options.PageSetup.PageMargins.Top = CDec(IIf(FormatCommand.Options.PageSetup.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.PageSetup.PageMargins.Right < RightMarginInput.Minimum Or FormatCommand.Options.PageSetup.PageMargins.Right > RightMarginInput.Maximum Then _
+                FormatCommand.Options.PageSetup.PageMargins.Right = CDec(IIf(FormatCommand.Options.PageSetup.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
+            If FormatCommand.Options.PageSetup.PageMargins.Bottom < BottomMarginUpDown.Minimum Or FormatCommand.Options.PageSetup.PageMargins.Bottom > BottomMarginUpDown.Maximum Then _
+                FormatCommand.Options.PageSetup.PageMargins.Bottom = CDec(IIf(FormatCommand.Options.PageSetup.PageMargins.Unit = StringTable.ReadString(32393), 2, 0.5))
         End Sub
 
         'Cancel

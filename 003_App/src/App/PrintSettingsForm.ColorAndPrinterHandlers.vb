@@ -132,7 +132,7 @@ Partial Friend Class PrintSettingsForm
         ' The item's Value holds the paper's RawKind as text, set in LoadPrintSettings. For
         ' example, "9" becomes PaperKind.A4.
         item = CType(FontComboBox.SelectedItem, ColorItem)
-        FormatCommand.Options.Watermark.PaperSize = CType(CInt(item.Value), System.Drawing.Printing.PaperKind)
+        FormatCommand.Options.PageSetup.PaperSize = CType(CInt(item.Value), System.Drawing.Printing.PaperKind)
         PrintReport(False, Defaults.MarkupKind.Normal)
     End Sub
 

@@ -133,7 +133,7 @@ Partial Friend Class PrintSettingsForm
         If FormatCommand.IsAddInLoaded2 = False Then
             Dim itm As ColorItem
             itm = CType(ColorNameCombo.SelectedItem, ColorItem)
-            FormatCommand.Options.Watermark.PageMargins.Unit = itm.Value
+            FormatCommand.Options.PageSetup.PageMargins.Unit = itm.Value
             UpdateMargins()
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If

@@ -211,7 +211,7 @@ Partial Friend Class PrintSettingsForm
             ' switch.
             If sender Is FitToWidthRadioButton Then
                 If FitToWidthRadioButton.Checked Then
-                    FormatCommand.Options.Watermark.SizeMode = FormatCommand.MeasureUnit.FitToWidth
+                    FormatCommand.Options.PageSetup.SizeMode = FormatCommand.MeasureUnit.FitToWidth
                     ' The two picture boxes are always shown one at a time, matching the size
                     ' mode.
                     PreviewPictureBox.Visible = False
@@ -220,7 +220,7 @@ Partial Friend Class PrintSettingsForm
                 End If
             ElseIf sender Is ActualSizeRadioButton Then
                 If ActualSizeRadioButton.Checked Then
-                    FormatCommand.Options.Watermark.SizeMode = FormatCommand.MeasureUnit.ActualSize
+                    FormatCommand.Options.PageSetup.SizeMode = FormatCommand.MeasureUnit.ActualSize
                     PreviewPictureBox.Visible = True
                     LogoPictureBox.Visible = False
                     PrintReport(False, Defaults.MarkupKind.None)
@@ -239,7 +239,7 @@ Partial Friend Class PrintSettingsForm
             ' Each Maximum is changed before its value is converted. NumericUpDown clamps Value to
             ' a new Maximum, so when the limit drops to 5, a 12.7 is first clamped to 5 and then
             ' becomes 5 * 0.394 = 1.97.
-            Select Case FormatCommand.Options.Watermark.PageMargins.Unit
+            Select Case FormatCommand.Options.PageSetup.PageMargins.Unit
                 Case StringTable.ReadString(2214)
                     BottomMarginInput.Maximum = 5
                     PointSizeNumeric.Maximum = 5
@@ -302,10 +302,10 @@ Partial Friend Class PrintSettingsForm
             ' This runs even when Units matches neither case. The unconverted control values are
             ' then written back. PointSizeNumeric feeds Top and BottomMarginUpDown feeds Left.
             With FormatCommand.Options
-                .Watermark.PageMargins.Bottom = BottomMarginInput.Value
-                .Watermark.PageMargins.Top = PointSizeNumeric.Value
-                .Watermark.PageMargins.Right = RightMarginInput.Value
-                .Watermark.PageMargins.Left = BottomMarginUpDown.Value
+                .PageSetup.PageMargins.Bottom = BottomMarginInput.Value
+                .PageSetup.PageMargins.Top = PointSizeNumeric.Value
+                .PageSetup.PageMargins.Right = RightMarginInput.Value
+                .PageSetup.PageMargins.Left = BottomMarginUpDown.Value
             End With
         Catch ex As Exception
             FormatCommand.LogError(ex, source)

@@ -52,36 +52,36 @@ Partial Class PrintSettingsForm
             LoadPrintSettings()
             ' Surrounding spaces are trimmed from the stored theme name before it is matched.
             SelectThemeItem(Trim(FormatCommand.Options.Theme.Name))
-            SelectPaperSize(FormatCommand.Options.Watermark.PaperSize)
-            SelectColorName(FormatCommand.Options.Watermark.PageMargins.Unit)
+            SelectPaperSize(FormatCommand.Options.PageSetup.PaperSize)
+            SelectColorName(FormatCommand.Options.PageSetup.PageMargins.Unit)
 
             ' NumericUpDown throws when Value is set outside Minimum..Maximum, so each margin is
             ' checked against its own control first. An out-of-range margin is overwritten in
             ' Options with that control's Minimum. For example, with a range of 0 to 10, a stored
             ' 15 becomes 0.
-            If FormatCommand.Options.Watermark.PageMargins.Top >= BottomMarginInput.Minimum And FormatCommand.Options.Watermark.PageMargins.Top <= BottomMarginInput.Maximum Then
-                BottomMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Top
+            If FormatCommand.Options.PageSetup.PageMargins.Top >= BottomMarginInput.Minimum And FormatCommand.Options.PageSetup.PageMargins.Top <= BottomMarginInput.Maximum Then
+                BottomMarginInput.Value = FormatCommand.Options.PageSetup.PageMargins.Top
             Else
-                FormatCommand.Options.Watermark.PageMargins.Top = BottomMarginInput.Minimum
-                BottomMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Top
+                FormatCommand.Options.PageSetup.PageMargins.Top = BottomMarginInput.Minimum
+                BottomMarginInput.Value = FormatCommand.Options.PageSetup.PageMargins.Top
             End If
-            If FormatCommand.Options.Watermark.PageMargins.Bottom >= PointSizeNumeric.Minimum And FormatCommand.Options.Watermark.PageMargins.Bottom <= PointSizeNumeric.Maximum Then
-                PointSizeNumeric.Value = FormatCommand.Options.Watermark.PageMargins.Bottom
+            If FormatCommand.Options.PageSetup.PageMargins.Bottom >= PointSizeNumeric.Minimum And FormatCommand.Options.PageSetup.PageMargins.Bottom <= PointSizeNumeric.Maximum Then
+                PointSizeNumeric.Value = FormatCommand.Options.PageSetup.PageMargins.Bottom
             Else
-                FormatCommand.Options.Watermark.PageMargins.Bottom = PointSizeNumeric.Minimum
-                PointSizeNumeric.Value = FormatCommand.Options.Watermark.PageMargins.Bottom
+                FormatCommand.Options.PageSetup.PageMargins.Bottom = PointSizeNumeric.Minimum
+                PointSizeNumeric.Value = FormatCommand.Options.PageSetup.PageMargins.Bottom
             End If
-            If FormatCommand.Options.Watermark.PageMargins.Left >= RightMarginInput.Minimum And FormatCommand.Options.Watermark.PageMargins.Left <= RightMarginInput.Maximum Then
-                RightMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Left
+            If FormatCommand.Options.PageSetup.PageMargins.Left >= RightMarginInput.Minimum And FormatCommand.Options.PageSetup.PageMargins.Left <= RightMarginInput.Maximum Then
+                RightMarginInput.Value = FormatCommand.Options.PageSetup.PageMargins.Left
             Else
-                FormatCommand.Options.Watermark.PageMargins.Left = RightMarginInput.Minimum
-                RightMarginInput.Value = FormatCommand.Options.Watermark.PageMargins.Left
+                FormatCommand.Options.PageSetup.PageMargins.Left = RightMarginInput.Minimum
+                RightMarginInput.Value = FormatCommand.Options.PageSetup.PageMargins.Left
             End If
-            If FormatCommand.Options.Watermark.PageMargins.Right >= BottomMarginUpDown.Minimum And FormatCommand.Options.Watermark.PageMargins.Right <= BottomMarginUpDown.Maximum Then
-                BottomMarginUpDown.Value = FormatCommand.Options.Watermark.PageMargins.Right
+            If FormatCommand.Options.PageSetup.PageMargins.Right >= BottomMarginUpDown.Minimum And FormatCommand.Options.PageSetup.PageMargins.Right <= BottomMarginUpDown.Maximum Then
+                BottomMarginUpDown.Value = FormatCommand.Options.PageSetup.PageMargins.Right
             Else
-                FormatCommand.Options.Watermark.PageMargins.Right = BottomMarginUpDown.Minimum
-                BottomMarginUpDown.Value = FormatCommand.Options.Watermark.PageMargins.Right
+                FormatCommand.Options.PageSetup.PageMargins.Right = BottomMarginUpDown.Minimum
+                BottomMarginUpDown.Value = FormatCommand.Options.PageSetup.PageMargins.Right
             End If
 
             ' Each nudge changes Value, so NumericUpDown raises ValueChanged for every margin even
@@ -91,14 +91,14 @@ Partial Class PrintSettingsForm
             RightMarginInput.Value += 0.1D : RightMarginInput.Value -= 0.1D
             BottomMarginUpDown.Value += 0.1D : BottomMarginUpDown.Value -= 0.1D
             ' Each line logs the control's value next to the stored margin it was loaded from.
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51147), BottomMarginInput.Value, FormatCommand.Options.Watermark.PageMargins.Top))
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51250), PointSizeNumeric.Value, FormatCommand.Options.Watermark.PageMargins.Bottom))
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51353), RightMarginInput.Value, FormatCommand.Options.Watermark.PageMargins.Left))
-            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51456), BottomMarginUpDown.Value, FormatCommand.Options.Watermark.PageMargins.Right))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51147), BottomMarginInput.Value, FormatCommand.Options.PageSetup.PageMargins.Top))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51250), PointSizeNumeric.Value, FormatCommand.Options.PageSetup.PageMargins.Bottom))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51353), RightMarginInput.Value, FormatCommand.Options.PageSetup.PageMargins.Left))
+            FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51456), BottomMarginUpDown.Value, FormatCommand.Options.PageSetup.PageMargins.Right))
 
             FormatCommand.ProcessMessages()
             ' Only 1 selects actual size. Zero and any other value select fit to width.
-            Select Case FormatCommand.Options.Watermark.SizeMode
+            Select Case FormatCommand.Options.PageSetup.SizeMode
                 Case 0 : FitToWidthRadioButton.Checked = True
                 Case 1 : ActualSizeRadioButton.Checked = True
                 Case Else : FitToWidthRadioButton.Checked = True

@@ -185,8 +185,8 @@ Partial Class PrintSettingsForm
             Dim v As Decimal = PointSizeNumeric.Value
             ' The margin is written and the preview rebuilt only when the value differs. The same
             ' pattern applies to the other margins.
-            If Not FormatCommand.Options.Watermark.PageMargins.Top = v Then
-                FormatCommand.Options.Watermark.PageMargins.Top = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Top = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Top = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -236,8 +236,8 @@ Partial Class PrintSettingsForm
 
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = RightMarginInput.Value
-            If Not FormatCommand.Options.Watermark.PageMargins.Right = v Then
-                FormatCommand.Options.Watermark.PageMargins.Right = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Right = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Right = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -269,8 +269,8 @@ Partial Class PrintSettingsForm
 
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = BottomMarginUpDown.Value
-            If Not FormatCommand.Options.Watermark.PageMargins.Left = v Then
-                FormatCommand.Options.Watermark.PageMargins.Left = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Left = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Left = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -286,8 +286,8 @@ Partial Class PrintSettingsForm
 
         If Not FormatCommand.IsAddInLoaded2 Then
             Dim v As Decimal = BottomMarginInput.Value
-            If Not FormatCommand.Options.Watermark.PageMargins.Bottom = v Then
-                FormatCommand.Options.Watermark.PageMargins.Bottom = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Bottom = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Bottom = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
