@@ -32,10 +32,10 @@ Partial Friend Class CodeElementPrinter
                 .LineNumberStyle.Parent = columnStyle
                 .LineNumberStyle.AmbientParent = columnStyle
 
-                .DrawConnectingLines = FormatCommand.Options.Margins.Enabled
-                .LabelConnectingLines = FormatCommand.Options.Margins.PrintAll
-                .ConnectingLinesColor = IIf(FormatCommand.Options.Fonts.ColorMode, FormatCommand.Options.Margins.Pen.Color, Color.Black)
-                .ConnectingLinesThickness = FormatCommand.Options.Margins.Pen.Width
+                .DrawConnectingLines = FormatCommand.Options.ConnectingLines.Enabled
+                .LabelConnectingLines = FormatCommand.Options.ConnectingLines.PrintAll
+                .ConnectingLinesColor = IIf(FormatCommand.Options.Fonts.ColorMode, FormatCommand.Options.ConnectingLines.Pen.Color, Color.Black)
+                .ConnectingLinesThickness = FormatCommand.Options.ConnectingLines.Pen.Width
 
                 .CurrentIndentLevel = 0
 

@@ -159,27 +159,27 @@ Partial Friend Class DocumentPropertySync
             End With
 
             '-----------------------------------
-            ' Margins and border
+            ' Connecting lines
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(30104)
-                .Margins.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), True, -1, -1))
-                .Margins.PrintAll = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30164), True, -1, -1))
+                .ConnectingLines.Enabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30151), True, -1, -1))
+                .ConnectingLines.PrintAll = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30164), True, -1, -1))
                 strSection = StringTable.ReadString(30175)
-                .Margins.Pen.Width = CShort(ReadAttributeValue(strSection, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
+                .ConnectingLines.Pen.Width = CShort(ReadAttributeValue(strSection, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
                 strBorderColor = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29784), StringTable.ReadString(30251), -1, -1))
-                ' Border colour follows the same format rules as the page layout colour above.
+                ' The line colour follows the same format rules as the colour above.
                 If FormatCommand.ContainsText(strBorderColor, StringTable.ReadString(29824)) Then
                     arrBorderColor = Split(strBorderColor, StringTable.ReadString(29824))
                     ' Three parts mean red, green and blue. With any other count, part 0 is
                     ' skipped and parts 1 to 3 give an opaque colour.
                     If UBound(arrBorderColor) = 2 Then
-                        .Margins.Pen.Color = Color.FromArgb(CByte(arrBorderColor(0)), CByte(arrBorderColor(1)), CByte(arrBorderColor(2)))
+                        .ConnectingLines.Pen.Color = Color.FromArgb(CByte(arrBorderColor(0)), CByte(arrBorderColor(1)), CByte(arrBorderColor(2)))
                     Else
-                        .Margins.Pen.Color = Color.FromArgb(CByte(arrBorderColor(1)), CByte(arrBorderColor(2)), CByte(arrBorderColor(3)))
+                        .ConnectingLines.Pen.Color = Color.FromArgb(CByte(arrBorderColor(1)), CByte(arrBorderColor(2)), CByte(arrBorderColor(3)))
                     End If
                 Else
-                    .Margins.Pen.Color = Color.FromName(strBorderColor)
+                    .ConnectingLines.Pen.Color = Color.FromName(strBorderColor)
                 End If
             End With
 

@@ -83,13 +83,13 @@ Partial Friend Class DocumentPropertySync
                     sSection = StringTable.ReadString(30104)
                     ' The Enabled attribute name is shared by several sections, so sSection must
                     ' be set before each group or the flags overwrite each other.
-                    WriteAttribute(sSection, StringTable.ReadString(30151), .Margins.Enabled)
+                    WriteAttribute(sSection, StringTable.ReadString(30151), .ConnectingLines.Enabled)
                     sSection = StringTable.ReadString(30104)
-                    WriteAttribute(sSection, StringTable.ReadString(30164), .Margins.PrintAll)
+                    WriteAttribute(sSection, StringTable.ReadString(30164), .ConnectingLines.PrintAll)
                     sSection = StringTable.ReadString(30175)
-                    WriteAttribute(sSection, StringTable.ReadString(30232), .Margins.Pen.Width)
-                    clrColor = .Margins.Pen.Color
-                    ' The border colour uses the same name-or-channels encoding as the page
+                    WriteAttribute(sSection, StringTable.ReadString(30232), .ConnectingLines.Pen.Width)
+                    clrColor = .ConnectingLines.Pen.Color
+                    ' The line colour uses the same name-or-channels encoding as the page
                     ' background.
                     strCustomColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(clrColor.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
                     If strCustomColor.StartsWith(StringTable.ReadString(35375)) Then

@@ -34,7 +34,7 @@ Partial Friend Class DocumentPropertySync
     Friend ConfigPath As String
     Friend PageLayout As FormatCommand.ColorSetting
     Friend Printer As FormatCommand.ReferenceBinding
-    Friend Margins As FormatCommand.ScopedValue
+    Friend ConnectingLines As FormatCommand.ScopedValue
     Friend Header As FormatCommand.ValueOption
     Friend Entries() As FormatCommand.ElementFormat
     Friend Footer As FormatCommand.ItemOption

@@ -34,7 +34,7 @@ Partial Friend Class PrintSettingsForm
         End If
 
         ' Stores the colour first so that the repaint and preview below both show it.
-        FormatCommand.Options.Margins.Pen.Color = e.color
+        FormatCommand.Options.ConnectingLines.Pen.Color = e.color
         ColorTargetBox.Refresh()
         PrintReport(False, Defaults.MarkupKind.Normal)
     End Sub

@@ -122,7 +122,7 @@ Partial Friend Class PrintSettingsForm
             ' CDbl parses with the current culture. CShort rounds half to even, so "1.5" gives 2
             ' and "2.5" also gives 2. There is no Try here, so a conversion error leaves this
             ' handler.
-            FormatCommand.Options.Margins.Pen.Width = CShort(CDbl(ColorTargetBox.SelectedItem.ToString))
+            FormatCommand.Options.ConnectingLines.Pen.Width = CShort(CDbl(ColorTargetBox.SelectedItem.ToString))
 
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
@@ -244,11 +244,11 @@ Partial Friend Class PrintSettingsForm
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' The line colour and width controls are usable only while connecting lines are on.
-            FormatCommand.Options.Margins.Enabled = AutoPreviewCheckBox.Checked
-            HeaderColorPicker.Enabled = FormatCommand.Options.Margins.Enabled
-            ZoomLabel.Enabled = FormatCommand.Options.Margins.Enabled
-            ColorTargetBox.Enabled = FormatCommand.Options.Margins.Enabled
-            PreviewLabel.Enabled = FormatCommand.Options.Margins.Enabled
+            FormatCommand.Options.ConnectingLines.Enabled = AutoPreviewCheckBox.Checked
+            HeaderColorPicker.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            ZoomLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            ColorTargetBox.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            PreviewLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
     End Sub

@@ -115,11 +115,11 @@ Partial Class PrintSettingsForm
             DuplexCheckBox.Checked = FormatCommand.Options.FooterText.Enabled
             DataPathBox.Text = FormatCommand.Options.FooterText.Title
             HeaderInput.Text = FormatCommand.Options.HeaderText.Title
-            AutoPreviewCheckBox.Checked = FormatCommand.Options.Margins.Enabled
-            HeaderColorPicker.Enabled = FormatCommand.Options.Margins.Enabled
-            ZoomLabel.Enabled = FormatCommand.Options.Margins.Enabled
-            ColorTargetBox.Enabled = FormatCommand.Options.Margins.Enabled
-            PreviewLabel.Enabled = FormatCommand.Options.Margins.Enabled
+            AutoPreviewCheckBox.Checked = FormatCommand.Options.ConnectingLines.Enabled
+            HeaderColorPicker.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            ZoomLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            ColorTargetBox.Enabled = FormatCommand.Options.ConnectingLines.Enabled
+            PreviewLabel.Enabled = FormatCommand.Options.ConnectingLines.Enabled
             ShowFooterCheckBox.Checked = FormatCommand.Options.CollapseSettings.ShowFooter
             PrintBackgroundCheckBox.Checked = FormatCommand.Options.CollapseSettings.PrintBackground
             ShowHeaderCheckBox.Checked = FormatCommand.Options.CollapseSettings.ShowHeader
@@ -168,8 +168,8 @@ Partial Class PrintSettingsForm
             ' The item's Value is converted through CInt before it is cast to SortOrder.
             LoadColorSetting(CType(CInt(item.Value), FormatCommand.SortOrder))
 
-            HeaderColorPicker.Color = FormatCommand.Options.Margins.Pen.Color
-            ColorTargetBox.Text = CStr(FormatCommand.Options.Margins.Pen.Width)
+            HeaderColorPicker.Color = FormatCommand.Options.ConnectingLines.Pen.Color
+            ColorTargetBox.Text = CStr(FormatCommand.Options.ConnectingLines.Pen.Width)
             FormatCommand.ProcessMessages()
             PrintReport(False, Defaults.MarkupKind.Standard)
 
