@@ -21,7 +21,7 @@ Public Class SettingsTests
                 .Entries = New FormatCommand.ElementFormat(15) {}
                 .IsDirty = True
                 .Template = ""
-                .Footer.Label = ".vb" & StringTable.ReadString(3272) & ".cs" & StringTable.ReadString(10511)
+                .SmartFormat.Label = ".vb" & StringTable.ReadString(3272) & ".cs" & StringTable.ReadString(10511)
                 .SaveSettingsFile(StringTable.ReadString(25959), "")
             End With
 

@@ -11,7 +11,7 @@ Public Class SmartFormatTests
         FormatCommand.Dte = dte
         FormatCommand.Messages = New VScodePrint.clsMessages()
         FormatCommand.Options = New DocumentPropertySync()
-        FormatCommand.Options.Footer.Label = ".vb"
+        FormatCommand.Options.SmartFormat.Label = ".vb"
         Return dte
     End Function
 

@@ -148,14 +148,14 @@ Partial Friend Class DocumentPropertySync
             End With
 
             '-----------------------------------
-            ' Footer
+            ' Smart format
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(29966)
-                .Footer.IsLocked = CBool(ReadAttributeValue(strSection, StringTable.ReadString(29995), True, -1, -1))
-                .Footer.Order = CInt(ReadAttributeValue(strSection, StringTable.ReadString(15607), 2, -1, -1))
-                .Footer.IsDefault = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30028), False, -1, -1))
-                .Footer.IsVisible = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30067), True, -1, -1))
+                .SmartFormat.IsLocked = CBool(ReadAttributeValue(strSection, StringTable.ReadString(29995), True, -1, -1))
+                .SmartFormat.Order = CInt(ReadAttributeValue(strSection, StringTable.ReadString(15607), 2, -1, -1))
+                .SmartFormat.IsDefault = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30028), False, -1, -1))
+                .SmartFormat.IsVisible = CBool(ReadAttributeValue(strSection, StringTable.ReadString(30067), True, -1, -1))
             End With
 
             '-----------------------------------
@@ -204,7 +204,7 @@ Partial Friend Class DocumentPropertySync
             With FormatCommand.Options
                 strSection = StringTable.ReadString(30332)
                 strText = CStr(ReadAttributeValue(strSection, StringTable.ReadString(30373), "", -1, -1))
-                ' The same token substitution is applied to the footer label further down.
+                ' The same token substitution is applied to the smart-format list further down.
                 .Template = strText.Replace(StringTable.ReadString(12872), StringTable.ReadString(3822))
             End With
 
@@ -246,10 +246,10 @@ Partial Friend Class DocumentPropertySync
                 .Palette.SubtitleFormat = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31166), StringTable.ReadString(31211), -1, -1)).ToUpper()
             End With
 
-            ' The footer label is read from where SaveSettingsFile writes it; until one is saved,
-            ' the title format stands in.
+            ' The smart-format list is read from where SaveSettingsFile writes it; until one is
+            ' saved, the title format stands in.
             strText = CStr(ReadAttributeValue(StringTable.ReadString(29966), StringTable.ReadString(36089), FormatCommand.Options.Palette.TitleFormat, -1, -1))
-            FormatCommand.Options.Footer.Label = strText.Replace(StringTable.ReadString(12872), StringTable.ReadString(3822))
+            FormatCommand.Options.SmartFormat.Label = strText.Replace(StringTable.ReadString(12872), StringTable.ReadString(3822))
 
             '-----------------------------------
             ' Header row alignment

@@ -198,11 +198,11 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(29966)
-                    WriteAttribute(sSection, StringTable.ReadString(29995), .Footer.IsLocked)
-                    WriteAttribute(sSection, StringTable.ReadString(15607), .Footer.Order)
-                    WriteAttribute(sSection, StringTable.ReadString(30067), .Footer.IsVisible)
-                    WriteAttribute(sSection, StringTable.ReadString(30028), .Footer.IsDefault)
-                    sCleanText = .Footer.Label.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
+                    WriteAttribute(sSection, StringTable.ReadString(29995), .SmartFormat.IsLocked)
+                    WriteAttribute(sSection, StringTable.ReadString(15607), .SmartFormat.Order)
+                    WriteAttribute(sSection, StringTable.ReadString(30067), .SmartFormat.IsVisible)
+                    WriteAttribute(sSection, StringTable.ReadString(30028), .SmartFormat.IsDefault)
+                    sCleanText = .SmartFormat.Label.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
                     WriteAttribute(sSection, StringTable.ReadString(36089), sCleanText)
                 End With
 

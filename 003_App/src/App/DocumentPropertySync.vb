@@ -37,7 +37,7 @@ Partial Friend Class DocumentPropertySync
     Friend ConnectingLines As FormatCommand.ScopedValue
     Friend Header As FormatCommand.ValueOption
     Friend Entries() As FormatCommand.ElementFormat
-    Friend Footer As FormatCommand.ItemOption
+    Friend SmartFormat As FormatCommand.ItemOption
     Friend Template As String
 
     Friend Fonts As New BelveNex.PrintPreview.clsFonts

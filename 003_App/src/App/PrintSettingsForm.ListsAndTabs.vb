@@ -188,7 +188,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub FooterHide_Changed(sender As Object, e As EventArgs)
 
         If Not FormatCommand.IsLoading Then
-            FormatCommand.Options.Footer.IsVisible = False
+            FormatCommand.Options.SmartFormat.IsVisible = False
             PrintReport(False, Defaults.MarkupKind.None)
         End If
 
@@ -197,7 +197,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub FooterShow_Changed(sender As Object, e As EventArgs)
 
         If Not FormatCommand.IsLoading Then
-            FormatCommand.Options.Footer.IsVisible = True
+            FormatCommand.Options.SmartFormat.IsVisible = True
             PrintReport(False, Defaults.MarkupKind.None)
         End If
 

@@ -52,7 +52,7 @@ Namespace App
             fileExtensions.Clear()  'clear this for retrieval
             ' Turning CR into LF lets one split handle both CRLF and LF text. The empty entries
             ' left between CR and LF are dropped by the blank check below.
-            Dim settingText As String = Options.Footer.Label.Replace(Chr(13), Chr(10)) 'replace [vbcrlf =Chr(13) + Chr(10)] with [Chr(10)] getting rid of Chr13 
+            Dim settingText As String = Options.SmartFormat.Label.Replace(Chr(13), Chr(10)) 'replace [vbcrlf =Chr(13) + Chr(10)] with [Chr(10)] getting rid of Chr13 
             Dim entries() As String = settingText.Split(Chr(10))
             Dim entry As String
             For i As Integer = 0 To entries.Length - 1
@@ -212,7 +212,7 @@ Namespace App
                                     If IsCheckedOutInSourceControl(fileName) Then
                                         canFormat = True
                                     Else
-                                        If Options.Footer.IsDefault Then
+                                        If Options.SmartFormat.IsDefault Then
                                             canFormat = True
                                         End If
 
@@ -223,7 +223,7 @@ Namespace App
                                 ' A read-only file is formatted either way. Its read-only
                                 ' attribute is cleared only when IsVisible is set.
                                 If IsReadOnlyFile(fileName) Then
-                                    If Options.Footer.IsVisible Then
+                                    If Options.SmartFormat.IsVisible Then
                                         ClearReadOnly(fileName)
                                         canFormat = True
                                     Else
