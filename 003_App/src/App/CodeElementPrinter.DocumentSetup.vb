@@ -41,12 +41,12 @@ Partial Friend Class CodeElementPrinter
 
                 .ResetLineNumber = True
 
-                If FormatCommand.Options.PageLayout.IsEnabled Then
-                    .AlternativeLineColor = FormatCommand.Options.PageLayout.Color
-                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.PageLayout.Intensity
+                If FormatCommand.Options.AlternateLines.IsEnabled Then
+                    .AlternativeLineColor = FormatCommand.Options.AlternateLines.Color
+                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.AlternateLines.Intensity
                 Else
                     .AlternativeLineColor = Color.White
-                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.PageLayout.Intensity
+                    .AlternativeLineColorAlphaBlend = FormatCommand.Options.AlternateLines.Intensity
                 End If
             End With
 

@@ -108,7 +108,7 @@ Partial Friend Class DocumentPropertySync
             FormatCommand.Options.Diagnostics.HasEnd = ReadAttributeValue(strSection, StringTable.ReadString(29407), 0, -1, -1) > 0
 
             '-----------------------------------
-            ' Page layout colour
+            ' Alternate-line colour
             '-----------------------------------
             strSection = StringTable.ReadString(29727)
             With FormatCommand.Options
@@ -122,17 +122,17 @@ Partial Friend Class DocumentPropertySync
                     ' are used and part 0 is ignored, so the colour is always opaque. For example,
                     ' 255 0 0 and 80 255 0 0 both give pure red.
                     If UBound(arrColor) = 2 Then
-                        .PageLayout.Color = Color.FromArgb(CByte(arrColor(0)), CByte(arrColor(1)), CByte(arrColor(2)))
+                        .AlternateLines.Color = Color.FromArgb(CByte(arrColor(0)), CByte(arrColor(1)), CByte(arrColor(2)))
                     Else
-                        .PageLayout.Color = Color.FromArgb(CByte(arrColor(1)), CByte(arrColor(2)), CByte(arrColor(3)))
+                        .AlternateLines.Color = Color.FromArgb(CByte(arrColor(1)), CByte(arrColor(2)), CByte(arrColor(3)))
                     End If
                 Else
                     ' A name that Color.FromName does not recognise yields a colour whose ARGB
                     ' value is zero, not an exception.
-                    .PageLayout.Color = Color.FromName(strColor)
+                    .AlternateLines.Color = Color.FromName(strColor)
                 End If
-                .PageLayout.Intensity = CDec(ReadAttributeValue(strSection, StringTable.ReadString(29827), 30D, -1, -1))
-                .PageLayout.IsEnabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(29848), True, -1, -1))
+                .AlternateLines.Intensity = CDec(ReadAttributeValue(strSection, StringTable.ReadString(29827), 30D, -1, -1))
+                .AlternateLines.IsEnabled = CBool(ReadAttributeValue(strSection, StringTable.ReadString(29848), True, -1, -1))
             End With
 
             '-----------------------------------

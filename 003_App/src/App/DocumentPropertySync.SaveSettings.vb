@@ -26,19 +26,19 @@ Partial Friend Class DocumentPropertySync
                     ' Color.ToString gives the colour's name inside brackets for named colours and
                     ' a channel list for unnamed ones. Only the text between the two markers is
                     ' kept.
-                    sColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(.PageLayout.Color.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
+                    sColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(.AlternateLines.Color.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
                     ' Unnamed colours are stored as four numbers in A, R, G, B order, joined by
                     ' the same separator. For example, alpha 255, red 10, green 20 and blue 30 are
                     ' written as 255, 10, 20 and 30 in that order, so a reader must split them
                     ' back in that order.
                     If sColor.StartsWith(StringTable.ReadString(35375)) Then
-                        WriteAttribute(sSection, StringTable.ReadString(29784), .PageLayout.Color.A.ToString & StringTable.ReadString(29824) & .PageLayout.Color.R.ToString & StringTable.ReadString(29824) & .PageLayout.Color.G.ToString & StringTable.ReadString(29824) & .PageLayout.Color.B.ToString)
+                        WriteAttribute(sSection, StringTable.ReadString(29784), .AlternateLines.Color.A.ToString & StringTable.ReadString(29824) & .AlternateLines.Color.R.ToString & StringTable.ReadString(29824) & .AlternateLines.Color.G.ToString & StringTable.ReadString(29824) & .AlternateLines.Color.B.ToString)
                     Else
                         ' Named colours are stored by name alone.
                         WriteAttribute(sSection, StringTable.ReadString(29784), sColor)
                     End If
-                    WriteAttribute(sSection, StringTable.ReadString(29827), .PageLayout.Intensity)
-                    WriteAttribute(sSection, StringTable.ReadString(29848), .PageLayout.IsEnabled)
+                    WriteAttribute(sSection, StringTable.ReadString(29827), .AlternateLines.Intensity)
+                    WriteAttribute(sSection, StringTable.ReadString(29848), .AlternateLines.IsEnabled)
                 End With
 
                 sSection = StringTable.ReadString(25551)
@@ -89,8 +89,8 @@ Partial Friend Class DocumentPropertySync
                     sSection = StringTable.ReadString(30175)
                     WriteAttribute(sSection, StringTable.ReadString(30232), .ConnectingLines.Pen.Width)
                     clrColor = .ConnectingLines.Pen.Color
-                    ' The line colour uses the same name-or-channels encoding as the page
-                    ' background.
+                    ' The line colour uses the same name-or-channels encoding as the
+                    ' alternate-line colour.
                     strCustomColor = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(clrColor.ToString, StringTable.ReadString(35360)), StringTable.ReadString(21866))
                     If strCustomColor.StartsWith(StringTable.ReadString(35375)) Then
                         WriteAttribute(sSection, StringTable.ReadString(29784), clrColor.A.ToString & StringTable.ReadString(29824) & clrColor.R.ToString & StringTable.ReadString(29824) & clrColor.G.ToString & StringTable.ReadString(29824) & clrColor.B.ToString)

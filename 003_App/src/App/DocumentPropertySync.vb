@@ -32,7 +32,7 @@ Partial Friend Class DocumentPropertySync
 
     Private Timeout As Integer
     Friend ConfigPath As String
-    Friend PageLayout As FormatCommand.ColorSetting
+    Friend AlternateLines As FormatCommand.ColorSetting
     Friend Printer As FormatCommand.ReferenceBinding
     Friend ConnectingLines As FormatCommand.ScopedValue
     Friend Header As FormatCommand.ValueOption

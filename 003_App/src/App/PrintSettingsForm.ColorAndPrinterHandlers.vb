@@ -19,7 +19,7 @@ Partial Friend Class PrintSettingsForm
             Exit Sub
         End If
         Try
-            FormatCommand.Options.PageLayout.Color = e.color
+            FormatCommand.Options.AlternateLines.Color = e.color
             FormatCommand.IsAddInLoaded2 = True
             PrintReport(False, Defaults.MarkupKind.Normal)
             FormatCommand.IsAddInLoaded2 = False

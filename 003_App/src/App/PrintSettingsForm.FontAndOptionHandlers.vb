@@ -319,15 +319,15 @@ Partial Friend Class PrintSettingsForm
         Dim ErrLoc As String = ""
         If FormatCommand.IsAddInLoaded2 = False Then
             Try
-                FormatCommand.Options.PageLayout.IsEnabled = EnableCheckBox.Checked
+                FormatCommand.Options.AlternateLines.IsEnabled = EnableCheckBox.Checked
                 ' The flag is raised only after Shade is saved, so enabling the dependent controls
                 ' and redrawing cannot re-enter this or other handlers.
                 FormatCommand.IsAddInLoaded2 = True
-                BackColorPicker.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-                ScaleNumeric.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-                CloseButton.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-                UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-                UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+                BackColorPicker.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+                ScaleNumeric.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+                CloseButton.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+                UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+                UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
                 PrintReport(False, Defaults.MarkupKind.Standard)
                 FormatCommand.IsAddInLoaded2 = False
             Catch ex As Exception

@@ -55,8 +55,8 @@ Partial Friend Class PrintSettingsForm
                 BackColorPicker.Color = Color.LightSlateGray
                 ScaleNumeric.Value = 30
 
-                FormatCommand.Options.PageLayout.Color = BackColorPicker.Color
-                FormatCommand.Options.PageLayout.Intensity = ScaleNumeric.Value
+                FormatCommand.Options.AlternateLines.Color = BackColorPicker.Color
+                FormatCommand.Options.AlternateLines.Intensity = ScaleNumeric.Value
 
                 PrintReport(False, Defaults.MarkupKind.Standard)
                 FormatCommand.IsAddInLoaded2 = False

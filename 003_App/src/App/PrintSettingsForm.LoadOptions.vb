@@ -137,15 +137,15 @@ Partial Class PrintSettingsForm
             SelectColorUsing(FormatCommand.Options.Fonts.ColorUsing)
             BorderColorPicker.Enabled = FormatCommand.Options.Fonts.ColorMode
             BackgroundColorPicker.Enabled = FormatCommand.Options.Fonts.ColorMode
-            BackColorPicker.Color = FormatCommand.Options.PageLayout.Color
-            ScaleNumeric.Value = FormatCommand.Options.PageLayout.Intensity
+            BackColorPicker.Color = FormatCommand.Options.AlternateLines.Color
+            ScaleNumeric.Value = FormatCommand.Options.AlternateLines.Intensity
             ScaleNumeric.Refresh()
-            EnableCheckBox.Checked = FormatCommand.Options.PageLayout.IsEnabled
-            BackColorPicker.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-            ScaleNumeric.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-            CloseButton.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-            UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
-            UnitLabel.Enabled = FormatCommand.Options.PageLayout.IsEnabled
+            EnableCheckBox.Checked = FormatCommand.Options.AlternateLines.IsEnabled
+            BackColorPicker.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+            ScaleNumeric.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+            CloseButton.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+            UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
+            UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
             FormatCommand.ProcessMessages()
             footer = FormatCommand.Options.Alignment.Footer
             CollationComboBox.Text = footer.Left.Value

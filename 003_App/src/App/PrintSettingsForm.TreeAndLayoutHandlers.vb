@@ -151,8 +151,8 @@ Partial Class PrintSettingsForm
             Try
                 Dim v As Decimal = ScaleNumeric.Value
                 ' Unchanged values are skipped, so only a real change re-renders the preview.
-                If Not FormatCommand.Options.PageLayout.Intensity = v Then
-                    FormatCommand.Options.PageLayout.Intensity = v
+                If Not FormatCommand.Options.AlternateLines.Intensity = v Then
+                    FormatCommand.Options.AlternateLines.Intensity = v
                     ' The flag is raised around the render so that control events fired during it
                     ' are ignored.
                     FormatCommand.IsAddInLoaded2 = True
