@@ -22,9 +22,9 @@ Partial Friend Class CodeElementPrinter
             With document
 
                 'Cerco di assegnare la stampante
-                FormatCommand.Logger.LogMessage(StringTable.ReadString(1559) & Trim(FormatCommand.Options.Printer.Path), True)
+                FormatCommand.Logger.LogMessage(StringTable.ReadString(1559) & Trim(FormatCommand.Options.Printer.Name), True)
                 Try
-                    .Printer = Trim(FormatCommand.Options.Printer.Path)
+                    .Printer = Trim(FormatCommand.Options.Printer.Name)
                 Catch ex As Exception
 
                     ' If the saved printer name is rejected, the document falls back to this fixed

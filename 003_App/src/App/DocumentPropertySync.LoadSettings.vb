@@ -144,7 +144,7 @@ Partial Friend Class DocumentPropertySync
                 ' ReferenceKind. The file's one ReferenceKind is the image alignment the Options
                 ' dialog sets and the renderers read.
                 .PrintOptions.Alignment = CType(ReadAttributeValue(strSection, StringTable.ReadString(29928), FormatCommand.ReferenceKind.Default, -1, -1), FormatCommand.ReferenceKind)
-                .Printer.Path = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29947), "", -1, -1))
+                .Printer.Name = CStr(ReadAttributeValue(strSection, StringTable.ReadString(29947), "", -1, -1))
             End With
 
             '-----------------------------------

@@ -76,7 +76,7 @@ Partial Friend Class DocumentPropertySync
                 sSection = StringTable.ReadString(29897)
                 With FormatCommand.Options
                     WriteAttribute(sSection, StringTable.ReadString(29928), .PrintOptions.Alignment)
-                    WriteAttribute(sSection, StringTable.ReadString(29947), .Printer.Path)
+                    WriteAttribute(sSection, StringTable.ReadString(29947), .Printer.Name)
                 End With
 
                 With FormatCommand.Options

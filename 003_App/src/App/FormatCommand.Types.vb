@@ -611,7 +611,7 @@ Partial Module FormatCommand
 
     Friend Structure ReferenceBinding
         Friend Kind As FormatCommand.ReferenceKind
-        Friend Path As String
+        Friend Name As String
     End Structure
 
 

@@ -118,7 +118,7 @@ Partial Friend Class PrintSettingsForm
 
         ' The printer name has to be stored before LoadPrintSettings, because the paper list is
         ' read for that stored name. The redraw comes last so it uses the new printer.
-        FormatCommand.Options.Printer.Path = PaperSizeComboBox2.SelectedItem.ToString()
+        FormatCommand.Options.Printer.Name = PaperSizeComboBox2.SelectedItem.ToString()
         LoadPrintSettings()
         PrintReport(False, Defaults.MarkupKind.Normal)
     End Sub
@@ -268,7 +268,7 @@ Partial Friend Class PrintSettingsForm
             If PaperSizeComboBox2.Items.Count > 1 Then
                 FontComboBox.Items.Clear()
                 FormatCommand.Options.PaperSizes.Clear()
-                For Each ps As PaperSize In GetPaperSizes(FormatCommand.Options.Printer.Path)
+                For Each ps As PaperSize In GetPaperSizes(FormatCommand.Options.Printer.Name)
                     ' A size that fails to add is skipped, so the rest are still listed.
                     Try
                         FontComboBox.Items.Add(New ColorItem(ps.PaperName, CStr(ps.RawKind)))
