@@ -31,7 +31,7 @@ Partial Friend Class DocumentPropertySync
     Private Priority As Integer
 
     Private Timeout As Integer
-    Friend ConfigPath As String
+    Friend SystemColorValue As String
     Friend AlternateLines As FormatCommand.ColorSetting
     Friend Printer As FormatCommand.ReferenceBinding
     Friend ConnectingLines As FormatCommand.ScopedValue

@@ -607,11 +607,11 @@ Public Class Connect
 
                 ' This runs for every connect mode, including modes that skip the Select Case
                 ' above. SysColorChange compares against the value it stores.
-                FormatCommand.Options.ConfigPath = ReadRegistryKey()
+                FormatCommand.Options.SystemColorValue = ReadRegistryKey()
 
                 FormatCommand.Logger.WriteEntry(StringTable.ReadString(14350), _
                                 StringTable.ReadString(14371), _
-                                String.Format(StringTable.ReadString(16531), FormatCommand.Options.ConfigPath))
+                                String.Format(StringTable.ReadString(16531), FormatCommand.Options.SystemColorValue))
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(16554) & FormatCommand.IsStarted.ToString())
 
                 FormatCommand.IsBusy2 = False
@@ -754,7 +754,7 @@ Public Class Connect
         End Try
 
         ' ColorTransform maps the two recognised values and returns "" for everything else.
-        ' ConfigPath therefore holds one of two lowercase strings or "".
+        ' SystemColorValue therefore holds one of two lowercase strings or "".
         Return ColorTransform(strColorValue).ToLower
 
     End Function
@@ -767,8 +767,8 @@ Public Class Connect
 
         ' Colours are reapplied only when the mapped registry value differs from the stored one.
         ' Repeated system colour events with no change do nothing.
-        If Not SystemColor = FormatCommand.Options.ConfigPath Then
-            FormatCommand.Options.ConfigPath = SystemColor
+        If Not SystemColor = FormatCommand.Options.SystemColorValue Then
+            FormatCommand.Options.SystemColorValue = SystemColor
             ' System colours reapply the defaults, theme colours reapply the custom colours, and
             ' any other setting reloads the custom fonts.
             If FormatCommand.Options.Fonts.ColorUsing = BelveNex.PrintPreview.enColorUsing.SystemColor Then
