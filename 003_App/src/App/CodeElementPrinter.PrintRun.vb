@@ -96,7 +96,7 @@ Partial Friend Class CodeElementPrinter
 
             ' Set the report printer name
             _previewControl = Preview.PreviewControl
-            _previewControl.PrinterName = FormatCommand.Options.Borders.Caption
+            _previewControl.PrinterName = FormatCommand.Options.ReportPrinter.Caption
 
             ' The cover document exists only when HeaderText is enabled. It is filled and inserted
             ' later under the same test.
@@ -778,7 +778,7 @@ Partial Friend Class CodeElementPrinter
                     ' preferences, so printing from the preview uses the same page setup.
                     .Landscape = FormatCommand.Options.PageSetup.Orientation = FormatCommand.MeasureUnit.Landscape
                     .PaperKInd = FormatCommand.Options.PageSetup.PaperSize
-                    .PrinterName = FormatCommand.Options.Borders.Caption
+                    .PrinterName = FormatCommand.Options.ReportPrinter.Caption
                     .ZoomMode = FormatCommand.Options.Preview.ZoomMode
                     .ZoomFactor = FormatCommand.Options.Preview.Scale
                 End With

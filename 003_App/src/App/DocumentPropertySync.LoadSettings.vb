@@ -430,7 +430,7 @@ Partial Friend Class DocumentPropertySync
                     For Each strInstalledPrinter In PrinterSettings.InstalledPrinters
                         ' The name must match an installed printer exactly; the first match wins.
                         If strInstalledPrinter = strPrinterName Then
-                            .Borders.Caption = strPrinterName
+                            .ReportPrinter.Caption = strPrinterName
                             bFoundPrinter = True
                             Exit For
                         End If
@@ -440,7 +440,7 @@ Partial Friend Class DocumentPropertySync
 
                 ' The printer name is always set: to the stored printer when it is installed, and
                 ' otherwise to the system default.
-                If Not bFoundPrinter Then .Borders.Caption = strDefaultPrinter
+                If Not bFoundPrinter Then .ReportPrinter.Caption = strDefaultPrinter
             End With
 
             '-----------------------------------

@@ -208,7 +208,7 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(32627)
-                    WriteAttribute(sSection, StringTable.ReadString(32658), .Borders.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(32658), .ReportPrinter.Caption)
                 End With
 
                 With FormatCommand.Options

@@ -48,7 +48,7 @@ Partial Friend Class DocumentPropertySync
     Friend Scaling As FormatCommand.LayoutOptions
     Friend PageSetup As FormatCommand.PrintSettings
     Friend Preview As FormatCommand.PreviewSettings
-    Friend Borders As FormatCommand.FieldLabel
+    Friend ReportPrinter As FormatCommand.FieldLabel
     Friend Shading As FormatCommand.NameSet
     Friend Spacing As FormatCommand.StateFlags
     Friend Tabs As FormatCommand.TokenInfo
