@@ -20,7 +20,7 @@ Public Class SettingsTests
                 ' What a load leaves behind.
                 .Entries = New FormatCommand.ElementFormat(15) {}
                 .IsDirty = True
-                .Template = ""
+                .ExcludePatterns = ""
                 .SmartFormat.Label = ".vb" & StringTable.ReadString(3272) & ".cs" & StringTable.ReadString(10511)
                 .SaveSettingsFile(StringTable.ReadString(25959), "")
             End With

@@ -199,13 +199,13 @@ Partial Friend Class DocumentPropertySync
             ApplyColorSetting(FormatCommand.SortOrder.Quaternary)
 
             '-----------------------------------
-            ' Template
+            ' Exclude patterns
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(30332)
                 strText = CStr(ReadAttributeValue(strSection, StringTable.ReadString(30373), "", -1, -1))
                 ' The same token substitution is applied to the smart-format list further down.
-                .Template = strText.Replace(StringTable.ReadString(12872), StringTable.ReadString(3822))
+                .ExcludePatterns = strText.Replace(StringTable.ReadString(12872), StringTable.ReadString(3822))
             End With
 
             '-----------------------------------

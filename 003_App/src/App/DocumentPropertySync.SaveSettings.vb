@@ -116,7 +116,7 @@ Partial Friend Class DocumentPropertySync
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(30332)
-                    sCleanText = .Template.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
+                    sCleanText = .ExcludePatterns.Replace(StringTable.ReadString(3272), StringTable.ReadString(12872)).Replace(StringTable.ReadString(10511), "")
                     WriteAttribute(sSection, StringTable.ReadString(30373), sCleanText)
                 End With
                 ApplyFontSettings()

@@ -38,7 +38,7 @@ Partial Friend Class DocumentPropertySync
     Friend Header As FormatCommand.ValueOption
     Friend Entries() As FormatCommand.ElementFormat
     Friend SmartFormat As FormatCommand.ItemOption
-    Friend Template As String
+    Friend ExcludePatterns As String
 
     Friend Fonts As New BelveNex.PrintPreview.clsFonts
     ''printing / screen

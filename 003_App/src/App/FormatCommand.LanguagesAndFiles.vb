@@ -164,10 +164,10 @@ Namespace App
             vStrOriginal = vStrOriginal.ToLower
 
             Dim liste() As String
-            ' The template patterns are prepended and doubled backslashes collapsed before
+            ' The exclude patterns are prepended and doubled backslashes collapsed before
             ' splitting. vStrTmp is ByRef, so the caller's variable is overwritten and afterwards
             ' holds the last line examined, trimmed and lowercased.
-            vStrTmp = (Options.Template & vStrTmp).Replace("\\", "\")
+            vStrTmp = (Options.ExcludePatterns & vStrTmp).Replace("\\", "\")
             ' Split is on LF only. A trailing CR on each line is removed by the Trim below.
             liste = vStrTmp.Split(vbLf)
 
