@@ -252,76 +252,76 @@ Partial Friend Class DocumentPropertySync
             FormatCommand.Options.SmartFormat.Label = strText.Replace(StringTable.ReadString(12872), StringTable.ReadString(3822))
 
             '-----------------------------------
-            ' Header row alignment
+            ' Page header texts
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(31252)
-                .Alignment.Header.Left.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31317), -1, -1))
+                .HeaderFooter.Header.Left.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31317), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' When the stored key equals the section's default key, the caption comes from the
                 ' resources and any stored value is ignored. Otherwise the stored value is used,
                 ' with the resource caption as its fallback.
-                If .Alignment.Header.Left.Caption = strDefaultValue Then
-                    .Alignment.Header.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .HeaderFooter.Header.Left.Caption = strDefaultValue Then
+                    .HeaderFooter.Header.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.Header.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .HeaderFooter.Header.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31399)
-                .Alignment.Header.Center.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31468), -1, -1))
+                .HeaderFooter.Header.Center.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31468), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left cell: the default key takes the resource caption, and any
                 ' other key takes the stored value.
-                If .Alignment.Header.Center.Caption = strDefaultValue Then
-                    .Alignment.Header.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .HeaderFooter.Header.Center.Caption = strDefaultValue Then
+                    .HeaderFooter.Header.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.Header.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .HeaderFooter.Header.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31515)
-                .Alignment.Header.Right.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31582), -1, -1))
+                .HeaderFooter.Header.Right.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31582), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left cell, applied to the right cell.
-                If .Alignment.Header.Right.Caption = strDefaultValue Then
-                    .Alignment.Header.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .HeaderFooter.Header.Right.Caption = strDefaultValue Then
+                    .HeaderFooter.Header.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.Header.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .HeaderFooter.Header.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
             End With
 
             '-----------------------------------
-            ' Footer row alignment
+            ' Page footer texts
             '-----------------------------------
             With FormatCommand.Options
                 strSection = StringTable.ReadString(31643)
-                .Alignment.Footer.Left.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31708), -1, -1))
+                .HeaderFooter.Footer.Left.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31708), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Footer cells follow the header-cell rule: the default key takes the resource
                 ' caption, and any other key takes the stored value.
-                If .Alignment.Footer.Left.Caption = strDefaultValue Then
-                    .Alignment.Footer.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .HeaderFooter.Footer.Left.Caption = strDefaultValue Then
+                    .HeaderFooter.Footer.Left.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.Footer.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .HeaderFooter.Footer.Left.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31777)
-                .Alignment.Footer.Center.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31846), -1, -1))
+                .HeaderFooter.Footer.Center.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31846), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left footer cell.
-                If .Alignment.Footer.Center.Caption = strDefaultValue Then
-                    .Alignment.Footer.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .HeaderFooter.Footer.Center.Caption = strDefaultValue Then
+                    .HeaderFooter.Footer.Center.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.Footer.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .HeaderFooter.Footer.Center.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
 
                 strSection = StringTable.ReadString(31905)
-                .Alignment.Footer.Right.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31972), -1, -1))
+                .HeaderFooter.Footer.Right.Caption = CStr(ReadAttributeValue(strSection, StringTable.ReadString(21727), StringTable.ReadString(31972), -1, -1))
                 strDefaultValue = CStr(ReadAttributeValue(strSection, StringTable.ReadString(31380), "", -1, -1))
                 ' Same rule as the left footer cell.
-                If .Alignment.Footer.Right.Caption = strDefaultValue Then
-                    .Alignment.Footer.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
+                If .HeaderFooter.Footer.Right.Caption = strDefaultValue Then
+                    .HeaderFooter.Footer.Right.Value = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue)
                 Else
-                    .Alignment.Footer.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
+                    .HeaderFooter.Footer.Right.Value = CStr(ReadAttributeValue(strSection, StringTable.ReadString(26984), FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Caption, strDefaultValue), -1, -1))
                 End If
             End With
 

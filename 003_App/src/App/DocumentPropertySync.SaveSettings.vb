@@ -137,26 +137,26 @@ Partial Friend Class DocumentPropertySync
                     sSection = StringTable.ReadString(31252)
                     ' Left, centre and right each get their own section, with the same content and
                     ' font-name keys repeated in each.
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Header.Left.Caption)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Header.Left.Value)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .HeaderFooter.Header.Left.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .HeaderFooter.Header.Left.Value)
                     sSection = StringTable.ReadString(31399)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Header.Center.Caption)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Header.Center.Value)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .HeaderFooter.Header.Center.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .HeaderFooter.Header.Center.Value)
                     sSection = StringTable.ReadString(31515)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Header.Right.Caption)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Header.Right.Value)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .HeaderFooter.Header.Right.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .HeaderFooter.Header.Right.Value)
                 End With
 
                 With FormatCommand.Options
                     sSection = StringTable.ReadString(31643)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Footer.Left.Caption)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Footer.Left.Value)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .HeaderFooter.Footer.Left.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .HeaderFooter.Footer.Left.Value)
                     sSection = StringTable.ReadString(31777)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Footer.Center.Caption)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Footer.Center.Value)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .HeaderFooter.Footer.Center.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .HeaderFooter.Footer.Center.Value)
                     sSection = StringTable.ReadString(31905)
-                    WriteAttribute(sSection, StringTable.ReadString(21727), .Alignment.Footer.Right.Caption)
-                    WriteAttribute(sSection, StringTable.ReadString(26984), .Alignment.Footer.Right.Value)
+                    WriteAttribute(sSection, StringTable.ReadString(21727), .HeaderFooter.Footer.Right.Caption)
+                    WriteAttribute(sSection, StringTable.ReadString(26984), .HeaderFooter.Footer.Right.Value)
                 End With
 
                 With FormatCommand.Options

@@ -43,7 +43,7 @@ Partial Friend Class DocumentPropertySync
     Friend Fonts As New BelveNex.PrintPreview.clsFonts
     ''printing / screen
     Friend Palette As FormatCommand.FieldOptions
-    Friend Alignment As FormatCommand.ColumnFormat
+    Friend HeaderFooter As FormatCommand.ColumnFormat
     Friend Orientation As FormatCommand.CellStyle
     Friend Scaling As FormatCommand.LayoutOptions
     Friend PageSetup As FormatCommand.PrintSettings

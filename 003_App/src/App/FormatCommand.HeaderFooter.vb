@@ -20,7 +20,7 @@ Partial Module FormatCommand
 
             leftText = "" : centerText = "" : rightText = ""
 
-            headerLayout = Options.Alignment.Header
+            headerLayout = Options.HeaderFooter.Header
 
             leftText = ExpandTokens(headerLayout.Left.Value, headerLayout.Left.Caption)
             centerText = ExpandTokens(headerLayout.Center.Value, headerLayout.Center.Caption)
@@ -49,7 +49,7 @@ Partial Module FormatCommand
 
             leftText = "" : centerText = "" : rightText = ""
 
-            footerLayout = Options.Alignment.Footer
+            footerLayout = Options.HeaderFooter.Footer
 
             leftText = ExpandTokens(footerLayout.Left.Value, footerLayout.Left.Caption)
             centerText = ExpandTokens(footerLayout.Center.Value, footerLayout.Center.Caption)

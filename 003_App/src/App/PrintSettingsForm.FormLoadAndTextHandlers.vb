@@ -62,29 +62,29 @@ Partial Friend Class PrintSettingsForm
                 ' No selected item means the user typed text that is not in the list. The typed
                 ' text is read from the combo and stored under a fixed id from the string table,
                 ' not a list item id.
-                footerslist.Alignment.Header.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Header.Left.Caption = StringTable.ReadString(49025)
+                footerslist.HeaderFooter.Header.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.HeaderFooter.Header.Left.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Header.Left.Value = x.Text
-                footerslist.Alignment.Header.Left.Caption = x.ID
+                footerslist.HeaderFooter.Header.Left.Value = x.Text
+                footerslist.HeaderFooter.Header.Left.Caption = x.ID
             End If
         ElseIf sender Is PaperSizeComboBox Then
             Dim x As VScodePrint.clsListItem = PaperSizeComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Header.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Header.Center.Caption = StringTable.ReadString(49025)
+                footerslist.HeaderFooter.Header.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.HeaderFooter.Header.Center.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Header.Center.Value = x.Text
-                footerslist.Alignment.Header.Center.Caption = x.ID
+                footerslist.HeaderFooter.Header.Center.Value = x.Text
+                footerslist.HeaderFooter.Header.Center.Caption = x.ID
             End If
         ElseIf sender Is DpiComboBox Then
             Dim x As VScodePrint.clsListItem = DpiComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Header.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Header.Right.Caption = StringTable.ReadString(49025)
+                footerslist.HeaderFooter.Header.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.HeaderFooter.Header.Right.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Header.Right.Value = x.Text
-                footerslist.Alignment.Header.Right.Caption = x.ID
+                footerslist.HeaderFooter.Header.Right.Value = x.Text
+                footerslist.HeaderFooter.Header.Right.Caption = x.ID
             End If
         End If
     End Sub
@@ -129,29 +129,29 @@ Partial Friend Class PrintSettingsForm
         If sender Is CollationComboBox Then
             Dim x As VScodePrint.clsListItem = CollationComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Footer.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Footer.Left.Caption = StringTable.ReadString(49025)
+                footerslist.HeaderFooter.Footer.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.HeaderFooter.Footer.Left.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Footer.Left.Value = x.Text
-                footerslist.Alignment.Footer.Left.Caption = x.ID
+                footerslist.HeaderFooter.Footer.Left.Value = x.Text
+                footerslist.HeaderFooter.Footer.Left.Caption = x.ID
             End If
         ElseIf sender Is CenterComboBox Then
             Dim x As VScodePrint.clsListItem = CenterComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Footer.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Footer.Center.Caption = StringTable.ReadString(49025)
+                footerslist.HeaderFooter.Footer.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.HeaderFooter.Footer.Center.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Footer.Center.Value = x.Text
-                footerslist.Alignment.Footer.Center.Caption = x.ID
+                footerslist.HeaderFooter.Footer.Center.Value = x.Text
+                footerslist.HeaderFooter.Footer.Center.Caption = x.ID
             End If
         ElseIf sender Is DuplexComboBox Then
             Dim x As VScodePrint.clsListItem = DuplexComboBox.SelectedItem
             If x Is Nothing Then
-                footerslist.Alignment.Footer.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.Alignment.Footer.Right.Caption = StringTable.ReadString(49025)
+                footerslist.HeaderFooter.Footer.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                footerslist.HeaderFooter.Footer.Right.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.Alignment.Footer.Right.Value = x.Text
-                footerslist.Alignment.Footer.Right.Caption = x.ID
+                footerslist.HeaderFooter.Footer.Right.Value = x.Text
+                footerslist.HeaderFooter.Footer.Right.Caption = x.ID
             End If
         End If
     End Sub

@@ -147,11 +147,11 @@ Partial Class PrintSettingsForm
             UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
             UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
             FormatCommand.ProcessMessages()
-            footer = FormatCommand.Options.Alignment.Footer
+            footer = FormatCommand.Options.HeaderFooter.Footer
             CollationComboBox.Text = footer.Left.Value
             CenterComboBox.Text = footer.Center.Value
             DuplexComboBox.Text = footer.Right.Value
-            header = FormatCommand.Options.Alignment.Header
+            header = FormatCommand.Options.HeaderFooter.Header
             ScaleComboBox.Text = header.Left.Value
             PaperSizeComboBox.Text = header.Center.Value
             DpiComboBox.Text = header.Right.Value
