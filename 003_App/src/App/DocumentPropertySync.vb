@@ -44,7 +44,7 @@ Partial Friend Class DocumentPropertySync
     ''printing / screen
     Friend Palette As FormatCommand.FieldOptions
     Friend HeaderFooter As FormatCommand.ColumnFormat
-    Friend Orientation As FormatCommand.CellStyle
+    Friend FontStyleFlags As FormatCommand.CellStyle
     Friend Scaling As FormatCommand.LayoutOptions
     Friend PageSetup As FormatCommand.PrintSettings
     Friend Preview As FormatCommand.PreviewSettings

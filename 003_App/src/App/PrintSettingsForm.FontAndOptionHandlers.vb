@@ -276,28 +276,28 @@ Partial Friend Class PrintSettingsForm
 
         If FormatCommand.IsAddInLoaded2 = False Then
             ' Title font settings are saved without a redraw and appear at the next PrintReport.
-            FormatCommand.Options.Orientation.IsBold = BoldCheckBox.Checked
+            FormatCommand.Options.FontStyleFlags.IsBold = BoldCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnStrikeoutStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
-            FormatCommand.Options.Orientation.IsStrikeout = StrikeoutCheckBox.Checked
+            FormatCommand.Options.FontStyleFlags.IsStrikeout = StrikeoutCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnUnderlineStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
-            FormatCommand.Options.Orientation.IsUnderline = UnderlineCheckBox.Checked
+            FormatCommand.Options.FontStyleFlags.IsUnderline = UnderlineCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnItalicStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.IsAddInLoaded2 = False Then
-            FormatCommand.Options.Orientation.IsItalic = ItalicCheckBox.Checked
+            FormatCommand.Options.FontStyleFlags.IsItalic = ItalicCheckBox.Checked
         End If
     End Sub
 

@@ -173,10 +173,10 @@ Partial Class PrintSettingsForm
             FormatCommand.ProcessMessages()
             PrintReport(False, Defaults.MarkupKind.Standard)
 
-            BoldCheckBox.Checked = FormatCommand.Options.Orientation.IsBold
-            UnderlineCheckBox.Checked = FormatCommand.Options.Orientation.IsUnderline
-            StrikeoutCheckBox.Checked = FormatCommand.Options.Orientation.IsStrikeout
-            ItalicCheckBox.Checked = FormatCommand.Options.Orientation.IsItalic
+            BoldCheckBox.Checked = FormatCommand.Options.FontStyleFlags.IsBold
+            UnderlineCheckBox.Checked = FormatCommand.Options.FontStyleFlags.IsUnderline
+            StrikeoutCheckBox.Checked = FormatCommand.Options.FontStyleFlags.IsStrikeout
+            ItalicCheckBox.Checked = FormatCommand.Options.FontStyleFlags.IsItalic
 
         Catch sqlex As System.Exception
             Me.Cursor = Cursors.Default
