@@ -66,7 +66,7 @@ Public Class PrintPathTests
             dialog.LoadOptions()
             FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
             dialog.PopulateControls(False)
-            FormatCommand.IsAddInLoaded2 = False
+            FormatCommand.SuppressOptionEvents = False
             dialog.FilePathTextBox.Text = folder
             Dim bar As ToolBar = dialog.AlignmentToolBar
             GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _

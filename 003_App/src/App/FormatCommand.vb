@@ -164,7 +164,7 @@ Partial Module FormatCommand
     ' Used to control the flow of the add-in
     Friend DocumentState As Defaults.AddInState
     Friend IsRunning As Boolean
-    Friend IsAddInLoaded2 As Boolean
+    Friend SuppressOptionEvents As Boolean
     Friend HostVersion As Integer
     Friend WithEvents ApplicationObject As EnvDTE80.DTE2
     Friend Dte As EnvDTE80.DTE2

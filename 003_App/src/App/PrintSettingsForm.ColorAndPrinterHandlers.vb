@@ -15,21 +15,21 @@ Partial Friend Class PrintSettingsForm
         Dim errorText As String = ""
 
         ' While the flag is set, another handler is already redrawing, so this change is ignored.
-        If FormatCommand.IsAddInLoaded2 Then
+        If FormatCommand.SuppressOptionEvents Then
             Exit Sub
         End If
         Try
             FormatCommand.Options.AlternateLines.Color = e.color
-            FormatCommand.IsAddInLoaded2 = True
+            FormatCommand.SuppressOptionEvents = True
             PrintReport(False, Defaults.MarkupKind.Normal)
-            FormatCommand.IsAddInLoaded2 = False
+            FormatCommand.SuppressOptionEvents = False
         Catch ex As Exception
             FormatCommand.LogError(ex, errorText)
         End Try
     End Sub
 
     Private Sub RefreshColorPreview(ByVal sender As Object, ByVal e As VScodePrint.ColorEventArgs)
-        If FormatCommand.IsAddInLoaded2 Then
+        If FormatCommand.SuppressOptionEvents Then
             Exit Sub
         End If
 
@@ -42,7 +42,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub ApplyElementColors(ByVal sender As Object, ByVal e As VScodePrint.ColorEventArgs)
         Dim errorText As String = ""
         Try
-            If Not FormatCommand.IsAddInLoaded2 Then
+            If Not FormatCommand.SuppressOptionEvents Then
                 ColorLevelCombo.Refresh()
                 ' Every selected element gets the same colour, so one pick can recolour several
                 ' elements.
@@ -62,7 +62,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub ApplyFontBackground(ByVal sender As Object, ByVal e As VScodePrint.ColorEventArgs)
         Dim errorText As String = ""
         Try
-            If Not FormatCommand.IsAddInLoaded2 Then
+            If Not FormatCommand.SuppressOptionEvents Then
                 For Each col As ColorItem In FontItemList.SelectedItems
                     ' Outside custom mode, the editor item and the custom item both get the colour
                     ' so the two sets stay in step. In custom mode only the custom item changes.
@@ -88,7 +88,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub ApplyFontForeground(ByVal sender As Object, ByVal e As VScodePrint.ColorEventArgs)
         Dim errorText As String = ""
         Try
-            If Not FormatCommand.IsAddInLoaded2 Then
+            If Not FormatCommand.SuppressOptionEvents Then
                 For Each col As ColorItem In FontItemList.SelectedItems
                     ' Same rule as the background handler: both sets outside custom mode, only the
                     ' custom set inside it.
@@ -112,7 +112,7 @@ Partial Friend Class PrintSettingsForm
     End Sub
 
     Private Sub PrinterChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        If FormatCommand.IsAddInLoaded2 Then
+        If FormatCommand.SuppressOptionEvents Then
             Exit Sub
         End If
 
@@ -125,7 +125,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub PaperSizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim item As ColorItem
-        If FormatCommand.IsAddInLoaded2 Then
+        If FormatCommand.SuppressOptionEvents Then
             Exit Sub
         End If
 

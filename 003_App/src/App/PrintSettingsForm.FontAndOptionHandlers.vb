@@ -19,9 +19,9 @@ Partial Friend Class PrintSettingsForm
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(48632), "")
 
-            ' Every handler here does nothing while IsAddInLoaded2 is True. Several set it around
-            ' their own updates so that events raised in the meantime are ignored.
-            If FormatCommand.IsAddInLoaded2 = False Then
+            ' Every handler here does nothing while SuppressOptionEvents is True. Several set it
+            ' around their own updates so that events raised in the meantime are ignored.
+            If FormatCommand.SuppressOptionEvents = False Then
                 'Apply font size
                 Dim itm2 As ColorItem
                 Dim FontItem As clsFontItem
@@ -118,7 +118,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnLineWidthChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             ' CDbl parses with the current culture. CShort rounds half to even, so "1.5" gives 2
             ' and "2.5" also gives 2. There is no Try here, so a conversion error leaves this
             ' handler.
@@ -130,7 +130,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnMeasureUnitChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             Dim itm As ColorItem
             itm = CType(ColorNameCombo.SelectedItem, ColorItem)
             FormatCommand.Options.PageSetup.PageMargins.Unit = itm.Value
@@ -141,17 +141,17 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnPageModeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim ErrLoc As String = ""
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             Try
                 Dim kind As Defaults.MarkupKind
                 Dim itm As ColorItem = CType(PrinterComboBox.SelectedItem, ColorItem)
                 ' The flag is raised before the mode changes so that events from the redraw are
                 ' ignored. The chosen kind, not Standard, is passed to PrintReport.
-                FormatCommand.IsAddInLoaded2 = True
+                FormatCommand.SuppressOptionEvents = True
                 kind = CType(itm.Value, Defaults.MarkupKind)
                 FormatCommand.Options.Preview.Wrapping = kind
                 PrintReport(False, kind)
-                FormatCommand.IsAddInLoaded2 = False
+                FormatCommand.SuppressOptionEvents = False
             Catch ex As Exception
                 FormatCommand.LogError(ex, ErrLoc)
             End Try
@@ -162,7 +162,7 @@ Partial Friend Class PrintSettingsForm
 
         Dim ErrLoc As String = ""
         Try
-            If FormatCommand.IsAddInLoaded2 = False Then
+            If FormatCommand.SuppressOptionEvents = False Then
                 Dim itm2 As ColorItem
                 Dim FontItem As clsFontItem
                 For Each itm2 In FontItemList.SelectedItems
@@ -187,14 +187,14 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnPrintFlagChecked(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim ErrLoc As String = ""
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             Try
                 FormatCommand.Options.CollapseSettings.IsCollapsed = OptionCheckBox.Checked
                 ' The flag is raised only after the option is saved and is cleared once the
                 ' preview is redrawn.
-                FormatCommand.IsAddInLoaded2 = True
+                FormatCommand.SuppressOptionEvents = True
                 PrintReport(False, Defaults.MarkupKind.Standard)
-                FormatCommand.IsAddInLoaded2 = False
+                FormatCommand.SuppressOptionEvents = False
             Catch ex As Exception
                 FormatCommand.LogError(ex, ErrLoc)
             End Try
@@ -202,7 +202,7 @@ Partial Friend Class PrintSettingsForm
     End Sub
 
     Private Sub OnColorModeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             ' ColorMode is the inverse of the check box, and the border colour picker is usable
             ' only while ColorMode is True.
             FormatCommand.Options.Fonts.ColorMode = Not EmbedFontsCheckBox.Checked
@@ -215,7 +215,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnShowHeaderChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             ' This handler saves the option without redrawing, so the preview shows the change
             ' only at the next PrintReport.
             FormatCommand.Options.CollapseSettings.ShowHeader = ShowHeaderCheckBox.Checked
@@ -224,7 +224,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnShowPreviewChecked(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShowPreviewCheckBox.CheckedChanged
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             FormatCommand.Options.CollapseSettings.ShowPreview = ShowPreviewCheckBox.Checked
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
@@ -232,7 +232,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnDebugLoggingChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             ' Both the saved option and the running logger are set, so debug logging switches at
             ' once.
             FormatCommand.Options.Diagnostics.HasStart = GrayscaleCheckBox.Checked
@@ -242,7 +242,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnConnectingLinesChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             ' The line colour and width controls are usable only while connecting lines are on.
             FormatCommand.Options.ConnectingLines.Enabled = AutoPreviewCheckBox.Checked
             HeaderColorPicker.Enabled = FormatCommand.Options.ConnectingLines.Enabled
@@ -255,14 +255,14 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnPrintBackgroundChecked(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             FormatCommand.Options.CollapseSettings.PrintBackground = PrintBackgroundCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnLineNumberingEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             ' The line spacing and range controls are usable only while line numbering is on.
             FormatCommand.Options.LineNumbering.Enabled = IncludeHeadersCheckBox.Checked
             LineSpacingInput.Enabled = FormatCommand.Options.LineNumbering.Enabled
@@ -274,7 +274,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnBoldStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             ' Title font settings are saved without a redraw and appear at the next PrintReport.
             FormatCommand.Options.FontStyleFlags.IsBold = BoldCheckBox.Checked
         End If
@@ -282,54 +282,54 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub OnStrikeoutStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             FormatCommand.Options.FontStyleFlags.IsStrikeout = StrikeoutCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnUnderlineStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             FormatCommand.Options.FontStyleFlags.IsUnderline = UnderlineCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnItalicStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             FormatCommand.Options.FontStyleFlags.IsItalic = ItalicCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnHeaderTextEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             FormatCommand.Options.HeaderText.Enabled = FitWidthCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnFooterTextEnabledChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             FormatCommand.Options.FooterText.Enabled = DuplexCheckBox.Checked
         End If
     End Sub
 
     Private Sub OnAlternateLinesEnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EnableCheckBox.CheckedChanged
         Dim ErrLoc As String = ""
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             Try
                 FormatCommand.Options.AlternateLines.IsEnabled = EnableCheckBox.Checked
                 ' The flag is raised only after Shade is saved, so enabling the dependent controls
                 ' and redrawing cannot re-enter this or other handlers.
-                FormatCommand.IsAddInLoaded2 = True
+                FormatCommand.SuppressOptionEvents = True
                 BackColorPicker.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
                 ScaleNumeric.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
                 CloseButton.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
                 UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
                 UnitLabel.Enabled = FormatCommand.Options.AlternateLines.IsEnabled
                 PrintReport(False, Defaults.MarkupKind.Standard)
-                FormatCommand.IsAddInLoaded2 = False
+                FormatCommand.SuppressOptionEvents = False
             Catch ex As Exception
                 FormatCommand.LogError(ex, ErrLoc)
             End Try

@@ -12,7 +12,7 @@ Partial Friend Class PrintSettingsForm
 
         ' Runs only when a single element is selected, outside form loading and with refresh
         ' allowed. With zero or several elements selected, no choice is saved.
-        If Not FormatCommand.IsAddInLoaded2 And (Not _suppressRefresh) Then
+        If Not FormatCommand.SuppressOptionEvents And (Not _suppressRefresh) Then
             If ElementList.SelectedItems.Count = 1 Then
                 Dim item As ColorItem = ElementList.SelectedItem
                 Dim entryKey As FormatCommand.SortOrder = CInt(item.Value)
@@ -52,7 +52,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub SaveTitleTextValues(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = True Then Exit Sub
+        If FormatCommand.SuppressOptionEvents = True Then Exit Sub
         Dim footerslist As DocumentPropertySync = FormatCommand.Options
         ' The title combos map to fixed positions: ScaleComboBox to Middle, PaperSizeComboBox to
         ' OddPages and DpiComboBox to EvenPages.
@@ -100,7 +100,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub OnFormLoad(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Every save handler exits while this flag is set, so filling the controls in LoadOptions
         ' does not write back to the shared options.
-        FormatCommand.IsAddInLoaded2 = True
+        FormatCommand.SuppressOptionEvents = True
         ' Called while the flag is still set, so any messages it dispatches reach handlers that
         ' ignore them.
         Call FormatCommand.ProcessMessages()
@@ -116,12 +116,12 @@ Partial Friend Class PrintSettingsForm
         Else
             Call SelectTabForNode(_optionsTreeNode)
         End If
-        FormatCommand.IsAddInLoaded2 = False
+        FormatCommand.SuppressOptionEvents = False
     End Sub
 
     Private Sub SaveFooterTextValues(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If FormatCommand.IsAddInLoaded2 = True Then Exit Sub
+        If FormatCommand.SuppressOptionEvents = True Then Exit Sub
 
         Dim footerslist As DocumentPropertySync = FormatCommand.Options
         ' The footer combos map to CollationComboBox for Middle, CenterComboBox for OddPages and

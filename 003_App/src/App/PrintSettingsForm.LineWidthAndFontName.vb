@@ -41,14 +41,14 @@ Partial Friend Class PrintSettingsForm
     Friend WithEvents ForeColorPicker As VScodePrint.ColorPicker
 
     ''' <summary>
-    ''' IsAddInLoaded2 is set to True before the controls change, so change handlers that check it
-    ''' for False skip their own refresh while the values are applied here.
+    ''' SuppressOptionEvents is set to True before the controls change, so change handlers that
+    ''' check it for False skip their own refresh while the values are applied here.
     ''' </summary>
     Private Sub ApplySettingsClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim methodName = ""
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             Try
-                FormatCommand.IsAddInLoaded2 = True
+                FormatCommand.SuppressOptionEvents = True
 
                 ' This sets fixed alternate-line shading: LightSlateGray blended at 30. The
                 ' options then read the values back from the controls.
@@ -59,7 +59,7 @@ Partial Friend Class PrintSettingsForm
                 FormatCommand.Options.AlternateLines.Intensity = ScaleNumeric.Value
 
                 PrintReport(False, Defaults.MarkupKind.Standard)
-                FormatCommand.IsAddInLoaded2 = False
+                FormatCommand.SuppressOptionEvents = False
             Catch ex As System.Exception
                 FormatCommand.LogError(ex, methodName)
             End Try
@@ -117,7 +117,7 @@ Partial Friend Class PrintSettingsForm
     Private Sub SaveSelectedFonts(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim methodName = ""
         Try
-            If FormatCommand.IsAddInLoaded2 = False Then
+            If FormatCommand.SuppressOptionEvents = False Then
 
 
                 For Each item As ColorItem In ElementList.SelectedItems
@@ -143,7 +143,7 @@ Partial Friend Class PrintSettingsForm
 
         Dim fontItem As BelveNex.PrintPreview.clsFontItem = Nothing
 
-        If FormatCommand.IsAddInLoaded2 = False Then
+        If FormatCommand.SuppressOptionEvents = False Then
             If FormatCommand.IsLoading = False Then
 
                 ' For any ColorUsing other than Log, only the single selected item changes, and both

@@ -129,7 +129,7 @@ Partial Class PrintSettingsForm
             ' FontItemList must hold at least one item, or Items(0) throws and the rest of the
             ' load is skipped. ElementList has the same rule.
             item = CType(FontItemList.Items(0), ColorItem)
-            LoadFontItem(item.Value, Not FormatCommand.IsAddInLoaded2)
+            LoadFontItem(item.Value, Not FormatCommand.SuppressOptionEvents)
             FontItemList.SelectedIndex = 0
             ' The checkbox shows the inverse of ColorMode, while the two pickers below are enabled
             ' directly by ColorMode.

@@ -14,7 +14,7 @@ Partial Friend Class PrintSettingsForm
 			FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(49074), "")
 
 			' Set True for the whole fill and reset to False after the last selection below.
-			FormatCommand.IsAddInLoaded2 = True
+			FormatCommand.SuppressOptionEvents = True
 			_isInitializing = False
 
 			' The height ends where it started; the two changes only make the form raise its size
@@ -361,7 +361,7 @@ Partial Friend Class PrintSettingsForm
 			Me.NavigationTree.SelectedNode = Me.NavigationTree.Nodes(0)
 
 			Me.PreviewControl.ZoomMode = CType(0, C1.Win.C1Preview.ZoomModeEnum)
-			FormatCommand.IsAddInLoaded2 = False
+			FormatCommand.SuppressOptionEvents = False
 
 		Catch exception As Exception
 

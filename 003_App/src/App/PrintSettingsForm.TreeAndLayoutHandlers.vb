@@ -15,9 +15,9 @@ Partial Class PrintSettingsForm
 
         Try
 
-            ' While IsAddInLoaded2 is True the handlers do nothing. This keeps values written back
-            ' into the controls from storing themselves again and re-rendering.
-            If Not FormatCommand.IsAddInLoaded2 Then
+            ' While SuppressOptionEvents is True the handlers do nothing. This keeps values written
+            ' back into the controls from storing themselves again and re-rendering.
+            If Not FormatCommand.SuppressOptionEvents Then
 
                 ' Buttons are matched by their Tag text. Buttons 0, 1 and 2 are left, centre and
                 ' right, and exactly one is left pushed. A tag that matches none of them changes
@@ -147,7 +147,7 @@ Partial Class PrintSettingsForm
 
         Dim o As String = ""
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             Try
                 Dim v As Decimal = ScaleNumeric.Value
                 ' Unchanged values are skipped, so only a real change re-renders the preview.
@@ -155,9 +155,9 @@ Partial Class PrintSettingsForm
                     FormatCommand.Options.AlternateLines.Intensity = v
                     ' The flag is raised around the render so that control events fired during it
                     ' are ignored.
-                    FormatCommand.IsAddInLoaded2 = True
+                    FormatCommand.SuppressOptionEvents = True
                     PrintReport(False, Defaults.MarkupKind.Standard)
-                    FormatCommand.IsAddInLoaded2 = False
+                    FormatCommand.SuppressOptionEvents = False
                 End If
             Catch ex As System.Exception
                 FormatCommand.LogError(ex, o)
@@ -181,7 +181,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             Dim v As Decimal = PointSizeNumeric.Value
             ' The margin is written and the preview rebuilt only when the value differs. The same
             ' pattern applies to the other margins.
@@ -200,7 +200,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             FormatCommand.Options.HeaderText.Title = HeaderInput.Text
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
@@ -215,7 +215,7 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
         '------------------------------------------------
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             Dim o As String = ""
             ' Leading and trailing blanks are trimmed. The title is stored without refreshing the
             ' preview.
@@ -234,7 +234,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             Dim v As Decimal = RightMarginInput.Value
             If Not FormatCommand.Options.PageSetup.PageMargins.Right = v Then
                 FormatCommand.Options.PageSetup.PageMargins.Right = v
@@ -251,7 +251,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             Dim v As Decimal = LineSpacingInput.Value
             ' Unlike the margins, this re-renders even when the value is unchanged.
             FormatCommand.Options.LineNumbering.Interval = v
@@ -267,7 +267,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             Dim v As Decimal = BottomMarginUpDown.Value
             If Not FormatCommand.Options.PageSetup.PageMargins.Left = v Then
                 FormatCommand.Options.PageSetup.PageMargins.Left = v
@@ -284,7 +284,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             Dim v As Decimal = BottomMarginInput.Value
             If Not FormatCommand.Options.PageSetup.PageMargins.Bottom = v Then
                 FormatCommand.Options.PageSetup.PageMargins.Bottom = v
@@ -300,7 +300,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        If Not FormatCommand.IsAddInLoaded2 Then
+        If Not FormatCommand.SuppressOptionEvents Then
             ' Footer edits re-render on every text change.
             FormatCommand.Options.FooterText.Title = DataPathBox.Text
             PrintReport(False, Defaults.MarkupKind.Standard)

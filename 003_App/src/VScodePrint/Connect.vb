@@ -312,7 +312,7 @@ Public Class Connect
 
             FormatCommand.ApplicationObject = CType(application, DTE2)
             m_addInInstance = CType(addInInst, AddIn)
-            FormatCommand.IsAddInLoaded2 = True
+            FormatCommand.SuppressOptionEvents = True
             FormatCommand.AddIn = CType(addInInst, AddIn)
             FormatCommand.Dte = CType(application, DTE2)
             FormatCommand.HostApplicationCopy = CType(application, DTE2)
