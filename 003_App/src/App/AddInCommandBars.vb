@@ -847,7 +847,7 @@ Friend Class AddInCommandBars
             ' formatting follows it rather than the host's culture.
             FormatCommand.CultureSettings.ApplyUiCulture()
             oCulture = System.Threading.Thread.CurrentThread.CurrentCulture
-            FormatCommand.PageHeight = 1
+            FormatCommand.CurrentSourceLine = 1
 
             strParts = Split(strCommandName, StringTable.ReadString(19895))
 

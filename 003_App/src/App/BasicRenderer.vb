@@ -37,9 +37,8 @@ Friend Class BasicRenderer
     Private mS1RenderSourceCode As S1RenderSourceCode
     Private mCodeParser As BasicCodeParser
     ''' <summary>
-    ''' Keyed by FormatCommand.PageHeight, which serves as the key of the line being rendered. The
-    ''' replay methods set PageHeight to a buffered line's ID so this lookup finds that line's
-    ''' outline.
+    ''' Keyed by FormatCommand.CurrentSourceLine, the line being rendered. The replay methods set
+    ''' CurrentSourceLine to a buffered line's ID so this lookup finds that line's outline.
     ''' </summary>
     Private mcolLineOutlines As SortedList
     Private mrecCurrentCID As FormatCommand.PrintNode
@@ -94,9 +93,9 @@ Friend Class BasicRenderer
             blnUseBanner = False
             blnDeleteLastLine = False
             strBannerText = ""
-            ' PageHeight is overwritten for each replayed line and put back after the loop, so the
-            ' line that triggered the flush is rendered under its own ID.
-            intSavedLineID = FormatCommand.PageHeight
+            ' CurrentSourceLine is overwritten for each replayed line and put back after the loop,
+            ' so the line that triggered the flush is rendered under its own ID.
+            intSavedLineID = FormatCommand.CurrentSourceLine
 
             If blnCollapseEnabled Then
 
@@ -112,7 +111,7 @@ Friend Class BasicRenderer
                         strBannerText = arrAggregations(3) & StringTable.ReadString(3272)
                         intTempLineID = CInt(arrAggregations(0))
 
-                        FormatCommand.PageHeight = intTempLineID
+                        FormatCommand.CurrentSourceLine = intTempLineID
                         FormatCommand.CurrentPage = intTempLineID
 
                         Select Case eMarkupKind
@@ -124,7 +123,7 @@ Friend Class BasicRenderer
                         End Select
                     Next
 
-                    FormatCommand.PageHeight = intSavedLineID
+                    FormatCommand.CurrentSourceLine = intSavedLineID
                     FormatCommand.CurrentPage = intSavedLineID
 
                 End If
@@ -172,7 +171,7 @@ Friend Class BasicRenderer
             strBannerText = ""
             intIndentLevel = -1
             strBanner = ""
-            intSavedLineID = FormatCommand.PageHeight
+            intSavedLineID = FormatCommand.CurrentSourceLine
 
             If blnCollapseEnabled Then
 
@@ -201,8 +200,8 @@ Friend Class BasicRenderer
                 For cnt = 0 To colPreColonLines.Count - 1
 
                     arrAggregations = Split(mcolPreColonLines(cnt).ToString, StringTable.ReadString(3272))
-                    FormatCommand.PageHeight = CInt(arrAggregations(0))
-                    FormatCommand.CurrentPage = FormatCommand.PageHeight
+                    FormatCommand.CurrentSourceLine = CInt(arrAggregations(0))
+                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
                     strPrintText = arrAggregations(1) & StringTable.ReadString(3272)
 
                     ' enumElementType and intCIDLevel are never assigned here. So every line is
@@ -214,10 +213,10 @@ Friend Class BasicRenderer
 
             End If
 
-            ' Only PageHeight is restored here. CurrentPage keeps the ID of the last replayed
+            ' Only CurrentSourceLine is restored here. CurrentPage keeps the ID of the last replayed
             ' line.
             colPreColonLines.Clear()
-            FormatCommand.PageHeight = intSavedLineID
+            FormatCommand.CurrentSourceLine = intSavedLineID
 
         Catch ex As Exception
             FormatCommand.LogError(ex, strErrorText)
@@ -324,7 +323,7 @@ Friend Class BasicRenderer
                 ' only after one has started.
                 If strTest.StartsWith(StringTable.ReadString(10782)) Or mblnAddFromPostStyleConversion And strTest = "" Then
 
-                    Call mcolPostStyleConversionLines.Add(FormatCommand.PageHeight & StringTable.ReadString(3272) & eElementKind & StringTable.ReadString(3272) & CStr(0) & StringTable.ReadString(3272) & strLine)
+                    Call mcolPostStyleConversionLines.Add(FormatCommand.CurrentSourceLine & StringTable.ReadString(3272) & eElementKind & StringTable.ReadString(3272) & CStr(0) & StringTable.ReadString(3272) & strLine)
                     mblnAddFromPostStyleConversion = True
 
                     Exit Sub
@@ -339,7 +338,7 @@ Friend Class BasicRenderer
                 mblnAddFromPostStyleConversion = False
 
                 If IsDirectiveLine(strTest) Then
-                    Call mcolPreColonLines.Add(FormatCommand.PageHeight & StringTable.ReadString(3272) & strLine)
+                    Call mcolPreColonLines.Add(FormatCommand.CurrentSourceLine & StringTable.ReadString(3272) & strLine)
                     mblnAddFromPreColon = True
                     Exit Sub
                 End If
@@ -347,7 +346,7 @@ Friend Class BasicRenderer
                 ' The first non-directive line after a directive run is added to that run and ends
                 ' it. Then the whole run is replayed together.
                 If mblnAddFromPreColon Then
-                    Call mcolPreColonLines.Add(FormatCommand.PageHeight & StringTable.ReadString(3272) & strLine)
+                    Call mcolPreColonLines.Add(FormatCommand.CurrentSourceLine & StringTable.ReadString(3272) & strLine)
                     mblnAddFromPreColon = False
                     Call AddToS1SourceCodePreColon(mcolPreColonLines, eSortOrder, blnCollapseEnabled, objParser)
                     mblnAddFromPreColon = False
@@ -374,8 +373,8 @@ Friend Class BasicRenderer
 
             If mcolLineOutlines Is Nothing Then
                 mOutline = Nothing
-            ElseIf mcolLineOutlines.ContainsKey(FormatCommand.PageHeight) Then
-                mOutline = CType(mcolLineOutlines(FormatCommand.PageHeight), Outline)
+            ElseIf mcolLineOutlines.ContainsKey(FormatCommand.CurrentSourceLine) Then
+                mOutline = CType(mcolLineOutlines(FormatCommand.CurrentSourceLine), Outline)
             Else
                 mOutline = Nothing
             End If
@@ -453,7 +452,7 @@ Friend Class BasicRenderer
                             End If
                         End If
 
-                        objRenderOptions = mConnectionAnalyser.ParseConnection(mscolHierarchyLevels, FormatCommand.PageHeight, strFullText, colItems, blnIsExpanded, blnEndParentheses, blnIsFirstLine)
+                        objRenderOptions = mConnectionAnalyser.ParseConnection(mscolHierarchyLevels, FormatCommand.CurrentSourceLine, strFullText, colItems, blnIsExpanded, blnEndParentheses, blnIsFirstLine)
 
                         If objRenderOptions IsNot Nothing Then
                             ' Timeout shifts the indent before this line is drawn. MaxItems,
@@ -504,7 +503,7 @@ Friend Class BasicRenderer
 
                     ' The editor reports each line in coloured segments. intLineIndex selects the
                     ' segment, and the loop stops when TryGetLineInfo returns False.
-                    While objParser.TryGetLineInfo(FormatCommand.PageHeight, intLineIndex, intIndentLen, strLineText, strForeground, strBackground, blnBold)
+                    While objParser.TryGetLineInfo(FormatCommand.CurrentSourceLine, intLineIndex, intIndentLen, strLineText, strForeground, strBackground, blnBold)
 
                         With objFontStyle
                             .Foreground = strForeground

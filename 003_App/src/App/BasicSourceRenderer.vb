@@ -29,8 +29,8 @@ Friend Class BasicSourceRenderer
     Dim inBlockComment As Boolean
     Dim lineFlag As Boolean
     ''' <summary>
-    ''' Keys are compared with FormatCommand.PageHeight, which is used as the current line number. A
-    ''' line whose number is a key is analysed with isExpanded forced to True.
+    ''' Keys are compared with FormatCommand.CurrentSourceLine, the current line number. A line
+    ''' whose number is a key is analysed with isExpanded forced to True.
     ''' </summary>
     Dim labelEntries As New SortedList
     Dim leadingSpaces As Integer
@@ -142,7 +142,7 @@ Friend Class BasicSourceRenderer
         Dim logText As String = ""
         Dim handled As Boolean
         Dim isReplay As Boolean
-        Dim savedPageHeight, lineIndex As Integer
+        Dim savedSourceLine, lineIndex As Integer
         Dim isEnabled As Boolean
         ' isExpanded and isEnabled are passed ByRef and shared by all replayed lines, so one
         ' line's changes carry into the next.
@@ -162,7 +162,7 @@ Friend Class BasicSourceRenderer
             isExpanded = False
             lineText = ""
             '
-            savedPageHeight = FormatCommand.PageHeight
+            savedSourceLine = FormatCommand.CurrentSourceLine
             handled = False
             '
             If collapseEnabled Then
@@ -177,10 +177,10 @@ Friend Class BasicSourceRenderer
                         lineText = parts(3) & StringTable.ReadString(3272)
                         '
                         lineIndex = CInt(parts(0))
-                        ' RenderLine treats PageHeight as the current line number, both for the
-                        ' label lookup and for rtfParser.TryGetLineInfo. It must therefore point
+                        ' RenderLine treats CurrentSourceLine as the current line number, both for
+                        ' the label lookup and for rtfParser.TryGetLineInfo. It must therefore point
                         ' at the replayed line until the loop ends, and it is restored afterwards.
-                        FormatCommand.PageHeight = lineIndex
+                        FormatCommand.CurrentSourceLine = lineIndex
                         FormatCommand.CurrentPage = lineIndex
                         '
                         RenderLine(kind, lineIndex, lineText, element, _
@@ -188,8 +188,8 @@ Friend Class BasicSourceRenderer
                         '
                     Next
                     '
-                    FormatCommand.PageHeight = savedPageHeight
-                    FormatCommand.CurrentPage = savedPageHeight
+                    FormatCommand.CurrentSourceLine = savedSourceLine
+                    FormatCommand.CurrentPage = savedSourceLine
                     '
                 End If
                 '
@@ -570,7 +570,7 @@ Friend Class BasicSourceRenderer
                                 ' across the line the net change is +1 for Locked, 0 for UseCache
                                 ' and -1 for IsReadOnly.
                                 renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
-                                If labelEntries.ContainsKey(FormatCommand.PageHeight) Then
+                                If labelEntries.ContainsKey(FormatCommand.CurrentSourceLine) Then
                                     isExpanded = True
                                 End If
                                 lineOptions = connectionAnalyser.ParseTokensFromCursor(kind, tokens, tokenIndex, cursorPos, isExpanded)
@@ -617,9 +617,9 @@ Friend Class BasicSourceRenderer
                             currentStyle = GetStyle3(CType(4, enFonts))
                             renderObj = RenderText(segmentText, currentStyle)
                         Else
-                            ' Keyed by PageHeight, so replayed lines depend on FlushPendingLines
-                            ' setting it to their own line number.
-                            While rtfParser.TryGetLineInfo(FormatCommand.PageHeight, segmentIndex, startColumn, segmentText, foreground, background, isBold)
+                            ' Keyed by CurrentSourceLine, so replayed lines depend on
+                            ' FlushPendingLines setting it to their own line number.
+                            While rtfParser.TryGetLineInfo(FormatCommand.CurrentSourceLine, segmentIndex, startColumn, segmentText, foreground, background, isBold)
                                 With rtfFont
                                     .Foreground = foreground
                                     .Background = background

@@ -126,9 +126,9 @@ Partial Class CodeElementPrinter
                         FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem(SelectedProjectItem, _lineTokens, Logger)
 
                         For i As Integer = 0 To sourceLines.Length - 1
-                            FormatCommand.PageHeight = i + 1
-                            FormatCommand.CurrentPage = FormatCommand.PageHeight
-                            _previewRenderer.EmitLine(Defaults.MarkupKind.Code, FormatCommand.PageHeight, sourceLines(i) & StringTable.ReadString(3272), _
+                            FormatCommand.CurrentSourceLine = i + 1
+                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                            _previewRenderer.EmitLine(Defaults.MarkupKind.Code, FormatCommand.CurrentSourceLine, sourceLines(i) & StringTable.ReadString(3272), _
                                     vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _sortOrder, collapseRegions, _lineTokens)
 
                             If i Mod 10 = 0 Then

@@ -131,8 +131,8 @@ Partial Friend Class CodeElementPrinter
                     FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(8404), ex.ToString))
                 End Try
 
-                FormatCommand.PageHeight = StartLine
-                FormatCommand.CurrentPage = FormatCommand.PageHeight
+                FormatCommand.CurrentSourceLine = StartLine
+                FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
                 ' LineNumber is one past the last line to print, so the loop's test is exclusive.
                 If SelectedCodeElement Is Nothing Then
                     LineNumber = CurrentLine + 1
@@ -169,11 +169,11 @@ Partial Friend Class CodeElementPrinter
                 End If
 
                 StartRowIndex = -1
-                FormatCommand.PageHeight = StartLine
-                ' PageHeight serves as the current source line. The loop also stops as soon as a
+                FormatCommand.CurrentSourceLine = StartLine
+                ' CurrentSourceLine walks the element's lines. The loop also stops as soon as a
                 ' preview is showing.
                 While (Not FormatCommand.IsPreviewing) _
-                    AndAlso (FormatCommand.PageHeight < LineNumber)
+                    AndAlso (FormatCommand.CurrentSourceLine < LineNumber)
                     ' Progress is reported every tenth line; LineOffset starts at 1, so the first
                     ' report comes on the tenth pass.
                     If LineOffset Mod 10 = 0 Then
@@ -184,18 +184,18 @@ Partial Friend Class CodeElementPrinter
                     ' Nothing.
                     If _outlinesByLine Is Nothing Then
                         _outline = Nothing
-                    ElseIf _outlinesByLine.ContainsKey(FormatCommand.PageHeight) Then
-                        _outline = CType(_outlinesByLine.Item(FormatCommand.PageHeight), Outline)
+                    ElseIf _outlinesByLine.ContainsKey(FormatCommand.CurrentSourceLine) Then
+                        _outline = CType(_outlinesByLine.Item(FormatCommand.CurrentSourceLine), Outline)
                     Else
                         _outline = Nothing
                     End If
                     If CurrentPosEdPoint Is Nothing Then
                         CurrentPosEdPoint = SelectedCodeElement.StartPoint.CreateEditPoint
                     End If
-                    ThisLine = FormatCommand.GetLineWithoutIndent(CurrentPosEdPoint, FormatCommand.PageHeight, MinIndent)
+                    ThisLine = FormatCommand.GetLineWithoutIndent(CurrentPosEdPoint, FormatCommand.CurrentSourceLine, MinIndent)
                     ThisLine = ReplaceSpecialCharacters(ThisLine)
 
-                    CurrentPosEdPoint.MoveToLineAndOffset(FormatCommand.PageHeight, 1) ' set cursor to line start
+                    CurrentPosEdPoint.MoveToLineAndOffset(FormatCommand.CurrentSourceLine, 1) ' set cursor to line start
 
                     ' A line ending with this marker flips the comment-block state: the first one
                     ' opens the block, the next one closes it.
@@ -210,8 +210,8 @@ Partial Friend Class CodeElementPrinter
                     ' Reset every pass, so only a line where a member entry is found sets a start
                     ' line.
                     ElementStartLine = -1
-                    If _projectItemMembers.Entries.ContainsKey(FormatCommand.PageHeight) Then
-                        MemberEntry = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+                    If _projectItemMembers.Entries.ContainsKey(FormatCommand.CurrentSourceLine) Then
+                        MemberEntry = CType(_projectItemMembers.Entries.Item(FormatCommand.CurrentSourceLine), FormatCommand.CodeElementInfo)
                         PrintCodeElType = MemberEntry.ElementKind
 
                         Select Case MemberEntry.ElementKind
@@ -276,7 +276,7 @@ Partial Friend Class CodeElementPrinter
                     End If
 
                     TrimmedLower = ThisLine.Trim(FormatCommand.Separators).ToLower
-                    MemberEntry = CType(_projectItemMembers.Entries.Item(FormatCommand.PageHeight), FormatCommand.CodeElementInfo)
+                    MemberEntry = CType(_projectItemMembers.Entries.Item(FormatCommand.CurrentSourceLine), FormatCommand.CodeElementInfo)
 
                     ' When regions are not expanded, a line starting with either marker collapses
                     ' the outline attached to that line.
@@ -287,7 +287,7 @@ Partial Friend Class CodeElementPrinter
                         End If
                     End If
 
-                    FormatCommand.CurrentPage = FormatCommand.PageHeight
+                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
 
                     ' Bookmarks are made only for lines whose member entry has a declaration,
                     ' anchoring the member's signature to the current render position.
@@ -309,19 +309,19 @@ Partial Friend Class CodeElementPrinter
                         If FileLanguage = FormatCommand.ZoomLevel.CSharp Then
                             _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
                             ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
-                            _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                            _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, FormatCommand.CurrentSourceLine, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
                                                   _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                         Else
                             If FileLanguage = FormatCommand.ZoomLevel.JSharp Then
                                 _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
                                 ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
-                                _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                                _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, FormatCommand.CurrentSourceLine, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
                                                       _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                             Else
                                 If FileLanguage = FormatCommand.ZoomLevel.Cpp Then
                                     _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
                                     ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
-                                    _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, FormatCommand.PageHeight, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
+                                    _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, FormatCommand.CurrentSourceLine, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
                                                                   _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
                                 End If
                             End If
@@ -329,13 +329,13 @@ Partial Friend Class CodeElementPrinter
                     End If
 
                     If IsOutlineCollapsed() And Not FormatCommand.Options.CollapseSettings.ShowCollapsedBodies Then
-                        FormatCommand.PageHeight = _outline.EndLine
+                        FormatCommand.CurrentSourceLine = _outline.EndLine
                     End If
 
                     ' At a member's last line, the rows from its first row to the current row are
                     ' grouped with split behaviour 3. This only happens while KeepMembersTogether
                     ' is set.
-                    If (PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty) And FormatCommand.PageHeight = ElementEndLine Then
+                    If (PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty) And FormatCommand.CurrentSourceLine = ElementEndLine Then
                         If FormatCommand.Options.CollapseSettings.KeepMembersTogether Then
                             EndRowIndex = _renderSource.CurrentRowIndex
                             _renderSource.SetRowGroupPageSplitBehaviour(StartRowIndex, EndRowIndex, CType(3, C1.C1Preview.SplitBehaviorEnum))
@@ -345,13 +345,13 @@ Partial Friend Class CodeElementPrinter
                     ' The font goes back to the plain text style before the next line is printed.
                     LoadFontStyle(enFonts.Text)
 
-                    FormatCommand.PageHeight = FormatCommand.PageHeight + 1
-                    FormatCommand.CurrentPage = FormatCommand.PageHeight
+                    FormatCommand.CurrentSourceLine = FormatCommand.CurrentSourceLine + 1
+                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
                 End While
 
                 ' Hands the next unprinted line back to the caller, including any jump made past a
                 ' collapsed outline.
-                CurrentLine = FormatCommand.PageHeight
+                CurrentLine = FormatCommand.CurrentSourceLine
 
                 ' Closes the logger's member block for function and property elements.
                 If TypeOf SelectedCodeElement Is EnvDTE.CodeFunction Or TypeOf SelectedCodeElement Is EnvDTE.CodeProperty Then

@@ -114,7 +114,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.IsPrinting = False
             ' Page, line and column counters start at 1 for each run. Language and project are
             ' reset so the first printed item sets them.
-            FormatCommand.PageHeight = 1
+            FormatCommand.CurrentSourceLine = 1
             FormatCommand.CurrentPage = 1
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.None
             FormatCommand.CurrentProject = Nothing

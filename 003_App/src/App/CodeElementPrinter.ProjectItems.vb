@@ -459,11 +459,11 @@ Partial Friend Class CodeElementPrinter
 
                                                                 ' This restarts paging for PerFile and PerItem
                                                                 ' positions even when line numbering is disabled.
-                                                                ' CurrentPage takes PageHeight, which is set to 1
+                                                                ' CurrentPage takes CurrentSourceLine, which is set to 1
                                                                 ' just before.
                                                                 If FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerFile Or FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerItem Then
-                                                                    FormatCommand.PageHeight = 1
-                                                                    FormatCommand.CurrentPage = FormatCommand.PageHeight
+                                                                    FormatCommand.CurrentSourceLine = 1
+                                                                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
                                                                 End If
 
                                                                 ' In Appended summary mode the page state is reset

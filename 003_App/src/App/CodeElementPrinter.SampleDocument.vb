@@ -21,9 +21,9 @@ Namespace App
                 ApplyPrinterSettings(oPrintDocument)
                 Dim oRenderSourceCode = New S1RenderSourceCode(oPrintDocument)
 
-                ' PageHeight carries the 1-based index of the line being processed, and stays 1
-                ' when toPrint is empty.
-                FormatCommand.PageHeight = 1
+                ' CurrentSourceLine carries the 1-based index of the line being processed, and stays
+                ' 1 when toPrint is empty.
+                FormatCommand.CurrentSourceLine = 1
                 Dim specialKindBefore As EnvDTE.vsCMElement
                 Dim specialKind As EnvDTE.vsCMElement
                 Dim findIncludeKind As Boolean
@@ -80,7 +80,7 @@ Namespace App
                 ' toPrint is a VB Collection, so indexing starts at 1. An empty collection skips
                 ' the loop but still yields a document with the header and footer.
                 For index As Integer = 1 To toPrint.Count
-                    FormatCommand.PageHeight = index
+                    FormatCommand.CurrentSourceLine = index
                     ' Every line gets the same template and ends with a carriage return. The
                     ' buffered views below build their text the same way.
                     Dim rawSourceLine = String.Format(StringTable.ReadString(1452), toPrint(index), ControlChars.Cr)

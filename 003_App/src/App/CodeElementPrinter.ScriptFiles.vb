@@ -101,8 +101,8 @@ Partial Friend Class CodeElementPrinter
 
                         For n = 0 To aryCode.Length - 1
 
-                            FormatCommand.PageHeight = n + 1
-                            FormatCommand.CurrentPage = FormatCommand.PageHeight
+                            FormatCommand.CurrentSourceLine = n + 1
+                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
 
                             ' Lines longer than 10000 characters are re-split and emitted piece by
                             ' piece. PrintCurrentItem is set to False here and nothing sets it
@@ -119,7 +119,7 @@ Partial Friend Class CodeElementPrinter
                                     FormatCommand.ProcessMessages()
                                     ' Each piece gets the same entry that normalized line breaks
                                     ' are replaced with.
-                                    _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.PageHeight, arySubLine(y) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _lineTokens)
+                                    _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.CurrentSourceLine, arySubLine(y) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _lineTokens)
 
                                     If (y Mod 10 = 0) Then
                                         Logger.UpdateProgress(FormatCommand.BorderSide.CurrentFunction, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12890)), strFunction.Length, y, arySubLine.Length))
@@ -138,7 +138,7 @@ Partial Friend Class CodeElementPrinter
 
                                 FormatCommand.Options.LineNumbering.OutInnerText = bPrint
                             Else
-                                _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.PageHeight, aryCode(n) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _lineTokens)
+                                _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.CurrentSourceLine, aryCode(n) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _lineTokens)
 
                                 ' Progress is refreshed only every tenth line (n = 0, 10, 20, ...)
                                 ' to limit UI updates on large files.

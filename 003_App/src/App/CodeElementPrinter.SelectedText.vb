@@ -166,11 +166,11 @@ Partial Friend Class CodeElementPrinter
 
                 Dim chSource As Integer = 0
 
-                ' PageHeight is seeded with the first selected line's number and advanced as lines
-                ' are printed. It is the document line number used as the key into _outlinesByLine.
-                ' CurrentPage is kept equal to it throughout.
-                FormatCommand.PageHeight = nStartingLineNumber
-                FormatCommand.CurrentPage = FormatCommand.PageHeight
+                ' CurrentSourceLine is seeded with the first selected line's number and advanced as
+                ' lines are printed. It is the document line number used as the key into
+                ' _outlinesByLine. CurrentPage is kept equal to it throughout.
+                FormatCommand.CurrentSourceLine = nStartingLineNumber
+                FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
 
                 ' HTML is detected from the project item, while the other branches test
                 ' CurrentLanguage set earlier. Each branch sets the indent width again, overriding
@@ -317,11 +317,11 @@ Partial Friend Class CodeElementPrinter
 
                 ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.TEXT Then
 
-                    ' Plain text is written line by line with no collapsing. PageHeight still
+                    ' Plain text is written line by line with no collapsing. CurrentSourceLine still
                     ' advances once per line so numbering stays aligned.
                     For nTextIndex As Integer = 0 To sLines.Length - 1
                         _textBuilder.RenderPage(sLines(nTextIndex), False, _lineTokens)
-                        FormatCommand.PageHeight += 1
+                        FormatCommand.CurrentSourceLine += 1
                     Next
 
                 Else
@@ -362,7 +362,7 @@ Partial Friend Class CodeElementPrinter
                             _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
 
                             _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, _
-                                                                    FormatCommand.PageHeight, _
+                                                                    FormatCommand.CurrentSourceLine, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
                                                                                         "", _
@@ -379,7 +379,7 @@ Partial Friend Class CodeElementPrinter
                             _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
 
                             _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, _
-                                                                    FormatCommand.PageHeight, _
+                                                                    FormatCommand.CurrentSourceLine, _
                                                                                     sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
                                                                                         "", _
@@ -396,7 +396,7 @@ Partial Friend Class CodeElementPrinter
                             _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
 
                             _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, _
-                                                                 FormatCommand.PageHeight, _
+                                                                 FormatCommand.CurrentSourceLine, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
                              "", _
@@ -413,7 +413,7 @@ Partial Friend Class CodeElementPrinter
                             _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndentSize
 
                             _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, _
-                                                                 FormatCommand.PageHeight, _
+                                                                 FormatCommand.CurrentSourceLine, _
                                                                                         sSourceCode, _
                                                                                         EnvDTE.vsCMElement.vsCMElementOther, _
                                                                                         "", _
@@ -436,8 +436,8 @@ Partial Friend Class CodeElementPrinter
                         If _outlinesByLine Is Nothing Then
                             _outline = Nothing
                         Else
-                            If _outlinesByLine.ContainsKey(FormatCommand.PageHeight) Then
-                                _outline = DirectCast(_outlinesByLine(FormatCommand.PageHeight), BelveNex.Outlines.Outline)
+                            If _outlinesByLine.ContainsKey(FormatCommand.CurrentSourceLine) Then
+                                _outline = DirectCast(_outlinesByLine(FormatCommand.CurrentSourceLine), BelveNex.Outlines.Outline)
                             Else
                                 _outline = Nothing
                             End If
@@ -445,12 +445,12 @@ Partial Friend Class CodeElementPrinter
 
                         If IsOutlineCollapsed() And Not FormatCommand.Options.CollapseSettings.HeadersOnly Then
                             s = s + (_outline.EndLine - _outline.StartLine) + 1
-                            FormatCommand.PageHeight = _outline.EndLine + 1
-                            FormatCommand.CurrentPage = FormatCommand.PageHeight
+                            FormatCommand.CurrentSourceLine = _outline.EndLine + 1
+                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
                         Else
                             s += 1
-                            FormatCommand.PageHeight += 1
-                            FormatCommand.CurrentPage = FormatCommand.PageHeight
+                            FormatCommand.CurrentSourceLine += 1
+                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
                         End If
 
                     End While

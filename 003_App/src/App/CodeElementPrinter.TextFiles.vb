@@ -301,9 +301,9 @@ Namespace App
                         Logger.MemberText = ""
                         Logger.StartProgress(FormatCommand.BorderSide.Detail, lLines.Length, pProjectItem.Name)
 
-                        ' PageHeight counts the lines rendered, so it must start at zero before
-                        ' the loop.
-                        FormatCommand.PageHeight = 0
+                        ' CurrentSourceLine counts the lines rendered, so it must start at zero
+                        ' before the loop.
+                        FormatCommand.CurrentSourceLine = 0
 
                         Dim lIntCount As Integer
                         For lIntCount = 0 To lLines.Length - 1 Step 1
@@ -311,7 +311,7 @@ Namespace App
                             _textBuilder.RenderPage(lLine, False, _lineTokens)
 
                             ' Show progress
-                            FormatCommand.PageHeight = FormatCommand.PageHeight + 1
+                            FormatCommand.CurrentSourceLine = FormatCommand.CurrentSourceLine + 1
                             If lIntCount Mod 10 = 0 Then ' mỗi 10 dòng mới show thông tin progess ra để tăng hiệu suất.
                                 Logger.UpdateProgress(FormatCommand.BorderSide.Status, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12863)), lIntCount, lLines.Length))
                                 Logger.UpdateProgress(FormatCommand.BorderSide.Detail, lIntCount, "")

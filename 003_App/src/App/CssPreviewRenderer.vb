@@ -132,15 +132,15 @@ Namespace App
                 aProgressForm.StartProgress(FormatCommand.BorderSide.Primary, aCurrentLine - aLastLine, ProjectItem.Name)
 
                 For iLine = aLastLine To aCurrentLine
-                    ' TryGetLineInfo reads its line from PageHeight, so PageHeight must be set
-                    ' before the inner loop.
-                    FormatCommand.PageHeight = iLine
+                    ' TryGetLineInfo reads its line from CurrentSourceLine, so CurrentSourceLine
+                    ' must be set before the inner loop.
+                    FormatCommand.CurrentSourceLine = iLine
                     ' iCount indexes the runs within one line and restarts for every line.
                     iCount = 0
                     RenderLineNumber(True)
                     aProgressForm.UpdateProgress(FormatCommand.BorderSide.Secondary, 0, String.Format(StringTable.ReadString(10514), iLine, aCurrentLine))
 
-                    Do While objRtfParser.TryGetLineInfo(FormatCommand.PageHeight, iCount, iLevel, sReadText, sReadForeColor, sReadBackColor, bReadBold)
+                    Do While objRtfParser.TryGetLineInfo(FormatCommand.CurrentSourceLine, iCount, iLevel, sReadText, sReadForeColor, sReadBackColor, bReadBold)
                         ' One font item is reused for every run. Only colours and bold change, so
                         ' other attributes come from the RepToolMailSignature entry.
                         With aFPointer

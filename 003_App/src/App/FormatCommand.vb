@@ -119,7 +119,7 @@ Partial Module FormatCommand
     Friend MarginValues() As Double
     Friend CurrentCulture As Globalization.CultureInfo
     Friend PageWidth As Integer
-    Friend PageHeight As Integer
+    Friend CurrentSourceLine As Integer
     Friend CurrentPage As Integer
     Friend HelpFilePath As String
 

@@ -29,7 +29,7 @@ Friend Class PreviewRenderer
     ''' <summary>
     ''' The constructor stores the caller's SortedList itself, so the Clear and Add calls in
     ''' FontTable also change the list the caller passed in. EmitLine looks keys up by
-    ''' FormatCommand.PageHeight.
+    ''' FormatCommand.CurrentSourceLine.
     ''' </summary>
     Private mColAttributes As New SortedList
 
@@ -132,7 +132,7 @@ Friend Class PreviewRenderer
                                    ByVal oRtfParser As CodeWindowRtfParser)
         Dim strSection As String = ""
         Dim bGenerateHyperlink As Boolean
-        Dim iSavedPageHeight As Integer
+        Dim iSavedSourceLine As Integer
         Dim iLineNumber As Integer
         Dim bInHTMLBlock As Boolean
         Dim bInCPPComment As Boolean
@@ -150,10 +150,10 @@ Friend Class PreviewRenderer
             bInHTMLBlock = False
             bInCPPComment = False
             strBanner = ""
-            ' The loop below points PageHeight and CurrentPage at each buffered line's number. It
-            ' does this because the colour lookup and the mColAttributes lookup in EmitLine key on
-            ' PageHeight.
-            iSavedPageHeight = FormatCommand.PageHeight
+            ' The loop below points CurrentSourceLine and CurrentPage at each buffered line's
+            ' number. It does this because the colour lookup and the mColAttributes lookup in
+            ' EmitLine key on CurrentSourceLine.
+            iSavedSourceLine = FormatCommand.CurrentSourceLine
 
             If bRenderCommentsInBlackFont Then
                 If colLines.Count > 0 Then
@@ -164,14 +164,14 @@ Friend Class PreviewRenderer
                         strBanner = aParts(3) & StringTable.ReadString(3272)
                         iLineNumber = CInt(aParts(0))
                         FormatCommand.CurrentPage = iLineNumber
-                        FormatCommand.PageHeight = iLineNumber
+                        FormatCommand.CurrentSourceLine = iLineNumber
                         ' bGenerateHyperlink is always True here, so EmitLine skips both buffering
                         ' branches. As a result, the replay cannot add to colLines or call back
                         ' into this method while the loop walks it.
                         EmitLine(oItemType, iLineNumber, strBanner, iFunctionType, "", bInCPPComment, bInHTMLBlock, bCleanUpCode, bGenerateHyperlink, True, eSortOrder, bRenderCommentsInBlackFont, oRtfParser)
                     Next I
-                    FormatCommand.PageHeight = iSavedPageHeight
-                    FormatCommand.CurrentPage = iSavedPageHeight
+                    FormatCommand.CurrentSourceLine = iSavedSourceLine
+                    FormatCommand.CurrentPage = iSavedSourceLine
                 End If
             End If
 
@@ -182,8 +182,8 @@ Friend Class PreviewRenderer
             End If
             colLines.Clear()
         Catch ex As Exception
-            ' An exception inside the loop is only logged. It also skips the restore of PageHeight
-            ' and CurrentPage and the Clear of colLines.
+            ' An exception inside the loop is only logged. It also skips the restore of
+            ' CurrentSourceLine and CurrentPage and the Clear of colLines.
             FormatCommand.LogError(ex, strSection)
         End Try
     End Sub
@@ -499,9 +499,9 @@ Friend Class PreviewRenderer
                                 ' UseCache add one level back. The net change for the next line is
                                 ' +1 for IsLocked, 0 for UseCache and -1 for IsReadOnly.
                                 moCurrentRenderer.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
-                                ' An attribute stored under the current PageHeight makes
+                                ' An attribute stored under CurrentSourceLine makes
                                 ' ParseTokens treat the line as inside a comment.
-                                If mColAttributes.ContainsKey(FormatCommand.PageHeight) Then
+                                If mColAttributes.ContainsKey(FormatCommand.CurrentSourceLine) Then
                                     bInCPPComment = True
                                 End If
                                 oRenderOptions = moConnectionAnalyser.ParseTokens(oItemType, colNodes, iItemIndex, dIndent, bInCPPComment)
@@ -539,9 +539,9 @@ Friend Class PreviewRenderer
                             oRendered = RenderText(strSegment, moSyntaxStyle)
                         Else
                             ' Segments come from the code window's own formatting for the line
-                            ' numbered PageHeight. During a replay that is the buffered line's
-                            ' number.
-                            Do While oRtfParser.TryGetLineInfo(FormatCommand.PageHeight, iSegment, iColumn, strSegment, strForeground, strBackground, bBold)
+                            ' numbered CurrentSourceLine. During a replay that is the buffered
+                            ' line's number.
+                            Do While oRtfParser.TryGetLineInfo(FormatCommand.CurrentSourceLine, iSegment, iColumn, strSegment, strForeground, strBackground, bBold)
                                 With oFontItem
                                     .Foreground = strForeground
                                     .Background = strBackground

@@ -192,7 +192,7 @@ Friend Class RenderBasic
 
     For lineNumber = firstLine To lastLine
 
-      FormatCommand.PageHeight = lineNumber
+      FormatCommand.CurrentSourceLine = lineNumber
       segment = 0
 
       RenderLineNumber(True)
@@ -404,7 +404,7 @@ Friend Class RenderBasic
                     ' line of one item gets the same flag.
                     isMatch = item.Text.IndexOf(StringTable.ReadString(72941)) >= 0
                     Me.mSourceRenderer.RenderLine(Defaults.MarkupKind.SingleQuoted, _
-                                                  FormatCommand.PageHeight, _
+                                                  FormatCommand.CurrentSourceLine, _
                                                   lineText, _
                                                   element, _
                                                   "", _
@@ -418,7 +418,7 @@ Friend Class RenderBasic
                   Case Defaults.MarkupKind.Escaped
                     isMatch = item.Text.IndexOf(StringTable.ReadString(72941)) >= 0
                     Me.mSourceRenderer.RenderLine(Defaults.MarkupKind.Escaped, _
-                                                  FormatCommand.PageHeight, _
+                                                  FormatCommand.CurrentSourceLine, _
                                                   lineText, _
                                                   element, _
                                                   "", _
@@ -434,7 +434,7 @@ Friend Class RenderBasic
                     isMatch = item.Text.IndexOf(StringTable.ReadString(72941)) >= 0
 
                     Me.mSourceRenderer.RenderLine(Defaults.MarkupKind.Escaped, _
-                                                  FormatCommand.PageHeight, _
+                                                  FormatCommand.CurrentSourceLine, _
                                                   lineText, _
                                                   element, _
                                                   "", _
@@ -515,7 +515,7 @@ Friend Class RenderBasic
                   Case Defaults.MarkupKind.SingleQuoted
                     commentMatch = item.Text.IndexOf(StringTable.ReadString(72941)) >= 0
                     Me.mSourceRenderer.RenderLine(Defaults.MarkupKind.SingleQuoted, _
-                                                  FormatCommand.PageHeight, _
+                                                  FormatCommand.CurrentSourceLine, _
                                                   commentLine, _
                                                   commentElement, _
                                                   "", _
@@ -529,7 +529,7 @@ Friend Class RenderBasic
                   Case Defaults.MarkupKind.Escaped
                     commentMatch = item.Text.IndexOf(StringTable.ReadString(72941)) >= 0
                     Me.mSourceRenderer.RenderLine(Defaults.MarkupKind.Escaped, _
-                                                  FormatCommand.PageHeight, _
+                                                  FormatCommand.CurrentSourceLine, _
                                                   commentLine, _
                                                   commentElement, _
                                                   "", _
@@ -543,7 +543,7 @@ Friend Class RenderBasic
                   Case Else
                     commentMatch = item.Text.IndexOf(StringTable.ReadString(72941)) >= 0
                     Me.mSourceRenderer.RenderLine(Defaults.MarkupKind.Escaped, _
-                                                  FormatCommand.PageHeight, _
+                                                  FormatCommand.CurrentSourceLine, _
                                                   commentLine, _
                                                   commentElement, _
                                                   "", _

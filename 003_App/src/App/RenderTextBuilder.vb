@@ -106,14 +106,14 @@ Friend Class RenderTextBuilder
         If parser.ConvertProjectItem(item, Nothing) Then
             Font = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
             ' Each pass handles one source line. CurrentPage is the 1-based line counter here, and
-            ' PageHeight passes the same number to TryGetLineInfo.
+            ' CurrentSourceLine passes the same number to TryGetLineInfo.
             While FormatCommand.CurrentPage <= parser.LineCount
                 Pos = 0
-                FormatCommand.PageHeight = FormatCommand.CurrentPage
+                FormatCommand.CurrentSourceLine = FormatCommand.CurrentPage
                 RenderLineNumber(False)
                 ' Pos is the word index within the line. The loop ends when the parser has no word
                 ' at that index, so an empty line gets only its number and header line.
-                While parser.TryGetLineInfo(FormatCommand.PageHeight, Pos, _
+                While parser.TryGetLineInfo(FormatCommand.CurrentSourceLine, Pos, _
                     ciRTF, cRTF, fgColor, bgColor, bld)
                     ' The same Comment font item is reused for every word, so its colours and
                     ' weight always come from the latest TryGetLineInfo call.
@@ -172,9 +172,9 @@ Friend Class RenderTextBuilder
                 ciRTF = 0
                 cRTF = ""
                 FOnt = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
-                ' Reads words for the line number already held in PageHeight. Unlike RenderItem,
-                ' this method never sets or advances it.
-                While parser.TryGetLineInfo(FormatCommand.PageHeight, _
+                ' Reads words for the line number already held in CurrentSourceLine. Unlike
+                ' RenderItem, this method never sets or advances it.
+                While parser.TryGetLineInfo(FormatCommand.CurrentSourceLine, _
                                             Pos, ciRTF, cRTF, fgColor, bgColor, Bld)
                     With FOnt
                         .Foreground = fgColor

@@ -159,9 +159,9 @@ Namespace App
                 blnPrintIntoOutline = False
                 strPartText = ""
 
-                ' PageHeight and CurrentPage follow each replayed line number, and both are set
-                ' back to this saved PageHeight value afterwards.
-                SaveintLineNumber = FormatCommand.PageHeight
+                ' CurrentSourceLine and CurrentPage follow each replayed line number, and both are
+                ' set back to this saved CurrentSourceLine value afterwards.
+                SaveintLineNumber = FormatCommand.CurrentSourceLine
 
                 If bPrintCodeAfterLine Then
 
@@ -179,14 +179,14 @@ Namespace App
 
                             FormatCommand.CurrentPage = intLineNumber
 
-                            FormatCommand.PageHeight = intLineNumber
+                            FormatCommand.CurrentSourceLine = intLineNumber
 
                             ' blnReplaying is True here, so EmitLine neither rebuffers the line
                             ' nor adds index entries for it. The ByRef flags are shared by all
                             ' replayed lines, so state left by one line carries into the next.
                             Call EmitLine(markup, intLineNumber, strPartText, elementKind, "", blnPrintIntoOutline, blnPrintAtStartOfLine, blnIsConstant, blnFoundStaticFunction, True, cmdNEW, bPrintCodeAfterLine, clsParser)
                         Next
-                        FormatCommand.PageHeight = SaveintLineNumber
+                        FormatCommand.CurrentSourceLine = SaveintLineNumber
                         FormatCommand.CurrentPage = SaveintLineNumber
                     End If
                 End If
@@ -503,10 +503,10 @@ Namespace App
                             m_fnt = GetStyle3(CType(4, enFonts))
                             objRender = RenderText(strPart, m_fnt)
                         Else
-                            ' TryGetLineInfo is keyed on FormatCommand.PageHeight, which is why
-                            ' BufferOutLineCommand points PageHeight at each buffered line number
-                            ' before replaying it. intPart counts the parts from 0.
-                            Do While IndentContext.TryGetLineInfo(FormatCommand.PageHeight, intPart, intStart, strPart, strForeground, strBackground, blnBold)
+                            ' TryGetLineInfo is keyed on FormatCommand.CurrentSourceLine, which is
+                            ' why BufferOutLineCommand points CurrentSourceLine at each buffered
+                            ' line number before replaying it. intPart counts the parts from 0.
+                            Do While IndentContext.TryGetLineInfo(FormatCommand.CurrentSourceLine, intPart, intStart, strPart, strForeground, strBackground, blnBold)
 
                                 With objFontItem
                                     .Foreground = strForeground
