@@ -60,7 +60,7 @@ Namespace App
                 ProjectMembers = projectItemMembers
                 BuildDocument(oPrintDocument, oRenderSourceCode)
 
-                Dim oBasicRenderer = ClassWriter
+                Dim oBasicRenderer = BasicRenderer
                 Dim oSourceRenderer = AttributeWriter
                 Dim oPreviewRenderer = Configuration
                 Dim oRenderBasic = Formats

@@ -73,7 +73,7 @@ Partial Friend Class CodeElementPrinter
 #End Region
 #Region " Public Properties "
 
-    Friend ReadOnly Property ClassWriter() As BasicRenderer
+    Friend ReadOnly Property BasicRenderer() As BasicRenderer
         Get
             Return _basicRenderer
         End Get
