@@ -62,7 +62,7 @@ Namespace App
 
                 Dim oBasicRenderer = BasicRenderer
                 Dim oSourceRenderer = AttributeWriter
-                Dim oPreviewRenderer = Configuration
+                Dim oPreviewRenderer = PreviewRenderer
                 Dim oRenderBasic = Formats
                 Dim oCssRenderer = Templates
 

@@ -79,7 +79,7 @@ Partial Friend Class CodeElementPrinter
         End Get
     End Property
 
-    Friend ReadOnly Property Configuration() As PreviewRenderer
+    Friend ReadOnly Property PreviewRenderer() As PreviewRenderer
         Get
             Return _previewRenderer
         End Get
