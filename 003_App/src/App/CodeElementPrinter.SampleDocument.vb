@@ -64,7 +64,7 @@ Namespace App
                 Dim oSourceRenderer = AttributeWriter
                 Dim oPreviewRenderer = PreviewRenderer
                 Dim oRenderBasic = Formats
-                Dim oCssRenderer = Templates
+                Dim oCssRenderer = CssPreviewRenderer
 
 
                 ' Both renderers read the same line-number list.

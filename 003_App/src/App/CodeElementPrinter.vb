@@ -85,7 +85,7 @@ Partial Friend Class CodeElementPrinter
         End Get
     End Property
 
-    Friend ReadOnly Property Templates() As CssPreviewRenderer
+    Friend ReadOnly Property CssPreviewRenderer() As CssPreviewRenderer
         Get
             Return _cssRenderer
         End Get
