@@ -91,7 +91,7 @@ Partial Friend Class CodeElementPrinter
         End Get
     End Property
 
-    Friend ReadOnly Property Output() As SourceCodeRenderer
+    Friend ReadOnly Property SourceCodeRenderer() As SourceCodeRenderer
         Get
             Return _sourceCodeRenderer
         End Get
