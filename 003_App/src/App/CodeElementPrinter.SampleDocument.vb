@@ -63,7 +63,7 @@ Namespace App
                 Dim oBasicRenderer = BasicRenderer
                 Dim oSourceRenderer = AttributeWriter
                 Dim oPreviewRenderer = PreviewRenderer
-                Dim oRenderBasic = Formats
+                Dim oRenderBasic = RenderBasic
                 Dim oCssRenderer = CssPreviewRenderer
 
 

@@ -97,7 +97,7 @@ Partial Friend Class CodeElementPrinter
         End Get
     End Property
 
-    Friend ReadOnly Property Formats() As RenderBasic
+    Friend ReadOnly Property RenderBasic() As RenderBasic
         Get
             Return _renderBasic
         End Get
