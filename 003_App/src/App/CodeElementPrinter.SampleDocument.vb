@@ -61,7 +61,7 @@ Namespace App
                 BuildDocument(oPrintDocument, oRenderSourceCode)
 
                 Dim oBasicRenderer = BasicRenderer
-                Dim oSourceRenderer = AttributeWriter
+                Dim oSourceRenderer = BasicSourceRenderer
                 Dim oPreviewRenderer = PreviewRenderer
                 Dim oRenderBasic = RenderBasic
                 Dim oCssRenderer = CssPreviewRenderer

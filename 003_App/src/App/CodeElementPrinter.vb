@@ -103,7 +103,7 @@ Partial Friend Class CodeElementPrinter
         End Get
     End Property
 
-    Friend ReadOnly Property AttributeWriter() As BasicSourceRenderer
+    Friend ReadOnly Property BasicSourceRenderer() As BasicSourceRenderer
         Get
             Return _basicSourceRenderer
         End Get
