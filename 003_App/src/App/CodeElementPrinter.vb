@@ -109,7 +109,7 @@ Partial Friend Class CodeElementPrinter
         End Get
     End Property
 
-    Friend ReadOnly Property View() As RenderTextBuilder
+    Friend ReadOnly Property RenderTextBuilder() As RenderTextBuilder
         Get
             Return _textBuilder
         End Get
