@@ -458,9 +458,9 @@ Friend Class BasicRenderer
                             ' Timeout shifts the indent before this line is drawn. MaxItems,
                             ' applied after WriteHeaderLine, shifts it for the lines that follow.
                             mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.Timeout
-                            ' The checks run in order, so IsLocked wins over UseCache, and
+                            ' The checks run in order, so OpensBlock wins over UseCache, and
                             ' UseCache wins over IsReadOnly. With none set, the type stays None.
-                            If objRenderOptions.IsLocked Then
+                            If objRenderOptions.OpensBlock Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
                             ElseIf objRenderOptions.UseCache Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
@@ -597,7 +597,7 @@ Friend Class BasicRenderer
 
                 WriteHeaderLine(True)
                 If objRenderOptions IsNot Nothing Then
-                    If objRenderOptions.IsLocked Or objRenderOptions.UseCache Then
+                    If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
                         mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                     End If
                 End If
@@ -633,7 +633,7 @@ Friend Class BasicRenderer
                         Case 63
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
-                                If objRenderOptions.IsLocked Or objRenderOptions.UseCache Then
+                                If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
                                     mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                                 End If
                             End If
@@ -642,7 +642,7 @@ Friend Class BasicRenderer
                         Case 61
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
-                                If objRenderOptions.IsLocked Or objRenderOptions.UseCache Then
+                                If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
                                     mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                                 End If
                             End If
@@ -651,7 +651,7 @@ Friend Class BasicRenderer
                         Case 62
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
-                                If objRenderOptions.IsLocked Or objRenderOptions.UseCache Then
+                                If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
                                     mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                                 End If
                             End If

@@ -564,18 +564,18 @@ Friend Class BasicSourceRenderer
                             If Not (ShouldHideOutline(currentOutline)) Then
                                 connectionChecked = True
                                 ' The default is None, which is used when no options come back.
-                                ' Locked gives Open, UseCache OpenClose and IsReadOnly Close.
-                                ' UseCache and IsReadOnly also lower the indent level for this
-                                ' line. After drawing, Locked and UseCache raise it again, so
-                                ' across the line the net change is +1 for Locked, 0 for UseCache
-                                ' and -1 for IsReadOnly.
+                                ' OpensBlock gives Open, UseCache OpenClose and IsReadOnly Close.
+                                ' UseCache and IsReadOnly also lower the indent level for this line.
+                                ' After drawing, OpensBlock and UseCache raise it again, so across
+                                ' the line the net change is +1 for OpensBlock, 0 for UseCache and
+                                ' -1 for IsReadOnly.
                                 renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
                                 If labelEntries.ContainsKey(FormatCommand.CurrentSourceLine) Then
                                     isExpanded = True
                                 End If
                                 lineOptions = connectionAnalyser.ParseTokensFromCursor(kind, tokens, tokenIndex, cursorPos, isExpanded)
                                 If Not (lineOptions Is Nothing) Then
-                                    If lineOptions.IsLocked Then
+                                    If lineOptions.OpensBlock Then
                                         renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
                                     ElseIf lineOptions.UseCache Then
                                         renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
@@ -719,7 +719,7 @@ Friend Class BasicSourceRenderer
                         ' The line end is written once, after all segments.
                         WriteHeaderLine(True)
                         If Not (lineOptions Is Nothing) Then
-                            If lineOptions.IsLocked Then
+                            If lineOptions.OpensBlock Then
                                 renderSource.CurrentIndentLevel += 1
                             ElseIf lineOptions.UseCache Then
                                 renderSource.CurrentIndentLevel += 1
@@ -756,12 +756,12 @@ Friend Class BasicSourceRenderer
                                 Case 61, 62
                                     ' Of kinds 61 and 62, only the one equal to EndBlock writes
                                     ' the line end. Both restore the indent level lowered for
-                                    ' Locked or UseCache.
+                                    ' OpensBlock or UseCache.
                                     If node.ItemKind = FormatCommand.ItemKind.EndBlock Then
                                         WriteHeaderLine(True)
                                     End If
                                     If Not (lineOptions Is Nothing) Then
-                                        If lineOptions.IsLocked Then
+                                        If lineOptions.OpensBlock Then
                                             renderSource.CurrentIndentLevel += 1
                                         ElseIf lineOptions.UseCache Then
                                             renderSource.CurrentIndentLevel += 1

@@ -2,9 +2,10 @@ Namespace App
 
     ''' <summary>
     ''' Decides, line by line, where the connecting lines of code blocks open and close. The result
-    ''' tells the renderers: IsLocked, the line opens a block; IsReadOnly, it closes one; UseCache, it
-    ''' closes one and opens the next (Else, Case, "} else {"). Timeout is the indent shift before the
-    ''' line is drawn and MaxItems the shift after it. Nothing means the line does neither.
+    ''' tells the renderers: OpensBlock, the line opens a block; IsReadOnly, it closes one;
+    ''' UseCache, it closes one and opens the next (Else, Case, "} else {"). Timeout is the indent
+    ''' shift before the line is drawn and MaxItems the shift after it. Nothing means the line does
+    ''' neither.
     ''' </summary>
     Friend Class ConnectionAnalyser
         Implements IDisposable
@@ -77,7 +78,7 @@ Namespace App
 
         Private Shared Function Result(ByVal opens As Boolean, ByVal closes As Boolean) As RenderOptions
             Dim options As New RenderOptions
-            options.IsLocked = opens AndAlso Not closes
+            options.OpensBlock = opens AndAlso Not closes
             options.UseCache = opens AndAlso closes
             options.IsReadOnly = closes AndAlso Not opens
             options.Timeout = If(closes, -1, 0)

@@ -495,9 +495,9 @@ Friend Class PreviewRenderer
                                 bLineConnected = True
                                 ' Type 1 is the default for a shown line, and the ParseTokens
                                 ' result raises it to 2, 3 or 4. For UseCache and IsReadOnly the
-                                ' line is drawn one level further out. After drawing, IsLocked and
+                                ' line is drawn one level further out. After drawing, OpensBlock and
                                 ' UseCache add one level back. The net change for the next line is
-                                ' +1 for IsLocked, 0 for UseCache and -1 for IsReadOnly.
+                                ' +1 for OpensBlock, 0 for UseCache and -1 for IsReadOnly.
                                 moCurrentRenderer.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
                                 ' An attribute stored under CurrentSourceLine makes
                                 ' ParseTokens treat the line as inside a comment.
@@ -507,7 +507,7 @@ Friend Class PreviewRenderer
                                 oRenderOptions = moConnectionAnalyser.ParseTokens(oItemType, colNodes, iItemIndex, dIndent, bInCPPComment)
                                 If oRenderOptions Is Nothing Then
                                 Else
-                                    If oRenderOptions.IsLocked Then
+                                    If oRenderOptions.OpensBlock Then
                                         moCurrentRenderer.CurrentLineConnectionType = CType(2, BasPrintPreviewMain.LineConnectionType)
                                     Else
                                         If oRenderOptions.UseCache Then
@@ -628,7 +628,7 @@ Friend Class PreviewRenderer
 
                         WriteHeaderLine(True)
                         If oRenderOptions IsNot Nothing Then
-                            If oRenderOptions.IsLocked Then
+                            If oRenderOptions.OpensBlock Then
                                 moCurrentRenderer.CurrentIndentLevel += 1
                             Else
                                 If oRenderOptions.UseCache Then
@@ -670,7 +670,7 @@ Friend Class PreviewRenderer
                                         WriteHeaderLine(True)
                                     End If
                                     If oRenderOptions IsNot Nothing Then
-                                        If oRenderOptions.IsLocked Then
+                                        If oRenderOptions.OpensBlock Then
                                             moCurrentRenderer.CurrentIndentLevel += 1
                                         Else
                                             If oRenderOptions.UseCache Then

@@ -12,7 +12,7 @@ Friend Class RenderOptions
 	Friend MaxItems As Integer	'Y坐标
 	Friend IsReadOnly As Boolean	'使用印章
 	Friend UseCache As Boolean	'印刷页码
-	Friend IsLocked As Boolean	'排纸模式
+	Friend OpensBlock As Boolean	'排纸模式
 	Friend Label As String	'页码设定
 	Friend Priority As Integer	'偏移印刷
 	Friend Offset As Integer	'精细度

@@ -590,7 +590,7 @@ Namespace App
                         WriteHeaderLine(True)
 
                         If Not objOptions Is Nothing Then
-                            If objOptions.IsLocked Then
+                            If objOptions.OpensBlock Then
                                 mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
                             Else
                                 If objOptions.UseCache Then
@@ -639,7 +639,7 @@ Namespace App
                                         WriteHeaderLine(True)
                                     End If
                                     If Not objOptions Is Nothing Then
-                                        If objOptions.IsLocked Then
+                                        If objOptions.OpensBlock Then
                                             mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
                                         Else
                                             If objOptions.UseCache Then
