@@ -459,12 +459,12 @@ Friend Class BasicRenderer
                             ' applied after WriteHeaderLine, shifts it for the lines that follow.
                             mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.Timeout
                             ' The checks run in order, so OpensBlock wins over UseCache, and
-                            ' UseCache wins over IsReadOnly. With none set, the type stays None.
+                            ' UseCache wins over ClosesBlock. With none set, the type stays None.
                             If objRenderOptions.OpensBlock Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
                             ElseIf objRenderOptions.UseCache Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
-                            ElseIf objRenderOptions.IsReadOnly Then
+                            ElseIf objRenderOptions.ClosesBlock Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Close
                             End If
                         End If

@@ -564,11 +564,11 @@ Friend Class BasicSourceRenderer
                             If Not (ShouldHideOutline(currentOutline)) Then
                                 connectionChecked = True
                                 ' The default is None, which is used when no options come back.
-                                ' OpensBlock gives Open, UseCache OpenClose and IsReadOnly Close.
-                                ' UseCache and IsReadOnly also lower the indent level for this line.
-                                ' After drawing, OpensBlock and UseCache raise it again, so across
-                                ' the line the net change is +1 for OpensBlock, 0 for UseCache and
-                                ' -1 for IsReadOnly.
+                                ' OpensBlock gives Open, UseCache OpenClose and ClosesBlock Close.
+                                ' UseCache and ClosesBlock also lower the indent level for this
+                                ' line. After drawing, OpensBlock and UseCache raise it again, so
+                                ' across the line the net change is +1 for OpensBlock, 0 for
+                                ' UseCache and -1 for ClosesBlock.
                                 renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
                                 If labelEntries.ContainsKey(FormatCommand.CurrentSourceLine) Then
                                     isExpanded = True
@@ -580,7 +580,7 @@ Friend Class BasicSourceRenderer
                                     ElseIf lineOptions.UseCache Then
                                         renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
                                         renderSource.CurrentIndentLevel -= 1
-                                    ElseIf lineOptions.IsReadOnly Then
+                                    ElseIf lineOptions.ClosesBlock Then
                                         renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Close
                                         renderSource.CurrentIndentLevel -= 1
                                     End If

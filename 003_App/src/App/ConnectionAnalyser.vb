@@ -2,7 +2,7 @@ Namespace App
 
     ''' <summary>
     ''' Decides, line by line, where the connecting lines of code blocks open and close. The result
-    ''' tells the renderers: OpensBlock, the line opens a block; IsReadOnly, it closes one;
+    ''' tells the renderers: OpensBlock, the line opens a block; ClosesBlock, it closes one;
     ''' UseCache, it closes one and opens the next (Else, Case, "} else {"). Timeout is the indent
     ''' shift before the line is drawn and MaxItems the shift after it. Nothing means the line does
     ''' neither.
@@ -80,7 +80,7 @@ Namespace App
             Dim options As New RenderOptions
             options.OpensBlock = opens AndAlso Not closes
             options.UseCache = opens AndAlso closes
-            options.IsReadOnly = closes AndAlso Not opens
+            options.ClosesBlock = closes AndAlso Not opens
             options.Timeout = If(closes, -1, 0)
             options.MaxItems = If(opens, 1, 0)
             Return options

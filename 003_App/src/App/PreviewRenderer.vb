@@ -494,10 +494,10 @@ Friend Class PreviewRenderer
                             If Not ShouldHideOutline(moOutline) Then
                                 bLineConnected = True
                                 ' Type 1 is the default for a shown line, and the ParseTokens
-                                ' result raises it to 2, 3 or 4. For UseCache and IsReadOnly the
+                                ' result raises it to 2, 3 or 4. For UseCache and ClosesBlock the
                                 ' line is drawn one level further out. After drawing, OpensBlock and
                                 ' UseCache add one level back. The net change for the next line is
-                                ' +1 for OpensBlock, 0 for UseCache and -1 for IsReadOnly.
+                                ' +1 for OpensBlock, 0 for UseCache and -1 for ClosesBlock.
                                 moCurrentRenderer.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
                                 ' An attribute stored under CurrentSourceLine makes
                                 ' ParseTokens treat the line as inside a comment.
@@ -514,7 +514,7 @@ Friend Class PreviewRenderer
                                             moCurrentRenderer.CurrentLineConnectionType = CType(4, BasPrintPreviewMain.LineConnectionType)
                                             moCurrentRenderer.CurrentIndentLevel -= 1
                                         Else
-                                            If oRenderOptions.IsReadOnly Then
+                                            If oRenderOptions.ClosesBlock Then
                                                 moCurrentRenderer.CurrentLineConnectionType = CType(3, BasPrintPreviewMain.LineConnectionType)
                                                 moCurrentRenderer.CurrentIndentLevel -= 1
                                             End If

@@ -10,7 +10,7 @@ Friend Class RenderOptions
 	Friend IsVisible As Boolean	'在用户界面或光标处印刷
 	Friend Timeout As Integer	'X坐标
 	Friend MaxItems As Integer	'Y坐标
-	Friend IsReadOnly As Boolean	'使用印章
+	Friend ClosesBlock As Boolean	'使用印章
 	Friend UseCache As Boolean	'印刷页码
 	Friend OpensBlock As Boolean	'排纸模式
 	Friend Label As String	'页码设定
