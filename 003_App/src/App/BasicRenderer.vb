@@ -458,11 +458,12 @@ Friend Class BasicRenderer
                             ' Timeout shifts the indent before this line is drawn. MaxItems,
                             ' applied after WriteHeaderLine, shifts it for the lines that follow.
                             mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.Timeout
-                            ' The checks run in order, so OpensBlock wins over UseCache, and
-                            ' UseCache wins over ClosesBlock. With none set, the type stays None.
+                            ' The checks run in order, so OpensBlock wins over ClosesAndOpensBlock,
+                            ' and ClosesAndOpensBlock wins over ClosesBlock. With none set, the type
+                            ' stays None.
                             If objRenderOptions.OpensBlock Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
-                            ElseIf objRenderOptions.UseCache Then
+                            ElseIf objRenderOptions.ClosesAndOpensBlock Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
                             ElseIf objRenderOptions.ClosesBlock Then
                                 mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Close
@@ -597,7 +598,7 @@ Friend Class BasicRenderer
 
                 WriteHeaderLine(True)
                 If objRenderOptions IsNot Nothing Then
-                    If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
+                    If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
                         mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                     End If
                 End If
@@ -633,7 +634,7 @@ Friend Class BasicRenderer
                         Case 63
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
-                                If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
+                                If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
                                     mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                                 End If
                             End If
@@ -642,7 +643,7 @@ Friend Class BasicRenderer
                         Case 61
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
-                                If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
+                                If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
                                     mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                                 End If
                             End If
@@ -651,7 +652,7 @@ Friend Class BasicRenderer
                         Case 62
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
-                                If objRenderOptions.OpensBlock Or objRenderOptions.UseCache Then
+                                If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
                                     mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
                                 End If
                             End If

@@ -564,11 +564,12 @@ Friend Class BasicSourceRenderer
                             If Not (ShouldHideOutline(currentOutline)) Then
                                 connectionChecked = True
                                 ' The default is None, which is used when no options come back.
-                                ' OpensBlock gives Open, UseCache OpenClose and ClosesBlock Close.
-                                ' UseCache and ClosesBlock also lower the indent level for this
-                                ' line. After drawing, OpensBlock and UseCache raise it again, so
-                                ' across the line the net change is +1 for OpensBlock, 0 for
-                                ' UseCache and -1 for ClosesBlock.
+                                ' OpensBlock gives Open, ClosesAndOpensBlock OpenClose and
+                                ' ClosesBlock Close. ClosesAndOpensBlock and ClosesBlock also lower
+                                ' the indent level for this line. After drawing, OpensBlock and
+                                ' ClosesAndOpensBlock raise it again, so across the line the net
+                                ' change is +1 for OpensBlock, 0 for ClosesAndOpensBlock and -1 for
+                                ' ClosesBlock.
                                 renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
                                 If labelEntries.ContainsKey(FormatCommand.CurrentSourceLine) Then
                                     isExpanded = True
@@ -577,7 +578,7 @@ Friend Class BasicSourceRenderer
                                 If Not (lineOptions Is Nothing) Then
                                     If lineOptions.OpensBlock Then
                                         renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
-                                    ElseIf lineOptions.UseCache Then
+                                    ElseIf lineOptions.ClosesAndOpensBlock Then
                                         renderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
                                         renderSource.CurrentIndentLevel -= 1
                                     ElseIf lineOptions.ClosesBlock Then
@@ -721,7 +722,7 @@ Friend Class BasicSourceRenderer
                         If Not (lineOptions Is Nothing) Then
                             If lineOptions.OpensBlock Then
                                 renderSource.CurrentIndentLevel += 1
-                            ElseIf lineOptions.UseCache Then
+                            ElseIf lineOptions.ClosesAndOpensBlock Then
                                 renderSource.CurrentIndentLevel += 1
                             End If
                         End If
@@ -756,14 +757,14 @@ Friend Class BasicSourceRenderer
                                 Case 61, 62
                                     ' Of kinds 61 and 62, only the one equal to EndBlock writes
                                     ' the line end. Both restore the indent level lowered for
-                                    ' OpensBlock or UseCache.
+                                    ' OpensBlock or ClosesAndOpensBlock.
                                     If node.ItemKind = FormatCommand.ItemKind.EndBlock Then
                                         WriteHeaderLine(True)
                                     End If
                                     If Not (lineOptions Is Nothing) Then
                                         If lineOptions.OpensBlock Then
                                             renderSource.CurrentIndentLevel += 1
-                                        ElseIf lineOptions.UseCache Then
+                                        ElseIf lineOptions.ClosesAndOpensBlock Then
                                             renderSource.CurrentIndentLevel += 1
                                         End If
                                     End If

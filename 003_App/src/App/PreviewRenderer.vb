@@ -493,11 +493,12 @@ Friend Class PreviewRenderer
                         If Not bLineConnected Then
                             If Not ShouldHideOutline(moOutline) Then
                                 bLineConnected = True
-                                ' Type 1 is the default for a shown line, and the ParseTokens
-                                ' result raises it to 2, 3 or 4. For UseCache and ClosesBlock the
-                                ' line is drawn one level further out. After drawing, OpensBlock and
-                                ' UseCache add one level back. The net change for the next line is
-                                ' +1 for OpensBlock, 0 for UseCache and -1 for ClosesBlock.
+                                ' Type 1 is the default for a shown line, and the ParseTokens result
+                                ' raises it to 2, 3 or 4. For ClosesAndOpensBlock and ClosesBlock
+                                ' the line is drawn one level further out. After drawing, OpensBlock
+                                ' and ClosesAndOpensBlock add one level back. The net change for the
+                                ' next line is +1 for OpensBlock, 0 for ClosesAndOpensBlock and -1
+                                ' for ClosesBlock.
                                 moCurrentRenderer.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
                                 ' An attribute stored under CurrentSourceLine makes
                                 ' ParseTokens treat the line as inside a comment.
@@ -510,7 +511,7 @@ Friend Class PreviewRenderer
                                     If oRenderOptions.OpensBlock Then
                                         moCurrentRenderer.CurrentLineConnectionType = CType(2, BasPrintPreviewMain.LineConnectionType)
                                     Else
-                                        If oRenderOptions.UseCache Then
+                                        If oRenderOptions.ClosesAndOpensBlock Then
                                             moCurrentRenderer.CurrentLineConnectionType = CType(4, BasPrintPreviewMain.LineConnectionType)
                                             moCurrentRenderer.CurrentIndentLevel -= 1
                                         Else
@@ -631,7 +632,7 @@ Friend Class PreviewRenderer
                             If oRenderOptions.OpensBlock Then
                                 moCurrentRenderer.CurrentIndentLevel += 1
                             Else
-                                If oRenderOptions.UseCache Then
+                                If oRenderOptions.ClosesAndOpensBlock Then
                                     moCurrentRenderer.CurrentIndentLevel += 1
                                 End If
                             End If
@@ -673,7 +674,7 @@ Friend Class PreviewRenderer
                                         If oRenderOptions.OpensBlock Then
                                             moCurrentRenderer.CurrentIndentLevel += 1
                                         Else
-                                            If oRenderOptions.UseCache Then
+                                            If oRenderOptions.ClosesAndOpensBlock Then
                                                 moCurrentRenderer.CurrentIndentLevel += 1
                                             End If
                                         End If

@@ -11,7 +11,7 @@ Friend Class RenderOptions
 	Friend Timeout As Integer	'X坐标
 	Friend MaxItems As Integer	'Y坐标
 	Friend ClosesBlock As Boolean	'使用印章
-	Friend UseCache As Boolean	'印刷页码
+	Friend ClosesAndOpensBlock As Boolean	'印刷页码
 	Friend OpensBlock As Boolean	'排纸模式
 	Friend Label As String	'页码设定
 	Friend Priority As Integer	'偏移印刷

@@ -593,7 +593,7 @@ Namespace App
                             If objOptions.OpensBlock Then
                                 mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
                             Else
-                                If objOptions.UseCache Then
+                                If objOptions.ClosesAndOpensBlock Then
                                     mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
                                 End If
                             End If
@@ -642,7 +642,7 @@ Namespace App
                                         If objOptions.OpensBlock Then
                                             mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
                                         Else
-                                            If objOptions.UseCache Then
+                                            If objOptions.ClosesAndOpensBlock Then
                                                 mLocalRenderSourceCode.CurrentIndentLevel = mLocalRenderSourceCode.CurrentIndentLevel + 1
                                             End If
                                         End If
