@@ -455,9 +455,9 @@ Friend Class BasicRenderer
                         objRenderOptions = mConnectionAnalyser.ParseConnection(mscolHierarchyLevels, FormatCommand.CurrentSourceLine, strFullText, colItems, blnIsExpanded, blnEndParentheses, blnIsFirstLine)
 
                         If objRenderOptions IsNot Nothing Then
-                            ' Timeout shifts the indent before this line is drawn. MaxItems,
+                            ' IndentBefore shifts the indent before this line is drawn. MaxItems,
                             ' applied after WriteHeaderLine, shifts it for the lines that follow.
-                            mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.Timeout
+                            mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.IndentBefore
                             ' The checks run in order, so OpensBlock wins over ClosesAndOpensBlock,
                             ' and ClosesAndOpensBlock wins over ClosesBlock. With none set, the type
                             ' stays None.

@@ -3,9 +3,9 @@ Namespace App
     ''' <summary>
     ''' Decides, line by line, where the connecting lines of code blocks open and close. The result
     ''' tells the renderers: OpensBlock, the line opens a block; ClosesBlock, it closes one;
-    ''' ClosesAndOpensBlock, it closes one and opens the next (Else, Case, "} else {"). Timeout is
-    ''' the indent shift before the line is drawn and MaxItems the shift after it. Nothing means the
-    ''' line does neither.
+    ''' ClosesAndOpensBlock, it closes one and opens the next (Else, Case, "} else {"). IndentBefore
+    ''' is the indent shift before the line is drawn and MaxItems the shift after it. Nothing means
+    ''' the line does neither.
     ''' </summary>
     Friend Class ConnectionAnalyser
         Implements IDisposable
@@ -81,7 +81,7 @@ Namespace App
             options.OpensBlock = opens AndAlso Not closes
             options.ClosesAndOpensBlock = opens AndAlso closes
             options.ClosesBlock = closes AndAlso Not opens
-            options.Timeout = If(closes, -1, 0)
+            options.IndentBefore = If(closes, -1, 0)
             options.MaxItems = If(opens, 1, 0)
             Return options
         End Function
