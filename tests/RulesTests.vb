@@ -11,7 +11,7 @@ Public Class RulesTests
 
     Private Shared Function Decide(options As RenderOptions) As String
         If options Is Nothing Then Return "none"
-        Return If(options.OpensBlock, "open", If(options.ClosesAndOpensBlock, "both", If(options.ClosesBlock, "close", "?"))) & options.IndentBefore & "/" & options.MaxItems
+        Return If(options.OpensBlock, "open", If(options.ClosesAndOpensBlock, "both", If(options.ClosesBlock, "close", "?"))) & options.IndentBefore & "/" & options.IndentAfter
     End Function
 
     <Fact>

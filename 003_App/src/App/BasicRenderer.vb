@@ -455,7 +455,7 @@ Friend Class BasicRenderer
                         objRenderOptions = mConnectionAnalyser.ParseConnection(mscolHierarchyLevels, FormatCommand.CurrentSourceLine, strFullText, colItems, blnIsExpanded, blnEndParentheses, blnIsFirstLine)
 
                         If objRenderOptions IsNot Nothing Then
-                            ' IndentBefore shifts the indent before this line is drawn. MaxItems,
+                            ' IndentBefore shifts the indent before this line is drawn. IndentAfter,
                             ' applied after WriteHeaderLine, shifts it for the lines that follow.
                             mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.IndentBefore
                             ' The checks run in order, so OpensBlock wins over ClosesAndOpensBlock,
@@ -599,7 +599,7 @@ Friend Class BasicRenderer
                 WriteHeaderLine(True)
                 If objRenderOptions IsNot Nothing Then
                     If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
-                        mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
+                        mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.IndentAfter
                     End If
                 End If
 
@@ -629,13 +629,13 @@ Friend Class BasicRenderer
 
                     Select Case CInt(recItem.ItemKind)
 
-                        ' Kinds 63, 61 and 62 end the line. They apply the post-line MaxItems
+                        ' Kinds 63, 61 and 62 end the line. They apply the post-line IndentAfter
                         ' indent in the same way as the editor-colour path.
                         Case 63
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
                                 If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
-                                    mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
+                                    mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.IndentAfter
                                 End If
                             End If
                             Exit Do
@@ -644,7 +644,7 @@ Friend Class BasicRenderer
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
                                 If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
-                                    mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
+                                    mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.IndentAfter
                                 End If
                             End If
                             Exit Do
@@ -653,7 +653,7 @@ Friend Class BasicRenderer
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
                                 If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
-                                    mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.MaxItems
+                                    mS1RenderSourceCode.CurrentIndentLevel = mS1RenderSourceCode.CurrentIndentLevel + objRenderOptions.IndentAfter
                                 End If
                             End If
                             Exit Do

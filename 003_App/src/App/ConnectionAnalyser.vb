@@ -4,8 +4,8 @@ Namespace App
     ''' Decides, line by line, where the connecting lines of code blocks open and close. The result
     ''' tells the renderers: OpensBlock, the line opens a block; ClosesBlock, it closes one;
     ''' ClosesAndOpensBlock, it closes one and opens the next (Else, Case, "} else {"). IndentBefore
-    ''' is the indent shift before the line is drawn and MaxItems the shift after it. Nothing means
-    ''' the line does neither.
+    ''' is the indent shift before the line is drawn and IndentAfter the shift after it. Nothing
+    ''' means the line does neither.
     ''' </summary>
     Friend Class ConnectionAnalyser
         Implements IDisposable
@@ -82,7 +82,7 @@ Namespace App
             options.ClosesAndOpensBlock = opens AndAlso closes
             options.ClosesBlock = closes AndAlso Not opens
             options.IndentBefore = If(closes, -1, 0)
-            options.MaxItems = If(opens, 1, 0)
+            options.IndentAfter = If(opens, 1, 0)
             Return options
         End Function
 

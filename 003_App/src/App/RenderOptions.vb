@@ -9,7 +9,7 @@ Friend Class RenderOptions
 	Friend IsEnabled As Boolean	'使用ADF
 	Friend IsVisible As Boolean	'在用户界面或光标处印刷
 	Friend IndentBefore As Integer	'X坐标
-	Friend MaxItems As Integer	'Y坐标
+	Friend IndentAfter As Integer	'Y坐标
 	Friend ClosesBlock As Boolean	'使用印章
 	Friend ClosesAndOpensBlock As Boolean	'印刷页码
 	Friend OpensBlock As Boolean	'排纸模式
