@@ -423,7 +423,7 @@ Namespace BelveNex.PrintPreview
                 Table.Style.Parent = cssFooter
                 Table.Style.AmbientParent = cssFooter
 
-                If Text.Trim() = "|||" Then
+                If Text.Trim() = "||" Then
                 Else
                     Table.Style.Borders.Top = New _
                         LineDef(New Unit("2pt"), Color.DarkGray)
@@ -505,7 +505,12 @@ Namespace BelveNex.PrintPreview
                     objFontItem.Background = System.Drawing.Color.Transparent.Name
                 End If
 
-                strStyle = String.Format("{0}|{1}|{2}|{3}|{4}", objFontItem.Name, objFontItem.Size, objFontItem.Foreground, objFontItem.Background, objFontItem.Bold).ToUpper.Replace("#", "")
+                Dim clrFore As Color = TranslateColor(objFontItem.Foreground)
+                Dim clrBack As Color = Color.Transparent
+                If objFontItem.Background <> "Transparent" Then clrBack = TranslateColor(objFontItem.Background)
+                If clrBack = Color.White Then clrBack = Color.Transparent
+
+                strStyle = String.Format("{0}|{1}|{2}|{3}|{4}", objFontItem.Name, objFontItem.Size, clrFore.Name, clrBack.Name, objFontItem.Bold).ToUpper.Replace("#", "")
 
                 strFunction = String.Format("getStyle({0}) ", strStyle)
                 ' When no entry matches, AddStyle builds and caches one and the same key is looked
