@@ -259,6 +259,7 @@ Namespace BelveNex.PrintPreview
             With tb
                 .Style.Padding.Top = PaddingTop
                 .Style.Padding.Bottom = PaddingBottom
+                .Style.Borders.Top = New LineDef(Thickness, color)
             End With
             ' The table goes into the document body, not into this area's children.
             m_doc.Body.Children.Add(tb)
@@ -339,6 +340,8 @@ Namespace BelveNex.PrintPreview
             g.DrawLine(pn, rc.Left, rc.Top + rc.Width, rc.Left, rc.Bottom - rc.Width)
             g.DrawArc(pn, rc.Left, rc.Bottom - rc.Width * 2, rc.Width * 2, rc.Width * 2, -180, -90)
 
+            pn.Dispose()
+            sf.Dispose()
         End Sub
     End Class
 
@@ -490,9 +493,13 @@ Namespace BelveNex.PrintPreview
             ' UserData must hold a Color; anything else makes the cast throw.
             c = CType(ro.UserData, Color)
             Dim p As New Pen(c, 1)
+            Dim sf As Font = Nothing
+            Dim sb As SolidBrush = Nothing
+            gp = Nothing
+            Try
 
-            Dim sf As New Font("", 8)
-            g.DrawString(ChrW(9991), sf, Brushes.Black, New PointF(0, 0))
+            sf = New Font("", 8)
+            g.DrawString(ChrW(9991), sf, Brushes.Transparent, New PointF(0, 0))
 
             ' The marker unit is a quarter of the 8 pt font height, rounded to whole pixels when
             ' stored. The initial 16 is replaced on every draw.
@@ -522,12 +529,16 @@ Namespace BelveNex.PrintPreview
             gp.AddLines(pt)
             gp.CloseFigure()
 
-            Dim sb As New SolidBrush(c)
+            sb = New SolidBrush(c)
             g.FillPath(sb, gp)
             g.DrawLines(p, pt)
 
-            p.Dispose()
-            gp.Dispose()
+            Finally
+                If sb IsNot Nothing Then sb.Dispose()
+                If sf IsNot Nothing Then sf.Dispose()
+                p.Dispose()
+                If gp IsNot Nothing Then gp.Dispose()
+            End Try
         End Sub
 
     End Class
