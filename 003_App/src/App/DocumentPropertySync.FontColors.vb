@@ -107,7 +107,7 @@ Namespace App
                                                     ' logged.
                                                     strName = StringTable.ReadString(34300) & strName.Replace(StringTable.ReadString(34313), StringTable.ReadString(19895)).Replace(StringTable.ReadString(34316), StringTable.ReadString(19895)).Replace(StringTable.ReadString(465), StringTable.ReadString(19895)).Replace(StringTable.ReadString(462), StringTable.ReadString(19895)).Replace(StringTable.ReadString(33077), StringTable.ReadString(19895)).Replace(StringTable.ReadString(23060), StringTable.ReadString(19895)).Replace(StringTable.ReadString(20587), StringTable.ReadString(19895)).Replace(StringTable.ReadString(34319), StringTable.ReadString(19895))
 
-                                                    customFont = FormatCommand.Options.Fonts.CustomFontItems.Font(strName.ToUpper)
+                                                    customFont = FormatCommand.Options.Fonts.CustomFontItems.Font(strName)
                                                     FormatCommand.ProcessMessages()
 
                                                     ' With no custom match, the editor copy keeps the
@@ -122,7 +122,7 @@ Namespace App
                                                         ' unchanged.
                                                         If strName.Equals(customFont.FontFor) Then
                                                             FormatCommand.Logger.WriteEntry(StringTable.ReadString(29123), StringTable.ReadString(34385), String.Format(StringTable.ReadString(34883), strName))
-                                                            Dim cls As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(strName.ToUpper)
+                                                            Dim cls As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(strName)
                                                             If Not cls Is Nothing Then
                                                                 ' Every matched item gets the one family and size
                                                                 ' read from the page. Italic and Underline are

@@ -233,7 +233,7 @@ Partial Friend Class DocumentPropertySync
                                                 ' The lookup uses the uppercased key, but the check
                                                 ' below compares FontFor with the key as built,
                                                 ' case-sensitively. Only an exact match is updated.
-                                                FontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(ItemName.ToUpper())
+                                                FontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(ItemName)
                                                 FormatCommand.ProcessMessages()
                                                 If FontItem Is Nothing Then
                                                 Else

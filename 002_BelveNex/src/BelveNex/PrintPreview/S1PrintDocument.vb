@@ -533,7 +533,7 @@ Namespace BelveNex.PrintPreview
             Try
                 ' GetName returns Nothing for a value with no enum member, so ToUpper throws into
                 ' the outer Catch.
-                Dim strName As String = System.Enum.GetName(GetType(enFonts), StyleId).ToUpper()
+                Dim strName As String = System.Enum.GetName(GetType(enFonts), StyleId).ToUpper(BasPrintPreviewMain.EnglishCulture)
                 ' The inner Try turns a missing key into Nothing so the fallbacks can run.
                 ' Collection keys ignore case, so the upper-cased name matches keys that SetStyles
                 ' stored in any case. The fallback lookups sit outside this Try, so a missing

@@ -106,11 +106,11 @@ Public Class clsFontItems
     ''' </summary>
     Default Public Property Item(ByVal FontFor As String) As clsFontItem
         Get
-            Return CType(MyBase.Dictionary(FontFor.ToUpper), clsFontItem)
+            Return CType(MyBase.Dictionary(FontFor.ToUpper(BasPrintPreviewMain.EnglishCulture)), clsFontItem)
         End Get
         Set(ByVal Value As clsFontItem)
             ' Unlike Add, this overwrites an existing key without throwing.
-            MyBase.Dictionary(FontFor.ToUpper) = Value
+            MyBase.Dictionary(FontFor.ToUpper(BasPrintPreviewMain.EnglishCulture)) = Value
         End Set
     End Property
 
