@@ -264,9 +264,9 @@ Public Class clsFonts
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             ' Dispose managed resources
-            m_CustomFontItems.RemoveAll()
+            If m_CustomFontItems IsNot Nothing Then m_CustomFontItems.RemoveAll()
             m_CustomFontItems = Nothing
-            m_EditorFontItems.RemoveAll()
+            If m_EditorFontItems IsNot Nothing Then m_EditorFontItems.RemoveAll()
             m_EditorFontItems = Nothing
 
         End If
