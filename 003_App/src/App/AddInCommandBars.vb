@@ -640,6 +640,7 @@ Friend Class AddInCommandBars
         Dim res As System.Windows.Forms.DialogResult
 
         res = objform.ShowDialog
+        objform.Dispose()
 
     End Sub
 
@@ -650,6 +651,7 @@ Friend Class AddInCommandBars
         Dim res As System.Windows.Forms.DialogResult
 
         res = objform.ShowDialog
+        objform.Dispose()
 
     End Sub
 
@@ -683,12 +685,12 @@ Friend Class AddInCommandBars
     Private Sub ShowOptionsForm()
 
         Dim strError As String = ""
+        Dim frmSplash As TitleBarForm = Nothing
 
         Try
 
             FormatCommand.Logger.BeginAction(StringTable.ReadString(23063), StringTable.ReadString(25829), "")
 
-            Dim frmSplash As TitleBarForm
             Dim res As System.Windows.Forms.DialogResult
             Dim strLauncher As String = ""
 
@@ -734,6 +736,9 @@ Friend Class AddInCommandBars
 
         Finally
             Call FormatCommand.Logger.Reset()
+            If frmSplash IsNot Nothing Then
+                frmSplash.Dispose()
+            End If
             ' Cleared on every path, so each call builds a fresh settings form.
             FormatCommand.Options2 = Nothing
 
@@ -748,6 +753,7 @@ Friend Class AddInCommandBars
         Dim res As System.Windows.Forms.DialogResult
 
         res = objform.ShowDialog
+        objform.Dispose()
 
     End Sub
 
@@ -763,7 +769,7 @@ Friend Class AddInCommandBars
     ''' </summary>
     Friend Function InitializeAddIn() As Boolean
 
-        Dim blnResult As Boolean = True
+        Dim blnResult As Boolean = False
 
         m_oCustomSelectionHandler = New CodeElementPrinter()
         m_oEnumerator = New VScodePrint.clsProjectItemMembers()
@@ -887,6 +893,7 @@ Friend Class AddInCommandBars
                 End If
 
                 If blnContinue Then
+                    Try
 
                     Select Case strCommandName
                         Case StringTable.ReadString(23779)
@@ -953,6 +960,7 @@ Friend Class AddInCommandBars
                             ShowAboutForm()
                     End Select
 
+                    Finally
                     If strCommandName = StringTable.ReadString(23779) Or strCommandName = StringTable.ReadString(26155) Or strCommandName = StringTable.ReadString(24152) Then
                         FormatCommand.Logger.AppendLog(StringTable.ReadString(26533))
 
@@ -961,6 +969,7 @@ Friend Class AddInCommandBars
                             Dim res As MsgBoxResult = FormatCommand.ShowMessage(StringTable.ReadString(26568), StringTable.ReadString(26577), MsgBoxStyle.Exclamation)
                         End If
                     End If
+                    End Try
 
                 End If
             End If
