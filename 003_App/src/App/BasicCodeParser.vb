@@ -427,11 +427,12 @@ Friend Class BasicCodeParser
                         sChar = mSP.Read()
                         sb.Append(sChar)
                         aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, sb.ToString(), bIsExpanded, mbLineContinued))
-                        ' This Read consumes one more character. That character appears in the
-                        ' output only as the start of the EndOfInput text, and only when
-                        ' MatchesAhead succeeds.
-                        sChar = mSP.Read()
-                        If mSP.MatchesAhead(StringTable.ReadString(70164)) Then
+                        ' This Read consumes one more character unless it ends the line. That
+                        ' character appears in the output only as the start of the EndOfInput
+                        ' text, and only when MatchesAhead succeeds.
+                        sChar = mSP.Peek()
+                        If sChar <> StringTable.ReadString(3272) AndAlso sChar <> StringTable.ReadString(70161) Then sChar = mSP.Read()
+                        If sChar <> StringTable.ReadString(3272) AndAlso sChar <> StringTable.ReadString(70161) AndAlso mSP.MatchesAhead(StringTable.ReadString(70164)) Then
                             sb = New StringBuilder()
                             sb.Append(sChar)
                             While True
