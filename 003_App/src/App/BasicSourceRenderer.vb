@@ -184,7 +184,7 @@ Friend Class BasicSourceRenderer
                         FormatCommand.CurrentPage = lineIndex
                         '
                         RenderLine(kind, lineIndex, lineText, element, _
-                            "", isExpanded, isEnabled, suppressLineNumber, isReplay, True, lineState, collapseEnabled, rtfParser)
+                            "", isExpanded, isEnabled, suppressLineNumber, isReplay, includeOutlines, lineState, collapseEnabled, rtfParser)
                         '
                     Next
                     '
@@ -783,13 +783,21 @@ Friend Class BasicSourceRenderer
                                     ' The rest of the line is drawn in style 1 up to an EndBlock,
                                     ' Tab or Directive token. That token is consumed here, so the
                                     ' outer loop continues after it and never takes the 61/62
-                                    ' branch for it.
+                                    ' branch for it; for EndBlock and Tab the indent level is
+                                    ' restored here instead.
                                     While True
                                         node = FetchNextItem(tokens, tokenIndex)
                                         If node.ItemKind = FormatCommand.ItemKind.EndBlock Or _
                                            node.ItemKind = FormatCommand.ItemKind.Tab Or _
                                            node.ItemKind = FormatCommand.ItemKind.Directive Then
                                             Me.WriteHeaderLine(node.ItemKind = FormatCommand.ItemKind.EndBlock)
+                                            If Not (lineOptions Is Nothing) And node.ItemKind <> FormatCommand.ItemKind.Directive Then
+                                                If lineOptions.OpensBlock Then
+                                                    renderSource.CurrentIndentLevel += 1
+                                                ElseIf lineOptions.ClosesAndOpensBlock Then
+                                                    renderSource.CurrentIndentLevel += 1
+                                                End If
+                                            End If
                                             Exit While
                                         End If
                                         renderObj = RenderText( _
