@@ -59,6 +59,7 @@ Friend Class ClipboardSnapshot
         Catch ex As Exception
             bRes = False
         End Try
+        FormatCommand.Logger.LogEnd(StringTable.ReadString(37053))
 
         Return bRes
 
