@@ -80,14 +80,12 @@ Partial Class CodeElementPrinter
                                     filePath = Path.Combine(projectDir, filePath)
                                     If System.IO.File.Exists(filePath) Then
                                         FormatCommand.Logger.AppendLog(StringTable.ReadString(10788) & filePath & StringTable.ReadString(10782))
-                                        ' Hashtable.Add throws on a key that is already present,
-                                        ' so a path listed twice ends the loop. The general catch
-                                        ' then shows a message, and the remaining lines are not
-                                        ' read.
-                                        Me._documentsByName.Add(filePath, filePath)
+                                        ' Assigning by key keeps a single entry for a path listed
+                                        ' twice, so the remaining lines are still read.
+                                        Me._documentsByName(filePath) = filePath
                                     Else
                                         FormatCommand.Logger.AppendLog(StringTable.ReadString(10827) & filePath & StringTable.ReadString(10782))
-                                        Me._missingFiles.Add(filePath, filePath)
+                                        Me._missingFiles(filePath) = filePath
                                     End If
                                 Next
                             End If
