@@ -27,14 +27,16 @@ Partial Friend Class CodeElementPrinter
         Dim l_progress As String = ""
         Dim l_ErrNumber As Integer = 0
         Dim l_failed As Boolean
+        Dim l_busy As Boolean = False
 
         ' Set first so that later branches, the TOC and ResetNodeTags all use this run's tree
         ' loader.
         _nodeLocator = treeLoader
 
-        ' Every Exit Sub below still passes through the Finally block. That block resets the
-        ' shared FormatCommand flags, clears _isPrinting, releases _lineTokens and closes the
-        ' windows in _documentCollection, even when nothing was printed.
+        ' Every Exit Sub below still passes through the Finally block. Unless another job is
+        ' already printing, that block resets the shared FormatCommand flags, clears _isPrinting,
+        ' releases _lineTokens and closes the windows in _documentCollection, even when nothing
+        ' was printed.
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
             FormatCommand.Logger.AppendLog(StringTable.ReadString(3849))
@@ -67,6 +69,7 @@ Partial Friend Class CodeElementPrinter
 
             If _isPrinting Then
                 FormatCommand.ShowMessage(StringTable.ReadString(4285), StringTable.ReadString(4294), MsgBoxStyle.Information)
+                l_busy = True
                 Exit Sub
             Else
                 Dim l_solution As Solution2 = CType(FormatCommand.Dte.Solution, Solution2)
@@ -233,6 +236,7 @@ Partial Friend Class CodeElementPrinter
 
                                         WriteLog(StringTable.ReadString(3836), String.Format(StringTable.ReadString(4965), l_activeProject.Name))
                                         Logger.CurrentStatus = ""
+                                        l_builder.Dispose()
                                         l_builder = Nothing
                                     End If
 
@@ -448,6 +452,7 @@ Partial Friend Class CodeElementPrinter
                                     End If
                                 Catch ex As Exception
                                     FormatCommand.LogError(ex, l_progress)
+                                    l_failed = True
                                 End Try
                             End If
                         End If
@@ -834,8 +839,14 @@ Partial Friend Class CodeElementPrinter
 
         Catch ex As Exception
             FormatCommand.LogError(ex, l_progress)
+            l_failed = True
+            If Not Logger Is Nothing Then
+                Logger.Dispose()
+                Logger = Nothing
+            End If
 
         Finally
+          If Not l_busy Then
             ' SelectedProject maps to Print, whose branch has already disposed Preview. The
             ' Nothing test stops a second dispose. In Preview mode on success the form stays open
             ' after this method returns.
@@ -864,7 +875,8 @@ Partial Friend Class CodeElementPrinter
             _isPrinting = False
             _lineTokens = Nothing
 
-            ' Runs on every exit, including the early ones above. A window whose document is
+            ' Runs on every exit, including the early ones above, except when another job is
+            ' already printing. A window whose document is
             ' already saved is closed without saving. A window with unsaved changes is closed with
             ' vsSaveChangesYes, so those edits are written to disk rather than dropped.
             For Each wnd As Window In _documentCollection
@@ -876,6 +888,7 @@ Partial Friend Class CodeElementPrinter
                     End If
                 End If
             Next
+          End If
 
         End Try
 
