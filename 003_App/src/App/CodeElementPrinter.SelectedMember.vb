@@ -55,8 +55,8 @@ Partial Friend Class CodeElementPrinter
 
       Else
 
-        ' Any failure while collecting or printing, including inside PrintCodeElement, shows the
-        ' same warning as finding nothing. It never reaches the outer error log.
+        ' Any failure while collecting or printing, including inside PrintCodeElement, is written
+        ' to the error log here. It never reaches the outer handler.
         Try
 
           Dim elements As Collection = CollectElementsAtSelection()
@@ -113,7 +113,7 @@ Partial Friend Class CodeElementPrinter
 
         Catch ex As Exception
           If Me.Logger IsNot Nothing Then Logger.Dispose() : Logger = Nothing
-          FormatCommand.ShowMessage(StringTable.ReadString(6752), StringTable.ReadString(10121), MsgBoxStyle.Exclamation)
+          FormatCommand.LogError(ex, errorContext)
 
           result = True
         End Try
