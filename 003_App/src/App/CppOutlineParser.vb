@@ -290,15 +290,15 @@ Friend Class CppOutlineParser
                             End Select
                         Loop
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Other, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
-                    ' The character after this one is always consumed here, whichever branch
-                    ' follows.
+                    ' The character after this one is consumed only when it is entry 70307;
+                    ' any other character, a line end included, is left for the next pass.
                     Case StringTable.ReadString(70259)
                         bIsLiteral = False
                         sProcedure = StringTable.ReadString(70924)
                         sbToken = New StringBuilder
                         sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
-                        sChar = CStr(mclsTokenScanner.Read())
+                        sChar = CStr(mclsTokenScanner.Peek())
                         If sChar = StringTable.ReadString(70307) Then
                             bIsLiteral = True
                             sChar = CStr(mclsTokenScanner.Read())
@@ -499,6 +499,7 @@ Friend Class CppOutlineParser
                         sbToken.Append(sChar)
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Other, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                 End Select
+                sPrevious = sbToken.ToString()
                 bStart = False
             End While
             ' Reached only on a clean exit. After an exception, the nodes added so far stay in
