@@ -271,6 +271,8 @@ Friend Class Defaults
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
+                            oEnumerator.Read()
+                            AddDescriptorItem(FontKey.DocTypeText, CStr(cCurrent))
                             nParseState = ConnectionMode.Declaration
                             Exit Do
                         End If
@@ -774,6 +776,7 @@ Friend Class Defaults
     Friend Function ParseExpression() As Boolean
         Dim nEnd, nStart As Int32
         Dim sExpression As String
+        Dim sClose As String = StringTable.ReadString(71220)
         Dim bError As Boolean = False
         sbToken = New StringBuilder
         sExpression = ""
@@ -783,10 +786,13 @@ Friend Class Defaults
         nEnd = oEnumerator.IndexOfInMode(StringTable.ReadString(71220), CType(activeKind, TextScanner.ScanMode))
         ' With no closing string found in the current mode, the expression runs to the scanner's
         ' end.
-        If nEnd = -1 Then nEnd = oEnumerator.SeekEnd()
+        If nEnd = -1 Then
+            nEnd = oEnumerator.SeekEnd()
+            sClose = ""
+        End If
         sExpression = oEnumerator.ReadRange(nStart, nEnd)
-        oEnumerator.Cursor = nEnd + 2
-        AddDescriptorItem(FontKey.Expression, StringTable.ReadString(71259) & sExpression & StringTable.ReadString(71220))
+        oEnumerator.Cursor = nEnd + sClose.Length
+        AddDescriptorItem(FontKey.Expression, StringTable.ReadString(71259) & sExpression & sClose)
         nParseState = ConnectionMode.None2
 
         Return bError
@@ -1083,10 +1089,12 @@ Friend Class Defaults
         Dim oWriter As XmlWriter
         Dim oSettings As New XmlWriterSettings
         oSettings.Indent = True
-        oSettings.IndentChars = StringTable.ReadString(1239)
+        oSettings.IndentChars = New StringBuilder().Insert(0, StringTable.ReadString(1239), nIndent).ToString()
         oWriter = XmlWriter.Create(sbXml, oSettings)
-        ' WriteRaw passes sXml through without escaping or checking it.
-        oWriter.WriteRaw(sXml)
+        ' sXml is read node by node and rewritten, so the writer applies its indentation.
+        Using oReader As XmlReader = XmlReader.Create(New System.IO.StringReader(sXml))
+            oWriter.WriteNode(oReader, True)
+        End Using
         ' Close flushes the writer into sbXml; reading sbXml before this would miss buffered
         ' output.
         oWriter.Close()
