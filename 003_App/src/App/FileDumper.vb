@@ -40,9 +40,9 @@ Module FileDumper
                     Next
                     ' Pads the unused slots of a short chunk so it lines up with full chunks.
                     For j As Integer = bytesRead To maxBytes - 1
-                        Console.Write(" * ")
+                        Debug.Write(" * ")
                     Next
-                    Console.Write(" ")
+                    Debug.Write(" ")
                     ' Demonstrate parsing out the text.
                     For y As Integer = 0 To bytesRead - 1
                         Dim ch As Integer = bytes(y)
