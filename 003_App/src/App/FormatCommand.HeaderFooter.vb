@@ -270,7 +270,7 @@ Partial Module FormatCommand
     text = text.Replace(token, stamp.ToString(StringTable.ReadString(66829))) 'per rendere corretta la nominazione delle stampe associate al documento
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{nuova riga}@")
-    text = text.Replace(token, "")
+    text = text.Replace(token, vbCrLf)
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{spazio}@")
     ' Both space tokens become a single space character.
@@ -287,6 +287,7 @@ Partial Module FormatCommand
         ' On an exception the text is returned with only the tokens handled so far replaced; the
         ' rest stay as literal tokens.
         lastError = ex
+        Call LogError(ex, context)
     End Try
     Return text
 End Function
