@@ -392,13 +392,15 @@ Partial Module FormatCommand
             hierarchy = Dte.Windows.Item(StringTable.ReadString(66405)).Object
             Dim items As System.Array = hierarchy.SelectedItems
 
-            ' With several items selected, the last project in selection order wins. The result is
-            ' Nothing when no project node is selected.
+            ' With several items selected, the last project in selection order wins. A selected
+            ' item resolves to its containing project. The result is Nothing when no project or
+            ' item node is selected.
             For Each currentitem As EnvDTE.UIHierarchyItem In items
                 If TypeOf currentitem.Object Is EnvDTE.Project Then
                     project = currentitem.Object
-                ElseIf TypeOf currentitem.Object Is EnvDTE.Project Then
-                    project = currentitem.Object
+                ElseIf TypeOf currentitem.Object Is EnvDTE.ProjectItem Then
+                    projectItem = currentitem.Object
+                    project = GetContainingProject(projectItem)
                 End If
             Next
 
@@ -565,12 +567,12 @@ Partial Module FormatCommand
                 End If
             Next
 
-            ' Leading text is removed only when the first text position is at least indent, so a
+            ' Leading text is removed only when the first text position is greater than indent, so a
             ' line indented less than indent is returned whole. For example, with indent 4, a line
             ' with four leading fill characters has its first text at position 5, and the first
             ' four characters are cut. A line with two leading characters has its first text at
             ' position 3 and is kept unchanged.
-            If firstTextPosition >= indent Then lineText = Mid(lineText, indent + 1)
+            If firstTextPosition > indent Then lineText = Mid(lineText, indent + 1)
 
 
         End If
