@@ -25,7 +25,7 @@ Partial Module FormatCommand
                 Dim ext As String = System.IO.Path.GetExtension(GetProjectItemFileName(ProjectItem)).ToLower
 
                 If GetItemKind(ProjectItem) = StringTable.ReadString(7376) And isOpen = False And ext <> "" And InStr(Options.Palette.Extensions, ext) > 0 And Not (Options.Palette.Language = PrintTag.MultiLanguage) And Not (Options.Palette.Language = PrintTag.Cpp) Then
-                    If Not ext = StringTable.ReadString(68036) Then
+                    If Not String.Equals(ext, StringTable.ReadString(68036), StringComparison.OrdinalIgnoreCase) Then
                         win = ProjectItem.Open(StringTable.ReadString(68045))
                     End If
                 End If
@@ -46,13 +46,18 @@ Partial Module FormatCommand
                 acceptIt = Not (cm Is Nothing)
             End If
 
+        Catch ex As Exception
+            acceptIt = False
+        Finally
             ' Only a window opened above is closed, so a document the user already had open stays
             ' open.
             If isOpen = False Then
-                If win IsNot Nothing Then win.Close(vsSaveChanges.vsSaveChangesNo)
+                Try
+                    If win IsNot Nothing Then win.Close(vsSaveChanges.vsSaveChangesNo)
+                Catch ex As Exception
+                    acceptIt = False
+                End Try
             End If
-        Catch ex As Exception
-            acceptIt = False
         End Try
 
         Return acceptIt
@@ -402,7 +407,7 @@ Partial Module FormatCommand
 
         ext = System.IO.Path.GetExtension(GetProjectItemFileName(ProjItem)).ToUpper
         ' Items with this extension are reported as closed without asking the editor.
-        If ext = StringTable.ReadString(68036) Then
+        If String.Equals(ext, StringTable.ReadString(68036), StringComparison.OrdinalIgnoreCase) Then
             IsDocumentOpen = False
         Else
             IsDocumentOpen = ProjItem.IsOpen(StringTable.ReadString(68045))

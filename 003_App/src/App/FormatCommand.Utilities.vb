@@ -43,7 +43,7 @@ Partial Module FormatCommand
             Else
                 If item.Kind = StringTable.ReadString(7376) Then
                     ' Items of this kind with this extension are never opened.
-                    If strExtension = StringTable.ReadString(68036) Then
+                    If String.Equals(strExtension, StringTable.ReadString(68036), StringComparison.OrdinalIgnoreCase) Then
                         SmblWin = Nothing
                     Else
                         SmblWin = item.Open(StringTable.ReadString(68045))
@@ -111,7 +111,7 @@ Partial Module FormatCommand
                                 If ObjectFuncs.DocumentTitle = GetProjectItemFileName(item) Then
                                     DoNotPrint = True
                                 Else
-                                    If Not strExtension = StringTable.ReadString(68036) Then
+                                    If Not String.Equals(strExtension, StringTable.ReadString(68036), StringComparison.OrdinalIgnoreCase) Then
                                         DoNotPrint = ObjectFuncs.ConvertProjectItem(item, ObjectList)
                                     End If
                                 End If
