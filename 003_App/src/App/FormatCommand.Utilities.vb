@@ -124,7 +124,7 @@ Partial Module FormatCommand
         If Not Options.Fonts.ColorUsing = BelveNex.PrintPreview.enColorUsing.CUSTOM_FONTS_AND_COLORS Then
             DoNotPrint = False
         End If
-        Return False
+        Return DoNotPrint
 
     End Function
     ''' <summary>
@@ -323,7 +323,7 @@ Partial Module FormatCommand
     End Sub
     Friend Sub LogError(ByVal sErrormessage As String, ByVal sUserMessage As String)
         Dim UserError As New SendMailForm
-        UserError.ShowErrorReport(Nothing, If(sUserMessage Is Nothing, "", sUserMessage))
+        UserError.ShowErrorReport(New Exception(sErrormessage), If(sUserMessage Is Nothing, "", sUserMessage))
     End Sub
     ''' <summary>
     ''' This uses the current culture, so case-insensitive matches can differ between user locales.
