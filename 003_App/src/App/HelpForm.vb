@@ -9,7 +9,11 @@ Friend Class HelpForm
 
 		sPath = System.IO.Path.Combine(FormatCommand.GetAssemblyDirectory(), "Help/BelveNexHelp.CHM")
 
-		System.Windows.Forms.Help.ShowHelp(Me, sPath, Nav)
+		If Nav = HelpNavigator.TopicId Then
+			System.Windows.Forms.Help.ShowHelp(Me, sPath, Nav, nTopic)
+		Else
+			System.Windows.Forms.Help.ShowHelp(Me, sPath, Nav)
+		End If
 
 	End Sub
 
