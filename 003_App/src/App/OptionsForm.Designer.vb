@@ -25,7 +25,8 @@ Partial Class OptionsForm
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(OptionsForm))
         Me.blockStyleLabel = New System.Windows.Forms.Label()
-        Me.CancelButton = New System.Windows.Forms.Button()
+        Dim cancelOptionsButton As System.Windows.Forms.Button = New System.Windows.Forms.Button()
+        Me.CancelButton = cancelOptionsButton
         Me.tabBlockStyle = New System.Windows.Forms.TabPage()
         Me.blockStyleText = New System.Windows.Forms.TextBox()
         Me.tabAddIn = New System.Windows.Forms.TabPage()
@@ -415,6 +416,15 @@ Partial Class OptionsForm
         Me.okButton.TabIndex = 19
         Me.okButton.Text = "OK"
         '
+        'cancelButton
+        '
+        cancelOptionsButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        cancelOptionsButton.Location = New System.Drawing.Point(251, 216)
+        cancelOptionsButton.Name = "cancelButton"
+        cancelOptionsButton.Size = New System.Drawing.Size(75, 23)
+        cancelOptionsButton.TabIndex = 20
+        cancelOptionsButton.Text = "Cancel"
+        '
         'Options
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
@@ -422,6 +432,7 @@ Partial Class OptionsForm
         Me.ClientSize = New System.Drawing.Size(492, 262)
         Me.Controls.Add(Me.tabs)
         Me.Controls.Add(Me.okButton)
+        Me.Controls.Add(cancelOptionsButton)
         Me.Name = "Options"
         Me.Text = "Options"
         Me.tabBlockStyle.ResumeLayout(False)
