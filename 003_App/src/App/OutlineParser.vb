@@ -335,7 +335,7 @@ Namespace App
                             buffer = New Text.StringBuilder()
                             token = CStr(co_Parse.Read())
                             buffer.Append(token)
-                            token = CStr(co_Parse.Read())
+                            token = CStr(co_Parse.Peek())
                             If token = StringTable.ReadString(70307) Then
                                 isQualified = True
                                 token = CStr(co_Parse.Read())
@@ -555,6 +555,7 @@ Namespace App
                             buffer.Append(token)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Other, buffer.ToString(), isExpanded, isEnabled))
                     End Select
+                    assignText = buffer.ToString()
                 Loop
 
                 ' Releases spare capacity in the list. The node count stays the same.
