@@ -62,7 +62,7 @@ Friend Class PerformanceLogger
                                           sw.Elapsed.Hours,
                                           sw.Elapsed.Minutes,
                                           sw.Elapsed.Seconds,
-                                          sw.Elapsed.Milliseconds / 10,
+                                          sw.Elapsed.Milliseconds \ 10,
                                           Act,
                                           Mtd,
                                           Level)
