@@ -5,7 +5,8 @@ Partial Friend Class PrintSettingsForm
 	
 	''' <summary>
 	''' This fills the line list and entry map for one layout kind and assigns the resulting print
-	''' document to the preview. The kind is taken from the selected item of PrinterComboBox.
+	''' document to the preview, which prints it when directPrint is True. The kind is taken from the
+	''' selected item of PrinterComboBox.
 	''' </summary>
 	Friend Sub PrintReport(Optional ByVal directPrint As Boolean = False, Optional ByVal kind As Defaults.MarkupKind = Defaults.MarkupKind.c18e27b9a948f8c0e2b7b0ac5fe0be1a2)
 		
@@ -394,6 +395,9 @@ Partial Friend Class PrintSettingsForm
                 ' This assignment is reached only if every earlier step in the Try succeeded. If
                 ' any of them throws, the preview keeps whatever PrintDocument it already had.
                 PreviewControl.PrintDocument = codePrinter.BuildPrintDocument(I_preview, _entryMap, _controlItems)
+                If directPrint Then
+                    PreviewControl.Print(False)
+                End If
 
             Catch ex As Exception
                 FormatCommand.LogError(ex, msg)
