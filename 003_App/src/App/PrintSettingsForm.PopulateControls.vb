@@ -13,7 +13,8 @@ Partial Friend Class PrintSettingsForm
 		Try
 			FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(49074), "")
 
-			' Set True for the whole fill and reset to False after the last selection below.
+			' Set True for the whole fill and reset to False after the last selection below, or
+			' when a step of the fill fails.
 			FormatCommand.SuppressOptionEvents = True
 			_isInitializing = False
 
@@ -280,6 +281,7 @@ Partial Friend Class PrintSettingsForm
 
 				End Try
 			Next
+			fonts.Dispose()
 
 			FormatCommand.ProcessMessages()
 
@@ -366,6 +368,7 @@ Partial Friend Class PrintSettingsForm
 		Catch exception As Exception
 
 			' The steps after the one that failed do not run.
+			FormatCommand.SuppressOptionEvents = False
 			FormatCommand.LogError(exception, sPrev)
 		End Try
 
