@@ -82,8 +82,8 @@ Partial Friend Class PrintSettingsForm
         Dim errorInfo As String = ""
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(51093), "")
-            ' Raised while the controls are filled from the stored format and lowered only after
-            ' the last of them is set.
+            ' Raised while the controls are filled from the stored format and lowered after the
+            ' last of them is set, or when filling them fails.
             _suppressRefresh = True
             format = FormatCommand.Options.Entries(order)
             ' Left shows the colour group and loads its level and colour; Right checks the
@@ -110,6 +110,7 @@ Partial Friend Class PrintSettingsForm
             End If
             _suppressRefresh = False
         Catch ex As Exception
+            _suppressRefresh = False
             FormatCommand.LogError(ex, errorInfo)
         End Try
     End Sub
@@ -118,12 +119,14 @@ Partial Friend Class PrintSettingsForm
     Optional ByVal updatePrint As Boolean = True)
         Dim fontItem As clsFontItem
         Dim errorInfo As String = ""
+        Dim ownsUpdate As Boolean = False
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(51122), "")
             ' If an update is already running, the call does nothing, so the controls are not
             ' reloaded and no preview or print follows.
             If Not FormatCommand.IsUpdating Then
                 FormatCommand.IsUpdating = True
+                ownsUpdate = True
                 ' The font comes from the custom list only in Custom colour mode; every other mode
                 ' reads the editor list.
                 If FormatCommand.Options.Fonts.ColorUsing = enColorUsing.Custom Then
@@ -161,12 +164,14 @@ Partial Friend Class PrintSettingsForm
                 ' Cleared before the preview and print run, so a later LoadFontItem call is not
                 ' skipped.
                 FormatCommand.IsUpdating = False
+                ownsUpdate = False
                 FormatCommand.ProcessMessages()
                 UpdatePreview()
                 ' Callers pass False to refresh the preview without reprinting.
                 If updatePrint Then PrintReport(False, Defaults.MarkupKind.Normal)
             End If
         Catch ex As Exception
+            If ownsUpdate Then FormatCommand.IsUpdating = False
             FormatCommand.LogError(ex, errorInfo)
         End Try
     End Sub
