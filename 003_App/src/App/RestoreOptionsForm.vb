@@ -149,6 +149,17 @@ Partial Class RestoreOptionsForm
                         'Close the form
                         FormatCommand.ProcessMessages()
                         Me.DialogResult = Windows.Forms.DialogResult.OK
+                    Else
+
+                        lblWait.Text = ""
+                        WaitPicture.Visible = False
+
+                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.resourceCatalog, "ErrorRestoringOptionsFile"), txtFilename.Text, ""), "", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground)
+
+                        'Put the focus on the file name control
+                        txtFilename.Focus()
+                        ' Reset to None so the Apply button's OK result does not close the form.
+                        Me.DialogResult = Windows.Forms.DialogResult.None
                     End If
 
                 End If
