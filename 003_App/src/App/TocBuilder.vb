@@ -159,7 +159,7 @@ Friend Class TocBuilder
             ' Each child call has its own Try, so a failing child skips only its own subtree. Its
             ' later siblings are still processed.
             For Each tv As TreeNode In _tvPnode.Nodes
-                Load_PDoc_to_View_Recursively(PD, tv, blChk, blSkipfunction, blMustToc)
+                Load_PDoc_to_View_Recursively(PD, tv, blChk, blMustToc, blSkipfunction)
             Next
         Catch ex As Exception
             FormatCommand.LogError(ex, cFncNm)
