@@ -79,7 +79,7 @@ Friend Class TranslationDictionary
             ' throws, the outer Catch logs it and "" is returned.
             If Me.ContainsKey(Key.Trim) Then
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(20560))
-                Source = CType(Dictionary(Key), Entry)
+                Source = CType(Dictionary(Key.Trim), Entry)
                 ' A separator found after the first character cuts the code to its first two
                 ' characters, so a regional code is matched by its two-character prefix. Because
                 ' of Option Compare Text, the Select Case below ignores case.
@@ -129,6 +129,8 @@ Friend Class TranslationDictionary
                     MsgBox(StringTable.ReadString(21102) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
                     Result = StringTable.ReadString(21288)
                     FormatCommand.IsPreviewing = True
+                Finally
+                    AccessDbConn.Close()
                 End Try
                 ' On a miss, the result is always this value, whatever the inner block did.
                 Result = StringTable.ReadString(465)
