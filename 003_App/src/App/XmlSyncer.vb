@@ -124,7 +124,9 @@ Namespace App
                             UpdateNodeAttributes(node, nodePath)
 
                             'sub 
-                            CompareDocuments(sourceDocument, compareDocument, node.ChildNodes, compareNodes)
+                            If CompareDocuments(sourceDocument, compareDocument, node.ChildNodes, compareNodes) = False Then
+                                bDone = True
+                            End If
                         Else
 
                             nodePath = ""
@@ -145,7 +147,7 @@ Namespace App
                                             Dim referenceKey As String
                                             ' Every master reference element must carry the key
                                             ' attribute. Without it this line throws, and the
-                                            ' Catch ends the current call level.
+                                            ' Catch fails the sync, so nothing is written.
                                             referenceKey = sourceElement.Attributes(StringTable.ReadString(20386)).Value.ToString
 
                                             Dim relatedNode As XmlNode
@@ -191,6 +193,7 @@ Namespace App
                 End If
             Catch ex As Exception
                 FormatCommand.LogError(ex, errorMessage)
+                bDone = True
             End Try
             Return Not bDone
         End Function
@@ -241,12 +244,14 @@ Namespace App
         Friend Function SyncFiles(ByVal targetFile As String, ByVal outputFile As String) As Boolean
 
             Dim errorMessage As String = ""
+            Dim result As Boolean = False
             Try
                 FormatCommand.Logger.BeginAction(ModuleName, StringTable.ReadString(37242), "")
 
                 ' A load failure sets the field to Nothing and is reported by message box instead
                 ' of being thrown.
                 Try
+                    masterDocument = New XmlDocument
                     masterDocument.Load(FormatCommand.GetAssemblyRelativePath())
                 Catch ex As Exception
                     masterDocument = Nothing
@@ -256,6 +261,7 @@ Namespace App
                 Else
 
                     Try
+                        targetDocument = New XmlDocument
                         targetDocument.Load(targetFile)
                     Catch ex As Exception
                         targetDocument = Nothing
@@ -269,15 +275,15 @@ Namespace App
                         'We now retrieve the collection's each item and then check its attributes with those of the source node of the other Xml.
                         If CompareDocuments(masterDocument, targetDocument, sourceNodes, compareNodes) = True Then
                             masterDocument.Save(outputFile)
+                            result = True
                         End If
                     End If
                 End If
             Catch ex As Exception
                 FormatCommand.LogError(ex, errorMessage)
             End Try
-            ' Always True, even after a load failure or a logged exception, so callers cannot
-            ' learn the outcome from the result.
-            Return True
+            ' True only when the output file was written.
+            Return result
         End Function
 
         ''' <summary>
