@@ -225,14 +225,14 @@ Namespace App
                             ' shape leaves the row out.
                             Dim startParts() As String = startText.Split(",")
                             If startParts.Length <> 2 Then
-                                Debugger.Break()
+                                If Debugger.IsAttached Then Debugger.Break()
                             Else
                                 startPart = Trim(startParts(0))
                                 endPart = Trim(startParts(1))
                                 If FormatCommand.IsNumeric(startPart) = False Then
-                                    Debugger.Break()
+                                    If Debugger.IsAttached Then Debugger.Break()
                                 ElseIf FormatCommand.IsNumeric(endPart) = False Then
-                                    Debugger.Break()
+                                    If Debugger.IsAttached Then Debugger.Break()
                                 Else
                                     With entry
                                         .Key = _cleanedKey
@@ -250,7 +250,7 @@ Namespace App
                                     ' read in order as the title, date and time flags.
                                     Dim flagParts() As String = flagsText.Split(",")
                                     If flagParts.Length <> 3 Then
-                                        Debugger.Break()
+                                        If Debugger.IsAttached Then Debugger.Break()
                                     Else
                                         Dim timeFlag As String
                                         Dim dateFlag As String
@@ -258,11 +258,11 @@ Namespace App
                                         dateFlag = Trim(flagParts(1))
                                         timeFlag = Trim(flagParts(2))
                                         If FormatCommand.IsNumeric(titleFlag) = False Then
-                                            Debugger.Break()
+                                            If Debugger.IsAttached Then Debugger.Break()
                                         ElseIf FormatCommand.IsNumeric(dateFlag) = False Then
-                                            Debugger.Break()
+                                            If Debugger.IsAttached Then Debugger.Break()
                                         ElseIf FormatCommand.IsNumeric(timeFlag) = False Then
-                                            Debugger.Break()
+                                            If Debugger.IsAttached Then Debugger.Break()
                                         Else
                                             With entry
                                                 .Key = _cleanedKey
@@ -304,7 +304,7 @@ Namespace App
                         Catch ex As Exception
                             ' Any failure while reading a row drops just that row, and loading
                             ' continues with the next node.
-                            Debugger.Break()
+                            If Debugger.IsAttached Then Debugger.Break()
                         End Try
                     Next
                     Return True
