@@ -26,7 +26,7 @@ Public Class ColorableItemStyle
     ''' <summary>
     ''' With a parent, only the settings that differ are written, because the nested element
     ''' inherits the rest. For example, a parent of Blue on White in bold with a child of Blue on
-    ''' White not bold gives just "font-weight:inherit;".
+    ''' White not bold gives just "font-weight:normal;".
     ''' </summary>
     Public Shared Function Create(foregroundColor As String, backgroundColor As String, bold As Boolean, parentStyle As ColorableItemStyle) As ColorableItemStyle
         Dim style As ColorableItemStyle
@@ -53,7 +53,7 @@ Public Class ColorableItemStyle
             If bold Then
                 style.Append("font-weight:bold;")
             Else
-                style.Append("font-weight:inherit;")
+                style.Append("font-weight:normal;")
             End If
         End If
 
