@@ -31,12 +31,12 @@ Public Class clsFleExtensions
         ElseIf FormatCommand.Dte.Version.StartsWith(StringTable.ReadString(14347)) Then
             strHive = "8.0"
         End If
-        Dim hk As Microsoft.Win32.RegistryKey
-        Dim hk2 As Microsoft.Win32.RegistryKey
-        Dim hk3 As Microsoft.Win32.RegistryKey
+        Dim hk As Microsoft.Win32.RegistryKey = Nothing
+        Dim hk2 As Microsoft.Win32.RegistryKey = Nothing
+        Dim hk3 As Microsoft.Win32.RegistryKey = Nothing
 
         ' Any exception in this block sends control to the built-in list below. Entries added
-        ' before the failure stay in the dictionary.
+        ' before the failure are cleared first, so the built-in list loads in full.
         Try
 
             ' Get list of keys from language description keys
@@ -50,14 +50,17 @@ Public Class clsFleExtensions
                     ' the Catch.
                     sList.Add(CStr(hk2.GetValue("", "")), SKeys(I))
                 End If
+                hk2.Close()
             Next
 
+            hk.Close()
             ' Get file extensions - omit file types not mapped to known languages
             hk = Microsoft.Win32.Registry.Users.OpenSubKey(String.Format("S-1-5-19\SOFTWARE\Microsoft\VisualStudio\{0}\FileExtensions", strHive), False)
             Ext = hk.GetSubKeyNames
             For I As Integer = 0 To hk.SubKeyCount - 1
                 hk3 = Microsoft.Win32.Registry.Users.OpenSubKey(String.Format("S-1-5-19\SOFTWARE\Microsoft\VisualStudio\{0}\FileExtensions", strHive) & "\" & Ext(I), False)
                 Dim sDefLanguage As String = CStr(hk3.GetValue("", ""))
+                hk3.Close()
 
                 If sDefLanguage IsNot "" Then
                     If sList.ContainsKey(sDefLanguage) Then
@@ -78,6 +81,7 @@ Public Class clsFleExtensions
             If Not Me.ContainsExtension(StringTable.ReadString(18719)) Then Me.Add(StringTable.ReadString(18719), "XMLSTDLANGUAGE")
 
         Catch ex As Exception
+            RemoveAll()
             ' Every key in this list must be new. Dictionary.Add throws on a duplicate, and
             ' nothing inside this Catch handles that exception.
             Me.Add(StringTable.ReadString(18736), "XMLSTDLANGUAGE")
@@ -162,6 +166,10 @@ Public Class clsFleExtensions
             Me.Add(StringTable.ReadString(19658), "XMLSTDLANGUAGE")
             Me.Add(StringTable.ReadString(19667), "XMLSTDLANGUAGE")
             Me.Add(".txt", "TEXTSTDLANGUAGE")
+        Finally
+            If hk IsNot Nothing Then hk.Close()
+            If hk2 IsNot Nothing Then hk2.Close()
+            If hk3 IsNot Nothing Then hk3.Close()
         End Try
 
     End Sub
