@@ -147,7 +147,7 @@ Friend Class TranslationDictionary
     End Function
 
     ''' <summary>
-    ''' Containers get no lookup, so their Text is set to "". Controls with an empty Name are
+    ''' Containers get no lookup and keep their Text. Controls with an empty Name are
     ''' skipped together with their children.
     ''' </summary>
     Friend Function TranslateControls(ByVal MasterSourceName As String, ByVal Owner As System.Windows.Forms.Control, Optional ByVal ChngOnlyOwnerCtrlText As Boolean = False) As Boolean
@@ -178,7 +178,7 @@ Friend Class TranslationDictionary
                     ' controls are still translated.
                     Try
                         FormatCommand.Logger.AppendLog(MasterSourceName & StringTable.ReadString(1239) & ctrl.Name & StringTable.ReadString(21679) & Value)
-                        ctrl.Text = Value
+                        If Not HasNestedControls Then ctrl.Text = Value
                     Catch Excp As Exception
 
                     End Try

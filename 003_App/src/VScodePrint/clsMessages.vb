@@ -616,7 +616,8 @@ Public Class clsMessages
                         ' Text ending with the marker string counts as untranslated and clears the
                         ' control. The log call comes first so it records the control's text from
                         ' before clearing.
-                        If strText.EndsWith(StringTable.ReadString(28345)) Then
+                        If blSkip Then
+                        ElseIf strText.EndsWith(StringTable.ReadString(28345)) Then
                             If Debugger.IsAttached Then
                                 If Not blSkip Then
                                     Me.AppendLog(String.Format(StringTable.ReadString(28364), Now, strModuleName, strName, TypeName(objControl), objControl.Text))
