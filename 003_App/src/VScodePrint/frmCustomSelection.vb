@@ -210,12 +210,14 @@ Partial Public Class frmCustomSelection
             If Not (filename = "") Then
                 'Open file for writing with UTF8 encoding, creating file if necessary.
                 fileWriter = File.CreateText(filename)
-                ' Export starts at the root node. With an empty tree, Nodes(0) throws and the
-                ' error is logged by the Catch below.
-                Call ExportTreeNodeToFile(m_SolutionLoader.SolutionView.Nodes(0), fileWriter)
-
-                'Close the file to make sure it gets flushed.
-                fileWriter.Close()
+                Try
+                    ' Export starts at the root node. With an empty tree, Nodes(0) throws and the
+                    ' error is logged by the Catch below.
+                    Call ExportTreeNodeToFile(m_SolutionLoader.SolutionView.Nodes(0), fileWriter)
+                Finally
+                    'Close the file to make sure it gets flushed.
+                    fileWriter.Close()
+                End Try
             End If
         Catch e As Exception
             App.FormatCommand.LogError(e, phaseID)
@@ -513,6 +515,9 @@ Partial Public Class frmCustomSelection
 
                 ' Removes the previous tree control before the new one is hosted, so only one tree
                 ' sits in the picture box.
+                For intIndex As Integer = picTreeView.Controls.Count - 1 To 0 Step -1
+                    If picTreeView.Controls(intIndex) IsNot fthvTreeView Then picTreeView.Controls(intIndex).Dispose()
+                Next
                 picTreeView.Controls.Clear()
                 picTreeView.Controls.Add(fthvTreeView)
 
@@ -655,7 +660,9 @@ Partial Public Class frmCustomSelection
         Dim myimg As Image
         Dim strFilename As String
         For Each fileinfo In files
-            myimg = Image.FromFile(fileinfo.FullName)
+            Using imgSource As Image = Image.FromFile(fileinfo.FullName)
+                myimg = New Bitmap(imgSource)
+            End Using
             strFilename = Path.GetFileNameWithoutExtension(fileinfo.FullName)
             ' A file with no name before its extension is added under the key "New".
             If strFilename = "" Then strFilename = "New"
