@@ -21,8 +21,8 @@ Public Class frmGenerateProgress
         ' bar's range make the setter throw.
         GenerateProgressBar.Value = CInt(Math.Truncate(complete * 100))
 
-        ' This is re-enabled on each update, which undoes the disable from a Cancel click.
-        btnCancel.Enabled = True
+        ' This is re-enabled on each update unless a Cancel click is still pending.
+        btnCancel.Enabled = Not Cancelled
 
         'make sure the screen updates or things get... complicated
         App.FormatCommand.ProcessMessages()
