@@ -98,6 +98,29 @@ Public Class PrintPreviewTests
         Assert.True(tall > 3 * wide, $"bracket {wide} x {tall} px")
     End Sub
 
+    ' The rich-text path restyles one font item per word with the colours the code window's copy names (RgbColor):
+    ' the editor's white background is printed as no background, and the style built for it is found again.
+    <Fact>
+    Public Sub AWordOnTheEditorsWhiteBackgroundGetsItsColourStyleWithoutAnError()
+        Dim doc As New S1PrintDocument(New clsFonts With {.ColorMode = True}, False)
+        Dim src As New S1RenderSourceCode(doc)
+        Dim word = FontItem("Comment", 10, "Blue")
+        word.Background = "White"
+        Dim first As Style = Nothing, again As Style = Nothing
+
+        Dim dialogs = DialogsShownBy(
+            Sub()
+                first = src.getStyle(word, True)
+                again = src.getStyle(word, True)
+            End Sub)
+
+        Assert.Empty(dialogs)
+        Assert.NotNull(first)
+        Assert.Equal(Color.Blue, first.TextColor)
+        Assert.Equal(Color.Transparent, first.BackColor)
+        Assert.Same(first, again)
+    End Sub
+
     <Fact>
     Public Sub GridColumnFormatsSetWidthAndAlignmentAndFillCellsFillsRowsBelowTheHeadings()
         Dim area As New S1RenderArea(New S1PrintDocument())
