@@ -121,6 +121,27 @@ Public Class PrintPreviewTests
         Assert.Same(first, again)
     End Sub
 
+    ' Each numbered line asks for the line-number style by its font name (OutlineRenderer.RenderLineNumber). Under a
+    ' culture whose upper case of "i" is not "I", the name still finds the style its font item was stored under.
+    <Fact>
+    Public Sub UnderATurkishCultureTheLineNumberStyleIsStillFound()
+        Dim saved = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("tr-TR")
+        Try
+            Dim fonts As New clsFonts With {.ColorMode = True}
+            fonts.CurrentFontItems.Add(FontItem("line_number", 8, "Gray"))
+            Dim src As New S1RenderSourceCode(New S1PrintDocument(fonts, False))
+            Dim numberStyle As Style = Nothing
+
+            Dim dialogs = DialogsShownBy(Sub() numberStyle = src.getStyle(enFonts.line_number))
+
+            Assert.Empty(dialogs)
+            Assert.Equal(Color.Gray, numberStyle.TextColor)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GridColumnFormatsSetWidthAndAlignmentAndFillCellsFillsRowsBelowTheHeadings()
         Dim area As New S1RenderArea(New S1PrintDocument())
