@@ -66,4 +66,16 @@ Public Class RulesTests
         End Using
     End Sub
 
+    ' A header or footer field that holds the new-line token prints as two lines (FormatCommand.BuildFooter, as the print jobs call it).
+    <Fact>
+    Public Sub TheNewLineTokenOfAFooterFieldBecomesALineBreak()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        FormatCommand.Options = New DocumentPropertySync()
+        Dim newLine As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Token, "@{nuova riga}@")
+        FormatCommand.Options.HeaderFooter.Footer.Left.Value = "Page" & newLine & "Total"
+        FormatCommand.Options.HeaderFooter.Footer.Center.Value = ""
+        FormatCommand.Options.HeaderFooter.Footer.Right.Value = ""
+        Assert.Equal("Page" & vbCrLf & "Total\\", FormatCommand.BuildFooter())
+    End Sub
+
 End Class
