@@ -30,4 +30,27 @@ Public Class StartTests
         Assert.False(FormatCommand.IsStarted)
     End Sub
 
+    ' The menus the start builds once its settings load (InitializeAddIn, Connect.OnConnection): the host refuses the bar
+    ' the menu is added to (README: hidden bar names), so no menu is built and the start must not report success.
+    <Fact>
+    Public Sub AMenuBuildThatFailsReportsTheAddInNotInitialized()
+        Dim dte As New VsHost.HostDte(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample", "Sample.sln"))
+        FormatCommand.Dte = dte
+        FormatCommand.HostApplication = dte
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        FormatCommand.Options = New DocumentPropertySync()
+        Dim initialized As Boolean
+        ' The add-in's error report is a modal form; the timer closes it.
+        Using timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                           If form.Modal Then form.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            initialized = New AddInCommandBars().InitializeAddIn()
+        End Using
+        Assert.False(initialized)
+    End Sub
+
 End Class
