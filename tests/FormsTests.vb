@@ -16,6 +16,28 @@ Public Class FormsTests
         Next
     End Sub
 
+    ' The Options dialog made as its job makes it (AddInCommandBars.ShowOptionsForm): with no settings loaded (README:
+    ' hidden texts) its fill stops partway, and the dialog still answers its controls, here the alternate-lines check.
+    <Fact>
+    Public Sub OptionsDialogTakesEditsAfterItsFillStopsPartway()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        ' The add-in's error reports are modal forms; the timer ticks in their message loop and closes each one.
+        Using timer As New Timer With {.Interval = 200}, dialog As New PrintSettingsForm()
+            AddHandler timer.Tick, Sub()
+                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                           If form.Modal Then form.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            dialog.LoadOptions()
+            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
+            dialog.PopulateControls(False)
+            dialog.EnableCheckBox.Checked = Not FormatCommand.Options.AlternateLines.IsEnabled
+            Assert.Equal(dialog.EnableCheckBox.Checked, FormatCommand.Options.AlternateLines.IsEnabled)
+        End Using
+    End Sub
+
     ' The controls lying outside their parent or over a sibling, through the nested containers.
     Private Shared Function Faults(ByVal parent As Control, ByVal overlay As Control) As List(Of String)
         Dim found As New List(Of String)

@@ -35,4 +35,36 @@ Public Class SettingsTests
         End Try
     End Sub
 
+    ' Restoring the options (RestoreOptionsForm's Apply) from a file that is not a settings file writes nothing: the
+    ' dialog stays open instead of closing with OK, on which the Options dialog reloads and reports a restore.
+    <Fact>
+    Public Sub RestoreFromAFileThatIsNotASettingsFileKeepsTheDialogOpen()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "restore-" & Guid.NewGuid().ToString("N"))
+        Dim previous As String = Environment.CurrentDirectory
+        IO.Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        Try
+            FormatCommand.Messages = New VScodePrint.clsMessages()
+            Dim notes As String = IO.Path.Combine(folder, "notes.txt")
+            IO.File.WriteAllText(notes, "notes")
+            ' The add-in's messages are modal forms; the timer ticks in their message loop and closes each one.
+            Using timer As New Timer With {.Interval = 200}, dialog As New RestoreOptionsForm()
+                AddHandler timer.Tick, Sub()
+                                           For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                               If form.Modal Then form.Close()
+                                           Next
+                                       End Sub
+                timer.Start()
+                dialog.Show()
+                CType(dialog.Controls.Find("chkDefaultOptions", True)(0), CheckBox).Checked = False
+                dialog.Controls.Find("txtFilename", True)(0).Text = notes
+                dialog.ApplyButton.PerformClick()
+                Assert.Equal(DialogResult.None, dialog.DialogResult)
+            End Using
+        Finally
+            Environment.CurrentDirectory = previous
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Sub
+
 End Class
