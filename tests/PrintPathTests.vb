@@ -55,7 +55,7 @@ Public Class PrintPathTests
         FormatCommand.Messages = New VScodePrint.clsMessages()
         Dim folder As String = System.IO.Path.GetTempPath()
         ' With no settings loaded (README: hidden texts), filling the dialog shows the add-in's error reports (modal forms,
-        ' closed by a timer) and stops before PopulateControls' last step, which clears the flag its handlers skip under.
+        ' closed by a timer) and stops before PopulateControls' last step; its Catch clears the flag its handlers skip under.
         Using timer As New Timer With {.Interval = 200}, dialog As New PrintSettingsForm()
             AddHandler timer.Tick, Sub()
                                        For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
@@ -66,7 +66,6 @@ Public Class PrintPathTests
             dialog.LoadOptions()
             FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
             dialog.PopulateControls(False)
-            FormatCommand.SuppressOptionEvents = False
             dialog.FilePathTextBox.Text = folder
             Dim bar As ToolBar = dialog.AlignmentToolBar
             GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
