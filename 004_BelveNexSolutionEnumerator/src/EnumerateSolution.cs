@@ -60,7 +60,7 @@ namespace BelveNex.SolutionEnumerator
 
         private NodeAdded _changed;
 
-        private DTE2 _DTEX;
+        private DTE2 _dte;
         private int _traceIndent;
         private StreamWriter _TraceStreamWriter;
         private ImageList _treeViewImageList;
@@ -84,7 +84,7 @@ namespace BelveNex.SolutionEnumerator
         /// </summary>
         public EnumerateSolution(DTE2 dte, ImageList imgList,bool trace)
         {
-            this._DTEX = dte;
+            this._dte = dte;
             this._treeViewImageList = imgList;
         }
         private string GetTempFile(string fileExtension)
@@ -126,7 +126,7 @@ namespace BelveNex.SolutionEnumerator
             {
                 // Get the solution from the DTE object, which 
                 // implements the IServiceProvider interface. 
-                Microsoft.VisualStudio.OLE.Interop.IServiceProvider serviceProvider = (Microsoft.VisualStudio.OLE.Interop.IServiceProvider)this._DTEX;
+                Microsoft.VisualStudio.OLE.Interop.IServiceProvider serviceProvider = (Microsoft.VisualStudio.OLE.Interop.IServiceProvider)this._dte;
                 IVsHierarchy solutionHierarchy = (IVsHierarchy)GetService(serviceProvider,
                     typeof(SVsSolution), typeof(IVsSolution));
 
