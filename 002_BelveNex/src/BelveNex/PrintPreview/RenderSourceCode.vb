@@ -37,7 +37,7 @@ Public Class S1RenderSourceCode
     Private mvarCurrentOutlineKind As BasPrintPreviewMain.enOutlineKind
     Private mblnDrawConnectingLines As Boolean
     Private miConnectingLinesColumnWidth As Integer
-    Private mlbnIndentLeft As Boolean
+    Private mblnIndentLeft As Boolean
     Private collLineConnectionRows As List(Of Integer)
     Private miIndentSize As Integer
     Private msglIndentSize As Double
@@ -278,7 +278,7 @@ Public Class S1RenderSourceCode
 
     Public WriteOnly Property IndentLeft As Boolean
         Set(value As Boolean)
-            mlbnIndentLeft = value
+            mblnIndentLeft = value
         End Set
     End Property
 
@@ -471,24 +471,24 @@ Public Class S1RenderSourceCode
 
     ''' <summary>Adds a code line to the document.</summary>
     Public Sub AddCodeLine(text As C1.C1Preview.RenderParagraph)
-        Dim miLastIndentLevel As Integer
+        Dim iLastIndentLevel As Integer
 
         'Output connecting lines
         If DrawConnectingLines Then
             ' collLineConnectionRows holds, per indent level, the last row seen at that level; its
             ' count minus one is the previous line's level. With an empty list the level is -1, so
             ' the first line always pushes.
-            miLastIndentLevel = collLineConnectionRows.Count - 1
-            If CurrentIndentLevel > miLastIndentLevel Then
+            iLastIndentLevel = collLineConnectionRows.Count - 1
+            If CurrentIndentLevel > iLastIndentLevel Then
                 'Starting a new child
                 collLineConnectionRows.Add(miCurrentRow)
-            ElseIf CurrentIndentLevel < miLastIndentLevel Then
+            ElseIf CurrentIndentLevel < iLastIndentLevel Then
                 'We have an ending line
                 collLineConnectionRows.RemoveAt(collLineConnectionRows.Count - 1)
                 ' The line is drawn from the row after the parent level's last row down to this
                 ' row, in the column of the level being closed.
                 Dim LastRowAtThisLevel As Integer = collLineConnectionRows(collLineConnectionRows.Count - 1)
-                RenderConnectionLine(LastRowAtThisLevel + 1, miCurrentRow, miLastIndentLevel)
+                RenderConnectionLine(LastRowAtThisLevel + 1, miCurrentRow, iLastIndentLevel)
                 ' The closing row becomes the parent level's last row, so the next line drawn at
                 ' this level starts below it.
                 collLineConnectionRows(collLineConnectionRows.Count - 1) = miCurrentRow
@@ -496,8 +496,8 @@ Public Class S1RenderSourceCode
                 collLineConnectionRows(collLineConnectionRows.Count - 1) = miCurrentRow
             End If
 
-            If miLastIndentLevel > miMaximumDrawnConnectingLineLevel Then
-                miMaximumDrawnConnectingLineLevel = miLastIndentLevel
+            If iLastIndentLevel > miMaximumDrawnConnectingLineLevel Then
+                miMaximumDrawnConnectingLineLevel = iLastIndentLevel
             End If
         End If
 
@@ -598,18 +598,18 @@ Public Class S1RenderSourceCode
     Public Function AppendText(txtCharsToRender As String, style As C1.C1Preview.Style) As C1.C1Preview.RenderObject
         Dim strProcedure As String = ""
         Dim text As C1.C1Preview.ParagraphText
-        Dim miNumberOfChars As Double
+        Dim dblTextWidth As Double
         Dim iCharsPerLine As Integer
         Dim strRenderedText As String
-        Dim Remainder As Double
+        Dim dblIndentation As Double
         Dim chars() As Char
         Dim iChar As Integer
 
         Try
             BasPrintPreviewMain.TraceLog.Log(msModuleName, "AppendText", "")
 
-            miNumberOfChars = 0
-            Remainder = 0
+            dblTextWidth = 0
+            dblIndentation = 0
             If tBlockText Is Nothing Then
                 Initialise()
             End If
@@ -624,16 +624,16 @@ Public Class S1RenderSourceCode
             System.Windows.Forms.Application.DoEvents()
 
             strRenderedText = objRenderParagraph.Text
-            Remainder = ContinuationLineIndentation()
+            dblIndentation = ContinuationLineIndentation()
 
-            miNumberOfChars = CalcText(strRenderedText + txtCharsToRender, style)
+            dblTextWidth = CalcText(strRenderedText + txtCharsToRender, style)
 
             mdblCharWidth = CharWidth(style)
 
             ' Characters that fit after the indentation, less one per indent level. Example:
             ' (10000 available - 2000 indentation) / 100 per character = 80, minus level 2 = 78.
             ' CInt rounds to nearest, with halves going to even.
-            iCharsPerLine = CInt((AvailablePageWidth - Remainder) / mdblCharWidth - miCurrentIndentLevel)
+            iCharsPerLine = CInt((AvailablePageWidth - dblIndentation) / mdblCharWidth - miCurrentIndentLevel)
 
             strRenderedText = objRenderParagraph.Text
 
@@ -727,21 +727,21 @@ Public Class S1RenderSourceCode
         Try
             BasPrintPreviewMain.TraceLog.Log(msModuleName, "CheckForLineWrap", "")
 
-            Dim sglCharWidth As Double = 0
-            Dim sglCharSpace As Double = 0
+            Dim dblTextWidth As Double = 0
+            Dim dblIndentation As Double = 0
 
             If tBlockText Is Nothing Then
                 PrepareNextLine()
             End If
 
-            sglCharSpace = ContinuationLineIndentation()
+            dblIndentation = ContinuationLineIndentation()
 
-            sglCharWidth = CalcText(txtToRender, TextStyle)
+            dblTextWidth = CalcText(txtToRender, TextStyle)
 
             ' Wrapping is needed when indentation, text width and one more character pass the
             ' available width. The character width is the one from the last AppendText, which is
             ' zero before any text is appended.
-            mblnNeedToWrap = (sglCharSpace + sglCharWidth + mdblCharWidth * 1) > AvailablePageWidth
+            mblnNeedToWrap = (dblIndentation + dblTextWidth + mdblCharWidth * 1) > AvailablePageWidth
         Catch ex As Exception
             BasPrintPreviewMain.ShowErrorDialog(ex, strProcedure)
         End Try
@@ -756,7 +756,7 @@ Public Class S1RenderSourceCode
     Private Function CreateBlockText(Optional AllowAddBlankLine As Boolean = True) As C1.C1Preview.RenderTable
         Dim strProcedure As String = ""
         Dim tReturnValue As New C1.C1Preview.RenderTable
-        Dim miCodeTextSizeInTwips As Integer
+        Dim iCodeTextSizeInTwips As Integer
         Dim x As Integer
         Dim spacer As C1.C1Preview.Unit
         Dim remainingWidthInTwips As Integer
@@ -773,7 +773,7 @@ Public Class S1RenderSourceCode
             msglCurrentIndentSize = 0
             ' IndentLeft and ShowGrid are reset for every new block, so they must be set again
             ' after Initialise or FinaliseSourceCodeLines.
-            mlbnIndentLeft = False
+            mblnIndentLeft = False
             mblnShowGrid = False
             miConnectingLinesColumnWidth = 1
             miIconColSize = 240
@@ -839,7 +839,7 @@ Public Class S1RenderSourceCode
                 ' The divider space is taken once inside msglCurrentIndentSize and once more here.
                 ' Example: 10000 available with 2500 of fixed columns gives 10000 - 2500 - 240 =
                 ' 7260 twips for code.
-                miCodeTextSizeInTwips = AvailablePageWidth - msglCurrentIndentSize - sglMinimumDividerSpace
+                iCodeTextSizeInTwips = AvailablePageWidth - msglCurrentIndentSize - sglMinimumDividerSpace
                 ' One indent column is as wide as IndentSize "F" characters in the line-number
                 ' style. 32 twips is used when that measures as zero.
                 sglIndentSize = CalcText("".PadLeft(miIndentSize, "F"c), mLineNumberStyle)
@@ -851,10 +851,10 @@ Public Class S1RenderSourceCode
                 Else
                     ' Example: 7260 twips of code with 120-twip indent columns gives 60 columns,
                     ' and 7260 - 7200 = 60 twips is left for the remainder column.
-                    iNumberOfSpacesForCode = miCodeTextSizeInTwips \ sglIndentSize
+                    iNumberOfSpacesForCode = iCodeTextSizeInTwips \ sglIndentSize
                 End If
 
-                remainingWidthInTwips = miCodeTextSizeInTwips - sglIndentSize * iNumberOfSpacesForCode
+                remainingWidthInTwips = iCodeTextSizeInTwips - sglIndentSize * iNumberOfSpacesForCode
 
                 isClosedOutline = False
                 ' Starting at 1 makes the first PrepareNextLine place the first code line at row
@@ -1292,7 +1292,7 @@ Public Class S1RenderSourceCode
 
         BasPrintPreviewMain.TraceLog.Log(msModuleName, "MergeTextColumns", "")
         ExtraCol = 0
-        If mlbnIndentLeft Then ExtraCol = 1
+        If mblnIndentLeft Then ExtraCol = 1
 
         Try
             ' The code cell starts at the column for the current indent level, one column further
