@@ -283,7 +283,7 @@ Namespace BelveNex.PrintPreview
             Dim rcf As RenderFragment = TryCast(shapeParams.Context, RenderFragment)
 
             Dim r As Single
-            Dim Color As Color
+            Dim lineColor As Color
             Dim pn As Pen
             Dim nThickness
 
@@ -308,29 +308,29 @@ Namespace BelveNex.PrintPreview
             If st.IndexOf(",") >= 0 Then
                 ary = Split(st, ",")
                 If UBound(ary) = 2 Then
-                    Color = Color.FromArgb(CByte(ary(0)), CByte(ary(1)), CByte(ary(2)))   ' R,G,B : 1,255,255
+                    lineColor = Color.FromArgb(CByte(ary(0)), CByte(ary(1)), CByte(ary(2)))   ' R,G,B : 1,255,255
                 Else
-                    Color = Color.FromArgb(CByte(ary(1)), CByte(ary(2)), CByte(ary(3)))   ' R,G,B : 255,255
+                    lineColor = Color.FromArgb(CByte(ary(1)), CByte(ary(2)), CByte(ary(3)))   ' R,G,B : 255,255
                 End If
             Else
                 ' An unknown name gives a colour with every component zero, so the line is
                 ' invisible.
-                Color = Color.FromName(st)  'Color Name : Red
+                lineColor = Color.FromName(st)  'Color Name : Red
             End If
 
-            Dim sf As New Font("", 8)
+            Dim markerFont As New Font("", 8)
 
-            g.DrawString(ChrW(9991), sf, Brushes.Transparent, New PointF(0, 0))
+            g.DrawString(ChrW(9991), markerFont, Brushes.Transparent, New PointF(0, 0))
 
             ' r is half the pixel height of an 8 pt font on this Graphics and is the radius of
             ' both end arcs. Rectangle stores it rounded to whole pixels.
-            r = sf.GetHeight(g) / 2
+            r = markerFont.GetHeight(g) / 2
 
             Dim rc As Rectangle
             rc = New Rectangle(drawBoundsPx.Right - r, drawBoundsPx.Top, r, drawBoundsPx.Height)
 
             ' Single.Parse reads the thickness with the current culture's decimal separator.
-            pn = New Pen(Color, Single.Parse(nThickness))
+            pn = New Pen(lineColor, Single.Parse(nThickness))
 
             ' The arcs are centred on the right edge, so the shape is a bracket that leaves the
             ' edge at the top, runs down r pixels in from it and returns at the bottom. With Right
@@ -341,7 +341,7 @@ Namespace BelveNex.PrintPreview
             g.DrawArc(pn, rc.Left, rc.Bottom - rc.Width * 2, rc.Width * 2, rc.Width * 2, -180, -90)
 
             pn.Dispose()
-            sf.Dispose()
+            markerFont.Dispose()
         End Sub
     End Class
 
@@ -364,7 +364,7 @@ Namespace BelveNex.PrintPreview
             End If
 
             Dim i As Integer
-            Dim sf As Font
+            Dim labelFont As Font
             Dim c As String
             Dim tc As TableCell
             Dim e As Integer    'Ending Row
@@ -421,11 +421,11 @@ Namespace BelveNex.PrintPreview
                 ' beyond makes Substring throw.
                 c = " OST".Substring(i, 1)
 
-                sf = Me.Style.Font
+                labelFont = Me.Style.Font
                 cl = Me.Style.TextColor
                 sb = New SolidBrush(cl)
                 Try
-                    g.DrawString(c, sf, sb, drawBoundsPx, s_DrawStringFormat)
+                    g.DrawString(c, labelFont, sb, drawBoundsPx, s_DrawStringFormat)
                 Finally
                     If Not sb Is Nothing Then
                         sb.Dispose()
@@ -493,17 +493,17 @@ Namespace BelveNex.PrintPreview
             ' UserData must hold a Color; anything else makes the cast throw.
             c = CType(ro.UserData, Color)
             Dim p As New Pen(c, 1)
-            Dim sf As Font = Nothing
+            Dim markerFont As Font = Nothing
             Dim sb As SolidBrush = Nothing
             gp = Nothing
             Try
 
-            sf = New Font("", 8)
-            g.DrawString(ChrW(9991), sf, Brushes.Transparent, New PointF(0, 0))
+            markerFont = New Font("", 8)
+            g.DrawString(ChrW(9991), markerFont, Brushes.Transparent, New PointF(0, 0))
 
             ' The marker unit is a quarter of the 8 pt font height, rounded to whole pixels when
             ' stored. The initial 16 is replaced on every draw.
-            w = sf.GetHeight(g) / 4
+            w = markerFont.GetHeight(g) / 4
             mHeight = w
             mWidth = mHeight
 
@@ -535,7 +535,7 @@ Namespace BelveNex.PrintPreview
 
             Finally
                 If sb IsNot Nothing Then sb.Dispose()
-                If sf IsNot Nothing Then sf.Dispose()
+                If markerFont IsNot Nothing Then markerFont.Dispose()
                 p.Dispose()
                 If gp IsNot Nothing Then gp.Dispose()
             End Try
