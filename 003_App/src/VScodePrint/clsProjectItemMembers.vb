@@ -160,11 +160,11 @@ Public Class clsProjectItemMembers
                                 ' GetCodeElement4RowObjFindBorder and is added under the line it
                                 ' returns, if that key is still free.
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
-                                    Dim cf4 As New FormatCommand.CodeElementInfo
-                                    cf4.intStartLine = -1
-                                    GetCodeElement4RowObjFindBorder(cf4)
-                                    If Not m_htMembers.ContainsKey(cf4.intStartLine) Then
-                                        m_htMembers.Add(cf4.intStartLine, cf4)
+                                    Dim cf As New FormatCommand.CodeElementInfo
+                                    cf.intStartLine = -1
+                                    GetCodeElement4RowObjFindBorder(cf)
+                                    If Not m_htMembers.ContainsKey(cf.intStartLine) Then
+                                        m_htMembers.Add(cf.intStartLine, cf)
                                     End If
                                 Else
                                     m_htMembers.Add(clsMem.intStartLine, clsMem)
@@ -353,11 +353,11 @@ Public Class clsProjectItemMembers
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeFunc.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeFunc.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
-                                    Dim c1 As New FormatCommand.CodeElementInfo
-                                    c1.intStartLine = -1
-                                    GetCodeElement4RowObjFindBorder(c1)
-                                    If Not m_htMembers.ContainsKey(c1.intStartLine) Then
-                                        m_htMembers.Add(c1.intStartLine, c1)
+                                    Dim cf As New FormatCommand.CodeElementInfo
+                                    cf.intStartLine = -1
+                                    GetCodeElement4RowObjFindBorder(cf)
+                                    If Not m_htMembers.ContainsKey(cf.intStartLine) Then
+                                        m_htMembers.Add(cf.intStartLine, cf)
                                     End If
                                 Else
                                     m_htMembers.Add(clsMem.intStartLine, clsMem)
@@ -402,11 +402,11 @@ Public Class clsProjectItemMembers
                                 clsMem.strProjectItemName = FormatCommand.GetContainingProject(objCodeProp.ProjectItem).Name
                                 clsMem.strDocumentName = objCodeProp.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
-                                    Dim cf3 As New FormatCommand.CodeElementInfo
-                                    cf3.intStartLine = -1
-                                    GetCodeElement4RowObjFindBorder(cf3)
-                                    If Not m_htMembers.ContainsKey(cf3.intStartLine) Then
-                                        m_htMembers.Add(cf3.intStartLine, cf3)
+                                    Dim cf As New FormatCommand.CodeElementInfo
+                                    cf.intStartLine = -1
+                                    GetCodeElement4RowObjFindBorder(cf)
+                                    If Not m_htMembers.ContainsKey(cf.intStartLine) Then
+                                        m_htMembers.Add(cf.intStartLine, cf)
                                     End If
                                 Else
                                     m_htMembers.Add(clsMem.intStartLine, clsMem)
@@ -541,7 +541,7 @@ Public Class clsProjectItemMembers
         m_ProgressForm = objProgressForm
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(27744), StringTable.ReadString(36459), "")
-            Dim blnValueChanged As Boolean = False
+            Dim blnWasAlreadyOpen As Boolean = False
             If objProjectItem Is Nothing Then
                 Exit Sub
             ElseIf objProjectItem.FileCodeModel Is Nothing Then
@@ -551,7 +551,7 @@ Public Class clsProjectItemMembers
                 m_htMembers.Clear()
                 m_ProgressForm.StatusMessage = "Resolve member element"
                 Dim objCodeElement As CodeElement
-                Dim vwPropInProjectItem As Window = FormatCommand.OpenDocumentWindow(objProjectItem, blnValueChanged)
+                Dim objDocumentWindow As Window = FormatCommand.OpenDocumentWindow(objProjectItem, blnWasAlreadyOpen)
                 ' enumarete code elements
                 Try
                     Dim objElements As CodeElements = objProjectItem.FileCodeModel.CodeElements
@@ -573,9 +573,9 @@ Public Class clsProjectItemMembers
                 m_ProjectItemName = FormatCommand.GetProjectItemFileName(objProjectItem)
                 m_ProgressForm.StatusMessage = ""
 
-                If blnValueChanged = False Then
-                    If Not vwPropInProjectItem Is Nothing Then
-                        vwPropInProjectItem.Close(vsSaveChanges.vsSaveChangesNo)
+                If blnWasAlreadyOpen = False Then
+                    If Not objDocumentWindow Is Nothing Then
+                        objDocumentWindow.Close(vsSaveChanges.vsSaveChangesNo)
                     End If
                 End If
             End If
