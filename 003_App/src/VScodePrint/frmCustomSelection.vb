@@ -610,10 +610,10 @@ Partial Public Class frmCustomSelection
     End Sub
 
     ''' <summary>
-    ''' Runs for each ProgressChanged of the loader and shows the member name it passes.
+    ''' Runs for each ProgressChanged of the loader and shows the text it passes.
     ''' </summary>
-    Private Sub UpdateActiveCollection(ByVal disabledID As Integer, ByVal currentMember As String) Handles m_SolutionLoader.ProgressChanged
-        StatusLabel.Text = currentMember
+    Private Sub SolutionLoader_ProgressChanged(ByVal counter As Integer, ByVal statusText As String) Handles m_SolutionLoader.ProgressChanged
+        StatusLabel.Text = statusText
         App.FormatCommand.ProcessMessages()
     End Sub
 
