@@ -176,11 +176,11 @@ Namespace App
 
 
     Class IndexBuilder
-        Private _pub_procname As String
+        Private _moduleName As String
         Private _pvtIndexEntryColl As Dictionary(Of String, IndexEntry)
 
         Sub New()
-            _pub_procname = "cclIndexEntry.New"
+            _moduleName = "cclIndexEntry.New"
             _pvtIndexEntryColl = New Dictionary(Of String, IndexEntry)
         End Sub
 
@@ -194,7 +194,7 @@ Namespace App
             Dim anchorIndexEntry As C1Anchor
 
             Try
-                FormatCommand.Logger.BeginAction(_pub_procname, "cclVSCodeIndexEntries", "")
+                FormatCommand.Logger.BeginAction(_moduleName, "cclVSCodeIndexEntries", "")
 
                 If Not (FormatCommand.Options.CollapseSettings.ExcludeHelpIndexes = FormatCommand.ContentAlignment2.Yes) Then
 
@@ -245,7 +245,7 @@ Namespace App
             Dim rdareaIndexEntry As New S1RenderArea(InDoc)
 
             Try
-                FormatCommand.Logger.BeginAction(_pub_procname, "GetIndexEntryRenderArea", "")
+                FormatCommand.Logger.BeginAction(_moduleName, "GetIndexEntryRenderArea", "")
                 'Added portion of code to toggle use of Color vs Black ink for Index Header
 
                 rdareaIndexEntry.SetPageHeaderFooter("Help Index (VScodePrint)", FormatCommand.BuildHeader(), 3, False, False)
@@ -276,9 +276,9 @@ Namespace App
 
                 rdareaIndexEntry.Children.Add(rdrenGeneratedIndex)
 
-                For Each celncIndexEntry As IndexEntry In Me._pvtIndexEntryColl.Values
-                    If celncIndexEntry.HasOccurrences Then
-                        rdrenGeneratedIndex.Entries.Add(celncIndexEntry)
+                For Each entry As IndexEntry In Me._pvtIndexEntryColl.Values
+                    If entry.HasOccurrences Then
+                        rdrenGeneratedIndex.Entries.Add(entry)
                     End If
                 Next
 
