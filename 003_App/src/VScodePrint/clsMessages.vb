@@ -86,11 +86,11 @@ Public Class clsMessages
     Friend Function GetAttributeValue(ByVal strModuleName As String,
                                       ByVal strElementName As String,
                                       ByVal strAttrib As String,
-                                      ByVal blMultiLingViaLocal As Boolean) As String
+                                      ByVal blUseSecondaryDoc As Boolean) As String
         Dim strResult As String = ""
-        Dim xmlElement, xmlElmntModule, xmlElmntElmnt As Xml.XmlElement
+        Dim xmlElement, xmlElementNode, xmlEntry As Xml.XmlElement
         Try
-            If blMultiLingViaLocal Then
+            If blUseSecondaryDoc Then
                 xmlElement = xmlDoc_AppMsg.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
             Else
 
@@ -100,16 +100,16 @@ Public Class clsMessages
                 Exit Try
             End If
 
-            xmlElmntModule = xmlElement.SelectSingleNode(StringTable.ReadString(26924) & strElementName & StringTable.ReadString(26860))
-            If xmlElmntModule Is Nothing Then
+            xmlElementNode = xmlElement.SelectSingleNode(StringTable.ReadString(26924) & strElementName & StringTable.ReadString(26860))
+            If xmlElementNode Is Nothing Then
                 Exit Try
             End If
 
-            xmlElmntElmnt = xmlElmntModule.SelectSingleNode(StringTable.ReadString(26955) & strAttrib & StringTable.ReadString(26860))
-            If xmlElmntElmnt Is Nothing Then
+            xmlEntry = xmlElementNode.SelectSingleNode(StringTable.ReadString(26955) & strAttrib & StringTable.ReadString(26860))
+            If xmlEntry Is Nothing Then
                 Exit Try
             End If
-            strResult = xmlElmntElmnt.GetAttribute(StringTable.ReadString(26984))
+            strResult = xmlEntry.GetAttribute(StringTable.ReadString(26984))
         Catch ex As Exception
 
         End Try
@@ -122,11 +122,11 @@ Public Class clsMessages
     ''' must check for both.
     ''' </summary>
     Friend Function ListChildNodes(ByVal strModuleName As String,
-                                   ByVal blMultiLingViaLocal As Boolean) As Xml.XmlNodeList
+                                   ByVal blUseSecondaryDoc As Boolean) As Xml.XmlNodeList
         Dim xmlElement As Xml.XmlElement
         Dim xmlNodeList As Xml.XmlNodeList = Nothing
         Try
-            If blMultiLingViaLocal Then
+            If blUseSecondaryDoc Then
                 xmlElement = xmlDoc_AppMsg.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
             Else
                 xmlElement = xmlDoc_RepPr.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
@@ -145,11 +145,11 @@ Public Class clsMessages
 
     Friend Function ListNestedNodes(ByVal strModuleName As String,
                                     ByVal strElementName As String,
-                                    ByVal blMultiLingViaLocal As Boolean) As Xml.XmlNodeList
+                                    ByVal blUseSecondaryDoc As Boolean) As Xml.XmlNodeList
         Dim xmlElement As Xml.XmlElement
         Dim xmlNodeList As Xml.XmlNodeList = Nothing
         Try
-            If blMultiLingViaLocal Then
+            If blUseSecondaryDoc Then
                 xmlElement = xmlDoc_AppMsg.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
             Else
                 xmlElement = xmlDoc_RepPr.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
@@ -271,7 +271,7 @@ Public Class clsMessages
         arrEntries = New SortedList
         Dim xmlElement As Xml.XmlElement
         Dim xmlNodeList As Xml.XmlNodeList
-        Dim xmlModuleElement As Xml.XmlElement
+        Dim xmlElementNode As Xml.XmlElement
         Dim strName As String
         Dim xmlEntry As Xml.XmlElement
         Try
@@ -280,12 +280,12 @@ Public Class clsMessages
                 Exit Try
             End If
 
-            xmlModuleElement = xmlElement.SelectSingleNode(StringTable.ReadString(26924) & strElementName & StringTable.ReadString(26860))
-            If xmlModuleElement Is Nothing Then
+            xmlElementNode = xmlElement.SelectSingleNode(StringTable.ReadString(26924) & strElementName & StringTable.ReadString(26860))
+            If xmlElementNode Is Nothing Then
                 Exit Try
             End If
 
-            xmlNodeList = xmlModuleElement.SelectNodes(StringTable.ReadString(27589))
+            xmlNodeList = xmlElementNode.SelectNodes(StringTable.ReadString(27589))
             If xmlNodeList Is Nothing Then
                 Exit Try
             End If
@@ -391,12 +391,12 @@ Public Class clsMessages
 
     Friend Function FindChildElement(ByVal strModuleName As String,
                                      ByVal strAddressIndex As String,
-                                     ByVal blMultiLingViaLocal As Boolean) As Xml.XmlElement
+                                     ByVal blUseSecondaryDoc As Boolean) As Xml.XmlElement
         Dim xmlElement As Xml.XmlElement
         Dim xmlElementElement As Xml.XmlElement = Nothing
 
         Try
-            If blMultiLingViaLocal Then
+            If blUseSecondaryDoc Then
                 xmlElement =
                     xmlDoc_AppMsg.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
             Else
@@ -426,12 +426,12 @@ Public Class clsMessages
     Friend Sub SetAttributeValue(ByVal strModuleName As String, _
                                  ByVal strAddressIndex As String, _
                                  ByVal valAddress As String, _
-                                 ByVal blUseLocalizedXmlDoc As Boolean)
+                                 ByVal blUseSecondaryDoc As Boolean)
         Dim xmlElement As Xml.XmlElement
         Dim xmlElementElement As Xml.XmlElement = Nothing
 
         Try
-            If blUseLocalizedXmlDoc Then
+            If blUseSecondaryDoc Then
                 xmlElement = Me.xmlDoc_AppMsg.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
             Else
                 xmlElement = Me.xmlDoc_RepPr.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
@@ -454,12 +454,12 @@ Public Class clsMessages
     Friend Sub SetAlternateAttributeValue(ByVal strModuleName As String, _
                                           ByVal strAddressIndex As String, _
                                           ByVal valAddress As String, _
-                                          ByVal blUseLocalizedXmlDoc As Boolean)
+                                          ByVal blUseSecondaryDoc As Boolean)
         Dim xmlElement As Xml.XmlElement
         Dim xmlElementElement As Xml.XmlElement = Nothing
 
         Try
-            If blUseLocalizedXmlDoc Then
+            If blUseSecondaryDoc Then
                 xmlElement = Me.xmlDoc_AppMsg.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
             Else
                 xmlElement = Me.xmlDoc_RepPr.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
@@ -481,12 +481,12 @@ Public Class clsMessages
     ''' absent.
     ''' </summary>
     Friend Function ListElementNodes(ByVal strModuleName As String, _
-                                     ByVal blGetActMsgObj As Boolean) As Xml.XmlNodeList
+                                     ByVal blUseSecondaryDoc As Boolean) As Xml.XmlNodeList
 
         Dim xmlElemntParent As Xml.XmlElement
         Dim xmlNodeList As Xml.XmlNodeList = Nothing
         Try
-            If blGetActMsgObj Then
+            If blUseSecondaryDoc Then
                 xmlElemntParent = xmlDoc_AppMsg.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
             Else
                 xmlElemntParent = xmlDoc_RepPr.SelectSingleNode(StringTable.ReadString(26789) & strModuleName & StringTable.ReadString(26860))
