@@ -46,23 +46,23 @@ Public Class clsCulture
     ' Log entries from this method carry this name, not ApplyUiCulture.
     Const cSubName As String = "SetCurrentCultureInfo()"
 
-    Dim mCultureRequest as CultureInfo , mActCultureName As String
+    Dim uiCulture as CultureInfo , uiCultureName As String
     Try
       Call FormatCommand.Logger.BeginAction(cModName, cSubName, "")
 
       '━━━ to get actual used culture (not the "Invariant")
-      mCultureRequest = Threading.Thread.CurrentThread.CurrentUICulture
-      FormatCommand.Logger.AppendLog(String.Format("Actual Thread.CurrentThread.CurrentUICulture = [{0}]; cultureInfo calculated", mCultureRequest.Name))
+      uiCulture = Threading.Thread.CurrentThread.CurrentUICulture
+      FormatCommand.Logger.AppendLog(String.Format("Actual Thread.CurrentThread.CurrentUICulture = [{0}]; cultureInfo calculated", uiCulture.Name))
 
       '━━━ make some tests regarding culture
-      mActCultureName = mCultureRequest.Name
+      uiCultureName = uiCulture.Name
       cCultureNameOfThreadToOverwrite = "en-US"
 
       ' StartsWith is a case-sensitive prefix test, so a name such as de-AT falls through to the
       ' en-US default.
-      If mActCultureName.StartsWith("de-DE") Then
+      If uiCultureName.StartsWith("de-DE") Then
           cCultureNameOfThreadToOverwrite = "de-DE"
-      ElseIf mActCultureName.StartsWith("bg-BG") Then
+      ElseIf uiCultureName.StartsWith("bg-BG") Then
           cCultureNameOfThreadToOverwrite = "de-DE"
       End If
 
@@ -72,7 +72,7 @@ Public Class clsCulture
 
       ' This method never assigns the thread culture, so this stores the UI culture as it stands
       ' when the method is called.
-      cCultureUsed = mCultureRequest
+      cCultureUsed = uiCulture
 
     Catch ex As Exception
       Call FormatCommand.LogError(ex, cSubName)
