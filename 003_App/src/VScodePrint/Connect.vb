@@ -883,7 +883,7 @@ Public Class Connect
 
 #End Region
 
-    Private Sub VBProjectItemsEventsvb_ItemAdded(ByVal ProjectItem As ProjectItem) Handles m_VBProjectItemsEvents.ItemAdded
+    Private Sub VBProjectItemsEvents_ItemAdded(ByVal ProjectItem As ProjectItem) Handles m_VBProjectItemsEvents.ItemAdded
         FormatCommand.IsReady = True
     End Sub
 
