@@ -37,8 +37,7 @@ namespace BelveNex.SolutionEnumerator
                 do
                 {
                     compareHandler = handler;
-                    NodeAdded value2 = (NodeAdded) Delegate.Combine(compareHandler, value);
-                    handler = Interlocked.CompareExchange(ref this._changed, value2, compareHandler);
+                    handler = Interlocked.CompareExchange(ref this._changed, (NodeAdded) Delegate.Combine(compareHandler, value), compareHandler);
                 }
                 while ((object)handler != (object)compareHandler);
             }
@@ -50,8 +49,7 @@ namespace BelveNex.SolutionEnumerator
                 do
                 {
                     compareHandler = handler;
-                    NodeAdded value2 = (NodeAdded) Delegate.Remove(compareHandler, value);
-                    handler = Interlocked.CompareExchange(ref this._changed, value2, compareHandler);
+                    handler = Interlocked.CompareExchange(ref this._changed, (NodeAdded) Delegate.Remove(compareHandler, value), compareHandler);
                 }
                 while ((object)handler != (object)compareHandler);
             }
