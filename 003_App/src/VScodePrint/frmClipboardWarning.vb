@@ -3,10 +3,10 @@ Namespace VScodePrint
 Public Class frmClipboardWarning
 
 	Private Sub frmClipboardWarning_MouseMove(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
-		MoveControl(picFormTitle, eventArgs)
+		MoveForm(picFormTitle, eventArgs)
 	End Sub
 	
-	Private Sub MoveControl(ByVal objControl As System.Windows.Forms.Control, ByVal eventArgs As System.Windows.Forms.MouseEventArgs)
+	Private Sub MoveForm(ByVal objControl As System.Windows.Forms.Control, ByVal eventArgs As System.Windows.Forms.MouseEventArgs)
 		If eventArgs.Button = System.Windows.Forms.MouseButtons.Left Then
 			' Capture must be released first, or the control keeps the mouse and the move loop
 			' never starts.
@@ -48,15 +48,15 @@ Public Class frmClipboardWarning
 	End Sub
 	
 	Private Sub frmClipboardWarning_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
-		MoveControl(Me, eventArgs)
+		MoveForm(Me, eventArgs)
 	End Sub
 	
 	Private Sub txtNotice_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles TxtNotice.MouseDown
-		MoveControl(TxtNotice, eventArgs)
+		MoveForm(TxtNotice, eventArgs)
 	End Sub
 	
 	Private Sub picFormTitle_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles picFormTitle.MouseDown
-		MoveControl(picFormTitle, eventArgs)
+		MoveForm(picFormTitle, eventArgs)
 	End Sub
 End Class
 End Namespace

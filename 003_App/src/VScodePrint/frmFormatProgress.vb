@@ -4,7 +4,7 @@ Namespace VScodePrint
 Public Class frmFormatProgress
 
     Private Sub frmFormatProgress_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
-        MonitorDragMove(Me.FormTitlePictureBox, e)
+        MoveForm(Me.FormTitlePictureBox, e)
     End Sub
 
     Private Sub frmFormatProgress_Shown(sender As Object, e As EventArgs) Handles Me.Shown
@@ -16,17 +16,17 @@ Public Class frmFormatProgress
 
     Private Sub frmFormatProgress_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 
-        MonitorDragMove(Me, e)
+        MoveForm(Me, e)
 
     End Sub
 
     Private Sub frmProgress_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs)
 
-        MonitorDragMove(Me.FormTitlePictureBox, e)
+        MoveForm(Me.FormTitlePictureBox, e)
 
     End Sub
 
-    Private Sub MonitorDragMove(ByVal pControl As Control, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub MoveForm(ByVal pControl As Control, ByVal e As System.Windows.Forms.MouseEventArgs)
 
         ' The following code makes the control draggable
         If e.Button = Windows.Forms.MouseButtons.Left Then
