@@ -213,12 +213,12 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
     End Sub
 
 
-    Private Sub ApplyHeaderFooter(ByVal sLeft As String, ByVal sCenter As String,
-                                  ByVal iRuleLoc As Integer, ByVal bHeader As Boolean,
-                                  ByVal bFirstPage As Boolean)
+    Private Sub ApplyHeaderFooter(ByVal headerText As String, ByVal footerText As String,
+                                  ByVal columns As Integer, ByVal forceLandscape As Boolean,
+                                  ByVal startNewPage As Boolean)
 
 
-        _printDocument.SetPageHeaderFooter(sLeft, sCenter, iRuleLoc, bHeader, bFirstPage)
+        _printDocument.SetPageHeaderFooter(headerText, footerText, columns, forceLandscape, startNewPage)
     End Sub
 
     Private Sub LoadFontStyle(ByVal styleId As BelveNex.PrintPreview.enFonts)
