@@ -494,11 +494,11 @@ Friend Class BasicRenderer
                 strBackground = ""
                 intIndentLen = 0
                 strLineText = ""
-                objFontStyle = FormatCommand.Options.Fonts.CustomFontItems.Font(CType(61, enFonts))
+                objFontStyle = FormatCommand.Options.Fonts.CustomFontItems.Font(enFonts.Font61)
 
                 If ShouldHideOutline(mOutline) And Not FormatCommand.Options.CollapseSettings.PrintCollapsed Then
                     strLineText = strLine.Replace(StringTable.ReadString(3272), "").Trim
-                    mstlRestraintBaseStyles = GetStyle3(CType(4, enFonts))
+                    mstlRestraintBaseStyles = GetStyle3(enFonts.Font4)
                     rcrdRenderObject = RenderText(strLineText, mstlRestraintBaseStyles)
                 Else
 
@@ -515,7 +515,7 @@ Friend Class BasicRenderer
                         mstlRestraintBaseStyles = GetStyle4(objFontStyle, FormatCommand.Options.Fonts.ColorMode)
                         ' Falls back to font 3 when no style can be built from the editor colours.
                         If mstlRestraintBaseStyles Is Nothing Then
-                            mstlRestraintBaseStyles = GetStyle3(CType(3, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font3)
                         End If
 
                         ' Only the first segment carries the leading indent, so only that one is
@@ -607,7 +607,7 @@ Friend Class BasicRenderer
 
                 strErrorText = StringTable.ReadString(72768)
                 recItem = FetchNextItem(colItems, intItemIndex)
-                mstlRestraintBaseStyles = GetStyle3(CType(3, enFonts))
+                mstlRestraintBaseStyles = GetStyle3(enFonts.Font3)
 
                 Do While True
 
@@ -616,7 +616,7 @@ Friend Class BasicRenderer
                     ' This title test runs before the kind switch. A matching item is drawn word
                     ' by word in font 5 and ends the line, whatever its kind.
                     If FormatCommand.StartsWithIgnoreCase(LTrim(UCase(strTest)), StringTable.ReadString(70164)) Then
-                        mstlRestraintBaseStyles = GetStyle3(CType(5, enFonts))
+                        mstlRestraintBaseStyles = GetStyle3(enFonts.Font5)
                         ' Splitting on single spaces yields an empty word for each repeated space.
                         ' Each word, empty or not, is followed by the 465 string.
                         arrWords = recItem.Title.Split(" "c)
@@ -659,15 +659,15 @@ Friend Class BasicRenderer
                             Exit Do
 
                         Case 0
-                            mstlRestraintBaseStyles = GetStyle3(CType(4, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font4)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
                         Case 33
-                            mstlRestraintBaseStyles = GetStyle3(CType(3, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font3)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
                         Case 16
-                            mstlRestraintBaseStyles = GetStyle3(CType(1, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
                         Case 1
@@ -679,7 +679,7 @@ Friend Class BasicRenderer
                                     BeginNewPage()
                                     RenderLineNumber(True)
                                 End If
-                                mstlRestraintBaseStyles = GetStyle3(CType(5, enFonts))
+                                mstlRestraintBaseStyles = GetStyle3(enFonts.Font5)
                                 If recItem.Title <> "" Then
                                     arrWords = recItem.Title.Split(" "c)
                                     For intCnt = 0 To arrWords.Length - 1
@@ -734,14 +734,14 @@ Friend Class BasicRenderer
                             End If
 
                         Case 29
-                            mstlRestraintBaseStyles = GetStyle3(CType(28, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font28)
                             arrWords = recItem.Title.Split(" "c)
                             For intCnt = 0 To arrWords.Length - 1
                                 rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlRestraintBaseStyles)
                             Next
 
                         Case 21
-                            mstlRestraintBaseStyles = GetStyle3(CType(24, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font24)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
                         Case 19
@@ -750,29 +750,29 @@ Friend Class BasicRenderer
                             ' case, and in every other case, it is printed in font 22 and added to
                             ' the index.
                             If FormatCommand.Settings.Find(recItem.Title, Defaults.MarkupKind.Code) And mrecCurrentCID.Title <> StringTable.ReadString(1239) And mrecCurrentCID.Title <> StringTable.ReadString(71017) Then
-                                mstlRestraintBaseStyles = GetStyle3(CType(23, enFonts))
+                                mstlRestraintBaseStyles = GetStyle3(enFonts.Font23)
                                 rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
                             Else
-                                mstlRestraintBaseStyles = GetStyle3(CType(22, enFonts))
+                                mstlRestraintBaseStyles = GetStyle3(enFonts.Font22)
                                 rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
                                 mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
                             End If
 
                         Case 18
-                            mstlRestraintBaseStyles = GetStyle3(CType(22, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font22)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
                             mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
 
                         Case 22
-                            mstlRestraintBaseStyles = GetStyle3(CType(1, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
                         Case 25
-                            mstlRestraintBaseStyles = GetStyle3(CType(1, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
                         Case Else
-                            mstlRestraintBaseStyles = GetStyle3(CType(22, enFonts))
+                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font22)
                             ' The style is still set for an empty title, but nothing is rendered
                             ' for it.
                             If recItem.Title <> "" Then

@@ -384,7 +384,7 @@ Friend Class BasicSourceRenderer
                         lineText = FormatCommand.WrapText(sourceText, FormatCommand.Options.ThirdTabSize, Defaults.MarkupKind.Text2)
                 End Select
                 '
-                currentStyle = GetStyle3(CType(3, enFonts))
+                currentStyle = GetStyle3(enFonts.Font3)
                 ' Queuing applies only on the first pass. Replayed lines must fall through, or
                 ' they would be queued again.
                 If Not (isReplay) Then
@@ -610,12 +610,12 @@ Friend Class BasicSourceRenderer
                         background = ""
                         startColumn = 0
                         segmentText = ""
-                        rtfFont = FormatCommand.Options.Fonts.CurrentFontItems.Font(CType(61, enFonts))
+                        rtfFont = FormatCommand.Options.Fonts.CurrentFontItems.Font(enFonts.Font61)
                         If ShouldHideOutline(currentOutline) Then
                             ' A hidden outline is drawn as its banner in style 4, with the
                             ' separator removed.
                             segmentText = lineText.Replace(StringTable.ReadString(3272), "").Trim
-                            currentStyle = GetStyle3(CType(4, enFonts))
+                            currentStyle = GetStyle3(enFonts.Font4)
                             renderObj = RenderText(segmentText, currentStyle)
                         Else
                             ' Keyed by CurrentSourceLine, so replayed lines depend on
@@ -630,7 +630,7 @@ Friend Class BasicSourceRenderer
                                     FormatCommand.Options.Fonts.ColorMode)
                                 If Me.currentStyle Is Nothing Then
                                     Me.currentStyle = _
-                                        Me.GetStyle3(CType(3, enFonts))
+                                        Me.GetStyle3(enFonts.Font3)
                                 End If
                                 'Pad with proper white spaces if necessary
                                 If segmentIndex = 0 Then
@@ -730,7 +730,7 @@ Friend Class BasicSourceRenderer
                         ' Plain path: only the leading characters beyond level × TabSize are drawn
                         ' as padding. Example: 10 leading characters at level 2 with TabSize 4
                         ' give 2. No excess means no padding.
-                        currentStyle = GetStyle3(CType(3, enFonts))
+                        currentStyle = GetStyle3(enFonts.Font3)
                         If (leadingSpaces > 0) Then
                             padding = ""
                             If renderSource.CurrentIndentLevel > 0 Then
@@ -770,16 +770,16 @@ Friend Class BasicSourceRenderer
                                     End If
                                     Exit While
                                 Case 0
-                                    currentStyle = GetStyle3(CType(57, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font57)
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
                                 Case 26
-                                    currentStyle = GetStyle3(CType(26, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font26)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
-                                    currentStyle = GetStyle3(CType(1, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font1)
                                     ' The rest of the line is drawn in style 1 up to an EndBlock,
                                     ' Tab or Directive token. That token is consumed here, so the
                                     ' outer loop continues after it and never takes the 61/62
@@ -810,7 +810,7 @@ Friend Class BasicSourceRenderer
                                       node.Title, _
                                       currentStyle)
                                 Case 9
-                                    currentStyle = GetStyle3(CType(26, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font26)
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
@@ -829,7 +829,7 @@ Friend Class BasicSourceRenderer
                                             BeginNewPage()
                                             RenderLineNumber(True)
                                         End If
-                                        currentStyle = GetStyle3(CType(5, enFonts))
+                                        currentStyle = GetStyle3(enFonts.Font5)
                                         If Not (node.Title = "") Then
                                             chars = node.Title.ToCharArray
                                             For charIndex = 0 To chars.Length - 1
@@ -883,12 +883,12 @@ Friend Class BasicSourceRenderer
                                         End If
                                     End If
                                 Case 29
-                                    currentStyle = GetStyle3(CType(28, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font28)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
                                 Case 21
-                                    currentStyle = GetStyle3(CType(24, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font24)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
@@ -900,12 +900,12 @@ Friend Class BasicSourceRenderer
                                     If FormatCommand.Settings.Find(node.Title, kind) _
                                        And previousNode.Title <> StringTable.ReadString(1239) _
                                        And previousNode.Title <> StringTable.ReadString(71017) Then
-                                        currentStyle = GetStyle3(CType(23, enFonts))
+                                        currentStyle = GetStyle3(enFonts.Font23)
                                         renderObj = RenderText( _
                                           node.Title, _
                                           currentStyle)
                                     Else
-                                        currentStyle = GetStyle3(CType(22, enFonts))
+                                        currentStyle = GetStyle3(enFonts.Font22)
                                         renderObj = RenderText( _
                                            node.Title, _
                                            currentStyle)
@@ -914,7 +914,7 @@ Friend Class BasicSourceRenderer
                                            renderObj)
                                     End If
                                 Case 18
-                                    currentStyle = GetStyle3(CType(22, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font22)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
@@ -923,17 +923,17 @@ Friend Class BasicSourceRenderer
                                        node.Title, _
                                        renderObj)
                                 Case 22
-                                    currentStyle = GetStyle3(CType(25, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font25)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
                                 Case 25
-                                    currentStyle = GetStyle3(CType(1, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font1)
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
                                 Case Else
-                                    currentStyle = GetStyle3(CType(22, enFonts))
+                                    currentStyle = GetStyle3(enFonts.Font22)
                                     ' Empty titles are skipped so they create no render object.
                                     If Not (node.Title = "") Then
                                         renderObj = RenderText(node.Title, currentStyle)

@@ -77,7 +77,7 @@ Partial Friend Class CodeElementPrinter
                             _renderSource.IndentSize = FormatCommand.Options.INDENT_SIZE
 
                             Call ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
-                            LoadFontStyle(CType(1, BelveNex.PrintPreview.enFonts))
+                            LoadFontStyle(BelveNex.PrintPreview.enFonts.Font1)
 
                         End With
 
@@ -165,7 +165,7 @@ Partial Friend Class CodeElementPrinter
 
                         ' When the file does not exist, two messages are rendered into the preview
                         ' instead of code, and the second one carries the file name.
-                        LoadFontStyle(CType(1, BelveNex.PrintPreview.enFonts))
+                        LoadFontStyle(BelveNex.PrintPreview.enFonts.Font1)
 
                         Dim ro As C1.C1Preview.RenderObject
 
