@@ -476,7 +476,7 @@ Friend Class BasicRenderer
             strCompactLine = strLine.Replace(StringTable.ReadString(465), "")
 
             ' Lines that contain 72705, 72728 or 72749 once every 465 string is removed get no
-            ' line number here. In the item path (case 1), the same test starts a new page and
+            ' line number here. In the item path (EndOfInput), the same test starts a new page and
             ' writes the number there instead.
             If FormatCommand.ContainsText(strCompactLine, StringTable.ReadString(72705)) Or FormatCommand.ContainsText(strCompactLine, StringTable.ReadString(72728)) Or FormatCommand.ContainsText(strCompactLine, StringTable.ReadString(72749)) Then
                 'Do nothing
@@ -627,11 +627,11 @@ Friend Class BasicRenderer
                         Exit Do
                     End If
 
-                    Select Case CInt(recItem.ItemKind)
+                    Select Case recItem.ItemKind
 
-                        ' Kinds 63, 61 and 62 end the line. They apply the post-line IndentAfter
-                        ' indent in the same way as the editor-colour path.
-                        Case 63
+                        ' Directive, EndBlock and Tab items end the line. They apply the post-line
+                        ' IndentAfter indent in the same way as the editor-colour path.
+                        Case FormatCommand.ItemKind.Directive
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
                                 If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
@@ -640,7 +640,7 @@ Friend Class BasicRenderer
                             End If
                             Exit Do
 
-                        Case 61
+                        Case FormatCommand.ItemKind.EndBlock
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
                                 If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
@@ -649,7 +649,7 @@ Friend Class BasicRenderer
                             End If
                             Exit Do
 
-                        Case 62
+                        Case FormatCommand.ItemKind.Tab
                             WriteHeaderLine(True)
                             If objRenderOptions IsNot Nothing Then
                                 If objRenderOptions.OpensBlock Or objRenderOptions.ClosesAndOpensBlock Then
@@ -658,19 +658,19 @@ Friend Class BasicRenderer
                             End If
                             Exit Do
 
-                        Case 0
+                        Case FormatCommand.ItemKind.Assignment
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font4)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
-                        Case 33
+                        Case FormatCommand.ItemKind.EndOfItems
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font3)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
-                        Case 16
+                        Case FormatCommand.ItemKind.Continuation
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
-                        Case 1
+                        Case FormatCommand.ItemKind.EndOfInput
                             strImageText = ""
                             If blnCollapseEnabled Then
                                 strImageText = recItem.Title
@@ -733,18 +733,18 @@ Friend Class BasicRenderer
                                 End If
                             End If
 
-                        Case 29
+                        Case FormatCommand.ItemKind.Label2
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font28)
                             arrWords = recItem.Title.Split(" "c)
                             For intCnt = 0 To arrWords.Length - 1
                                 rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlRestraintBaseStyles)
                             Next
 
-                        Case 21
+                        Case FormatCommand.ItemKind.Other
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font24)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
-                        Case 19
+                        Case FormatCommand.ItemKind.[Operator]
                             ' A title that matches the Code pattern is printed in font 23 and is
                             ' not indexed, unless the current title equals 1239 or 71017. In that
                             ' case, and in every other case, it is printed in font 22 and added to
@@ -758,16 +758,16 @@ Friend Class BasicRenderer
                                 mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
                             End If
 
-                        Case 18
+                        Case FormatCommand.ItemKind.Link2
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font22)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
                             mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
 
-                        Case 22
+                        Case FormatCommand.ItemKind.Keyword
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 
-                        Case 25
+                        Case FormatCommand.ItemKind.Whitespace
                             mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
                             rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
 

@@ -750,14 +750,14 @@ Friend Class BasicSourceRenderer
                             If node.IsEnabled Then isExpanded = True
                             isExpanded = node.IsExpanded
                             Select Case node.ItemKind
-                                ' Kind 63 stops the line without writing a line end or restoring
-                                ' the indent.
-                                Case 63
+                                ' A Directive item stops the line without writing a line end or
+                                ' restoring the indent.
+                                Case FormatCommand.ItemKind.Directive
                                     Exit While
-                                Case 61, 62
-                                    ' Of kinds 61 and 62, only the one equal to EndBlock writes
-                                    ' the line end. Both restore the indent level lowered for
-                                    ' OpensBlock or ClosesAndOpensBlock.
+                                Case FormatCommand.ItemKind.EndBlock, FormatCommand.ItemKind.Tab
+                                    ' Of EndBlock and Tab, only EndBlock writes the line end. Both
+                                    ' restore the indent level lowered for OpensBlock or
+                                    ' ClosesAndOpensBlock.
                                     If node.ItemKind = FormatCommand.ItemKind.EndBlock Then
                                         WriteHeaderLine(True)
                                     End If
@@ -769,12 +769,12 @@ Friend Class BasicSourceRenderer
                                         End If
                                     End If
                                     Exit While
-                                Case 0
+                                Case FormatCommand.ItemKind.Assignment
                                     currentStyle = GetStyle3(enFonts.Font57)
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
-                                Case 26
+                                Case FormatCommand.ItemKind.Comment
                                     currentStyle = GetStyle3(enFonts.Font26)
                                     renderObj = RenderText( _
                                        node.Title, _
@@ -782,7 +782,7 @@ Friend Class BasicSourceRenderer
                                     currentStyle = GetStyle3(enFonts.Font1)
                                     ' The rest of the line is drawn in style 1 up to an EndBlock,
                                     ' Tab or Directive token. That token is consumed here, so the
-                                    ' outer loop continues after it and never takes the 61/62
+                                    ' outer loop continues after it and never takes the EndBlock/Tab
                                     ' branch for it; for EndBlock and Tab the indent level is
                                     ' restored here instead.
                                     While True
@@ -804,17 +804,17 @@ Friend Class BasicSourceRenderer
                                            node.Title, _
                                            currentStyle)
                                     End While
-                                ' Kind 33 keeps whatever style the previous token set.
-                                Case 33
+                                ' An EndOfItems item keeps whatever style the previous token set.
+                                Case FormatCommand.ItemKind.EndOfItems
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
-                                Case 9
+                                Case FormatCommand.ItemKind.Token9
                                     currentStyle = GetStyle3(enFonts.Font26)
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
-                                Case 1
+                                Case FormatCommand.ItemKind.EndOfInput
                                     printText = ""
                                     ' The title is drawn, one character at a time, only when
                                     ' collapseEnabled is True. The same markers that suppress the
@@ -882,17 +882,17 @@ Friend Class BasicSourceRenderer
                                             renderSource.RenderImage(imagePath, imageAlign)
                                         End If
                                     End If
-                                Case 29
+                                Case FormatCommand.ItemKind.Label2
                                     currentStyle = GetStyle3(enFonts.Font28)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
-                                Case 21
+                                Case FormatCommand.ItemKind.Other
                                     currentStyle = GetStyle3(enFonts.Font24)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
-                                Case 19
+                                Case FormatCommand.ItemKind.[Operator]
                                     isMatched = False
                                     ' A known name gets style 23 and no index entry, except after
                                     ' a token equal to entry 1239 or 71017. Everything else gets
@@ -913,21 +913,21 @@ Friend Class BasicSourceRenderer
                                            node.Title, _
                                            renderObj)
                                     End If
-                                Case 18
+                                Case FormatCommand.ItemKind.Link2
                                     currentStyle = GetStyle3(enFonts.Font22)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
-                                    ' Kind 18 is always indexed.
+                                    ' A Link2 item is always indexed.
                                     indexBuilder.AddEntry( _
                                        node.Title, _
                                        renderObj)
-                                Case 22
+                                Case FormatCommand.ItemKind.Keyword
                                     currentStyle = GetStyle3(enFonts.Font25)
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
-                                Case 25
+                                Case FormatCommand.ItemKind.Whitespace
                                     currentStyle = GetStyle3(enFonts.Font1)
                                     renderObj = RenderText( _
                                       node.Title, _
