@@ -281,11 +281,8 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            ' DirectCast needs S1PrintDocument to derive from
-                                            ' C1PrintDocument; otherwise it throws
-                                            ' InvalidCastException, which the outer handler logs.
                                             ' UserData carries the file path with the document.
-                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             ' The reference is dropped once the document is added,
                                             ' so the next item must build a new one.
@@ -315,7 +312,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
@@ -344,7 +341,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             ' C++ files pass False, so they ignore the
                                             ' StartOnNewPage preference that the other branches
                                             ' pass.
@@ -373,7 +370,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
@@ -398,7 +395,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Me.WriteLog(StringTable.ReadString(10067))
@@ -526,7 +523,7 @@ Partial Friend Class CodeElementPrinter
                                                                 _renderSource.FinaliseSourceCodeLines()
                                                                 AddWatermark(_printDocument)
                                                                 AddReservedNotice(_printDocument)
-                                                                DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                                                _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                                                 AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                                                 _printDocument = Nothing
