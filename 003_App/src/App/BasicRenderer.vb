@@ -287,7 +287,6 @@ Friend Class BasicRenderer
         Dim objFontStyle As clsFontItem
         Dim arrCharAgg As ArrayList
         Dim strIndent As String
-        Dim strPadded As String
         Dim strImageText As String
         Dim strImagePath As String
 
@@ -540,11 +539,9 @@ Friend Class BasicRenderer
                             ' with a width of 8 leaves 4 characters. Otherwise the editor's own
                             ' indent is removed, provided it is positive and fits within the text.
                             If intIndentLen >= strIndent.Length And strIndent.Length <= strLineText.Length Then
-                                strPadded = strLineText.Substring(strIndent.Length)
-                                strLineText = strPadded
+                                strLineText = strLineText.Substring(strIndent.Length)
                             ElseIf intIndentLen > 0 And intIndentLen <= strLineText.Length Then
-                                strPadded = strLineText.Substring(intIndentLen)
-                                strLineText = strPadded
+                                strLineText = strLineText.Substring(intIndentLen)
                             End If
                         End If
 

@@ -352,8 +352,6 @@ Friend Class BasicSourceRenderer
         Dim segmentChars As Char()
         Dim segmentPos As Integer
         Dim indentText As String
-        Dim trimmedSegment As String
-        Dim cutSegment As String
         Dim padding As String
         Dim printText As String
         Dim imagePath As String
@@ -656,13 +654,11 @@ Friend Class BasicSourceRenderer
                                     If startColumn >= indentText.Length _
                                     And indentText.Length > 0 _
                                     And indentText.Length <= segmentText.Length Then
-                                        trimmedSegment = segmentText.Substring(indentText.Length)
-                                        segmentText = trimmedSegment
+                                        segmentText = segmentText.Substring(indentText.Length)
                                     ElseIf startColumn > 0 _
                                     And startColumn <= segmentText.Length Then
-                                        cutSegment = segmentText.Substring( _
+                                        segmentText = segmentText.Substring( _
                                                 startColumn)
-                                        segmentText = cutSegment
                                     End If
                                 End If
                                 '

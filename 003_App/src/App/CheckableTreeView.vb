@@ -110,7 +110,6 @@ Friend Class CheckableTreeView
     Friend Function GetNodeCheckState(ByVal node As TreeNode) As Tier
         Dim resultCheck As Tier = Tier.Primary
         Dim intRet As Integer
-        Dim intImageIndex As Integer
         Dim tvi As NativeItem
         ' Only ItemHandle, State and StateMask are used.
         tvi.Mask = StateFlag Or HandleFlag
@@ -120,7 +119,7 @@ Friend Class CheckableTreeView
         intRet = SendMessage(Handle, GetItemMessage, 0, tvi)
         If intRet <> 0 Then
             ' If the message fails, the item reads as having no mark.
-            intImageIndex = tvi.State : Select Case intImageIndex \ 4095
+            Select Case tvi.State \ 4095
                 Case StateImageNone : resultCheck = Tier.Primary
                 Case StateImageUnchecked : resultCheck = Tier.Secondary
                 Case StateImageChecked : resultCheck = Tier.Tertiary

@@ -83,9 +83,7 @@ Partial Friend Class CodeElementPrinter
 
                         Dim nLine As Integer = 0
                         Dim strValue As String = ""
-                        Dim aryBuffer As String = strAllText
-
-                        Dim aryCode = aryBuffer.Split(vbCrLf)
+                        Dim aryCode = strAllText.Split(vbCrLf)
 
                         Dim bIsComment As Boolean = False
                         Dim bStart As Boolean = False

@@ -160,9 +160,8 @@ Partial Friend Class CodeElementPrinter
             ' The +1 skips the separator itself, so a path ending in the separator leaves an empty
             ' file part.
             Dim sFile As String = sN.Substring(nIndex + 1)
-            Dim sStart As String = StringTable.ReadString(1239)
             ' Keeps only the file name text before the marker, so the title drops what follows it.
-            sN = FormatCommand.GetTextBefore(sFile, sStart)
+            sN = FormatCommand.GetTextBefore(sFile, StringTable.ReadString(1239))
             Return sN
         End Get
     End Property
