@@ -32,7 +32,7 @@ Friend Class BasicRenderer
     Private mscolHierarchyLevels As SortedList
     Private mintIndentLevel As Integer
     Private mOutline As Outline
-    Private mstlRestraintBaseStyles As C1.C1Preview.Style
+    Private mstlCurrentStyle As C1.C1Preview.Style
     Private mIndexBuilder As IndexBuilder
     Private mS1RenderSourceCode As S1RenderSourceCode
     Private mCodeParser As BasicCodeParser
@@ -497,8 +497,8 @@ Friend Class BasicRenderer
 
                 If ShouldHideOutline(mOutline) And Not FormatCommand.Options.CollapseSettings.PrintCollapsed Then
                     strLineText = strLine.Replace(StringTable.ReadString(3272), "").Trim
-                    mstlRestraintBaseStyles = GetStyle3(enFonts.Font4)
-                    rcrdRenderObject = RenderText(strLineText, mstlRestraintBaseStyles)
+                    mstlCurrentStyle = GetStyle3(enFonts.Font4)
+                    rcrdRenderObject = RenderText(strLineText, mstlCurrentStyle)
                 Else
 
                     ' The editor reports each line in coloured segments. intLineIndex selects the
@@ -511,10 +511,10 @@ Friend Class BasicRenderer
                             .Bold = blnBold
                         End With
 
-                        mstlRestraintBaseStyles = GetStyle4(objFontStyle, FormatCommand.Options.Fonts.ColorMode)
+                        mstlCurrentStyle = GetStyle4(objFontStyle, FormatCommand.Options.Fonts.ColorMode)
                         ' Falls back to font 3 when no style can be built from the editor colours.
-                        If mstlRestraintBaseStyles Is Nothing Then
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font3)
+                        If mstlCurrentStyle Is Nothing Then
+                            mstlCurrentStyle = GetStyle3(enFonts.Font3)
                         End If
 
                         ' Only the first segment carries the leading indent, so only that one is
@@ -561,10 +561,10 @@ Friend Class BasicRenderer
                         Do While True
                             Select Case recItem.ItemKind
                                 Case FormatCommand.ItemKind.Directive
-                                    rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                                    rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                                     Exit Do
                                 Case Else
-                                    rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                                    rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                             End Select
                             recItem = FetchNextItem(arrCharAgg, intItemIndex)
                         Loop
@@ -604,7 +604,7 @@ Friend Class BasicRenderer
 
                 strErrorText = StringTable.ReadString(72768)
                 recItem = FetchNextItem(colItems, intItemIndex)
-                mstlRestraintBaseStyles = GetStyle3(enFonts.Font3)
+                mstlCurrentStyle = GetStyle3(enFonts.Font3)
 
                 Do While True
 
@@ -613,12 +613,12 @@ Friend Class BasicRenderer
                     ' This title test runs before the kind switch. A matching item is drawn word
                     ' by word in font 5 and ends the line, whatever its kind.
                     If FormatCommand.StartsWithIgnoreCase(LTrim(UCase(strTest)), StringTable.ReadString(70164)) Then
-                        mstlRestraintBaseStyles = GetStyle3(enFonts.Font5)
+                        mstlCurrentStyle = GetStyle3(enFonts.Font5)
                         ' Splitting on single spaces yields an empty word for each repeated space.
                         ' Each word, empty or not, is followed by the 465 string.
                         arrWords = recItem.Title.Split(" "c)
                         For intCnt = 0 To arrWords.Length - 1
-                            rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlRestraintBaseStyles)
+                            rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlCurrentStyle)
                         Next
                         WriteHeaderLine(True)
                         Exit Do
@@ -656,16 +656,16 @@ Friend Class BasicRenderer
                             Exit Do
 
                         Case FormatCommand.ItemKind.Assignment
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font4)
-                            rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font4)
+                            rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.EndOfItems
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font3)
-                            rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font3)
+                            rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.Continuation
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
-                            rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font1)
+                            rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.EndOfInput
                             strImageText = ""
@@ -676,11 +676,11 @@ Friend Class BasicRenderer
                                     BeginNewPage()
                                     RenderLineNumber(True)
                                 End If
-                                mstlRestraintBaseStyles = GetStyle3(enFonts.Font5)
+                                mstlCurrentStyle = GetStyle3(enFonts.Font5)
                                 If recItem.Title <> "" Then
                                     arrWords = recItem.Title.Split(" "c)
                                     For intCnt = 0 To arrWords.Length - 1
-                                        rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlRestraintBaseStyles)
+                                        rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlCurrentStyle)
                                     Next
                                 End If
                             End If
@@ -706,7 +706,7 @@ Friend Class BasicRenderer
                                     strImagePath = FormatCommand.Options.PrintOptions.ImageFolder & StringTable.ReadString(1236) & strImagePath
                                 End If
 
-                                rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                                rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                                 ' Without an existing file, only the text is printed.
                                 ' FinaliseSourceCodeLines runs first so that lines already
@@ -731,15 +731,15 @@ Friend Class BasicRenderer
                             End If
 
                         Case FormatCommand.ItemKind.Label2
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font28)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font28)
                             arrWords = recItem.Title.Split(" "c)
                             For intCnt = 0 To arrWords.Length - 1
-                                rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlRestraintBaseStyles)
+                                rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlCurrentStyle)
                             Next
 
                         Case FormatCommand.ItemKind.Other
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font24)
-                            rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font24)
+                            rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.[Operator]
                             ' A title that matches the Code pattern is printed in font 23 and is
@@ -747,33 +747,33 @@ Friend Class BasicRenderer
                             ' case, and in every other case, it is printed in font 22 and added to
                             ' the index.
                             If FormatCommand.Settings.Find(recItem.Title, Defaults.MarkupKind.Code) And mrecCurrentCID.Title <> StringTable.ReadString(1239) And mrecCurrentCID.Title <> StringTable.ReadString(71017) Then
-                                mstlRestraintBaseStyles = GetStyle3(enFonts.Font23)
-                                rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                                mstlCurrentStyle = GetStyle3(enFonts.Font23)
+                                rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                             Else
-                                mstlRestraintBaseStyles = GetStyle3(enFonts.Font22)
-                                rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                                mstlCurrentStyle = GetStyle3(enFonts.Font22)
+                                rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                                 mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
                             End If
 
                         Case FormatCommand.ItemKind.Link2
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font22)
-                            rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font22)
+                            rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                             mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
 
                         Case FormatCommand.ItemKind.Keyword
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
-                            rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font1)
+                            rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.Whitespace
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font1)
-                            rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font1)
+                            rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case Else
-                            mstlRestraintBaseStyles = GetStyle3(enFonts.Font22)
+                            mstlCurrentStyle = GetStyle3(enFonts.Font22)
                             ' The style is still set for an empty title, but nothing is rendered
                             ' for it.
                             If recItem.Title <> "" Then
-                                rcrdRenderObject = RenderText(recItem.Title, mstlRestraintBaseStyles)
+                                rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                             End If
 
                     End Select

@@ -12,14 +12,14 @@ Friend Class CodeWindowRtfParser
     Private Const msClass As String = "clsCodeWindowParser"
 
 
-    Private moStyleTable As ColorTable                    '  colour table found while parsing the RTF
+    Private moColorTable As ColorTable                    '  colour table found while parsing the RTF
     Private mnBraceLevel As Integer                       '  current brace level
     Private moEncoding As System.Text.Encoding            '  default character set
     Private mnColumn As Integer
     Private moPreferences As VScodePrint.clsPreferences
     Private moTokens As VScodePrint.clsTokenisedLines
-    Private msSourceRTF As String
-    Private mbInstanceCanProcess As Boolean
+    Private msSourceText As String
+    Private mbSucceeded As Boolean
     Private msDocumentTitle As String
     Private msAllText As String
     Private msDTEVersion As String
@@ -100,7 +100,7 @@ Friend Class CodeWindowRtfParser
                         nBlue = System.Convert.ToInt32(oMatch.Groups("Blue").Value)
                         ' The three captured groups are used as the red, green and blue parts of a
                         ' colour at the current table index.
-                        Me.moStyleTable.SetColor(nIndex, New RgbColor(nRed, nGreen, nBlue))
+                        Me.moColorTable.SetColor(nIndex, New RgbColor(nRed, nGreen, nBlue))
                     End If
 
                     ' The index advances for every ';', including entries the pattern does not
@@ -223,7 +223,7 @@ Friend Class CodeWindowRtfParser
 
         ' Each call rebuilds the colour table, tokens and encoding, so no state from an earlier
         ' parse leaks into this render.
-        moStyleTable = New ColorTable()
+        moColorTable = New ColorTable()
         moTokens = New VScodePrint.clsTokenisedLines(moPreferences.WrapWords, moPreferences.TabSize)
         moEncoding = System.Text.Encoding.Default
         ParseRtf(rtf)
@@ -326,8 +326,8 @@ Friend Class CodeWindowRtfParser
                             If sContent.Length > 0 Then
                                 bStarted = True
                                 oTokenStyle = New VScodePrint.HtmlStyle()
-                                If moStyleTable.Contains(oToken.ForegroundColor) Then
-                                    sForeColor = moStyleTable.GetColor(oToken.ForegroundColor).ToString()
+                                If moColorTable.Contains(oToken.ForegroundColor) Then
+                                    sForeColor = moColorTable.GetColor(oToken.ForegroundColor).ToString()
                                     ' Colours and bold are emitted only when they differ from the
                                     ' plain-text style, so default text inherits from the
                                     ' file-level style.
@@ -335,8 +335,8 @@ Friend Class CodeWindowRtfParser
                                         oTokenStyle.AppendFormat(StringTable.GetString2(75435), sForeColor)
                                     End If
                                 End If
-                                If moStyleTable.Contains(oToken.BackgroundColor) Then
-                                    sBackColor = moStyleTable.GetColor(oToken.BackgroundColor).ToString()
+                                If moColorTable.Contains(oToken.BackgroundColor) Then
+                                    sBackColor = moColorTable.GetColor(oToken.BackgroundColor).ToString()
                                     If sBackColor <> moPreferences.PlainTextStyle.BackgroundColor Then
                                         oTokenStyle.AppendFormat(StringTable.GetString2(75458), sBackColor)
                                     End If
@@ -408,13 +408,13 @@ Friend Class CodeWindowRtfParser
     Friend ReadOnly Property SourceText() As String
         Get
             ' A missing source is cached as an empty string.
-            If msSourceRTF Is Nothing Then msSourceRTF = ""
-            Return msSourceRTF.Replace(StringTable.GetString2(10511), StringTable.GetString2(3822))
+            If msSourceText Is Nothing Then msSourceText = ""
+            Return msSourceText.Replace(StringTable.GetString2(10511), StringTable.GetString2(3822))
         End Get
     End Property
 
     Friend Function GetColorTable() As ColorTable
-        Return moStyleTable
+        Return moColorTable
     End Function
 
     Friend Function GetLine(ByVal nLine As Integer) As VScodePrint.clsLine
@@ -476,8 +476,8 @@ Friend Class CodeWindowRtfParser
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75750), "")
-            If moStyleTable.Contains(oToken.BackgroundColor) Then
-                sColor = moStyleTable.GetColor(oToken.BackgroundColor).ToString()
+            If moColorTable.Contains(oToken.BackgroundColor) Then
+                sColor = moColorTable.GetColor(oToken.BackgroundColor).ToString()
                 ' One specific colour string is swapped for another before it is returned. Tokens
                 ' whose colour is not in the table report Transparent.
                 If sColor.Equals(StringTable.GetString2(75805)) Then sColor = StringTable.GetString2(75816)
@@ -547,8 +547,8 @@ Friend Class CodeWindowRtfParser
     Friend Function GetForegroundColorName(ByVal oToken As VScodePrint.clsLineToken) As String
         Try
             FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(75878), "")
-            If moStyleTable.Contains(oToken.ForegroundColor) Then
-                Return moStyleTable.GetColor(oToken.ForegroundColor).ToString()
+            If moColorTable.Contains(oToken.ForegroundColor) Then
+                Return moColorTable.GetColor(oToken.ForegroundColor).ToString()
             End If
             Return System.Drawing.Color.Black.Name
         Catch ex As Exception
@@ -758,7 +758,7 @@ Friend Class CodeWindowRtfParser
                     End If
                     nAttempts += 1
                     If sRtf IsNot Nothing Then
-                        msSourceRTF = sText
+                        msSourceText = sText
                         Exit While
                     End If
                 End While
@@ -793,7 +793,7 @@ Friend Class CodeWindowRtfParser
         End Try
 
         ' Succeeded reflects the outcome of the latest conversion.
-        mbInstanceCanProcess = bResult
+        mbSucceeded = bResult
         Return bResult
     End Function
 
@@ -804,7 +804,7 @@ Friend Class CodeWindowRtfParser
         Try
             FormatCommand.Logger.BeginAction(StringTable.GetString2(74988), StringTable.GetString2(70150), "")
             mnBraceLevel = 0
-            moStyleTable = New ColorTable()
+            moColorTable = New ColorTable()
             If moPreferences Is Nothing Then
                 moTokens = New VScodePrint.clsTokenisedLines()
             Else
@@ -936,10 +936,10 @@ Friend Class CodeWindowRtfParser
 
     Friend Property Succeeded() As Boolean
         Get
-            Return mbInstanceCanProcess
+            Return mbSucceeded
         End Get
         Set(ByVal Value As Boolean)
-            mbInstanceCanProcess = Value
+            mbSucceeded = Value
         End Set
     End Property
 

@@ -29,7 +29,7 @@ Namespace App
         Dim sParameter As String
 
         Private oIndexBuilder As IndexBuilder = New IndexBuilder
-        Private objSourceCodeHelper As IniScanner
+        Private objScanner As IniScanner
         Private aSource As S1.S1RenderSourceCode
         Private aLineOutlines As SortedList
         Private objOwner As FormatCommand.SortOrder
@@ -49,7 +49,7 @@ Namespace App
             aLineOutlines = scolLineOutlines
             bEnumsAdd = False
             bUsingAdd = False
-            objSourceCodeHelper = New IniScanner
+            objScanner = New IniScanner
         End Sub
 
         ''' <summary>
@@ -100,11 +100,11 @@ Namespace App
         End Function
 
         ''' <summary>
-        ''' Renders lines aLastLine through aCurrentLine inclusive, one styled run at a time. Each
+        ''' Renders lines firstLine through lastLine inclusive, one styled run at a time. Each
         ''' line gets a line number before it and a header line after it. Nothing is rendered when
         ''' ConvertProjectItem returns False.
         ''' </summary>
-        Friend Sub RenderProjectItem(ByRef ProjectItem As EnvDTE.ProjectItem, ByVal FinalEditWork As Boolean, ByVal objRtfParser As CodeWindowRtfParser, ByVal aLastLine As Int32, ByVal aCurrentLine As Int32)
+        Friend Sub RenderProjectItem(ByRef ProjectItem As EnvDTE.ProjectItem, ByVal FinalEditWork As Boolean, ByVal objRtfParser As CodeWindowRtfParser, ByVal firstLine As Int32, ByVal lastLine As Int32)
             Dim bReadBold As Boolean
             Dim sReadBackColor, sReadText As String
             Dim iLine As Int32
@@ -117,39 +117,39 @@ Namespace App
 
             Dim aRObject As C1.C1Preview.RenderObject = Nothing
 
-            FormatCommand.CurrentPage = aLastLine
+            FormatCommand.CurrentPage = firstLine
             sReadText = ""
 
             aProgressForm.StartProgress(FormatCommand.BorderSide.Primary, objRtfParser.LineCount, ProjectItem.Name)
 
-            Dim aFPointer As S1.clsFontItem
+            Dim fontItem As S1.clsFontItem
             Dim oProgress As ProgressForm = Nothing
             If objRtfParser.ConvertProjectItem(ProjectItem, oProgress) Then
 
-                aFPointer = FormatCommand.Options.Fonts.CurrentFontItems.Font(S1.enFonts.RepToolMailSignature)
+                fontItem = FormatCommand.Options.Fonts.CurrentFontItems.Font(S1.enFonts.RepToolMailSignature)
                 ' Once conversion succeeds, this range total replaces the LineCount total set
                 ' above.
-                aProgressForm.StartProgress(FormatCommand.BorderSide.Primary, aCurrentLine - aLastLine, ProjectItem.Name)
+                aProgressForm.StartProgress(FormatCommand.BorderSide.Primary, lastLine - firstLine, ProjectItem.Name)
 
-                For iLine = aLastLine To aCurrentLine
+                For iLine = firstLine To lastLine
                     ' TryGetLineInfo reads its line from CurrentSourceLine, so CurrentSourceLine
                     ' must be set before the inner loop.
                     FormatCommand.CurrentSourceLine = iLine
                     ' iCount indexes the runs within one line and restarts for every line.
                     iCount = 0
                     RenderLineNumber(True)
-                    aProgressForm.UpdateProgress(FormatCommand.BorderSide.Secondary, 0, String.Format(StringTable.ReadString(10514), iLine, aCurrentLine))
+                    aProgressForm.UpdateProgress(FormatCommand.BorderSide.Secondary, 0, String.Format(StringTable.ReadString(10514), iLine, lastLine))
 
                     Do While objRtfParser.TryGetLineInfo(FormatCommand.CurrentSourceLine, iCount, iLevel, sReadText, sReadForeColor, sReadBackColor, bReadBold)
                         ' One font item is reused for every run. Only colours and bold change, so
                         ' other attributes come from the RepToolMailSignature entry.
-                        With aFPointer
+                        With fontItem
                             .Foreground = sReadForeColor
                             .Background = sReadBackColor
                             .Bold = bReadBold
                         End With
 
-                        mStyle = GetStyle4(aFPointer, FormatCommand.Options.Fonts.ColorMode)
+                        mStyle = GetStyle4(fontItem, FormatCommand.Options.Fonts.ColorMode)
                         ' Falls back to the CodeVars style when no style matches the run's colours
                         ' in the current colour mode.
                         If mStyle Is Nothing Then mStyle = GetStyle3(S1.enFonts.CodeVars)
@@ -170,14 +170,14 @@ Namespace App
 
 
         ''' <summary>
-        ''' Tokenizes GetText from StartIndex into ResCollection and renders each token in a style
+        ''' Tokenizes chars from StartIndex into tokens and renders each token in a style
         ''' chosen by its kind. Errors are logged, not rethrown.
         ''' </summary>
-        Friend Sub RenderTokens(ByRef GetText() As Char, ByRef StartIndex As Int32, ByRef ResCollection As List(Of IniScanner.Token), ByVal FinalEditWork As Boolean)
+        Friend Sub RenderTokens(ByRef chars() As Char, ByRef StartIndex As Int32, ByRef tokens As List(Of IniScanner.Token), ByVal FinalEditWork As Boolean)
             Dim sText As String = ""
 
             Dim newRenderObject As C1.C1Preview.RenderObject
-            Dim newTxtObject As IniScanner.Token
+            Dim token As IniScanner.Token
             Dim iResultItemIndex As Int32
             Dim ex As System.Exception
 
@@ -185,12 +185,12 @@ Namespace App
                 FormatCommand.Logger.BeginAction(StringTable.ReadString(72863), StringTable.ReadString(3836), "")
 
                 newRenderObject = Nothing
-                objSourceCodeHelper.Tokenize(GetText, StartIndex, ResCollection)
+                objScanner.Tokenize(chars, StartIndex, tokens)
 
                 ProcessMessages()
 
                 ' A cancel request handled by ProcessMessages stops rendering before any token is
-                ' drawn, and ResCollection is left filled.
+                ' drawn, and the tokens list is left filled.
                 If FormatCommand.IsPreviewing Then Exit Sub
 
                 aSource.CurrentLineConnectionType = S1.BasPrintPreviewMain.LineConnectionType.Solid
@@ -199,9 +199,9 @@ Namespace App
 
                 mStyle = GetStyle3(S1.enFonts.CodeVars)
 
-                For iResultItemIndex = 0 To ResCollection.Count - 1
-                    newTxtObject = ResCollection.Item(iResultItemIndex)
-                    Select Case newTxtObject.Kind
+                For iResultItemIndex = 0 To tokens.Count - 1
+                    token = tokens.Item(iResultItemIndex)
+                    Select Case token.Kind
                         ' Comment tokens write only a line number and a header line. Their text is
                         ' not rendered.
                         Case IniScanner.TokenKind.Comment
@@ -215,37 +215,37 @@ Namespace App
 
                         Case IniScanner.TokenKind.WhiteSpaceLine
                             mStyle = GetStyle3(S1.enFonts.CodeEmptyLine)
-                            newRenderObject = RenderText(newTxtObject.Text, mStyle)
+                            newRenderObject = RenderText(token.Text, mStyle)
 
                         Case IniScanner.TokenKind.Usings
                             mStyle = GetStyle3(S1.enFonts.CodeUsings)
-                            newRenderObject = RenderText(newTxtObject.Text, mStyle)
+                            newRenderObject = RenderText(token.Text, mStyle)
 
                         Case IniScanner.TokenKind.Enums
                             mStyle = GetStyle3(S1.enFonts.CodeEnums)
-                            newRenderObject = RenderText(newTxtObject.Text, mStyle)
+                            newRenderObject = RenderText(token.Text, mStyle)
 
                         Case IniScanner.TokenKind.Class
                             ' Class tokens are drawn only when FinalEditWork is set. Otherwise
                             ' they are dropped.
                             If FinalEditWork Then
                                 mStyle = GetStyle3(S1.enFonts.CodeClass)
-                                newRenderObject = RenderText(newTxtObject.Text, mStyle)
+                                newRenderObject = RenderText(token.Text, mStyle)
                             End If
 
                         Case IniScanner.TokenKind.BracketOpen
                             mStyle = GetStyle3(S1.enFonts.CodeVars)
-                            newRenderObject = RenderText(newTxtObject.Text, mStyle)
+                            newRenderObject = RenderText(token.Text, mStyle)
 
                         Case Else
                             mStyle = GetStyle3(S1.enFonts.RenderOwn)
-                            newRenderObject = RenderText(newTxtObject.Text, mStyle)
+                            newRenderObject = RenderText(token.Text, mStyle)
 
                     End Select
                 Next
-                ' Reached only when no exception occurs, so a failed pass leaves its tokens in
-                ' ResCollection.
-                ResCollection.Clear()
+                ' Reached only when no exception occurs, so a failed pass leaves its tokens in the
+                ' list.
+                tokens.Clear()
             Catch ex
                 FormatCommand.LogError(ex, sText)
             End Try
@@ -258,7 +258,7 @@ Namespace App
         Protected Overridable Sub ReleaseResources(ByVal disposing As Boolean)
             If Not bLocalDisposeFlag Then
                 If disposing Then
-                    objSourceCodeHelper = Nothing
+                    objScanner = Nothing
                 End If
 
             End If
