@@ -123,13 +123,13 @@ Partial Class CodeElementPrinter
                         Call Logger.StartProgress(FormatCommand.BorderSide.RenderSourceCodeInfo, sourceLines.Length, SelectedProjectItem.Name)
                         Call Logger.StartProgress(FormatCommand.BorderSide.RenderCode, sourceLines.Length, SelectedProjectItem.Name)
 
-                        FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem(SelectedProjectItem, _lineTokens, Logger)
+                        FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem(SelectedProjectItem, _rtfParser, Logger)
 
                         For i As Integer = 0 To sourceLines.Length - 1
                             FormatCommand.CurrentSourceLine = i + 1
                             FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
                             _previewRenderer.EmitLine(Defaults.MarkupKind.Code, FormatCommand.CurrentSourceLine, sourceLines(i) & StringTable.ReadString(3272), _
-                                    vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _sortOrder, collapseRegions, _lineTokens)
+                                    vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _sortOrder, collapseRegions, _rtfParser)
 
                             If i Mod 10 = 0 Then
                                 Logger.UpdateProgress(FormatCommand.BorderSide.RenderCode, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(8455)), i, sourceLines.Length))
@@ -238,9 +238,9 @@ Partial Class CodeElementPrinter
                     FormatCommand.ViewOptions = FormatCommand.ImageSizeMode.Normal
                     isCompleted = False
 
-                    FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem(SelectedProjectItem, _lineTokens, Logger)
+                    FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem(SelectedProjectItem, _rtfParser, Logger)
                     If FormatCommand.ItemPrintable Then
-                        _cssRenderer.RenderProjectItem(SelectedProjectItem, FormatCommand.Options.CollapseSettings.Enabled, _lineTokens, 1, _lineTokens.LineCount)
+                        _cssRenderer.RenderProjectItem(SelectedProjectItem, FormatCommand.Options.CollapseSettings.Enabled, _rtfParser, 1, _rtfParser.LineCount)
                     Else
                         CodeFilePath = FormatCommand.GetProjectItemFileName(SelectedProjectItem)
                         FormatCommand.LastMessage = CodeFilePath

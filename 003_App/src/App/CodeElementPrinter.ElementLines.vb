@@ -105,9 +105,9 @@ Partial Friend Class CodeElementPrinter
                     _isRendering = True
                 End If
 
-                _pageTable.Clear()
+                _configurationNames.Clear()
 
-                ' Configuration names are read into _pageTable as a comma-separated list of
+                ' Configuration names are read into _configurationNames as a comma-separated list of
                 ' name=value pairs, keeping only the names. A failure here is logged and printing
                 ' goes on with whatever was added.
                 Try
@@ -122,7 +122,7 @@ Partial Friend Class CodeElementPrinter
                                 ConfigEntry = ConfigEntries(EntryIndex)
                                 EntryParts = ConfigEntry.Split("="c)
                                 If ConfigValue.Length > 1 Then
-                                    _pageTable.Add(EntryParts(0), EntryParts(0))
+                                    _configurationNames.Add(EntryParts(0), EntryParts(0))
                                 End If
                             Next
                         End If
@@ -163,7 +163,7 @@ Partial Friend Class CodeElementPrinter
                         MinIndent = 0
                     Else
                         If FormatCommand.TrimIndent Then
-                            _lineTokens.OffsetX = MinIndent
+                            _rtfParser.OffsetX = MinIndent
                         End If
                     End If
                 End If
@@ -304,25 +304,25 @@ Partial Friend Class CodeElementPrinter
                         _renderSource.IndentSize = FormatCommand.Options.BasicIndentSize
                         ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                         _basicRenderer.RenderLine(ThisLine, PrintCodeElType, "", InElement, True, False, False, ThisLine.EndsWith(StringTable.ReadString(8464)), CommentBlockBegin, _
-                                               _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                               _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _rtfParser)
                     Else
                         If FileLanguage = FormatCommand.ZoomLevel.CSharp Then
                             _renderSource.IndentSize = FormatCommand.Options.CSharpIndentSize
                             ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                             _basicSourceRenderer.RenderLine(Defaults.MarkupKind.CSharp, FormatCommand.CurrentSourceLine, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
-                                                  _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                                  _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _rtfParser)
                         Else
                             If FileLanguage = FormatCommand.ZoomLevel.JSharp Then
                                 _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
                                 ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                                 _basicSourceRenderer.RenderLine(Defaults.MarkupKind.JSharp, FormatCommand.CurrentSourceLine, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
-                                                      _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                                      _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _rtfParser)
                             Else
                                 If FileLanguage = FormatCommand.ZoomLevel.Cpp Then
                                     _renderSource.IndentSize = FormatCommand.Options.CppIndentSize
                                     ThisLine = ReplaceSpecialCharacters(ThisLine) & StringTable.ReadString(3272)
                                     _previewRenderer.EmitLine(Defaults.MarkupKind.Cpp, FormatCommand.CurrentSourceLine, ThisLine, PrintCodeElType, ThisLine, InElement, MultiLine, False, False, True, _
-                                                                  _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _lineTokens)
+                                                                  _sortOrder, FormatCommand.Options.CollapseSettings.PrintImplementation, _rtfParser)
                                 End If
                             End If
                         End If

@@ -8,7 +8,7 @@ Partial Friend Class CodeElementPrinter
     Implements IDisposable
 
 #Region " ----- CCStyleIComparer ----------------------------------------------------------------------------- "
-    Private Sub AddProjectItemAnchor(ByVal sender As S1PrintDocument, ByVal projitem As EnvDTE.ProjectItem)
+    Private Sub AddProjectItemAnchor(ByVal document As S1PrintDocument, ByVal projitem As EnvDTE.ProjectItem)
         Dim Strtmp As String = ""
 
         ' Every exception is caught and dropped, so a failure keeps any changes made up to that
@@ -16,7 +16,7 @@ Partial Friend Class CodeElementPrinter
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(13970), "")
 
-            Dim i_node As TreeNode = Nothing
+            Dim node As TreeNode = Nothing
 
             Dim ProjName As String = FormatCommand.BuildItemKey(projitem)
             Dim nodeInfo As FormatCommand.ControlProperties
@@ -25,8 +25,8 @@ Partial Friend Class CodeElementPrinter
 
             ' The search starts at the first root node, so the tree must have at least one node;
             ' otherwise no anchor is added.
-            i_node = _nodeLocator.FindNodeByProjectItem(_nodeLocator.SolutionView.Nodes(0), projitem)
-            If Not i_node Is Nothing Then
+            node = _nodeLocator.FindNodeByProjectItem(_nodeLocator.SolutionView.Nodes(0), projitem)
+            If Not node Is Nothing Then
                 If nodeInfo.StartAnchor Is Nothing Then
 
                     '--- 创建一个目录
@@ -37,13 +37,13 @@ Partial Friend Class CodeElementPrinter
                     rndEmpty.Anchors.Add(anch)
 
                     '--- 插入到前面位置
-                    sender.Body.Children.Insert(0, rndEmpty)
-                    nodeInfo = CType(i_node.Tag, FormatCommand.ControlProperties)
+                    document.Body.Children.Insert(0, rndEmpty)
+                    nodeInfo = CType(node.Tag, FormatCommand.ControlProperties)
                     nodeInfo.StartAnchor = anch
-                    nodeInfo.ItemPath = i_node.FullPath
+                    nodeInfo.ItemPath = node.FullPath
                     ' Tag is assigned back so the node keeps the updated properties whatever kind
                     ' of type ControlProperties is.
-                    i_node.Tag = nodeInfo
+                    node.Tag = nodeInfo
 
                     '--- 修改标签 Tree1
                     Dim copyNode As TreeNode = _nodeLocator.FindNodeByProjectItem(_nodeLocator.CopyTree.Nodes(0), projitem)
@@ -63,13 +63,13 @@ Partial Friend Class CodeElementPrinter
         End Try
     End Sub
 
-    Private Sub AddProjectAnchor(ByVal sender As S1PrintDocument, ByVal cprj As EnvDTE.Project)
+    Private Sub AddProjectAnchor(ByVal document As S1PrintDocument, ByVal cprj As EnvDTE.Project)
         Dim Strtmp As String = ""
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(14098), "")
 
-            Dim i_node As TreeNode = Nothing
+            Dim node As TreeNode = Nothing
 
             Dim ProjName As String = FormatCommand.GetProjectUniqueName(cprj)
             Dim nodeInfo As FormatCommand.ControlProperties
@@ -77,8 +77,8 @@ Partial Friend Class CodeElementPrinter
 
             Dim rndEmpty As RenderEmpty = Nothing
 
-            i_node = _nodeLocator.FindNodeByProject(_nodeLocator.SolutionView.Nodes(0), cprj)
-            If Not i_node Is Nothing Then
+            node = _nodeLocator.FindNodeByProject(_nodeLocator.SolutionView.Nodes(0), cprj)
+            If Not node Is Nothing Then
 
                 '--- 创建一个目录
                 rndEmpty = New RenderEmpty
@@ -87,11 +87,11 @@ Partial Friend Class CodeElementPrinter
                 rndEmpty.Anchors.Add(anch)
 
                 '--- 插入到前面位置
-                sender.Body.Children.Insert(0, rndEmpty)
-                nodeInfo = CType(i_node.Tag, FormatCommand.ControlProperties)
+                document.Body.Children.Insert(0, rndEmpty)
+                nodeInfo = CType(node.Tag, FormatCommand.ControlProperties)
                 nodeInfo.StartAnchor = anch
-                nodeInfo.ItemPath = i_node.FullPath
-                i_node.Tag = nodeInfo
+                nodeInfo.ItemPath = node.FullPath
+                node.Tag = nodeInfo
 
                 '--- 修改标签 Tree1
                 Dim copyNode As TreeNode = _nodeLocator.FindNodeByProject(_nodeLocator.CopyTree.Nodes(0), cprj)
@@ -104,20 +104,20 @@ Partial Friend Class CodeElementPrinter
         End Try
     End Sub
 
-    Private Sub AddSolutionAnchor(ByVal sender As S1PrintDocument, ByVal CSolution As EnvDTE.Solution)
+    Private Sub AddSolutionAnchor(ByVal document As S1PrintDocument, ByVal CSolution As EnvDTE.Solution)
         Dim Strtmp As String = ""
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(14210), "")
 
             Dim anch As C1Anchor = Nothing
-            Dim i_node As TreeNode = Nothing
+            Dim node As TreeNode = Nothing
             Dim rndEmpty As RenderEmpty = Nothing
             Dim ItemName As String = FormatCommand.GetSolutionFullName(CSolution)
 
             Dim nodeInfo As FormatCommand.ControlProperties
-            i_node = _nodeLocator.FindNodeBySolution(_nodeLocator.SolutionView.Nodes(0), CSolution)
-            If Not i_node Is Nothing Then
+            node = _nodeLocator.FindNodeBySolution(_nodeLocator.SolutionView.Nodes(0), CSolution)
+            If Not node Is Nothing Then
 
                 '--- 创建一个目录
                 rndEmpty = New RenderEmpty
@@ -125,13 +125,13 @@ Partial Friend Class CodeElementPrinter
                 Dim idisplay As Integer = rndEmpty.Anchors.Add(anch)
 
                 '--- 插入到前面位置
-                sender.Body.Children.Insert(0, rndEmpty)
+                document.Body.Children.Insert(0, rndEmpty)
 
-                nodeInfo = CType(i_node.Tag, FormatCommand.ControlProperties)
+                nodeInfo = CType(node.Tag, FormatCommand.ControlProperties)
                 ' A solution's anchor goes in StartAnchor, the same field a project uses.
                 nodeInfo.StartAnchor = anch
-                nodeInfo.ItemPath = i_node.FullPath
-                i_node.Tag = nodeInfo
+                nodeInfo.ItemPath = node.FullPath
+                node.Tag = nodeInfo
 
                 '--- 修改标签 Tree1
                 Dim copyNode As TreeNode = _nodeLocator.FindNodeBySolution(_nodeLocator.CopyTree.Nodes(0), CSolution)

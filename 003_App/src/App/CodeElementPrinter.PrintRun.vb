@@ -35,7 +35,7 @@ Partial Friend Class CodeElementPrinter
 
         ' Every Exit Sub below still passes through the Finally block. Unless another job is
         ' already printing, that block resets the shared FormatCommand flags, clears _isPrinting,
-        ' releases _lineTokens and closes the windows in _documentCollection, even when nothing
+        ' releases _rtfParser and closes the windows in _documentCollection, even when nothing
         ' was printed.
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(3836), "")
@@ -163,7 +163,7 @@ Partial Friend Class CodeElementPrinter
                 DetectLegacyVersion()
 
                 ' A fresh parser is created per run and released in Finally.
-                _lineTokens = New CodeWindowRtfParser
+                _rtfParser = New CodeWindowRtfParser
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(4672))
 
                 Select Case l_printTarget
@@ -873,7 +873,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.ProjectSettings = FormatCommand.Corner.NoAction
 
             _isPrinting = False
-            _lineTokens = Nothing
+            _rtfParser = Nothing
 
             ' Runs on every exit, including the early ones above, except when another job is
             ' already printing. A window whose document is

@@ -277,15 +277,15 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(2760), "")
             ' A Tag that is not ControlProperties, or is Nothing, throws. The exception is logged
             ' and that node's children are not counted.
-            Dim Node As FormatCommand.ControlProperties = CType(parentNode.Tag, FormatCommand.ControlProperties)
+            Dim nodeInfo As FormatCommand.ControlProperties = CType(parentNode.Tag, FormatCommand.ControlProperties)
 
             ' The name test is case-insensitive under Option Compare Text, and both conditions are
             ' always evaluated.
-            If Node.Enabled And Node.Caption <> StringTable.ReadString(2787) Then
+            If nodeInfo.Enabled And nodeInfo.Caption <> StringTable.ReadString(2787) Then
                 enabledCount += 1
             End If
-            For Each Node1 As TreeNode In parentNode.Nodes
-                CountEnabledNodes(Node1, enabledCount)
+            For Each childNode As TreeNode In parentNode.Nodes
+                CountEnabledNodes(childNode, enabledCount)
             Next
 
         Catch ex As Exception

@@ -245,7 +245,7 @@ Partial Friend Class CodeElementPrinter
                                     ' otherwise it keeps its current value. Every printing branch
                                     ' below sets it back to False once its document is added.
                                     If bAllLines = True Then
-                                        FormatCommand.PrintItemLines = FormatCommand.ShouldPrintItem(prjItem, _lineTokens, Logger)
+                                        FormatCommand.PrintItemLines = FormatCommand.ShouldPrintItem(prjItem, _rtfParser, Logger)
                                     End If
 
                                     ' With per-file or per-item numbering, the page count restarts
@@ -269,9 +269,7 @@ Partial Friend Class CodeElementPrinter
                                             FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Printing
                                             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(11857), prjItem.Name))
-                                            ' This is the one-argument overload, not a recursive
-                                            ' call to this method.
-                                            PrintProjectItem(prjItem)
+                                            PrintTextFile(prjItem)
                                             FormatCommand.PrintItemLines = False
                                             ' Pending source lines are flushed before the
                                             ' watermark and notice are added and the document is
@@ -364,7 +362,7 @@ Partial Friend Class CodeElementPrinter
                                             _projectItemMembers.RebuildCache(prjItem, _nodeLocator, Logger)
                                             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(12034), prjItem.Name))
                                             AddProjectItemAnchor(_printDocument, prjItem)
-                                            PrintProjectItem2(prjItem)
+                                            PrintScriptFile(prjItem)
                                             FormatCommand.PrintItemLines = False
                                             _renderSource.FinaliseSourceCodeLines()
                                             AddWatermark(_printDocument)

@@ -8,7 +8,7 @@ Partial Friend Class CodeElementPrinter
     ''' file is reported to the user rather than thrown. Other exceptions are logged, and the logger
     ''' scope is always exited.
     ''' </summary>
-    Friend Sub PrintProjectItem2(ByVal itm As EnvDTE.ProjectItem)
+    Friend Sub PrintScriptFile(ByVal itm As EnvDTE.ProjectItem)
         Dim strProc As String = ""
         Try
 
@@ -95,7 +95,7 @@ Partial Friend Class CodeElementPrinter
                         Logger.StartProgress(FormatCommand.BorderSide.Output, aryCode.Length, itm.Name)
 
                         ' This is decided once per item, before any line is emitted.
-                        FormatCommand.PrintCurrentItem = FormatCommand.ShouldPrintItem(itm, _lineTokens, Logger)
+                        FormatCommand.PrintCurrentItem = FormatCommand.ShouldPrintItem(itm, _rtfParser, Logger)
 
                         For n = 0 To aryCode.Length - 1
 
@@ -117,7 +117,7 @@ Partial Friend Class CodeElementPrinter
                                     FormatCommand.ProcessMessages()
                                     ' Each piece gets the same entry that normalized line breaks
                                     ' are replaced with.
-                                    _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.CurrentSourceLine, arySubLine(y) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _lineTokens)
+                                    _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.CurrentSourceLine, arySubLine(y) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _rtfParser)
 
                                     If (y Mod 10 = 0) Then
                                         Logger.UpdateProgress(FormatCommand.BorderSide.CurrentFunction, 0, String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(12890)), strFunction.Length, y, arySubLine.Length))
@@ -136,7 +136,7 @@ Partial Friend Class CodeElementPrinter
 
                                 FormatCommand.Options.LineNumbering.OutInnerText = bPrint
                             Else
-                                _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.CurrentSourceLine, aryCode(n) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _lineTokens)
+                                _sourceCodeRenderer.EmitLine(Defaults.MarkupKind.Opening, FormatCommand.CurrentSourceLine, aryCode(n) & StringTable.ReadString(3272), EnvDTE.vsCMElement.vsCMElementOther, "", bIsComment, bStart, False, False, FormatCommand.PrintCurrentItem, _sortOrder, bMenu, _rtfParser)
 
                                 ' Progress is refreshed only every tenth line (n = 0, 10, 20, ...)
                                 ' to limit UI updates on large files.

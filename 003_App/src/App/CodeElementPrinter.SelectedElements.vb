@@ -90,7 +90,7 @@ Partial Friend Class CodeElementPrinter
 			Logger.StartProgress(FormatCommand.BorderSide.Primary, iSelectionLine, pProjectItem.Name)
 
 			FormatCommand.ItemPrintable = FormatCommand.ShouldPrintItem( _
-				pProjectItem, _lineTokens, Logger)
+				pProjectItem, _rtfParser, Logger)
 
 			' The shared outline list is cleared first so outlines from a previously printed item
 			' do not carry into this one. The same list object is then handed to the render

@@ -120,7 +120,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' This result decides whether each language branch below uses its outline-aware
                 ' renderer or the plain line renderer.
-                FormatCommand.UseOutlining = FormatCommand.ShouldPrintItem(FormatCommand.ActiveProjectItem, _lineTokens, Logger)
+                FormatCommand.UseOutlining = FormatCommand.ShouldPrintItem(FormatCommand.ActiveProjectItem, _rtfParser, Logger)
 
                 ' The text is split on carriage returns alone. Any other line-end character left
                 ' by the replacements above stays in the pieces.
@@ -146,12 +146,12 @@ Partial Friend Class CodeElementPrinter
                 Next
 
                 ' If every line is empty the marker is still in place and the indent falls back to
-                ' 0. The measured minimum is handed to _lineTokens only when outlining is on.
+                ' 0. The measured minimum is handed to _rtfParser only when outlining is on.
                 If nMinIndent = Integer.MaxValue Then
                     nMinIndent = 0
                 Else
                     If FormatCommand.UseOutlining = True Then
-                        _lineTokens.OffsetX = nMinIndent
+                        _rtfParser.OffsetX = nMinIndent
                     End If
                 End If
 
@@ -188,7 +188,7 @@ Partial Friend Class CodeElementPrinter
                                         sLineNumbers, oConnectionMode, True, aSubNodes, _
                                         Defaults.MarkupKind.Html, _
                                         FormatCommand.Options.CollapseSettings.CollapseEnabled,
-                               _lineTokens, _
+                               _rtfParser, _
                                nStartingLineNumber, nEndingLineNumber)
 
                         UpdateClosedOutline()
@@ -223,7 +223,7 @@ Partial Friend Class CodeElementPrinter
                                sLineNumbers, oConnectionMode, True, aSubNodes, _
                                Defaults.MarkupKind.Xaml, _
                                FormatCommand.Options.CollapseSettings.CollapseEnabled,
-                               _lineTokens, _
+                               _rtfParser, _
                                nStartingLineNumber, nEndingLineNumber)
 
                         UpdateClosedOutline()
@@ -261,7 +261,7 @@ Partial Friend Class CodeElementPrinter
                                                                                         aSubNodes, _
                                                                                         Defaults.MarkupKind.Xml, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
-                                                                                        _lineTokens, _
+                                                                                        _rtfParser, _
                                                                                         nStartingLineNumber, _
                                                                                         nEndingLineNumber)
 
@@ -294,7 +294,7 @@ Partial Friend Class CodeElementPrinter
 
                         _cssRenderer.RenderProjectItem(FormatCommand.ActiveProjectItem, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
-                                                                                        _lineTokens, _
+                                                                                        _rtfParser, _
                                                                                         nStartingLineNumber, _
                                                                                         nEndingLineNumber)
                     Else
@@ -320,7 +320,7 @@ Partial Friend Class CodeElementPrinter
                     ' Plain text is written line by line with no collapsing. CurrentSourceLine still
                     ' advances once per line so numbering stays aligned.
                     For nTextIndex As Integer = 0 To sLines.Length - 1
-                        _textBuilder.RenderPage(sLines(nTextIndex), False, _lineTokens)
+                        _textBuilder.RenderPage(sLines(nTextIndex), False, _rtfParser)
                         FormatCommand.CurrentSourceLine += 1
                     Next
 
@@ -355,7 +355,7 @@ Partial Friend Class CodeElementPrinter
                                                                                         False, False, _
                                                                                         _sortOrder, _
                                                                                         FormatCommand.Options.CollapseSettings.CollapseEnabled, _
-                                                                                        _lineTokens)
+                                                                                        _rtfParser)
 
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.CSHARP Then
 
@@ -373,7 +373,7 @@ Partial Friend Class CodeElementPrinter
                                                                                                 bShowCreateDate, _
                                                                                                 _sortOrder,
   FormatCommand.Options.CollapseSettings.CollapseEnabled, _
-               _lineTokens)
+               _rtfParser)
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.JSHARP Then
 
                             _renderSource.IndentSize = FormatCommand.Options.JSharpIndentSize
@@ -389,7 +389,7 @@ Partial Friend Class CodeElementPrinter
                                                                                                         False, _
                                                                                                 bShowCreateDate, _
                                                                                                 _sortOrder, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
-               _lineTokens)
+               _rtfParser)
 
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.CPP Then
 
@@ -407,7 +407,7 @@ Partial Friend Class CodeElementPrinter
                                                                                                 bShowCreateDate, _
                                                                                                 _sortOrder, _
                                                                                                 FormatCommand.Options.CollapseSettings.CollapseEnabled, _
-               _lineTokens)
+               _rtfParser)
                         ElseIf FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.JAVASCRIPT Then
 
                             _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndentSize
@@ -423,11 +423,11 @@ Partial Friend Class CodeElementPrinter
                                                                                                 False, _
                                                                                                 bShowCreateDate, _
                                                                                                 _sortOrder, FormatCommand.Options.CollapseSettings.CollapseEnabled, _
-               _lineTokens)
+               _rtfParser)
 
                         Else
                             'Just write out the text.
-                            _textBuilder.RenderPage(sSourceCode, False, _lineTokens)
+                            _textBuilder.RenderPage(sSourceCode, False, _rtfParser)
                         End If
 
                         ' _outline is cleared whenever no outline is indexed at the current

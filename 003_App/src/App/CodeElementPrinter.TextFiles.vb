@@ -32,7 +32,7 @@ Namespace App
                 Call FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12899), "")
 
                 Dim lShowPreview As Boolean = False
-                Dim lsTempfile As String = ""
+                Dim lsFilePath As String = ""
                 Dim lsString As String = ""
 
                 Dim lsLines As New ArrayList
@@ -56,7 +56,7 @@ Namespace App
                 End If
 
                 Dim lProjItemFull As String = ""
-                Dim lExportAnnexTemplate As Boolean = True
+                Dim lReadFromDisk As Boolean = True
 
                 FormatCommand.ActiveProjectItem = pProjectItem
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
@@ -70,7 +70,7 @@ Namespace App
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Template
                 FormatCommand.IsSkipped = False
                 FormatCommand.IsAddInLoaded = True
-                FormatCommand.LastMessage = lsTempfile
+                FormatCommand.LastMessage = lsFilePath
 
                 Dim lIgnoredByProjectName As Boolean = False
 
@@ -90,7 +90,7 @@ Namespace App
                             lsString = lEditStart.GetText(lTextDocument.EndPoint)
                             ' This is cleared only after the read succeeds, so any exception above
                             ' leaves it True and the copy on disk is read instead.
-                            lExportAnnexTemplate = False
+                            lReadFromDisk = False
                         Catch
                         End Try
                     End If
@@ -100,10 +100,10 @@ Namespace App
 
                 ' Reached only when no editor text was obtained. A missing file is not an error,
                 ' so the message below renders in place of the code.
-                If lExportAnnexTemplate Then
-                    lsTempfile = FormatCommand.GetProjectItemFileName(pProjectItem)
-                    If File.Exists(lsTempfile) Then
-                        Dim sr As StreamReader = File.OpenText(lsTempfile)
+                If lReadFromDisk Then
+                    lsFilePath = FormatCommand.GetProjectItemFileName(pProjectItem)
+                    If File.Exists(lsFilePath) Then
+                        Dim sr As StreamReader = File.OpenText(lsFilePath)
                         lsString = sr.ReadToEnd()
                         sr.Close()
                     Else
@@ -159,7 +159,7 @@ Namespace App
                     End If
 
                     If FormatCommand.IsOutlineView Then ' outliner view
-                        _renderBasic.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _lineTokens, FormatCommand.CurrentPage, _lineTokens.LineCount)
+                        _renderBasic.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _rtfParser, FormatCommand.CurrentPage, _rtfParser.LineCount)
 
                         Call UpdateClosedOutline()
                         Logger.UpdateProgress(FormatCommand.BorderSide.Detail, lRowCount, "")
@@ -205,9 +205,9 @@ Namespace App
                     CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                     Call UpdateClosedOutline()
 
-                    ' lsTempfile holds the path that was looked up, so the message names the file
+                    ' lsFilePath holds the path that was looked up, so the message names the file
                     ' that could not be found.
-                    CreateRenderObject(String.Format(StringTable.ReadString(12721), lsTempfile), _previewStyle)
+                    CreateRenderObject(String.Format(StringTable.ReadString(12721), lsFilePath), _previewStyle)
                     Call UpdateClosedOutline()
                 End If
 
@@ -224,13 +224,13 @@ Namespace App
         ''' Unlike the preview, this always reads the file from disk for text view and never uses
         ''' the editor buffer, so unsaved edits are not printed.
         ''' </summary>
-        Friend Sub PrintProjectItem(pProjectItem As ProjectItem)
+        Friend Sub PrintTextFile(pProjectItem As ProjectItem)
             Dim lsErrorInfo As String = ""
 
             Try
                 Call FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
 
-                Dim lsTempfile As String = ""
+                Dim lsFilePath As String = ""
                 Dim lsString As String = ""
 
                 Call FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12822), "")
@@ -247,7 +247,7 @@ Namespace App
                     Exit Sub
                 End If
 
-                Dim lExportAnnexTemplate As Boolean = True
+                Dim lReadFromDisk As Boolean = True
 
                 FormatCommand.ActiveProjectItem = pProjectItem
                 FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
@@ -264,20 +264,20 @@ Namespace App
 
                 ' IsOutlineView is shared state, and PreviewProjectItem branches on whatever value
                 ' was last stored here.
-                FormatCommand.IsOutlineView = FormatCommand.ShouldPrintItem(pProjectItem, _lineTokens, Logger)
+                FormatCommand.IsOutlineView = FormatCommand.ShouldPrintItem(pProjectItem, _rtfParser, Logger)
 
                 ' Load file để đọc nội dung file
                 If FormatCommand.IsOutlineView Then
                     ' The outline path does not check that the file exists and applies no header
                     ' or footer here.
-                    _textBuilder.RenderItem(pProjectItem, _lineTokens)
+                    _textBuilder.RenderItem(pProjectItem, _rtfParser)
                 Else
-                    lsTempfile = FormatCommand.GetProjectItemFileName(pProjectItem)
+                    lsFilePath = FormatCommand.GetProjectItemFileName(pProjectItem)
 
-                    FormatCommand.LastMessage = lsTempfile
+                    FormatCommand.LastMessage = lsFilePath
 
-                    If File.Exists(lsTempfile) Then
-                        Dim sr As StreamReader = File.OpenText(lsTempfile)
+                    If File.Exists(lsFilePath) Then
+                        Dim sr As StreamReader = File.OpenText(lsFilePath)
                         lsString = sr.ReadToEnd()
                         sr.Close()
 
@@ -308,7 +308,7 @@ Namespace App
                         Dim lIntCount As Integer
                         For lIntCount = 0 To lLines.Length - 1 Step 1
                             Dim lLine As String = lLines(lIntCount)
-                            _textBuilder.RenderPage(lLine, False, _lineTokens)
+                            _textBuilder.RenderPage(lLine, False, _rtfParser)
 
                             ' Show progress
                             FormatCommand.CurrentSourceLine = FormatCommand.CurrentSourceLine + 1
@@ -329,7 +329,7 @@ Namespace App
                         CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                         Call UpdateClosedOutline()
 
-                        CreateRenderObject(String.Format(StringTable.ReadString(12721), lsTempfile), _previewStyle)
+                        CreateRenderObject(String.Format(StringTable.ReadString(12721), lsFilePath), _previewStyle)
                         Call UpdateClosedOutline()
 
                     End If

@@ -21,7 +21,7 @@ Partial Friend Class CodeElementPrinter
         Dim methodName As String = ""
         ' Tag is copied here, so a changed Printed flag only holds once it is written back to the
         ' node's Tag.
-        Dim fp As FormatCommand.ControlProperties = node.Tag
+        Dim nodeInfo As FormatCommand.ControlProperties = node.Tag
         Try
 
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(12962), "")
@@ -34,11 +34,11 @@ Partial Friend Class CodeElementPrinter
             End If
 
             ' A node already flagged Printed is skipped along with its whole subtree.
-            If Not (fp.IsSelected) Then
+            If Not (nodeInfo.IsSelected) Then
                 If tier = Tier.Tertiary Then
-                    If TypeOf fp.DTE2Object Is EnvDTE.Solution Then
+                    If TypeOf nodeInfo.DTE2Object Is EnvDTE.Solution Then
 
-                        FormatCommand.ActiveSolution = DirectCast(fp.DTE2Object, EnvDTE.Solution)
+                        FormatCommand.ActiveSolution = DirectCast(nodeInfo.DTE2Object, EnvDTE.Solution)
 
                         ' Children are handled before the solution document is built, so their
                         ' documents reach the preview ahead of it.
@@ -85,8 +85,8 @@ Partial Friend Class CodeElementPrinter
                             MarkTreeNodes(n)
                         Next
 
-                    ElseIf TypeOf fp.DTE2Object Is EnvDTE.Project Then
-                        FormatCommand.CurrentProject = DirectCast(fp.DTE2Object, EnvDTE.Project)
+                    ElseIf TypeOf nodeInfo.DTE2Object Is EnvDTE.Project Then
+                        FormatCommand.CurrentProject = DirectCast(nodeInfo.DTE2Object, EnvDTE.Project)
                         FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
 
                         ProcessProject(FormatCommand.CurrentProject, 1, 1)
@@ -115,24 +115,24 @@ Partial Friend Class CodeElementPrinter
                             MarkTreeNodes(n)
                         Next
 
-                    ElseIf TypeOf fp.DTE2Object Is EnvDTE.ProjectItem AndAlso (FormatCommand.GetItemKind(DirectCast(fp.DTE2Object, EnvDTE.ProjectItem)) = StringTable.ReadString(12999) Or FormatCommand.GetItemKind(DirectCast(fp.DTE2Object, EnvDTE.ProjectItem)) = StringTable.ReadString(13076) Or FormatCommand.GetItemKind(DirectCast(fp.DTE2Object, EnvDTE.ProjectItem)) = StringTable.ReadString(13153)) Then
+                    ElseIf TypeOf nodeInfo.DTE2Object Is EnvDTE.ProjectItem AndAlso (FormatCommand.GetItemKind(DirectCast(nodeInfo.DTE2Object, EnvDTE.ProjectItem)) = StringTable.ReadString(12999) Or FormatCommand.GetItemKind(DirectCast(nodeInfo.DTE2Object, EnvDTE.ProjectItem)) = StringTable.ReadString(13076) Or FormatCommand.GetItemKind(DirectCast(nodeInfo.DTE2Object, EnvDTE.ProjectItem)) = StringTable.ReadString(13153)) Then
                         ' Recurse if this is a project or project item
 
                         For Each n As TreeNode In node.Nodes
                             ProcessNode(n, includeChildren)
                             If Not (n Is Nothing) Then
-                                Dim fpChild As FormatCommand.ControlProperties = n.Tag
+                                Dim childInfo As FormatCommand.ControlProperties = n.Tag
                                 ' Flagging the child after its own pass makes the recursion at the
                                 ' end of this method skip it, so it is not handled twice.
-                                fpChild.IsSelected = True
-                                n.Tag = fpChild
+                                childInfo.IsSelected = True
+                                n.Tag = childInfo
                             End If
                         Next
 
 
-                    ElseIf TypeOf fp.DTE2Object Is EnvDTE.ProjectItem Then
+                    ElseIf TypeOf nodeInfo.DTE2Object Is EnvDTE.ProjectItem Then
 
-                        FormatCommand.ActiveProjectItem = DirectCast(fp.DTE2Object, EnvDTE.ProjectItem)
+                        FormatCommand.ActiveProjectItem = DirectCast(nodeInfo.DTE2Object, EnvDTE.ProjectItem)
 
                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
                         ' With no containing project only a message is shown; the children stay
@@ -150,12 +150,12 @@ Partial Friend Class CodeElementPrinter
                             Next
                         End If
 
-                    ElseIf TypeOf fp.DTE2Object Is EnvDTE.CodeNamespace Or TypeOf fp.DTE2Object Is EnvDTE.CodeClass Or TypeOf fp.DTE2Object Is EnvDTE.CodeFunction Or TypeOf fp.DTE2Object Is EnvDTE.CodeProperty Then
+                    ElseIf TypeOf nodeInfo.DTE2Object Is EnvDTE.CodeNamespace Or TypeOf nodeInfo.DTE2Object Is EnvDTE.CodeClass Or TypeOf nodeInfo.DTE2Object Is EnvDTE.CodeFunction Or TypeOf nodeInfo.DTE2Object Is EnvDTE.CodeProperty Then
 
                         ' Marked before the project check, so this node counts as printed even
                         ' when no document is produced.
-                        fp.IsSelected = True
-                        node.Tag = fp
+                        nodeInfo.IsSelected = True
+                        node.Tag = nodeInfo
 
                         ' A new document per code element; grouping is off here and is applied
                         ' when the document is added to the preview instead.
@@ -163,7 +163,7 @@ Partial Friend Class CodeElementPrinter
 
                         ApplyPrinterSettings(_printDocument)
 
-                        FormatCommand.ActiveProjectItem = DirectCast(fp.DTE2Object, CodeElement).ProjectItem
+                        FormatCommand.ActiveProjectItem = DirectCast(nodeInfo.DTE2Object, CodeElement).ProjectItem
                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)
 
                         If FormatCommand.CurrentProject Is Nothing Then
@@ -204,20 +204,20 @@ Partial Friend Class CodeElementPrinter
 
                             Dim index As Integer
                             Dim n As TreeNode
-                            Dim fpSibling As FormatCommand.ControlProperties
+                            Dim siblingInfo As FormatCommand.ControlProperties
                             Dim siblingElement As CodeElement
 
                             For index = 0 To nodesByLine.Count - 1
 
                                 n = DirectCast(nodesByLine.GetByIndex(index), TreeNode)
 
-                                fpSibling = n.Tag
+                                siblingInfo = n.Tag
                                 ' Flagging each sibling here makes its own later visit skip it, so
                                 ' it is not printed a second time.
-                                fpSibling.IsSelected = True
-                                n.Tag = fpSibling
+                                siblingInfo.IsSelected = True
+                                n.Tag = siblingInfo
 
-                                siblingElement = DirectCast(fpSibling.DTE2Object, CodeElement)
+                                siblingElement = DirectCast(siblingInfo.DTE2Object, CodeElement)
                                 PrintCodeElement(siblingElement, False)
 
                             Next index

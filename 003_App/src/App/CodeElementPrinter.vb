@@ -21,7 +21,7 @@ Partial Friend Class CodeElementPrinter
 	Private _progressTextFormat As String
 	Private _isBusy As Boolean
 	Private _isCancelled As Boolean
-	Private _pageTable As SortedList = New SortedList
+	Private _configurationNames As SortedList = New SortedList
 	Private _totalBytes As Long
 	Private _currentPage As Integer
 	Private _outline As BelveNex.Outlines.Outline = Nothing
@@ -37,7 +37,7 @@ Partial Friend Class CodeElementPrinter
 	Private _isPrinting As Boolean
 
 	Private _pendingDocuments As Collection
-	Private _lineTokens As CodeWindowRtfParser
+	Private _rtfParser As CodeWindowRtfParser
 	Private _indexBuilder As IndexBuilder = New IndexBuilder()
 	Private _projectItemMembers As VScodePrint.clsProjectItemMembers
 
