@@ -29,7 +29,7 @@ Friend Class AddInCommandBars
     Private cbcCodeWindowSmartFormatMenu As CommandBarControl
     Private cbcMnuExport As CommandBarControl
     Private cbcVScodePrintMenus As CommandBarControl
-    Private cbcThisMenu As CommandBar
+    Private cbcMenuBar As CommandBar
     Private cbcMnuPreview As CommandBarControl
     Private cbcMnuPrint As CommandBarControl
     Private cbcMnuSmartFormat As CommandBarControl
@@ -444,10 +444,10 @@ Friend Class AddInCommandBars
 
             Dim objCommandBars As CommandBars = CType(FormatCommand.HostApplication.CommandBars, CommandBars)
 
-            cbcThisMenu = objCommandBars.Item(StringTable.ReadString(17474))
+            cbcMenuBar = objCommandBars.Item(StringTable.ReadString(17474))
 
             ' Missing appends the popup after the existing menu-bar entries.
-            Me.cbcVScodePrintMenus = Me.AddTopMenu(cbcThisMenu, strCaption, StringTable.ReadString(8289), System.Type.Missing)
+            Me.cbcVScodePrintMenus = Me.AddTopMenu(cbcMenuBar, strCaption, StringTable.ReadString(8289), System.Type.Missing)
 
             'Preview
             Me.cbcMnuPreview = Me.AddSubMenu(cbcVScodePrintMenus, FormatCommand.Messages.ResolveText(StringTable.ReadString(23347)), StringTable.ReadString(25051), 0, False)
@@ -692,7 +692,7 @@ Friend Class AddInCommandBars
             FormatCommand.Logger.BeginAction(StringTable.ReadString(23063), StringTable.ReadString(25829), "")
 
             Dim res As System.Windows.Forms.DialogResult
-            Dim strLauncher As String = ""
+            Dim strTempSettingsPath As String = ""
 
             frmSplash = New TitleBarForm()
             frmSplash.Show()
@@ -714,20 +714,20 @@ Friend Class AddInCommandBars
             ' a temp folder of C:\Temp\ and an assembly named Foo it begins C:\Temp\Foo. The
             ' settings are saved to it before the dialog opens, and the same path goes to the sync
             ' call when the dialog is not accepted.
-            strLauncher = IO.Path.Combine(IO.Path.GetTempPath, My.Application.Info.AssemblyName & StringTable.ReadString(19629))
-            FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(25856), strLauncher)
+            strTempSettingsPath = IO.Path.Combine(IO.Path.GetTempPath, My.Application.Info.AssemblyName & StringTable.ReadString(19629))
+            FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(25856), strTempSettingsPath)
 
             res = FormatCommand.Options2.ShowDialog()
 
             ' OK saves the settings and marks the add-in ready. Any other result syncs the file at
-            ' strLauncher with the application data folder instead.
+            ' strTempSettingsPath with the application data folder instead.
             If res = System.Windows.Forms.DialogResult.OK Then
                 FormatCommand.Options.SaveSettingsFile(StringTable.ReadString(25959), "")
                 FormatCommand.IsReady = True
             Else
                 Dim oSyncer As New XmlSyncer()
 
-                Dim blnResult As Boolean = oSyncer.SyncFiles(strLauncher, FormatCommand.GetAppDataFolder())
+                Dim blnResult As Boolean = oSyncer.SyncFiles(strTempSettingsPath, FormatCommand.GetAppDataFolder())
             End If
 
         Catch ex As Exception

@@ -11,29 +11,29 @@ Partial Friend Class BuyNowDialog
     End Sub
 
     Private Sub lblNotice_MouseDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles Notice.MouseDown
-        Call frmBuyNow_MouseDown(Notice, eventArgs)
+        Call DragForm(Notice, eventArgs)
     End Sub
 
     Private Sub picFormTitle_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormTitle.MouseDown
-        frmBuyNow_MouseDown(FormTitle, e)
+        DragForm(FormTitle, e)
     End Sub
 
     ''' <summary>
     ''' A drag also starts when the pointer moves over the form with the left button held.
     ''' </summary>
     Private Sub frmBuyNow_MouseMove(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
-        Call frmBuyNow_MouseDown(Me, eventArgs)
+        Call DragForm(Me, eventArgs)
     End Sub
 
     ''' <summary>
     ''' Shared by the form body, the notice and the title picture. Only the left button starts a
     ''' drag.
     ''' </summary>
-    Private Sub frmBuyNow_MouseDown(ByVal eventSender As System.Windows.Forms.Control, ByVal eventArgs As System.Windows.Forms.MouseEventArgs)
+    Private Sub DragForm(ByVal pressedControl As System.Windows.Forms.Control, ByVal eventArgs As System.Windows.Forms.MouseEventArgs)
         If eventArgs.Button = System.Windows.Forms.MouseButtons.Left Then
             ' Mouse capture must be released first, or this control keeps the mouse and the system
             ' move loop never starts.
-            eventSender.Capture = False
+            pressedControl.Capture = False
             ' Sends WM_NCLBUTTONDOWN (&HA1) with HTCAPTION (2), so Windows treats the press as a
             ' title-bar click and the form moves by dragging its body.
             Dim msg As System.Windows.Forms.Message = System.Windows.Forms.Message.Create(Me.Handle, &HA1, New System.IntPtr(2), System.IntPtr.Zero)
