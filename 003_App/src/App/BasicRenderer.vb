@@ -355,7 +355,7 @@ Friend Class BasicRenderer
 
             End If
 
-            ' Sort-order item kind 2 draws an outline divider and kind 3 starts a new page.
+            ' The sort-order entry's Alignment 2 draws an outline divider and 3 starts a new page.
             ' eSortOrder is reset just below, so only the first line rendered after a change
             ' triggers either.
             Select Case CInt(FormatCommand.Options.Entries(CInt(eSortOrder)).Alignment)

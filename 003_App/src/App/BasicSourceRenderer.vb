@@ -458,8 +458,8 @@ Friend Class BasicSourceRenderer
                 ElseIf Not suppressLineNumber Then
                     RenderLineNumber(True)
                 End If
-                ' The pending state is applied once: ItemKind 2 draws a divider and 3 starts a new
-                ' page. The reset below keeps it from repeating on the next line.
+                ' The pending state is applied once: an entry Alignment of 2 draws a divider and 3
+                ' starts a new page. The reset below keeps it from repeating on the next line.
                 Select Case FormatCommand.Options.Entries(lineState).Alignment
                     Case 2
                         DrawOutlineDivider(lineState, leadingSpaces, currentOutline)

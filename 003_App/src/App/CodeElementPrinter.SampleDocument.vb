@@ -204,7 +204,7 @@ Namespace App
                     ' then becomes 2 while the buffer is processed.
                     oRenderSourceCode.CurrentLineNumber = FormatCommand.CurrentPage
                     FormatCommand.CurrentPage = 2
-                    ' As with the token loop, StarProcessLine must advance bufferIndex for this
+                    ' As with the token loop, RenderLine must advance bufferIndex for this
                     ' loop to end.
                     While bufferIndex < s.Length
 

@@ -173,7 +173,7 @@ Namespace App
                         _renderSource.CurrentLineNumber = FormatCommand.CurrentPage
                         FormatCommand.CurrentPage = 2
 
-                        ' This loop ends only when RenderChars moves lLineStart to the end of
+                        ' This loop ends only when RenderLine moves lLineStart to the end of
                         ' lChars, because nothing else in the body changes it.
                         Do While lLineStart < lChars.Length
                             _renderBasic.RenderLine(lChars, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions)
