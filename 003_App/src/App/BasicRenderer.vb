@@ -227,7 +227,7 @@ Friend Class BasicRenderer
     ''' Refills the existing list in place so the reference shared with the caller stays valid. If
     ''' the same instance is passed in, Clear empties it first and nothing is copied.
     ''' </summary>
-    Friend WriteOnly Property Variables() As SortedList
+    Friend WriteOnly Property HierarchyLevels() As SortedList
         Set(ByVal scolHierarchyLevels As SortedList)
             Dim intCnt As Integer
 

@@ -68,7 +68,7 @@ Namespace App
 
 
                 ' Both renderers read the same line-number list.
-                oBasicRenderer.Variables = listLineNumbers
+                oBasicRenderer.HierarchyLevels = listLineNumbers
                 oSourceRenderer.LabelMap = listLineNumbers
                 ' Starting with Class means the first ordinary line gets Class as its kind even
                 ' when no marker line came before it.
