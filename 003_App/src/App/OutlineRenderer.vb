@@ -119,25 +119,24 @@ Friend Class OutlineRenderer
         Try
 
             Dim LineType As String = ""
-            Dim OutlineNotExpanded As Boolean
+            Dim drawDivider As Boolean
 
-            OutlineNotExpanded = False
+            drawDivider = False
 
             FormatCommand.Logger.BeginAction(StringTable.ReadString(72308), StringTable.ReadString(72335), "")
 
-            ' A divider is drawn when there is no outline or the outline is expanded, despite the
-            ' flag's name.
+            ' A divider is drawn when there is no outline or the outline is expanded.
             If Outline Is Nothing Then
-                OutlineNotExpanded = True
+                drawDivider = True
             Else
                 If Outline.IsExpanded = False Then
-                    OutlineNotExpanded = False
+                    drawDivider = False
                 Else
-                    OutlineNotExpanded = True
+                    drawDivider = True
                 End If
             End If
 
-            If OutlineNotExpanded = True Then
+            If drawDivider = True Then
 
                 If FormatCommand.IsPreviewing Then
                     ' Leaving here skips the reset below, so pLineType keeps its value while
@@ -147,20 +146,20 @@ Friend Class OutlineRenderer
 
                     LineType = StringTable.ReadString(72366)
 
-                    Dim wThickness As Short
-                    Dim pLineColor As System.Drawing.Color
+                    Dim thickness As Short
+                    Dim lineColor As System.Drawing.Color
 
-                    wThickness = FormatCommand.Options.Entries(pLineType).Pen.Width
+                    thickness = FormatCommand.Options.Entries(pLineType).Pen.Width
 
                     ' With colour mode off, the configured border colour is ignored in favour of
                     ' black.
                     If FormatCommand.Options.Fonts.ColorMode = False Then
-                        pLineColor = System.Drawing.Color.Black
+                        lineColor = System.Drawing.Color.Black
                     Else
-                        pLineColor = FormatCommand.Options.Entries(pLineType).Pen.Color
+                        lineColor = FormatCommand.Options.Entries(pLineType).Pen.Color
                     End If
 
-                    S1RenderSourceCode.DrawDividerLine(pLineColor, wThickness)
+                    S1RenderSourceCode.DrawDividerLine(lineColor, thickness)
 
                 End If
 
@@ -233,7 +232,7 @@ Friend Class OutlineRenderer
         End If
     End Function
 
-    Friend Sub RenderLineNumber(Optional ByVal pblnLineNumberWidth_NotInVB6 As Boolean = True)
+    Friend Sub RenderLineNumber(Optional ByVal reportProgress As Boolean = True)
 
         Dim PROCEDURE_NAME As String = ""
 
@@ -272,7 +271,7 @@ Friend Class OutlineRenderer
                 ' Progress is reported only when a form was supplied and the caller did not pass
                 ' False.
                 If Not Me.m_ProgressForm Is Nothing Then
-                    If pblnLineNumberWidth_NotInVB6 Then
+                    If reportProgress Then
                         m_ProgressForm.UpdateProgress(FormatCommand.BorderSide.Left, FormatCommand.CodeSegmentLineNumber, "")
                         m_ProgressForm.UpdateProgress(FormatCommand.BorderSide.Right, FormatCommand.CurrentlyDimmedColumn, "")
                     End If
