@@ -15,7 +15,7 @@ Friend Class Defaults
     Private detectedKind As MarkupKind
     Private nParseState As ConnectionMode
     Private sbToken As StringBuilder
-    Private oEnumerator As TextScanner
+    Private oScanner As TextScanner
     Private oTokens As List(Of PrintItem)
     Private disposedValue As Boolean
 
@@ -68,41 +68,41 @@ Friend Class Defaults
     ''' ParseLine continues with the content in DocType state.
     ''' </summary>
     Private Function ParseDocType() As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oEnumerator.Advance(StringTable.ReadString(71057).Length)
+        oScanner.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71062))
-        oEnumerator.Advance(StringTable.ReadString(71062).Length)
+        oScanner.Advance(StringTable.ReadString(71062).Length)
         nParseState = ConnectionMode.DocType
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseDocTypeContent() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         ' ParseWhitespace replaces sbToken, so the token builder must be created after it. If it
         ' returns True the loop below does not run.
-        bError = ParseWhitespace()
+        bDone = ParseWhitespace()
         sbToken = New StringBuilder
 
         ' IsAtEnd stops the loop when the scanner reports its end, even if no NullChar was seen.
-        Do While Not bError AndAlso Not oEnumerator.IsAtEnd
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone AndAlso Not oScanner.IsAtEnd
+            cCurrent = oScanner.Peek()
             If IsHtmlAttributeKeyChar(cCurrent) Then
-                oEnumerator.Read()
+                oScanner.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     ' Unlike the other content parsers, a line break here does not return True.
                     ' The loop goes on within the same call with a fresh token.
                     Case ControlChars.Cr
-                        oEnumerator.Read()
+                        oScanner.Read()
                         AddLineEnd(FontKey.DocTypeText, sbToken)
                         sbToken = New StringBuilder
                     Case ControlChars.NullChar
                         'Add last section
                         AddBufferEnd(FontKey.DocTypeText, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     ' A quote opens a quoted run and only the same character closes it, so a
                     ' single quote inside a double-quoted run is kept as text. Spaces, '>' and '['
@@ -111,15 +111,15 @@ Friend Class Defaults
                         If inQuote Then
                             If cCurrent = quoteChar Then
                                 inQuote = Not inQuote
-                                oEnumerator.Read()
+                                oScanner.Read()
                                 sbToken.Append(cCurrent)
                             Else
-                                oEnumerator.Read()
+                                oScanner.Read()
                                 sbToken.Append(cCurrent)
                             End If
                         Else
                             inQuote = Not inQuote
-                            oEnumerator.Read()
+                            oScanner.Read()
                             sbToken.Append(cCurrent)
                             quoteChar = cCurrent
                         End If
@@ -127,7 +127,7 @@ Friend Class Defaults
                     ' DocType, so the next pass's ParseWhitespace consumes it.
                     Case " "c
                         If inQuote Then
-                            oEnumerator.Read()
+                            oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
@@ -136,7 +136,7 @@ Friend Class Defaults
                         End If
                     Case ">"c
                         If inQuote Then
-                            oEnumerator.Read()
+                            oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
@@ -147,7 +147,7 @@ Friend Class Defaults
                         'Check for an open bracket
                     Case "["c
                         If inQuote Then
-                            oEnumerator.Read()
+                            oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             inAttr = True
@@ -157,13 +157,13 @@ Friend Class Defaults
                             Exit Do
                         End If
                     Case Else
-                        oEnumerator.Read()
+                        oScanner.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -171,80 +171,80 @@ Friend Class Defaults
     ''' Declaration state and ParseDeclarationContent.
     ''' </summary>
     Private Function ParseDeclaration1() As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oEnumerator.Advance(StringTable.ReadString(71057).Length)
+        oScanner.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71077))
-        oEnumerator.Advance(StringTable.ReadString(71077).Length)
+        oScanner.Advance(StringTable.ReadString(71077).Length)
         nParseState = ConnectionMode.Declaration
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseDeclaration2() As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oEnumerator.Advance(StringTable.ReadString(71057).Length)
+        oScanner.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71092))
-        oEnumerator.Advance(StringTable.ReadString(71092).Length)
+        oScanner.Advance(StringTable.ReadString(71092).Length)
         nParseState = ConnectionMode.Declaration
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseDeclaration3() As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oEnumerator.Advance(StringTable.ReadString(71057).Length)
+        oScanner.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71107))
-        oEnumerator.Advance(StringTable.ReadString(71107).Length)
+        oScanner.Advance(StringTable.ReadString(71107).Length)
         nParseState = ConnectionMode.Declaration
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseDeclarationContent() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
-        bError = ParseWhitespace()
+        Dim bDone As Boolean = False
+        bDone = ParseWhitespace()
         sbToken = New StringBuilder
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             If IsHtmlStringKeyChar(cCurrent) Then
-                oEnumerator.Read()
+                oScanner.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        oEnumerator.Read()
+                        oScanner.Read()
                         AddLineEnd(FontKey.DocTypeText, sbToken)
                         sbToken = New StringBuilder
                         ' In a declaration a line break does end the call. inQuote carries over,
                         ' so a quoted run can continue on the next line.
-                        bError = True
+                        bDone = True
                         Exit Do
                     Case ControlChars.NullChar
                         'Add last section
                         AddBufferEnd(FontKey.DocTypeText, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     Case """"c, "'"c 'Single & Double Quote
                         If inQuote Then
                             If cCurrent = quoteChar Then
                                 inQuote = Not inQuote
-                                oEnumerator.Read()
+                                oScanner.Read()
                                 sbToken.Append(cCurrent)
                             Else
-                                oEnumerator.Read()
+                                oScanner.Read()
                                 sbToken.Append(cCurrent)
                             End If
                         Else
                             inQuote = Not inQuote
-                            oEnumerator.Read()
+                            oScanner.Read()
                             sbToken.Append(cCurrent)
                             quoteChar = cCurrent
                         End If
                     Case " "c
                         If inQuote Then
-                            oEnumerator.Read()
+                            oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
@@ -267,11 +267,11 @@ Friend Class Defaults
                         Exit Do
                     Case Else
                         If inQuote Then
-                            oEnumerator.Read()
+                            oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
-                            oEnumerator.Read()
+                            oScanner.Read()
                             AddDescriptorItem(FontKey.DocTypeText, CStr(cCurrent))
                             nParseState = ConnectionMode.Declaration
                             Exit Do
@@ -280,17 +280,17 @@ Friend Class Defaults
             End If
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseDeclaration4() As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oEnumerator.Advance(StringTable.ReadString(71057).Length)
+        oScanner.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71120))
-        oEnumerator.Advance(StringTable.ReadString(71120).Length)
+        oScanner.Advance(StringTable.ReadString(71120).Length)
         nParseState = ConnectionMode.Declaration
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -300,33 +300,33 @@ Friend Class Defaults
     ''' </summary>
     Private Function ParseAttributeName() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
-        bError = ParseWhitespace()
+        Dim bDone As Boolean = False
+        bDone = ParseWhitespace()
         sbToken = New StringBuilder
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             If IsHtmlKeyChar(cCurrent) Then
-                cCurrent = oEnumerator.Read()
+                cCurrent = oScanner.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         AddLineEnd(FontKey.AttributeName, sbToken)
                         nParseState = ConnectionMode.AttributeValue
                         Exit Do
                     Case ControlChars.NullChar
                         'Add last section
                         AddBufferEnd(FontKey.AttributeName, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     ' Only '=' is read here. A space is left for the next ParseWhitespace. '/',
                     ' '>', '?' and '%' are left unread so ParseTagEnd can match the whole closing
                     ' string.
                     Case "="c, "/"c, ">"c, "?"c, " "c, "%"c
                         If inQuote Then
-                            cCurrent = oEnumerator.Read()
+                            cCurrent = oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             ' An empty name is not emitted, as when '=' directly follows
@@ -336,7 +336,7 @@ Friend Class Defaults
                             End If
                             Select Case cCurrent
                                 Case "="c
-                                    cCurrent = oEnumerator.Read()
+                                    cCurrent = oScanner.Read()
                                     AddDescriptorItem(FontKey.EqualSign, StringTable.ReadString(21679))
                                     nParseState = ConnectionMode.AttributeValue
                                 Case " "c
@@ -347,55 +347,55 @@ Friend Class Defaults
                             Exit Do
                         End If
                     Case Else
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseAttributeValue() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
-        bError = ParseWhitespace()
+        Dim bDone As Boolean = False
+        bDone = ParseWhitespace()
         sbToken = New StringBuilder
         ' Quote state is reset for every value, so quote flags left by earlier parsing do not
         ' apply here.
         inQuote = False
         quoteChar = ControlChars.NullChar
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             If Char.IsLetterOrDigit(cCurrent) Then
-                cCurrent = oEnumerator.Read()
+                cCurrent = oScanner.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         AddLineEnd(FontKey.AttributeValue, sbToken)
                         nParseState = ConnectionMode.AttributeName
                         Exit Do
                     Case ControlChars.NullChar
                         'Add last section
                         AddBufferEnd(FontKey.AttributeValue, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     Case """"c, "'"c 'Single & Double Quote
                         If inQuote Then
                             If cCurrent = quoteChar Then
                                 inQuote = Not inQuote
-                                cCurrent = oEnumerator.Read()
+                                cCurrent = oScanner.Read()
                                 sbToken.Append(cCurrent)
                             Else
-                                cCurrent = oEnumerator.Read()
+                                cCurrent = oScanner.Read()
                                 sbToken.Append(cCurrent)
                             End If
                         Else
                             inQuote = Not inQuote
-                            cCurrent = oEnumerator.Read()
+                            cCurrent = oScanner.Read()
                             sbToken.Append(cCurrent)
                             quoteChar = cCurrent
                         End If
@@ -403,7 +403,7 @@ Friend Class Defaults
                     ' AttributeName for the next attribute.
                     Case " "c
                         If inQuote Then
-                            cCurrent = oEnumerator.Read()
+                            cCurrent = oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.AttributeValue, sbToken.ToString)
@@ -414,7 +414,7 @@ Friend Class Defaults
                     ' matches them as part of the tag ending.
                     Case "/"c, ">"c, "%"c, "?"c
                         If inQuote Then
-                            cCurrent = oEnumerator.Read()
+                            cCurrent = oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.AttributeValue, sbToken.ToString)
@@ -422,13 +422,13 @@ Friend Class Defaults
                             Exit Do
                         End If
                     Case Else
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -438,46 +438,46 @@ Friend Class Defaults
     ''' </summary>
     Private Function ParseCodeBlock(ByVal bParseCode As Boolean) As Boolean
         Dim sCode As String
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sCode = ""
         sbToken = New StringBuilder
 
         If bParseCode Then
             sbToken.Append(StringTable.ReadString(71137))
-            oEnumerator.Advance(StringTable.ReadString(71137).Length)
+            oScanner.Advance(StringTable.ReadString(71137).Length)
             ' Text2 is treated as no kind found. Only a real detection replaces detectedKind, so a
             ' kind set earlier by a directive survives a code block whose text yields Text2.
-            If FormatCommand.ParseVersionKind(oEnumerator.ToString()) <> MarkupKind.Text2 Then
-                detectedKind = FormatCommand.ParseVersionKind(oEnumerator.ToString())
+            If FormatCommand.ParseVersionKind(oScanner.ToString()) <> MarkupKind.Text2 Then
+                detectedKind = FormatCommand.ParseVersionKind(oScanner.ToString())
             End If
             ' CType between two enums converts by underlying value, so the members of MarkupKind
             ' must stay in the same numeric order as TextScanner.ScanMode. Reordering either enum
             ' silently changes the scanning mode here and in ParseDirective and ParseExpression.
-            oEnumerator.Mode = CType(detectedKind, TextScanner.ScanMode)
-            sCode = oEnumerator.ReadUntil(StringTable.ReadString(71152))
+            oScanner.Mode = CType(detectedKind, TextScanner.ScanMode)
+            sCode = oScanner.ReadUntil(StringTable.ReadString(71152))
             ' From here every emitted item carries the detected kind, because AddDescriptorItem
             ' stamps each item with activeKind.
             activeKind = detectedKind
             ' When ReadUntil returns nothing, the scanner's whole text is emitted as the block
             ' body and the scanner is advanced by that length.
             If String.IsNullOrEmpty(sCode) Then
-                sCode = oEnumerator.ToString()
+                sCode = oScanner.ToString()
                 AddDescriptorItem(FontKey.CodeBlock, StringTable.ReadString(71137) & sCode & StringTable.ReadString(71152))
                 nParseState = ConnectionMode.None2
-                oEnumerator.Advance(oEnumerator.ToString().Length)
+                oScanner.Advance(oScanner.ToString().Length)
             Else
                 AddDescriptorItem(FontKey.CodeBlock, StringTable.ReadString(71137) & sCode & StringTable.ReadString(71152))
                 nParseState = ConnectionMode.None2
-                oEnumerator.SkipPast(StringTable.ReadString(71152))
+                oScanner.SkipPast(StringTable.ReadString(71152))
             End If
         Else
             AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(107))
             AddDescriptorItem(FontKey.ElementName, StringTable.ReadString(67685))
-            oEnumerator.Advance(StringTable.ReadString(71137).Length)
+            oScanner.Advance(StringTable.ReadString(71137).Length)
             nParseState = ConnectionMode.AttributeName
         End If
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -486,49 +486,49 @@ Friend Class Defaults
     ''' </summary>
     Private Function ParseComment(ByVal bContinue As Boolean) As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sbToken = New StringBuilder
 
         If Not bContinue Then
             AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71171))
-            oEnumerator.Advance(StringTable.ReadString(71171).Length)
+            oScanner.Advance(StringTable.ReadString(71171).Length)
             inQuote = False
         End If
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             Select Case cCurrent
                 ' A line break ends the call while the state stays Comment, so the next line
                 ' resumes here with bContinue True.
                 Case ControlChars.Cr
-                    cCurrent = oEnumerator.Read()
+                    cCurrent = oScanner.Read()
                     AddLineEnd(FontKey.Comment, sbToken)
-                    bError = True
+                    bDone = True
                     Exit Do
                 Case ControlChars.NullChar
                     'Add last section
                     AddBufferEnd(FontKey.Comment, sbToken)
-                    bError = True
+                    bDone = True
                     Exit Do
                 Case Else
                     ' The closing string is left unread and handed to ParseTagEnd through the
                     ' TagEnd state.
-                    If oEnumerator.MatchesAhead(StringTable.ReadString(71180)) Then
+                    If oScanner.MatchesAhead(StringTable.ReadString(71180)) Then
                         If inQuote Then
-                            oEnumerator.Advance(StringTable.ReadString(71180).Length)
+                            oScanner.Advance(StringTable.ReadString(71180).Length)
                         Else
                             AddDescriptorItem(FontKey.Comment, sbToken.ToString)
                             nParseState = ConnectionMode.TagEnd
                             Exit Do
                         End If
                     Else
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         sbToken.Append(cCurrent)
                     End If
             End Select
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -536,74 +536,74 @@ Friend Class Defaults
     ''' </summary>
     Private Function ParseServerComment(ByVal bContinue As Boolean) As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sbToken = New StringBuilder
 
         If Not bContinue Then
             AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71187))
-            oEnumerator.Advance(StringTable.ReadString(71187).Length)
+            oScanner.Advance(StringTable.ReadString(71187).Length)
             inQuote = False
         End If
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             Select Case cCurrent
                 Case ControlChars.Cr
-                    cCurrent = oEnumerator.Read()
+                    cCurrent = oScanner.Read()
                     AddLineEnd(FontKey.Comment, sbToken)
-                    bError = True
+                    bDone = True
                     Exit Do
                 Case ControlChars.NullChar
                     'Add last section
                     AddBufferEnd(FontKey.Comment, sbToken)
-                    bError = True
+                    bDone = True
                     Exit Do
                 Case Else
-                    If oEnumerator.MatchesAhead(StringTable.ReadString(71196)) Then
+                    If oScanner.MatchesAhead(StringTable.ReadString(71196)) Then
                         If inQuote Then
-                            oEnumerator.Advance(StringTable.ReadString(71196).Length)
+                            oScanner.Advance(StringTable.ReadString(71196).Length)
                         Else
                             AddDescriptorItem(FontKey.Comment, sbToken.ToString)
                             nParseState = ConnectionMode.TagEnd
                             Exit Do
                         End If
                     Else
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         sbToken.Append(cCurrent)
                     End If
             End Select
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseElementName() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
-        bError = ParseWhitespace()
+        Dim bDone As Boolean = False
+        bDone = ParseWhitespace()
         sbToken = New StringBuilder
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             If IsHtmlEntityKeyChar(cCurrent) Then
-                cCurrent = oEnumerator.Read()
+                cCurrent = oScanner.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         AddLineEnd(FontKey.AttributeName, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     Case ControlChars.NullChar
                         'Add last section
                         AddBufferEnd(FontKey.AttributeName, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     ' '>' is left unread for ParseTagEnd to match.
                     Case ">"c
                         If inQuote Then
-                            cCurrent = oEnumerator.Read()
+                            cCurrent = oScanner.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.ElementName, sbToken.ToString)
@@ -620,7 +620,7 @@ Friend Class Defaults
             End If
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -629,99 +629,99 @@ Friend Class Defaults
     ''' True from ParseWhitespace and skips the checks.
     ''' </summary>
     Private Function ParseTagEnd() As Boolean
-        Dim bError As Boolean = False
-        bError = ParseWhitespace()
+        Dim bDone As Boolean = False
+        bDone = ParseWhitespace()
 
-        If Not bError Then
+        If Not bDone Then
             sbToken = New StringBuilder
-            If oEnumerator.MatchesAhead(StringTable.ReadString(71205)) Then
+            If oScanner.MatchesAhead(StringTable.ReadString(71205)) Then
                 AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(71205))
-                oEnumerator.Advance(StringTable.ReadString(71205).Length)
+                oScanner.Advance(StringTable.ReadString(71205).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71210)) Then
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71210)) Then
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71210))
-                oEnumerator.Advance(StringTable.ReadString(71210).Length)
+                oScanner.Advance(StringTable.ReadString(71210).Length)
                 nParseState = ConnectionMode.ClosingTagName
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71215)) Then
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71215)) Then
                 ' This branch emits and reads its string but leaves the state at TagEnd, so the
                 ' next call starts with another tag-end check.
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71215))
-                oEnumerator.Advance(StringTable.ReadString(71215).Length)
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(110)) Then
+                oScanner.Advance(StringTable.ReadString(71215).Length)
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(110)) Then
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(110))
-                oEnumerator.Advance(StringTable.ReadString(110).Length)
+                oScanner.Advance(StringTable.ReadString(110).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71180)) Then
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71180)) Then
                 ' A comment's closing string is matched here rather than in ParseComment, which
                 ' stops in front of it. It keeps the Comment style.
                 AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71180))
-                oEnumerator.Advance(StringTable.ReadString(71180).Length)
+                oScanner.Advance(StringTable.ReadString(71180).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71196)) Then
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71196)) Then
                 AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71196))
-                oEnumerator.Advance(StringTable.ReadString(71196).Length)
+                oScanner.Advance(StringTable.ReadString(71196).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71220)) Then
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71220)) Then
                 AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(71220))
-                oEnumerator.Advance(StringTable.ReadString(71220).Length)
+                oScanner.Advance(StringTable.ReadString(71220).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71225)) Then
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71225)) Then
                 AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(71225))
-                oEnumerator.Advance(StringTable.ReadString(71225).Length)
+                oScanner.Advance(StringTable.ReadString(71225).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71230)) Then
+            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71230)) Then
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71210))
                 AddDescriptorItem(FontKey.ElementName, StringTable.ReadString(67685))
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(110))
-                oEnumerator.Advance(StringTable.ReadString(71152).Length)
+                oScanner.Advance(StringTable.ReadString(71152).Length)
                 nParseState = ConnectionMode.None2
             Else
                 nParseState = ConnectionMode.None2
             End If
         End If
 
-        Return bError
+        Return bDone
     End Function
 
     Private Function ParseClosingTagName() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sbToken = New StringBuilder
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             If IsHtmlEntityKeyChar(cCurrent) Then
-                cCurrent = oEnumerator.Read()
+                cCurrent = oScanner.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         AddLineEnd(FontKey.AttributeName, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     Case ControlChars.NullChar
                         'Add last section
                         AddBufferEnd(FontKey.AttributeName, sbToken)
-                        bError = True
+                        bDone = True
                         Exit Do
                     ' Unlike an opening tag, the '>' is read and emitted here, so no TagEnd step
                     ' follows a closing tag name.
                     Case ">"c
                         AddDescriptorItem(FontKey.ElementName, sbToken.ToString)
                         AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(110))
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         nParseState = ConnectionMode.None2
                         Exit Do
                     ' Non-name characters such as spaces are kept as part of the closing name.
                     Case Else
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -729,12 +729,12 @@ Friend Class Defaults
     ''' ParseWhitespace result is returned, so a line break right after the opener ends the call.
     ''' </summary>
     Private Function ParseOpeningTag() As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71247))
-        oEnumerator.Advance(StringTable.ReadString(71247).Length)
-        bError = ParseWhitespace()
+        oScanner.Advance(StringTable.ReadString(71247).Length)
+        bDone = ParseWhitespace()
         nParseState = ConnectionMode.ElementName
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -743,17 +743,17 @@ Friend Class Defaults
     ''' </summary>
     Friend Function ParseDirective(ByVal bParseCode As Boolean) As Boolean
         Dim sCode As String
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sCode = ""
         sbToken = New StringBuilder
 
         If bParseCode Then
             sbToken = New StringBuilder
             sbToken.Append(StringTable.ReadString(71252))
-            oEnumerator.Advance(StringTable.ReadString(71252).Length)
-            oEnumerator.Mode = CType(activeKind, TextScanner.ScanMode)
-            sCode = oEnumerator.ReadUntil(StringTable.ReadString(71220))
-            oEnumerator.SkipPast(StringTable.ReadString(71220))
+            oScanner.Advance(StringTable.ReadString(71252).Length)
+            oScanner.Mode = CType(activeKind, TextScanner.ScanMode)
+            sCode = oScanner.ReadUntil(StringTable.ReadString(71220))
+            oScanner.SkipPast(StringTable.ReadString(71220))
             ' The directive body sets detectedKind, which later code blocks fall back on.
             ' activeKind itself is not changed here.
             detectedKind = FormatCommand.ParseVersionKind(sCode)
@@ -762,11 +762,11 @@ Friend Class Defaults
         Else
             AddDescriptorItem(FontKey.ExpressionDelimiter, StringTable.ReadString(71259))
             AddDescriptorItem(FontKey.AttributeValue, StringTable.ReadString(71264))
-            oEnumerator.Advance(StringTable.ReadString(71252).Length)
+            oScanner.Advance(StringTable.ReadString(71252).Length)
             nParseState = ConnectionMode.ElementName
         End If
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -777,41 +777,41 @@ Friend Class Defaults
         Dim nEnd, nStart As Int32
         Dim sExpression As String
         Dim sClose As String = StringTable.ReadString(71220)
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sbToken = New StringBuilder
         sExpression = ""
 
-        oEnumerator.Advance(StringTable.ReadString(71259).Length)
-        nStart = oEnumerator.Position
-        nEnd = oEnumerator.IndexOfInMode(StringTable.ReadString(71220), CType(activeKind, TextScanner.ScanMode))
+        oScanner.Advance(StringTable.ReadString(71259).Length)
+        nStart = oScanner.Position
+        nEnd = oScanner.IndexOfInMode(StringTable.ReadString(71220), CType(activeKind, TextScanner.ScanMode))
         ' With no closing string found in the current mode, the expression runs to the scanner's
         ' end.
         If nEnd = -1 Then
-            nEnd = oEnumerator.SeekEnd()
+            nEnd = oScanner.SeekEnd()
             sClose = ""
         End If
-        sExpression = oEnumerator.ReadRange(nStart, nEnd)
-        oEnumerator.Cursor = nEnd + sClose.Length
+        sExpression = oScanner.ReadRange(nStart, nEnd)
+        oScanner.Cursor = nEnd + sClose.Length
         AddDescriptorItem(FontKey.Expression, StringTable.ReadString(71259) & sExpression & sClose)
         nParseState = ConnectionMode.None2
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
     ''' When bContinue is True nothing is emitted or read; only the state moves to ElementName.
     ''' </summary>
     Private Function ParseElementStart(ByVal bContinue As Boolean) As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sbToken = New StringBuilder
 
         If Not bContinue Then
             AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(107))
-            oEnumerator.Advance(StringTable.ReadString(107).Length)
+            oScanner.Advance(StringTable.ReadString(107).Length)
         End If
         nParseState = ConnectionMode.ElementName
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -821,49 +821,49 @@ Friend Class Defaults
     ''' </summary>
     Private Function ParseMarkup(ByVal bParseCode As Boolean) As Boolean
         Dim bResult As Boolean
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
 
-        If oEnumerator.MatchesAhead(StringTable.ReadString(71247)) Then
-            bError = ParseOpeningTag()
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71171)) Then
+        If oScanner.MatchesAhead(StringTable.ReadString(71247)) Then
+            bDone = ParseOpeningTag()
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71171)) Then
             nParseState = ConnectionMode.Comment
-            bError = ParseComment(False)
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71187)) Then
+            bDone = ParseComment(False)
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71187)) Then
             nParseState = ConnectionMode.ServerComment
-            bError = ParseServerComment(False)
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71210)) Then
+            bDone = ParseServerComment(False)
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71210)) Then
             ' The scanner is not moved here; ParseTagEnd reads the string on the next step.
             nParseState = ConnectionMode.TagEnd
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71252)) Then
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71252)) Then
             nParseState = ConnectionMode.Directive
-            bError = ParseDirective(bParseCode)
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71259)) Then
+            bDone = ParseDirective(bParseCode)
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71259)) Then
             nParseState = ConnectionMode.Expression
-            bError = ParseExpression()
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71057)) Then
-            bError = ParseElementStart(bParseCode)
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71225)) Then
+            bDone = ParseExpression()
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71057)) Then
+            bDone = ParseElementStart(bParseCode)
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71225)) Then
             nParseState = ConnectionMode.TagEnd
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71267)) Then
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71267)) Then
             nParseState = ConnectionMode.CodeBlock
             bResult = ParseCodeBlock(bParseCode)
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71284)) Then
-            bError = ParseDocType()
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71305)) Then
-            bError = ParseDeclaration2()
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71326)) Then
-            bError = ParseDeclaration1()
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71347)) Then
-            bError = ParseDeclaration3()
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71366)) Then
-            bError = ParseDeclaration4()
-        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(107)) Then
-            bError = ParseElementStart(False)
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71284)) Then
+            bDone = ParseDocType()
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71305)) Then
+            bDone = ParseDeclaration2()
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71326)) Then
+            bDone = ParseDeclaration1()
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71347)) Then
+            bDone = ParseDeclaration3()
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71366)) Then
+            bDone = ParseDeclaration4()
+        ElseIf oScanner.MatchesAhead(StringTable.ReadString(107)) Then
+            bDone = ParseElementStart(False)
         Else
             nParseState = ConnectionMode.None2
         End If
 
-        bResult = bError
+        bResult = bDone
         Return bResult
     End Function
 
@@ -873,21 +873,21 @@ Friend Class Defaults
     ''' </summary>
     Private Function ParseText() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sbToken = New StringBuilder
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             Select Case cCurrent
                 Case ControlChars.Cr
-                    cCurrent = oEnumerator.Read()
+                    cCurrent = oScanner.Read()
                     AddLineEnd(FontKey.Text, sbToken)
-                    bError = True
+                    bDone = True
                     Exit Do
                 Case ControlChars.NullChar
                     'Add last section
                     AddBufferEnd(FontKey.Text, sbToken)
-                    bError = True
+                    bDone = True
                     Exit Do
                 Case Else
                     If cCurrent = "<"c Then
@@ -897,12 +897,12 @@ Friend Class Defaults
                         nParseState = ConnectionMode.TagStart
                         Exit Do
                     End If
-                    cCurrent = oEnumerator.Read()
+                    cCurrent = oScanner.Read()
                     sbToken.Append(cCurrent)
             End Select
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -912,24 +912,24 @@ Friend Class Defaults
     ''' </summary>
     Private Function ParseWhitespace() As Boolean
         Dim cCurrent As Char
-        Dim bError As Boolean = False
+        Dim bDone As Boolean = False
         sbToken = New StringBuilder
 
-        Do While Not bError
-            cCurrent = oEnumerator.Peek()
+        Do While Not bDone
+            cCurrent = oScanner.Peek()
             If cCurrent.Equals(" "c) Then
-                cCurrent = oEnumerator.Read()
+                cCurrent = oScanner.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oEnumerator.Read()
+                        cCurrent = oScanner.Read()
                         AddLineEnd(FontKey.Whitespace, sbToken)
-                        bError = True
+                        bDone = True
                     Case ControlChars.NullChar
                         'Add last section
                         AddBufferEnd(FontKey.Whitespace, sbToken)
-                        bError = True
+                        bDone = True
                     Case Else
                         If sbToken.Length > 0 Then AddDescriptorItem(FontKey.Whitespace, sbToken.ToString)
                 End Select
@@ -937,7 +937,7 @@ Friend Class Defaults
             End If
         Loop
 
-        Return bError
+        Return bDone
     End Function
 
     ''' <summary>
@@ -1030,13 +1030,13 @@ Friend Class Defaults
     ''' declaration left open on one line resumes in the same state on the next.
     ''' </summary>
     Friend Function ParseLine(ByRef rCharacterBuffer() As Char, _
-        ByRef rCharactersInBuffer As Int32, _
+        ByRef rPosition As Int32, _
         ByRef rTokenBuffer As List(Of PrintItem), _
         ByVal bParseCode As Boolean, ByVal nKind As MarkupKind) As Boolean
 
         Dim bDone As Boolean = False
         activeKind = nKind
-        oEnumerator = New TextScanner(rCharacterBuffer, rCharactersInBuffer)
+        oScanner = New TextScanner(rCharacterBuffer, rPosition)
         oTokens = New List(Of PrintItem)
 
         While Not bDone
@@ -1057,7 +1057,7 @@ Friend Class Defaults
                     bDone = ParseTagEnd()
                     ' The TagEnd step always ends this call, whatever ParseTagEnd returned. So at
                     ' most one tag ending is handled per call, and the scanner position is
-                    ' reported back through rCharactersInBuffer.
+                    ' reported back through rPosition.
                     bDone = True
                 Case ConnectionMode.ClosingTagName
                     bDone = ParseClosingTagName()
@@ -1077,10 +1077,9 @@ Friend Class Defaults
         End While
 
         rTokenBuffer = oTokens
-        ' The count handed back is the scanner position, not the count passed in. If the call
-        ' stopped at index 12 of a 40-character buffer, 12 is returned. Each call also hands back
-        ' a new token list.
-        rCharactersInBuffer = oEnumerator.Position
+        ' The position handed back is where the scanner stopped: if the call stopped at index 12
+        ' of a 40-character buffer, 12 is returned. Each call also hands back a new token list.
+        rPosition = oScanner.Position
         Return bDone
     End Function
 
@@ -1117,9 +1116,9 @@ Friend Class Defaults
     Protected Overridable Sub ReleaseResources(ByVal disposing As Boolean)
         If Not disposedValue Then
             If disposing Then
-                If oEnumerator IsNot Nothing Then
-                    oEnumerator.Dispose()
-                    oEnumerator = Nothing
+                If oScanner IsNot Nothing Then
+                    oScanner.Dispose()
+                    oScanner = Nothing
                 End If
             End If
         End If

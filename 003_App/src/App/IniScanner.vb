@@ -28,13 +28,13 @@ Friend Class IniScanner
     ''' Collects section text up to "{". A piece is only flushed at a carriage return, end of input
     ''' or the brace, so one section name can span several lines.
     ''' </summary>
-    Private Function handleMapName() As Boolean
+    Private Function handleSection() As Boolean
         Dim c As Char
         Dim done As Boolean = False
 
         ' OrElse stops at the first handler that ends the line. If leading spaces run into a
         ' carriage return, no comment check is made on that pass.
-        done = handleWhiteSpace() OrElse handleDeclaration() OrElse handleWhiteSpace()
+        done = handleWhiteSpace() OrElse handleComment() OrElse handleWhiteSpace()
 
         If Not done Then
             m_data = New System.Text.StringBuilder
@@ -80,11 +80,11 @@ Friend Class IniScanner
     ''' Collects a property name up to ":". A "}" here closes the block with no value and returns to
     ''' Start mode.
     ''' </summary>
-    Private Function handleVersion() As Boolean
+    Private Function handleKey() As Boolean
         Dim c As Char
         Dim done As Boolean = False
 
-        done = handleWhiteSpace() OrElse handleDeclaration() OrElse handleWhiteSpace()
+        done = handleWhiteSpace() OrElse handleComment() OrElse handleWhiteSpace()
 
         If Not done Then
             m_data = New System.Text.StringBuilder
@@ -148,11 +148,11 @@ Friend Class IniScanner
     ''' Collects a value up to ";" or "}". Quoted text is tracked so that either character inside
     ''' quotes stays part of the value.
     ''' </summary>
-    Private Function handleVersionOnly() As Boolean
+    Private Function handleValue() As Boolean
         Dim c As Char
         Dim done As Boolean = False
 
-        done = handleWhiteSpace() OrElse handleDeclaration() OrElse handleWhiteSpace()
+        done = handleWhiteSpace() OrElse handleComment() OrElse handleWhiteSpace()
 
         If Not done Then
             m_data = New System.Text.StringBuilder
@@ -278,7 +278,7 @@ Friend Class IniScanner
     ''' Starts a comment only when the marker matches at the current position. The comment can span
     ''' lines, with each line flushed before its Blank token.
     ''' </summary>
-    Private Function handleDeclaration() As Boolean
+    Private Function handleComment() As Boolean
         Dim c As Char
         Dim done As Boolean = False
 
@@ -365,28 +365,28 @@ Friend Class IniScanner
 
     ''' <summary>
     ''' Runs the handler for the current mode until one reports the end of a line or of the input. A
-    ''' fresh token list is handed back each call, and cFile gets the scanner position so the caller
-    ''' can resume from there.
+    ''' fresh token list is handed back each call, and position is moved to where the scanner stopped,
+    ''' so the caller can resume from there.
     ''' </summary>
-    Friend Function Tokenize(ByRef allData() As Char, ByRef cFile As Int32, ByRef listOfParseObjects As List(Of Token)) As Boolean
+    Friend Function Tokenize(ByRef allData() As Char, ByRef position As Int32, ByRef tokens As List(Of Token)) As Boolean
 
         Dim done As Boolean = False
-        m_scanner = New TextScanner(allData, cFile)
+        m_scanner = New TextScanner(allData, position)
         m_tokens = New List(Of Token)
 
         Do While Not done
             Select Case m_state
                 Case ScanMode.Start
-                    done = handleMapName()
+                    done = handleSection()
                 Case ScanMode.Key
-                    done = handleVersion()
+                    done = handleKey()
                 Case ScanMode.Value
-                    done = handleVersionOnly()
+                    done = handleValue()
             End Select
         Loop
 
-        listOfParseObjects = m_tokens
-        cFile = m_scanner.Position
+        tokens = m_tokens
+        position = m_scanner.Position
 
         Return done
 
