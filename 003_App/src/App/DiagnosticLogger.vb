@@ -27,7 +27,7 @@ Friend Class DiagnosticLogger
         ts = New TraceSwitch(StringTable.ReadString(38754), StringTable.ReadString(38779))
         ' The per-run file name includes the current tick count, so each construction starts a new
         ' file in the temporary folder instead of appending to an earlier run's file.
-        FormatCommand.EmptyText = Path.Combine(Path.GetTempPath(), My.Application.Info.AssemblyName &
+        FormatCommand.TraceFilePath = Path.Combine(Path.GetTempPath(), My.Application.Info.AssemblyName &
             String.Format(StringTable.ReadString(39099), Now.Ticks))
     End Sub
 
@@ -50,7 +50,7 @@ Friend Class DiagnosticLogger
         Try
             ' FileMode.Append creates the file if it is missing, and the file is reopened for
             ' every line, so no handle stays open between calls.
-            fs = New FileStream(FormatCommand.EmptyText, FileMode.Append, FileAccess.Write)
+            fs = New FileStream(FormatCommand.TraceFilePath, FileMode.Append, FileAccess.Write)
             sw = New StreamWriter(fs)
             Dim nPos As Long = sw.BaseStream.Seek(0, SeekOrigin.End)       'встаем в конец потока
             sw.WriteLine(NLine)

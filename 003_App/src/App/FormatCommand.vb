@@ -123,7 +123,7 @@ Partial Module FormatCommand
     Friend CurrentPage As Integer
     Friend HelpFilePath As String
 
-    Friend EmptyText As String = ""
+    Friend TraceFilePath As String = ""
     Friend FontItemList As New clsFontItems()
     Friend ProjectSettings As Corner
     Friend OutputMode As BorderStyle2
