@@ -299,34 +299,34 @@ End Function
     ''' </summary>
     Friend Function ThresholdBitmap(sourceBitmap As System.Drawing.Bitmap, targetColor As System.Drawing.Color) As Drawing.Bitmap
 
-        Dim bmpTemp As System.Drawing.Bitmap
-        Dim colcolore As System.Drawing.Color 'variabile colore
-        Dim var_Argb As Integer
-        Dim var_Width As Integer
-        Dim var_Height As Integer
+        Dim mask As System.Drawing.Bitmap
+        Dim pixelColor As System.Drawing.Color
+        Dim targetArgb As Integer
+        Dim bitmapWidth As Integer
+        Dim bitmapHeight As Integer
 
-        var_Argb = CInt(targetColor.ToArgb)
-        var_Width = sourceBitmap.Width
-        var_Height = sourceBitmap.Height
+        targetArgb = CInt(targetColor.ToArgb)
+        bitmapWidth = sourceBitmap.Width
+        bitmapHeight = sourceBitmap.Height
         ' The mask is 24 bits per pixel, so it carries no alpha channel.
-        bmpTemp = New Drawing.Bitmap(var_Width, var_Height, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+        mask = New Drawing.Bitmap(bitmapWidth, bitmapHeight, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
 
-        For j As Integer = 0 To var_Width - 1
-            For n As Integer = 0 To var_Height - 1
+        For j As Integer = 0 To bitmapWidth - 1
+            For n As Integer = 0 To bitmapHeight - 1
 
-                colcolore = CType(sourceBitmap.GetPixel(j, n), Color)
+                pixelColor = CType(sourceBitmap.GetPixel(j, n), Color)
 
                 ' ToArgb includes alpha, so a pixel with the same RGB but a different alpha counts
                 ' as no match.
-                If colcolore.ToArgb = var_Argb Then
-                    bmpTemp.SetPixel(j, n, Color.White)
+                If pixelColor.ToArgb = targetArgb Then
+                    mask.SetPixel(j, n, Color.White)
                 Else
-                    bmpTemp.SetPixel(j, n, Color.Black)
+                    mask.SetPixel(j, n, Color.Black)
                 End If
 
             Next
         Next
-        Return bmpTemp
+        Return mask
     End Function
 
 #Region "Storage Directory"

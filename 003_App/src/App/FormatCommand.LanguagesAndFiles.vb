@@ -157,28 +157,28 @@ Namespace App
 
         End Function
 
-        Friend Function MatchesExcludePattern(ByVal vStrOriginal As String, ByRef vStrTmp As String) As Boolean
+        Friend Function MatchesExcludePattern(ByVal filePath As String, ByRef pattern As String) As Boolean
 
-            Dim fnd As Boolean = False
+            Dim found As Boolean = False
 
-            vStrOriginal = vStrOriginal.ToLower
+            filePath = filePath.ToLower
 
-            Dim liste() As String
+            Dim patterns() As String
             ' The exclude patterns are prepended and doubled backslashes collapsed before
-            ' splitting. vStrTmp is ByRef, so the caller's variable is overwritten and afterwards
+            ' splitting. pattern is ByRef, so the caller's variable is overwritten and afterwards
             ' holds the last line examined, trimmed and lowercased.
-            vStrTmp = (Options.ExcludePatterns & vStrTmp).Replace("\\", "\")
+            pattern = (Options.ExcludePatterns & pattern).Replace("\\", "\")
             ' Split is on LF only. A trailing CR on each line is removed by the Trim below.
-            liste = vStrTmp.Split(vbLf)
+            patterns = pattern.Split(vbLf)
 
-            For i As Integer = 0 To liste.Length - 1
+            For i As Integer = 0 To patterns.Length - 1
 
-                vStrTmp = liste(i).Trim.ToLower
+                pattern = patterns(i).Trim.ToLower
 
                 ' Blank lines, lines starting with the configured prefix and lines starting with
                 ' "#" are skipped. Skipping "#" matters because in a Like pattern "#" matches any
                 ' digit.
-                If vStrTmp.Equals("") Or vStrTmp.StartsWith(StringTable.ReadString(10782)) Or vStrTmp.StartsWith("#") Then
+                If pattern.Equals("") Or pattern.StartsWith(StringTable.ReadString(10782)) Or pattern.StartsWith("#") Then
                     Continue For
                 End If
 
@@ -186,10 +186,10 @@ Namespace App
                 ' set to. "*" also matches backslashes, so "*.designer.vb" matches
                 ' "c:\src\form1.designer.vb" through the full path. "form1.vb" matches it only
                 ' through the file-name test.
-                If vStrOriginal Like vStrTmp _
-                    Or System.IO.Path.GetFileName(vStrOriginal) Like vStrTmp Then
+                If filePath Like pattern _
+                    Or System.IO.Path.GetFileName(filePath) Like pattern Then
 
-                    fnd = True
+                    found = True
                     ' The first matching pattern ends the search.
                     Exit For
 
@@ -197,7 +197,7 @@ Namespace App
 
             Next
 
-            Return fnd
+            Return found
 
         End Function
 
@@ -302,49 +302,49 @@ Namespace App
         ''' </summary>
         Friend Function BuildMethodSignature(ByVal proj As EnvDTE.Project, _
                                              ByVal ce As EnvDTE.CodeElement) As String
-            Dim codeType As String = ""
+            Dim assemblyName As String = ""
             Dim vReturn As String
             Try
 
                 Dim myProp As EnvDTE.Property
-                ' Projects without an AssemblyName property leave codeType empty instead of
+                ' Projects without an AssemblyName property leave assemblyName empty instead of
                 ' failing.
                 myProp = proj.Properties.Item("AssemblyName")
-                codeType = myProp.Value.ToString
+                assemblyName = myProp.Value.ToString
             Catch ex As System.Exception
-                codeType = ""
+                assemblyName = ""
             End Try
             vReturn = ce.FullName
 
-            Dim codeQualif As String
-            codeQualif = String.Concat(ce.ProjectItem.FileNames(0), _
+            Dim signature As String
+            signature = String.Concat(ce.ProjectItem.FileNames(0), _
                                        vbLf, vReturn)
 
             Select Case ce.Kind
 
                 Case vsCMElement.vsCMElementFunction
 
-                    Dim sFuncParam As String
+                    Dim parameterList As String
                     Dim cf As EnvDTE.CodeFunction = CType(ce, EnvDTE.CodeFunction)
-                    sFuncParam = ""
+                    parameterList = ""
 
                     For Each cp As EnvDTE.CodeParameter In cf.Parameters
                         ' A parameter whose type cannot be read is left out of the list without
                         ' notice.
                         Try
-                            If sFuncParam = "" Then
-                                sFuncParam = String.Concat(cp.Name, " As ", cp.Type.AsString)
+                            If parameterList = "" Then
+                                parameterList = String.Concat(cp.Name, " As ", cp.Type.AsString)
                             Else
-                                sFuncParam = sFuncParam & ", " & cp.Name & " As " & cp.Type.AsString
+                                parameterList = parameterList & ", " & cp.Name & " As " & cp.Type.AsString
                             End If
                         Catch e As System.Exception
                         End Try
                     Next
 
-                    codeQualif = codeQualif & vbLf & "Parameters : " & sFuncParam
+                    signature = signature & vbLf & "Parameters : " & parameterList
             End Select
 
-            Return codeQualif
+            Return signature
 
         End Function
 
@@ -358,7 +358,7 @@ Namespace App
         ''' </summary>
         Friend Function GetSelectedProject2() As EnvDTE.Project
 
-            Dim v As String = ""
+            Dim context As String = ""
 
             Dim selectedProject As EnvDTE.Project
             Dim selectedProjectItem As EnvDTE.ProjectItem = Nothing
@@ -399,7 +399,7 @@ Namespace App
                 End If
 
             Catch ex As System.Exception
-                LogError(ex, v)
+                LogError(ex, context)
             End Try
 
             Return selectedProject
@@ -408,9 +408,9 @@ Namespace App
 
         Friend Function GetSelectedProjectItem() As EnvDTE.ProjectItem
 
-            Dim v As String = ""
-            Dim pProject As ProjectItem
-            pProject = Nothing
+            Dim context As String = ""
+            Dim selectedProjectItem As ProjectItem
+            selectedProjectItem = Nothing
             Dim selectedProject As EnvDTE.Project
             selectedProject = Nothing
 
@@ -429,16 +429,16 @@ Namespace App
                 End Try
 
                 If doc Is Nothing Then
-                    pProject = GetSelectedProjectItem2()
+                    selectedProjectItem = GetSelectedProjectItem2()
                 Else
                     ' A document outside any project has no ProjectItem, and TypeOf on Nothing is
                     ' False.
                     If TypeOf Dte.ActiveDocument.ProjectItem Is EnvDTE.ProjectItem Then
-                        pProject = Dte.ActiveDocument.ProjectItem
+                        selectedProjectItem = Dte.ActiveDocument.ProjectItem
                     End If
                 End If
 
-                If pProject Is Nothing Then
+                If selectedProjectItem Is Nothing Then
                     Dim uih As EnvDTE.UIHierarchy
                     uih = CType(Dte.Windows.Item(StringTable.ReadString(66405)).Object, EnvDTE.UIHierarchy)
                     Dim myArray As Array = uih.SelectedItems
@@ -447,16 +447,16 @@ Namespace App
                     For Each selectedItem As EnvDTE.UIHierarchyItem In myArray
                         Dim selected As Object = selectedItem.Object
                         If TypeOf selected Is EnvDTE.ProjectItem Then
-                            pProject = CType(selected, EnvDTE.ProjectItem)
+                            selectedProjectItem = CType(selected, EnvDTE.ProjectItem)
                         End If
                     Next
                 End If
 
             Catch ex As System.Exception
-                LogError(ex, v)
+                LogError(ex, context)
             End Try
 
-            Return pProject
+            Return selectedProjectItem
 
         End Function
 
@@ -466,7 +466,7 @@ Namespace App
         ''' </summary>
         Friend Function GetSelectedSolution2() As EnvDTE.Solution
 
-            Dim v As String = ""
+            Dim context As String = ""
             Dim selectedProjectItem As EnvDTE.ProjectItem = Nothing
             Dim selectedProject As EnvDTE.Project = Nothing
             Dim selectedSolution As EnvDTE.Solution = Nothing
@@ -501,7 +501,7 @@ Namespace App
                 Next
 
             Catch ex As System.Exception
-                LogError(ex, v)
+                LogError(ex, context)
             End Try
 
             Return selectedSolution

@@ -32,21 +32,21 @@ Partial Module FormatCommand
     Friend Function OpenDocumentWindow(ByVal item As EnvDTE.ProjectItem, ByRef blnWasOpened As Boolean) As EnvDTE.Window
 
         Dim strExtension As String
-        Dim SmblWin As EnvDTE.Window = Nothing
+        Dim window As EnvDTE.Window = Nothing
         strExtension = System.IO.Path.GetExtension(item.Name).ToUpper
 
         blnWasOpened = IsDocumentOpen(item)
 
         Try
             If blnWasOpened Then
-                SmblWin = item.Document.ActiveWindow
+                window = item.Document.ActiveWindow
             Else
                 If item.Kind = StringTable.ReadString(7376) Then
                     ' Items of this kind with this extension are never opened.
                     If String.Equals(strExtension, StringTable.ReadString(68036), StringComparison.OrdinalIgnoreCase) Then
-                        SmblWin = Nothing
+                        window = Nothing
                     Else
-                        SmblWin = item.Open(StringTable.ReadString(68045))
+                        window = item.Open(StringTable.ReadString(68045))
                     End If
                 End If
 
@@ -55,18 +55,18 @@ Partial Module FormatCommand
 
         End Try
 
-        Return SmblWin
+        Return window
 
     End Function
     Friend Function ShouldPrintItem(ByVal item As EnvDTE.ProjectItem, _
-                ByVal ObjectFuncs As CodeWindowRtfParser, ByVal ObjectList As ProgressForm _
+                ByVal rtfParser As CodeWindowRtfParser, ByVal progress As ProgressForm _
                 ) As Boolean
         Dim strExtension As String
-        Dim IncludeProject As Boolean
+        Dim inspectItem As Boolean
         Dim DoNotPrint As Boolean = False
 
         strExtension = System.IO.Path.GetExtension(GetProjectItemFileName(item)).ToUpper
-        IncludeProject = True
+        inspectItem = True
 
         ' Only these languages (CSS, HTML, JavaScript, J#, text, SQL: LanguageKind) lead to the item
         ' being inspected, its colours captured from the editor. Any other language skips it.
@@ -77,23 +77,23 @@ Partial Module FormatCommand
                     Select Case GetItemKind(item)
 
                         Case StringTable.ReadString(8875)
-                            IncludeProject = False
+                            inspectItem = False
                         Case StringTable.ReadString(7376)
-                            IncludeProject = True
+                            inspectItem = True
                         Case StringTable.ReadString(12999)
-                            IncludeProject = False
+                            inspectItem = False
                         Case StringTable.ReadString(13153), StringTable.ReadString(38923), StringTable.ReadString(13076)
-                            IncludeProject = False
+                            inspectItem = False
                         Case Else
-                            IncludeProject = False
+                            inspectItem = False
                     End Select
                     '
                     '   Verfica que el documento este abierto 
                     '
-                    If IncludeProject Then
+                    If inspectItem Then
 
-                        Dim SmblWin As EnvDTE.Window
-                        Dim SmblDoc As EnvDTE.Document
+                        Dim window As EnvDTE.Window
+                        Dim document As EnvDTE.Document
                         Dim blnWasOpened As Boolean
 
                         ' Opening the window first makes item.Document available to the check
@@ -102,17 +102,17 @@ Partial Module FormatCommand
                             OpenDocumentWindow(item, blnWasOpened)
                         End If
                         If Not item.Document Is Nothing Then
-                            SmblDoc = item.Document
-                            SmblWin = Nothing
-                            SmblWin = SmblDoc.ActiveWindow
-                            If Not SmblWin Is Nothing Then
+                            document = item.Document
+                            window = Nothing
+                            window = document.ActiveWindow
+                            If Not window Is Nothing Then
                                 ' When the parser's document title equals this item's file name,
                                 ' the conversion call is skipped.
-                                If ObjectFuncs.DocumentTitle = GetProjectItemFileName(item) Then
+                                If rtfParser.DocumentTitle = GetProjectItemFileName(item) Then
                                     DoNotPrint = True
                                 Else
                                     If Not String.Equals(strExtension, StringTable.ReadString(68036), StringComparison.OrdinalIgnoreCase) Then
-                                        DoNotPrint = ObjectFuncs.ConvertProjectItem(item, ObjectList)
+                                        DoNotPrint = rtfParser.ConvertProjectItem(item, progress)
                                     End If
                                 End If
                             End If
@@ -227,73 +227,73 @@ Partial Module FormatCommand
         Return sValue
 
     End Function
-    Friend Function WrapText(ByVal sValue As String, Optional ByVal Tab As Integer = 0, Optional ByVal IndentChar As Defaults.MarkupKind = Defaults.MarkupKind.Text2) As String
-        Dim intCount As Integer
+    Friend Function WrapText(ByVal sValue As String, Optional ByVal Tab As Integer = 0, Optional ByVal markupKind As Defaults.MarkupKind = Defaults.MarkupKind.Text2) As String
+        Dim column As Integer
         Dim sChar As String
         Dim intCounter As Integer
 
         If InStr(sValue, StringTable.ReadString(10785)) > 0 Then
-            Dim intTabNo As Integer
+            Dim tabWidth As Integer
             ' A nonzero Tab, or no current project, skips the per-language option lookup. Or
             ' evaluates both sides here.
             If CurrentProject Is Nothing Or Not Tab = 0 Then
-                intTabNo = Tab
+                tabWidth = Tab
             Else
-                Select Case IndentChar
+                Select Case markupKind
                     Case Defaults.MarkupKind.Basic
-                        intTabNo = Options.Priority2
+                        tabWidth = Options.Priority2
                     Case Defaults.MarkupKind.Cpp
-                        intTabNo = Options.Depth
+                        tabWidth = Options.Depth
                     Case Defaults.MarkupKind.Text2
-                        intTabNo = Options.Quality2
+                        tabWidth = Options.Quality2
                     Case Defaults.MarkupKind.Html
-                        intTabNo = Options.Height
+                        tabWidth = Options.Height
                     Case Defaults.MarkupKind.FSharp
-                        intTabNo = Options.Offset
+                        tabWidth = Options.Offset
                     Case Defaults.MarkupKind.CSharp
-                        intTabNo = Options.Width
+                        tabWidth = Options.Width
                     Case Defaults.MarkupKind.Css
-                        intTabNo = Options.Scale
+                        tabWidth = Options.Scale
                     Case Defaults.MarkupKind.JSharp
-                        intTabNo = Options.Margin
+                        tabWidth = Options.Margin
                     Case Defaults.MarkupKind.JavaScript
-                        intTabNo = Options.Margin
+                        tabWidth = Options.Margin
                 End Select
             End If
 
             ' A width of zero would make the Mod above divide by zero, so 2 is used instead.
-            If intTabNo = 0 Then intTabNo = 2
+            If tabWidth = 0 Then tabWidth = 2
 
-            Dim sCaracter() As Char
-            sCaracter = sValue.ToCharArray
+            Dim chars() As Char
+            chars = sValue.ToCharArray
 
             Dim sbValue As New System.Text.StringBuilder()
 
-            intCount = 1
-            For intCounter = 0 To sCaracter.Length - 1
-                sChar = sCaracter(intCounter)
+            column = 1
+            For intCounter = 0 To chars.Length - 1
+                sChar = chars(intCounter)
                 If sChar = StringTable.ReadString(10785) Then
                     Dim intSpace As Integer
-                    ' Next stop from the 1-based column intCount. With a width of 4: column 1
+                    ' Next stop from the 1-based column. With a width of 4: column 1
                     ' gives 4 spaces, column 3 gives 2, and column 4 gives 5, which becomes 1;
                     ' each time the next character lands on column 5.
-                    intSpace = intTabNo + 1 - (intCount Mod intTabNo)
-                    If intSpace = intTabNo + 1 Then
+                    intSpace = tabWidth + 1 - (column Mod tabWidth)
+                    If intSpace = tabWidth + 1 Then
                         intSpace = 1
                     End If
                     sbValue.Append(Space(intSpace))
                     ' Moves the column to the last space written. The shared increment below then
                     ' moves it past that space.
-                    intCount = intCount + intSpace - 1
+                    column = column + intSpace - 1
                 Else
                     sbValue.Append(sChar)
                 End If
                 ' The column counter restarts at 1 after either of these characters, so stops are
                 ' counted from the start of each line.
                 If sChar = StringTable.ReadString(3272) Or sChar = StringTable.ReadString(10511) Then
-                    intCount = 1
+                    column = 1
                 Else
-                    intCount = intCount + 1
+                    column = column + 1
                 End If
 
             Next
@@ -317,13 +317,13 @@ Partial Module FormatCommand
         Return sValue
     End Function
     Friend Sub LogError(ByVal ex As Exception, ByVal sUserMessage As String)
-        Dim UserError As New SendMailForm
+        Dim reportForm As New SendMailForm
         ' A Nothing user message is passed on as an empty string.
-        UserError.ShowErrorReport(ex, If(sUserMessage Is Nothing, "", sUserMessage))
+        reportForm.ShowErrorReport(ex, If(sUserMessage Is Nothing, "", sUserMessage))
     End Sub
     Friend Sub LogError(ByVal sErrormessage As String, ByVal sUserMessage As String)
-        Dim UserError As New SendMailForm
-        UserError.ShowErrorReport(New Exception(sErrormessage), If(sUserMessage Is Nothing, "", sUserMessage))
+        Dim reportForm As New SendMailForm
+        reportForm.ShowErrorReport(New Exception(sErrormessage), If(sUserMessage Is Nothing, "", sUserMessage))
     End Sub
     ''' <summary>
     ''' This uses the current culture, so case-insensitive matches can differ between user locales.
@@ -338,11 +338,11 @@ Partial Module FormatCommand
         '   Convert string to a array of byte
         arrBytesData = System.Text.Encoding.Default.GetBytes(sData)
 
-        Dim Simbolo As Byte
+        Dim dataByte As Byte
         '
         '   Prepare view hex of table
-        For Each Simbolo In arrBytesData
-            sText &= Simbolo.ToString(StringTable.ReadString(69048)).ToUpper + StringTable.ReadString(465)
+        For Each dataByte In arrBytesData
+            sText &= dataByte.ToString(StringTable.ReadString(69048)).ToUpper + StringTable.ReadString(465)
         Next
         Return sText.Trim
 
@@ -420,14 +420,14 @@ Partial Module FormatCommand
         Public Expanded As Boolean
 
         ''' <summary>
-        ''' blnUseFormatText sets Expanded and blnUseEnabled sets Enabled, so keep callers' argument
+        ''' expandedValue sets Expanded and enabledValue sets Enabled, so keep callers' argument
         ''' order in step.
         ''' </summary>
-        Friend Sub New(ByVal id As FormatCommand.ItemKind, ByVal sText As String, ByVal blnUseFormatText As Boolean, ByVal blnUseEnabled As Boolean)
+        Friend Sub New(ByVal id As FormatCommand.ItemKind, ByVal sText As String, ByVal expandedValue As Boolean, ByVal enabledValue As Boolean)
             Kind = id
             Caption = sText
-            Enabled = blnUseEnabled
-            Expanded = blnUseFormatText
+            Enabled = enabledValue
+            Expanded = expandedValue
         End Sub
     End Structure
 
