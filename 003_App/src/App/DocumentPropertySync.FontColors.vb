@@ -122,13 +122,13 @@ Namespace App
                                                         ' unchanged.
                                                         If strName.Equals(customFont.FontFor) Then
                                                             FormatCommand.Logger.WriteEntry(StringTable.ReadString(29123), StringTable.ReadString(34385), String.Format(StringTable.ReadString(34883), strName))
-                                                            Dim cls As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(strName)
-                                                            If Not cls Is Nothing Then
+                                                            Dim editorFont As clsFontItem = FormatCommand.Options.Fonts.EditorFontItems.Font(strName)
+                                                            If Not editorFont Is Nothing Then
                                                                 ' Every matched item gets the one family and size
                                                                 ' read from the page. Italic and Underline are
                                                                 ' forced False because only Bold is taken from the
                                                                 ' colorable item.
-                                                                With cls
+                                                                With editorFont
                                                                     .Name = prpFamily.Value
                                                                     .Size = prpSize.Value
                                                                     .Foreground = colorable.Foreground

@@ -17,21 +17,21 @@ Partial Friend Class DocumentPropertySync
         Try
 
 
-            Dim SetCodePath As String
+            Dim configFilePath As String
 
             FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(32880), "")
 
 
-            SetCodePath = FormatCommand.GetAssemblyDirectory() & StringTable.ReadString(32917)
+            configFilePath = FormatCommand.GetAssemblyDirectory() & StringTable.ReadString(32917)
 
-            If File.Exists(SetCodePath) = False Then
-                FormatCommand.Logger.AppendLog(StringTable.ReadString(32986) & SetCodePath & StringTable.ReadString(32999))
-                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(33030)), SetCodePath), "", MsgBoxStyle.Critical)
+            If File.Exists(configFilePath) = False Then
+                FormatCommand.Logger.AppendLog(StringTable.ReadString(32986) & configFilePath & StringTable.ReadString(32999))
+                FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(33030)), configFilePath), "", MsgBoxStyle.Critical)
                 Return False
             End If
 
 
-            FormatCommand.ConfigDocument.Load(SetCodePath)
+            FormatCommand.ConfigDocument.Load(configFilePath)
 
             ' Cleared only after the file exists and has loaded, so a missing or unparsable file
             ' leaves the previous entries in place. A reload replaces entries rather than
@@ -40,27 +40,27 @@ Partial Friend Class DocumentPropertySync
             Dim xmlNodeList As XmlNodeList
             xmlNodeList = FormatCommand.ConfigDocument.SelectNodes(StringTable.ReadString(33039))
 
-            For Each XSet As XmlElement In xmlNodeList
-                Dim strPWC As String
+            For Each styleElement As XmlElement In xmlNodeList
+                Dim styleValuesText As String
                 Dim StyleValues As String()
 
                 Dim Item As New StyleSettings
                 With Item
-                    .Name = XSet.GetAttribute(StringTable.ReadString(20386))
-                    strPWC = XSet.GetAttribute(StringTable.ReadString(33064))
+                    .Name = styleElement.GetAttribute(StringTable.ReadString(20386))
+                    styleValuesText = styleElement.GetAttribute(StringTable.ReadString(33064))
 
                     ' Strips these characters and tabs so padding in the attribute value never
                     ' reaches CInt.
-                    strPWC = Replace(strPWC, StringTable.ReadString(462), "")
-                    strPWC = Replace(strPWC, StringTable.ReadString(33077), "")
-                    strPWC = Replace(strPWC, CStr(ControlChars.Tab), "")
+                    styleValuesText = Replace(styleValuesText, StringTable.ReadString(462), "")
+                    styleValuesText = Replace(styleValuesText, StringTable.ReadString(33077), "")
+                    styleValuesText = Replace(styleValuesText, CStr(ControlChars.Tab), "")
                     ' Appending the separator before splitting adds one trailing element. The
                     ' check below counts that element, and only indexes 0 to 3 are read.
-                    StyleValues = Split(strPWC & StringTable.ReadString(29824), StringTable.ReadString(29824))
+                    StyleValues = Split(styleValuesText & StringTable.ReadString(29824), StringTable.ReadString(29824))
                     ' A malformed entry only shows a message and is skipped; the loop and the True
                     ' result go on.
                     If UBound(StyleValues) < 3 Then
-                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(33080)), SetCodePath, .Name), "", MsgBoxStyle.Critical)
+                        FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.ResolveText(StringTable.ReadString(33080)), configFilePath, .Name), "", MsgBoxStyle.Critical)
                     Else
                         ' A non-numeric field throws to the outer handler. Loading stops and False
                         ' is returned, but entries already added stay in Resources.
@@ -68,8 +68,8 @@ Partial Friend Class DocumentPropertySync
                         .Indent = CInt(StyleValues(1))
                         .Spacing = CInt(StyleValues(2))
                         .Padding = CInt(StyleValues(3))
-                        .Bold = XSet.GetAttribute(StringTable.ReadString(33089)) = StringTable.ReadString(33118)
-                        .Italic = XSet.GetAttribute(StringTable.ReadString(33121)) = StringTable.ReadString(33118)
+                        .Bold = styleElement.GetAttribute(StringTable.ReadString(33089)) = StringTable.ReadString(33118)
+                        .Italic = styleElement.GetAttribute(StringTable.ReadString(33121)) = StringTable.ReadString(33118)
                         ' A failed Add is ignored so one rejected entry does not stop the rest
                         ' from loading.
                         Try
@@ -87,40 +87,40 @@ Partial Friend Class DocumentPropertySync
     End Function
 
 
-    Friend Function IsPredefinedFont(ByVal Name_t As String) As Boolean
-        If Name_t = StringTable.ReadString(33150) Or Name_t = StringTable.ReadString(15875) Or Name_t = StringTable.ReadString(33155) Then
+    Friend Function IsPredefinedFont(ByVal fontName As String) As Boolean
+        If fontName = StringTable.ReadString(33150) Or fontName = StringTable.ReadString(15875) Or fontName = StringTable.ReadString(33155) Then
             Return True
         Else
             Return False
         End If
     End Function
 
-    Private Sub ApplyColorSetting(ByVal Item_t As FormatCommand.SortOrder)
+    Private Sub ApplyColorSetting(ByVal entry As FormatCommand.SortOrder)
         Dim ErrRoutine As String = ""
-        Dim RegKey, strColor As String
+        Dim section, strColor As String
         Dim arrColor As String()
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(33164), "")
-            RegKey = StringTable.ReadString(33187)
+            section = StringTable.ReadString(33187)
             ' Values outside 1 to 4 add no sub-key, so the base key is read.
-            Select Case CInt(Item_t)
+            Select Case CInt(entry)
                 Case 3
-                    RegKey &= StringTable.ReadString(33220)
+                    section &= StringTable.ReadString(33220)
                 Case 4
-                    RegKey &= StringTable.ReadString(33247)
+                    section &= StringTable.ReadString(33247)
                 Case 1
-                    RegKey &= StringTable.ReadString(33270)
+                    section &= StringTable.ReadString(33270)
                 Case 2
-                    RegKey &= StringTable.ReadString(33287)
+                    section &= StringTable.ReadString(33287)
             End Select
 
             ' Alignment is read from the element key before the sub-key is appended below; the pen
             ' settings come from that nested key.
-            FormatCommand.Options.Entries(Item_t).Alignment = CType(ReadAttributeValue(RegKey, StringTable.ReadString(27507), FormatCommand.PageAlignment.Top, 0, 4), FormatCommand.PageAlignment)
+            FormatCommand.Options.Entries(entry).Alignment = CType(ReadAttributeValue(section, StringTable.ReadString(27507), FormatCommand.PageAlignment.Top, 0, 4), FormatCommand.PageAlignment)
 
-            RegKey &= StringTable.ReadString(33310)
-            With FormatCommand.Options.Entries(Item_t)
-                strColor = CStr(ReadAttributeValue(RegKey, StringTable.ReadString(29784), StringTable.ReadString(30251), -1, -1))
+            section &= StringTable.ReadString(33310)
+            With FormatCommand.Options.Entries(entry)
+                strColor = CStr(ReadAttributeValue(section, StringTable.ReadString(29784), StringTable.ReadString(30251), -1, -1))
                 ' Three parts are read as R, G, B. Four or more use parts 1 to 3 and ignore part
                 ' 0. Two parts fail on index 3. A part above 255 fails in CByte. Both failures are
                 ' logged and leave the pen colour unchanged.
@@ -137,7 +137,7 @@ Partial Friend Class DocumentPropertySync
                     .Pen.Color = Color.FromName(strColor)
                 End If
 
-                .Pen.Width = CShort(ReadAttributeValue(RegKey, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
+                .Pen.Width = CShort(ReadAttributeValue(section, StringTable.ReadString(30232), StringTable.ReadString(19892), -1, -1))
             End With
         Catch ex As Exception
             FormatCommand.LogError(ex, ErrRoutine)

@@ -6,7 +6,7 @@ Partial Friend Class DocumentPropertySync
     ''' sOutFile. sOutFile is ByVal, so the empty-path fallback never changes the caller's variable.
     ''' </summary>
     Friend Sub SaveSettingsFile(ByVal sInFile As String, ByVal sOutFile As String)
-        Dim mthProcName As String = ""
+        Dim errorContext As String = ""
         Dim sCleanText As String = ""
         Dim sSection As String, sColor As String
         Dim clrColor As System.Drawing.Color
@@ -17,7 +17,7 @@ Partial Friend Class DocumentPropertySync
 
             ' The input path is the context in the error log. A failure before this line, such as
             ' in the entry log call, is logged with an empty context.
-            mthProcName = sInFile
+            errorContext = sInFile
             ' Nothing is written or saved unless IsDirty is set, so an unchanged state leaves the
             ' file on disk as it was.
             If IsDirty Then
@@ -270,7 +270,7 @@ Partial Friend Class DocumentPropertySync
             ' Every exception is logged and swallowed, including those from the attribute changes
             ' and Save. The caller gets no signal, and a failed Save can leave the file's flags
             ' cleared without its content rewritten.
-            FormatCommand.LogError(ex, mthProcName)
+            FormatCommand.LogError(ex, errorContext)
         End Try
     End Sub
 

@@ -245,11 +245,11 @@ Partial Friend Class DocumentPropertySync
     End Function
 
     ''' <summary>
-    ''' Looks up the parent of strConfigEntry and returns it through _XmlElement, which is Nothing
+    ''' Looks up the parent of strConfigEntry and returns it through parentElement, which is Nothing
     ''' if no node matches. Also returns a new element named after the last path segment. That
     ''' element is created but not attached to the document.
     ''' </summary>
-    Private Function GetOrCreateElement(strConfigEntry As String, ByRef _XmlElement As XmlElement) As XmlElement
+    Private Function GetOrCreateElement(strConfigEntry As String, ByRef parentElement As XmlElement) As XmlElement
 
         Dim strXpath As String
 
@@ -262,7 +262,7 @@ Partial Friend Class DocumentPropertySync
         Else
             strXpath = strConfigEntry
         End If
-        _XmlElement = FormatCommand.PageDocument.SelectSingleNode(strXpath)
+        parentElement = FormatCommand.PageDocument.SelectSingleNode(strXpath)
 
         If strConfigEntry.Contains(StringTable.ReadString(23060)) Then
             Dim strParts() As String = strConfigEntry.Split("/"c)
