@@ -103,14 +103,14 @@ Partial Friend Class DocumentPropertySync
             FormatCommand.Logger.BeginAction(StringTable.ReadString(29123), StringTable.ReadString(33164), "")
             section = StringTable.ReadString(33187)
             ' Values outside 1 to 4 add no sub-key, so the base key is read.
-            Select Case CInt(entry)
-                Case 3
+            Select Case entry
+                Case FormatCommand.SortOrder.Editor
                     section &= StringTable.ReadString(33220)
-                Case 4
+                Case FormatCommand.SortOrder.Text_Editor
                     section &= StringTable.ReadString(33247)
-                Case 1
+                Case FormatCommand.SortOrder.Basic_Text_Editor
                     section &= StringTable.ReadString(33270)
-                Case 2
+                Case FormatCommand.SortOrder.C_C_Plus_Plus_Text_Editor
                     section &= StringTable.ReadString(33287)
             End Select
 

@@ -402,7 +402,7 @@ Partial Friend Class DocumentPropertySync
             With FormatCommand.Options
                 strSection = StringTable.ReadString(32469)
                 .Preview.WindowBounds = CStr(ReadAttributeValue(strSection, StringTable.ReadString(32500), StringTable.ReadString(32535), -1, -1))
-                .Preview.ZoomMode = CType(ReadAttributeValue(strSection, StringTable.ReadString(32558), CType(3, ZoomModeEnum), 0, 4), ZoomModeEnum)
+                .Preview.ZoomMode = CType(ReadAttributeValue(strSection, StringTable.ReadString(32558), ZoomModeEnum.WholePage, 0, 4), ZoomModeEnum)
                 ' CDbl turns the returned value into the preview scale, with 1 as the default.
                 .Preview.Scale = CDbl(ReadAttributeValue(strSection, StringTable.ReadString(32575), 1D, 0, 1))
                 ' The enum cast does not validate the stored value.

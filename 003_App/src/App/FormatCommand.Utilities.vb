@@ -68,10 +68,10 @@ Partial Module FormatCommand
         strExtension = System.IO.Path.GetExtension(GetProjectItemFileName(item)).ToUpper
         inspectItem = True
 
-        ' Only these languages (CSS, HTML, JavaScript, J#, text, SQL: LanguageKind) lead to the item
-        ' being inspected, its colours captured from the editor. Any other language skips it.
+        ' Only these languages lead to the item being inspected, its colours captured from the
+        ' editor. Any other language skips it.
         Select Case GetItemLanguage(item)
-            Case 3, 5, 6, 7, 8, 9
+            Case LanguageKind.CSS, LanguageKind.HTML, LanguageKind.JAVASCRIPT, LanguageKind.JSHARP, LanguageKind.TEXT, LanguageKind.SQL
 
                 If Not item Is Nothing Then
                     Select Case GetItemKind(item)
