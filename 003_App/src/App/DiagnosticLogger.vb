@@ -52,7 +52,7 @@ Friend Class DiagnosticLogger
             ' every line, so no handle stays open between calls.
             fs = New FileStream(FormatCommand.TraceFilePath, FileMode.Append, FileAccess.Write)
             sw = New StreamWriter(fs)
-            Dim nPos As Long = sw.BaseStream.Seek(0, SeekOrigin.End)       'встаем в конец потока
+            sw.BaseStream.Seek(0, SeekOrigin.End)       'встаем в конец потока
             sw.WriteLine(NLine)
             sw.Flush()
             sw.Close()
@@ -167,10 +167,9 @@ Friend Class DiagnosticLogger
                 sw.Flush()
 
             Catch ex As Exception
-                Dim I As Microsoft.VisualBasic.MsgBoxResult
                 ' With logging enabled, a failed write shows a message box with the exception
                 ' text, which interrupts the user.
-                I = MsgBox(StringTable.ReadString(38235) & ex.Message, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.MsgBoxSetForeground)
+                MsgBox(StringTable.ReadString(38235) & ex.Message, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.MsgBoxSetForeground)
             Finally
                 If sw IsNot Nothing Then
                     sw.Close()

@@ -71,10 +71,8 @@ Partial Friend Class DocumentPropertySync
         End Get
         Set(ByVal value As Integer)
             LeftMargin = value
-            Dim tmp As String
-            tmp = "PrtInfoPrintMode"
             ' The page and item are looked up by name, so a misspelt name only fails when run.
-            FormatCommand.Dte.Properties("OptionEditor", tmp).Item("Value").Value = value
+            FormatCommand.Dte.Properties("OptionEditor", "PrtInfoPrintMode").Item("Value").Value = value
         End Set
     End Property
 

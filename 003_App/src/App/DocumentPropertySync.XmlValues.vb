@@ -12,7 +12,6 @@ Partial Friend Class DocumentPropertySync
     Private Sub UpdateEntryValue(ByVal whichEntry As FormatCommand.SortOrder)
 
         Dim c_ThisProc As String = ""
-        Dim curEntry As FormatCommand.ElementFormat
         Dim strXPath As String
         Dim strColor As String
 
@@ -31,7 +30,6 @@ Partial Friend Class DocumentPropertySync
                 Case FormatCommand.SortOrder.C_C_Plus_Plus_Text_Editor
                     strXPath &= StringTable.ReadString(33287)
             End Select
-            curEntry = FormatCommand.Options.Entries(whichEntry)
             WriteAttribute(strXPath, StringTable.ReadString(27507), FormatCommand.Options.Entries(whichEntry).Alignment)
             ' Alignment is written before the path is extended, so it lands on the entry element.
             ' Colour and width go on the child path.

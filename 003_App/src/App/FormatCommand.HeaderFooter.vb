@@ -91,7 +91,6 @@ Partial Module FormatCommand
     Friend Function ExpandTokens(text As String, style As String) As String
         Dim result As String = ""
         Dim context As String = ""
-        Dim lastError As Exception
         Try
             Logger.BeginAction(StringTable.ReadString(27787), StringTable.ReadString(66670), "")
 
@@ -100,9 +99,6 @@ Partial Module FormatCommand
             Dim folder As DirectoryInfo
 
             Dim projectPath, itemPath As String
-
-            Dim solutionNameMode, projectDirMode, projectNameMode As BorderStyle2
-            Dim itemDirMode, itemNameMode, itemPathMode, reportPathMode As BorderStyle2
 
             Dim stamp As DateTime
 
@@ -127,8 +123,7 @@ Partial Module FormatCommand
     ' This and the item tokens below get a value only when OutputMode is Solution_A_Parte (Body: printing bodies); in any
     ' other mode the token is removed and leaves nothing behind.
     If text.Contains(token) = True Then
-        solutionNameMode = OutputMode
-        If solutionNameMode = BorderStyle2.Solution_A_Parte Then
+        If OutputMode = BorderStyle2.Solution_A_Parte Then
             If Not CurrentProject Is Nothing Then
                 ' Directory.Exists resolves a relative name against the current working directory;
                 ' only when that succeeds is the last folder segment used instead of the raw
@@ -149,8 +144,7 @@ Partial Module FormatCommand
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{PROJECT_DIR}@")
     If text.Contains(token) = True Then
-        projectDirMode = OutputMode
-        If projectDirMode = BorderStyle2.Solution_A_Parte Then
+        If OutputMode = BorderStyle2.Solution_A_Parte Then
             If Not CurrentProject Is Nothing Then
                 text = text.Replace(token, CurrentProject.FullName) 'Formattazione path per l'incolonnamento sul pannello statico
             Else
@@ -163,8 +157,7 @@ Partial Module FormatCommand
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{PROJECT_NAME}@")
     If text.Contains(token) = True Then
-        projectNameMode = OutputMode
-        If projectNameMode = BorderStyle2.Solution_A_Parte Then
+        If OutputMode = BorderStyle2.Solution_A_Parte Then
             If Not CurrentProject Is Nothing Then
                 text = text.Replace(token, IO.Path.GetFileName(CurrentProject.FullName)) 'Formattazione path per l'incolonnamento sul pannello statico
             Else
@@ -177,8 +170,7 @@ Partial Module FormatCommand
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{ARTICOLO_DIR}@")
     If text.Contains(token) = True Then
-        itemDirMode = OutputMode
-        If itemDirMode = BorderStyle2.Solution_A_Parte Then
+        If OutputMode = BorderStyle2.Solution_A_Parte Then
             If Not ActiveProjectItem Is Nothing Then
                 text = text.Replace(token, ActiveProjectItem.Name)
             Else
@@ -191,8 +183,7 @@ Partial Module FormatCommand
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{ARTICOLO_NAME}@")
     If text.Contains(token) = True Then
-        itemNameMode = OutputMode
-        If itemNameMode = BorderStyle2.Solution_A_Parte Then
+        If OutputMode = BorderStyle2.Solution_A_Parte Then
             If Not ActiveProjectItem Is Nothing Then
                 text = text.Replace(token, GetProjectItemFileName(ActiveProjectItem)) 'Formattazione path per l'incolonnamento sul pannello statico
             Else
@@ -205,8 +196,7 @@ Partial Module FormatCommand
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{ARTICOLO_FULL_PATH}@")
     If text.Contains(token) = True Then
-        itemPathMode = OutputMode
-        If itemPathMode = BorderStyle2.Solution_A_Parte Then
+        If OutputMode = BorderStyle2.Solution_A_Parte Then
             If Not ActiveProjectItem Is Nothing Then
                 ' GetFileName keeps only the last path segment, so the output holds the bare file
                 ' name.
@@ -221,8 +211,7 @@ Partial Module FormatCommand
 
     token = Messages.GetTextByEnum(SymbolKind.Token, "@{REPORT_FULL_PATH}@")
     If text.Contains(token) = True Then
-        reportPathMode = OutputMode
-        If reportPathMode = BorderStyle2.Solution_A_Parte Then
+        If OutputMode = BorderStyle2.Solution_A_Parte Then
             If Not ActiveProjectItem Is Nothing Then
                 itemPath = IO.Path.GetFullPath(GetProjectItemFileName(ActiveProjectItem))
                 ' The token is filled with the item file's last write time, not with its path.
@@ -286,7 +275,6 @@ Partial Module FormatCommand
     Catch ex As Exception
         ' On an exception the text is returned with only the tokens handled so far replaced; the
         ' rest stay as literal tokens.
-        lastError = ex
         Call LogError(ex, context)
     End Try
     Return text

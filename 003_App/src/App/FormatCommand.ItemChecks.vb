@@ -235,8 +235,7 @@ Partial Module FormatCommand
                     matchGroup = aMatch.Groups.Item(aMatch.Groups.Count - 1)
                     s = matchGroup.Value
 
-                    Dim t As String = s.ToLower
-                    Select Case t
+                    Select Case s.ToLower
                         Case StringTable.ReadString(261), StringTable.ReadString(268)
                             elementKind = vsCMElement.vsCMElementFunction
                         Case StringTable.ReadString(873)

@@ -137,7 +137,7 @@ Namespace App
                 End If
 
                 ' Command Enable/Disable (SC_CLOSE)
-                Dim result As Boolean : result = EnableMenuItem(hMenu, ScClose, enableType)
+                EnableMenuItem(hMenu, ScClose, enableType)
 
             Catch ex As Exception
                 ' Failures are shown to the user and not rethrown, so callers never see an
@@ -306,11 +306,9 @@ Namespace App
             Dim vReturn As String
             Try
 
-                Dim myProp As EnvDTE.Property
                 ' Projects without an AssemblyName property leave assemblyName empty instead of
                 ' failing.
-                myProp = proj.Properties.Item("AssemblyName")
-                assemblyName = myProp.Value.ToString
+                assemblyName = proj.Properties.Item("AssemblyName").Value.ToString
             Catch ex As System.Exception
                 assemblyName = ""
             End Try
@@ -382,8 +380,7 @@ Namespace App
                         Dim selected As Object = uiItem.Object
 
                         If TypeOf selected Is EnvDTE.Project Then
-                            Dim aProject As EnvDTE.Project = CType(selected, EnvDTE.Project)
-                            selectedProject = aProject
+                            selectedProject = CType(selected, EnvDTE.Project)
                         ElseIf TypeOf selected Is EnvDTE.ProjectItem Then
                             selectedProjectItem = CType(selected, EnvDTE.ProjectItem)
                             Try

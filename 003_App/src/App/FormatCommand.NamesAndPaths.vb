@@ -278,14 +278,10 @@ Partial Module FormatCommand
     REM THIS FUNNY BUSINESS AROUND FILENAME IS BECAUSE I WANTED TO ADD PROJECT OFFSET AND ID TO TAG FOR USE IN NOTIFICATION HANDLER
 
     Friend Function BuildItemUniqueName(ByVal projectItem As EnvDTE.ProjectItem) As String
-        Dim uniqueName As String = ""
-
         Dim containingProject As EnvDTE.Project = GetContainingProject(projectItem)
         ' There is no Try here, so GetContainingProject must return a project. This name is the
         ' BuildItemKey text with the same suffix that GetProjectKey and GetSolutionKey append.
-        uniqueName = containingProject.UniqueName & StringTable.ReadString(1236) & GetProjectItemFileName(projectItem) & StringTable.ReadString(67611)
-
-        Return uniqueName
+        Return containingProject.UniqueName & StringTable.ReadString(1236) & GetProjectItemFileName(projectItem) & StringTable.ReadString(67611)
 
 
     End Function
@@ -312,9 +308,7 @@ Partial Module FormatCommand
         ' upper-cased first.
         If Extensions.ContainsExtension(extension) Then
             REM GET FILE TYPE ENUM FROM DICTIONARY
-            Dim languageInfo As NameStylePair = Extensions.Item(extension)
-
-            Return languageInfo.Style
+            Return Extensions.Item(extension).Style
         Else
             Return LanguageKind.BASIC
         End If
@@ -342,11 +336,10 @@ Partial Module FormatCommand
             Dim afterMarker As String = GetTextAfter(workText, StringTable.ReadString(67698))
             Dim versionText As String = GetTextAfter(afterMarker, StringTable.ReadString(21679)).Trim.Replace(StringTable.ReadString(67715), "").ToUpper
 
-            Dim matchValue As Boolean = True
             ' Select Case True runs the first Case whose StartsWithIgnoreCase call returns True,
             ' so the order of these tests decides the kind when one prefix starts with another.
             ' Two different prefixes both give Opening.
-            Select Case matchValue
+            Select Case True
                 Case StartsWithIgnoreCase(versionText, StringTable.ReadString(67718))
                     result = Defaults.MarkupKind.Opening
                 Case StartsWithIgnoreCase(versionText, StringTable.ReadString(19733))
@@ -500,41 +493,29 @@ Partial Module FormatCommand
 
     REM ============================================================================================================================================================
     Friend Function GetConfigFilePath() As String
-        Dim filePath As String
         Dim executingAssembly As Assembly = Assembly.GetExecutingAssembly()
         ' The config file is looked for in the folder of the executing add-in assembly, not the
         ' current directory.
-        filePath = Path.Combine(Path.GetDirectoryName(executingAssembly.Location), String.Format(StringTable.ReadString(67876), StringTable.ReadString(67909)))
-        Return filePath
+        Return Path.Combine(Path.GetDirectoryName(executingAssembly.Location), String.Format(StringTable.ReadString(67876), StringTable.ReadString(67909)))
     End Function
 
     REM =============================================================================================================================================================================
     REM ADDED TO TEST WHETHER SHIPPABLE DLL IS A WORKING SATELLITE ASSEMBLY
     Friend Function GetDefaultFilePath() As String
-        Dim filePath As String
         Dim executingAssembly As Assembly = Assembly.GetExecutingAssembly()
         ' This path is resolved beside the executing assembly, like the config file.
-        filePath = Path.Combine(Path.GetDirectoryName(executingAssembly.Location), StringTable.ReadString(67952))
-        Return filePath
+        Return Path.Combine(Path.GetDirectoryName(executingAssembly.Location), StringTable.ReadString(67952))
     End Function
 
     Friend Function GetSolutionFullName(ByVal solution As EnvDTE.Solution) As String
-        Dim fullName As String = ""
         ' solution must not be Nothing. There is no guard here.
-        fullName = solution.FullName
-
-        Return fullName
+        Return solution.FullName
 
     End Function
 
     Friend Function GetSolutionKey(ByVal solution As EnvDTE.Solution) As String
-        Dim key As String = ""
-
         ' solution must not be Nothing. The key is the full name plus the shared key suffix.
-        key = solution.FullName & StringTable.ReadString(67611)
-
-
-        Return key
+        Return solution.FullName & StringTable.ReadString(67611)
 
     End Function
 
@@ -589,15 +570,12 @@ Partial Module FormatCommand
 
             Logger.BeginAction(StringTable.ReadString(27787), StringTable.ReadString(68009), "") 'TRACE
 
-            Dim changeLine As String = ""
-
             If Not node Is Nothing Then
 
                 ' The tag must be non-Nothing and convertible by CInt, which rounds fractional
                 ' text to the nearest even number, so "2.5" gives 2. On any failure, or when node
                 ' is Nothing, id keeps its incoming value.
-                changeLine = node.Tag.ToString
-                id = CInt(changeLine)
+                id = CInt(node.Tag.ToString)
 
             End If
 

@@ -93,7 +93,6 @@ Partial Module FormatCommand
                     If inspectItem Then
 
                         Dim window As EnvDTE.Window
-                        Dim document As EnvDTE.Document
                         Dim blnWasOpened As Boolean
 
                         ' Opening the window first makes item.Document available to the check
@@ -102,9 +101,7 @@ Partial Module FormatCommand
                             OpenDocumentWindow(item, blnWasOpened)
                         End If
                         If Not item.Document Is Nothing Then
-                            document = item.Document
-                            window = Nothing
-                            window = document.ActiveWindow
+                            window = item.Document.ActiveWindow
                             If Not window Is Nothing Then
                                 ' When the parser's document title equals this item's file name,
                                 ' the conversion call is skipped.
@@ -220,11 +217,8 @@ Partial Module FormatCommand
     End Sub
 
     Friend Function ExpandEnvironmentPath(ByVal sEnvVariable As String) As String
-        Dim sValue As String
         ' Variables that are not defined are left in the text unchanged.
-        sValue = Environment.ExpandEnvironmentVariables(sEnvVariable)
-
-        Return sValue
+        Return Environment.ExpandEnvironmentVariables(sEnvVariable)
 
     End Function
     Friend Function WrapText(ByVal sValue As String, Optional ByVal Tab As Integer = 0, Optional ByVal markupKind As Defaults.MarkupKind = Defaults.MarkupKind.Text2) As String

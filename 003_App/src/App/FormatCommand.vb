@@ -390,7 +390,7 @@ Partial Module FormatCommand
             If Not IO.Directory.Exists(targetFolder) Then
                 ' Because the routine fails (exists) when it needs to create the folder
                 ' I need this step
-                Dim tmpDir As IO.DirectoryInfo = IO.Directory.CreateDirectory(targetFolder)
+                IO.Directory.CreateDirectory(targetFolder)
             End If
 
             ' Copy the file
@@ -398,20 +398,20 @@ Partial Module FormatCommand
 
             If sourceInfo.Exists Then
                 ' True replaces an existing targetFile.
-                Dim copied As IO.FileInfo = sourceInfo.CopyTo(targetFile, True)
+                sourceInfo.CopyTo(targetFile, True)
 
                 CopyFile = targetFile
             Else
                 ' Something bad happened
                 Dim errorText As String = String.Format(Messages.GetTextByEnum(FormatCommand.SymbolKind.FileMessages, StringTable.ReadString(38910)), sourceFile, targetFolder)
-                Dim _Error As MsgBoxResult = ShowMessage(errorText, "", MsgBoxStyle.Critical)
+                ShowMessage(errorText, "", MsgBoxStyle.Critical)
                 CopyFile = String.Empty
             End If
 
         Catch ex As Exception
             ' Format arguments are {0} the source, {1} the target and {2} the full exception text.
             Dim errorText As String = String.Format(Messages.GetTextByEnum(FormatCommand.SymbolKind.FileMessages, StringTable.ReadString(40129)), sourceFile, targetFile, ex.ToString)
-            Dim _Error As MsgBoxResult = ShowMessage(errorText, "", MsgBoxStyle.Critical)
+            ShowMessage(errorText, "", MsgBoxStyle.Critical)
             CopyFile = String.Empty
         End Try
     End Function

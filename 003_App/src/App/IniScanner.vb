@@ -330,10 +330,7 @@ Friend Class IniScanner
     End Function
 
     Private Sub addToList(ByVal state As TokenKind, ByVal value As String)
-        Dim info As Token
-
-        info = New Token(state, value)
-        m_tokens.Add(info)
+        m_tokens.Add(New Token(state, value))
     End Sub
 
     ''' <summary>

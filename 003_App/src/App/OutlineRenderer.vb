@@ -178,7 +178,7 @@ Friend Class OutlineRenderer
     Friend Sub WriteHeaderLine(pRenderFooter As Boolean)
 
         If Not (FormatCommand.IsPreviewing) Then
-            Dim ros As RenderObject = RenderText(StringTable.ReadString(465), GetStyle3(BelveNex.PrintPreview.enFonts.regular))
+            RenderText(StringTable.ReadString(465), GetStyle3(BelveNex.PrintPreview.enFonts.regular))
             If pRenderFooter Then S1RenderSourceCode.NewLine()
             S1RenderSourceCode.ContinuationLine = False
         End If
@@ -198,8 +198,7 @@ Friend Class OutlineRenderer
                 ' failure returns an empty Tab node, so the log line below always has a node.
                 FetchNextItem = New FormatCommand.PrintNode(FormatCommand.ItemKind.Directive, "", False, False)
             Else
-                Dim objHTMLSourceCodeItem As Object = plstLines.Item(pLineIndex)
-                FetchNextItem = CType(objHTMLSourceCodeItem, FormatCommand.PrintNode)
+                FetchNextItem = CType(plstLines.Item(pLineIndex), FormatCommand.PrintNode)
             End If
 
         Catch ex As Exception
@@ -238,8 +237,6 @@ Friend Class OutlineRenderer
 
         Try
 
-            Dim NewStyle As C1.C1Preview.Style
-
             FormatCommand.Logger.BeginAction(StringTable.ReadString(72308), StringTable.ReadString(72453), "")
 
             ' This guard makes repeated calls for the same line do nothing.
@@ -250,8 +247,7 @@ Friend Class OutlineRenderer
 
                 If FormatCommand.Options.LineNumbering.isLineNumberRendered Then
 
-                    NewStyle = GetStyle3(BelveNex.PrintPreview.enFonts.line_number)
-                    S1RenderSourceCode.LineNumberStyle = NewStyle
+                    S1RenderSourceCode.LineNumberStyle = GetStyle3(BelveNex.PrintPreview.enFonts.line_number)
                     S1RenderSourceCode.CurrentLineNumber = FormatCommand.CurrentPage
 
                 Else
