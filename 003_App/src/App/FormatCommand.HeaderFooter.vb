@@ -293,7 +293,7 @@ End Function
         Dim bitmapWidth As Integer
         Dim bitmapHeight As Integer
 
-        targetArgb = CInt(targetColor.ToArgb)
+        targetArgb = targetColor.ToArgb
         bitmapWidth = sourceBitmap.Width
         bitmapHeight = sourceBitmap.Height
         ' The mask is 24 bits per pixel, so it carries no alpha channel.
@@ -302,7 +302,7 @@ End Function
         For j As Integer = 0 To bitmapWidth - 1
             For n As Integer = 0 To bitmapHeight - 1
 
-                pixelColor = CType(sourceBitmap.GetPixel(j, n), Color)
+                pixelColor = sourceBitmap.GetPixel(j, n)
 
                 ' ToArgb includes alpha, so a pixel with the same RGB but a different alpha counts
                 ' as no match.
