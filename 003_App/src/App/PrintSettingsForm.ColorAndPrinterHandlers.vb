@@ -247,7 +247,7 @@ Partial Friend Class PrintSettingsForm
     End Function
     Private Sub LoadPrintSettings()
         Dim errorText As String = ""
-        Dim prints As Collection
+        Dim printerNames As Collection
         Dim s1Doc As New S1MultiDocument
 
         Try
@@ -256,10 +256,10 @@ Partial Friend Class PrintSettingsForm
             ' The printer list is filled only once, while the combo box is still empty. Later
             ' calls leave it unchanged.
             If PaperSizeComboBox2.Items.Count = 0 Then
-                prints = InstalledPrinters
+                printerNames = InstalledPrinters
                 ' A VB Collection is indexed from 1, so the loop runs from 1 to Count.
-                For i As Integer = 1 To prints.Count
-                    PaperSizeComboBox2.Items.Add(prints(i))
+                For i As Integer = 1 To printerNames.Count
+                    PaperSizeComboBox2.Items.Add(printerNames(i))
                 Next
             End If
 

@@ -53,9 +53,9 @@ Partial Friend Class PrintSettingsForm
                             For b As Integer = 1 To _controlGroups.Count
                                 ' The member name comes from the string table, so a wrong entry
                                 ' fails at run time rather than at compile time.
-                                Dim FntItm As clsFontItem = CType(CallByName(FormatCommand.Options.Fonts.CustomFontItems, StringTable.ReadString(37068), CallType.Get, _controlGroups(b)), clsFontItem)
-                                If FntItm.isCodeFont = True Then
-                                    FntItm.Size = CInt(FontSizeBox.Text)
+                                Dim groupFont As clsFontItem = CType(CallByName(FormatCommand.Options.Fonts.CustomFontItems, StringTable.ReadString(37068), CallType.Get, _controlGroups(b)), clsFontItem)
+                                If groupFont.isCodeFont = True Then
+                                    groupFont.Size = CInt(FontSizeBox.Text)
                                 End If
                             Next
                         End If
@@ -80,37 +80,37 @@ Partial Friend Class PrintSettingsForm
 
         ' Index is -1 when there is no item to draw, such as when the list is empty.
         If e.Index <> -1 Then
-            Dim R As Rectangle = e.Bounds
-            Dim mainRect As Rectangle = R
-            Dim mySize As Single = ColorTargetBox.Items.Item(e.Index)
+            Dim bounds As Rectangle = e.Bounds
+            Dim itemRect As Rectangle = bounds
+            Dim lineWidth As Single = ColorTargetBox.Items.Item(e.Index)
 
-            Dim myPen As Pen
-            myPen = New Pen(System.Drawing.Color.Gray)
+            Dim selectionPen As Pen
+            selectionPen = New Pen(System.Drawing.Color.Gray)
 
-            Dim Pn As New Pen(HeaderColorPicker.Color, mySize)
-            Dim x1 As Single = R.X + 5
-            Dim x2 As Single = R.X + R.Width - 5
-            Dim y1 As Single = R.Y + R.Height / 2
+            Dim linePen As New Pen(HeaderColorPicker.Color, lineWidth)
+            Dim x1 As Single = bounds.X + 5
+            Dim x2 As Single = bounds.X + bounds.Width - 5
+            Dim y1 As Single = bounds.Y + bounds.Height / 2
             Dim y2 As Single = y1
 
-            mainRect.Inflate(-2, -2)
+            itemRect.Inflate(-2, -2)
 
             If CBool(e.State And DrawItemState.Selected) Then
                 ' Draw the rectangle every time the focus changes
-                e.Graphics.DrawRectangle(myPen, mainRect)
+                e.Graphics.DrawRectangle(selectionPen, itemRect)
             Else
                 ' Removes the rectangle every time the focus changes (the color should be the orignal BackColor of your combobox) 
-                e.Graphics.DrawRectangle(New Pen(Color.White), mainRect)
+                e.Graphics.DrawRectangle(New Pen(Color.White), itemRect)
             End If
 
             ' Example: bounds of 100x20 at 0,0 give an outline at 2,2 of size 96x16, and a line
             ' from x=6 to x=94 at y=10.
-            mainRect.Inflate(-4, -4)
-            x1 = mainRect.X
-            x2 = mainRect.X + mainRect.Width
-            y1 = mainRect.Y + mainRect.Height / 2
+            itemRect.Inflate(-4, -4)
+            x1 = itemRect.X
+            x2 = itemRect.X + itemRect.Width
+            y1 = itemRect.Y + itemRect.Height / 2
             y2 = y1
-            e.Graphics.DrawLine(Pn, x1, y1, x2, y2)
+            e.Graphics.DrawLine(linePen, x1, y1, x2, y2)
 
             e.DrawFocusRectangle()
         End If

@@ -53,38 +53,38 @@ Partial Friend Class PrintSettingsForm
     Private Sub SaveTitleTextValues(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If FormatCommand.SuppressOptionEvents = True Then Exit Sub
-        Dim footerslist As DocumentPropertySync = FormatCommand.Options
+        Dim options As DocumentPropertySync = FormatCommand.Options
         ' The title combos map to fixed positions: ScaleComboBox to Middle, PaperSizeComboBox to
         ' OddPages and DpiComboBox to EvenPages.
         If sender Is ScaleComboBox Then
-            Dim x As VScodePrint.clsListItem = ScaleComboBox.SelectedItem
-            If x Is Nothing Then
+            Dim listItem As VScodePrint.clsListItem = ScaleComboBox.SelectedItem
+            If listItem Is Nothing Then
                 ' No selected item means the user typed text that is not in the list. The typed
                 ' text is read from the combo and stored under a fixed id from the string table,
                 ' not a list item id.
-                footerslist.HeaderFooter.Header.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.HeaderFooter.Header.Left.Caption = StringTable.ReadString(49025)
+                options.HeaderFooter.Header.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                options.HeaderFooter.Header.Left.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.HeaderFooter.Header.Left.Value = x.Text
-                footerslist.HeaderFooter.Header.Left.Caption = x.ID
+                options.HeaderFooter.Header.Left.Value = listItem.Text
+                options.HeaderFooter.Header.Left.Caption = listItem.ID
             End If
         ElseIf sender Is PaperSizeComboBox Then
-            Dim x As VScodePrint.clsListItem = PaperSizeComboBox.SelectedItem
-            If x Is Nothing Then
-                footerslist.HeaderFooter.Header.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.HeaderFooter.Header.Center.Caption = StringTable.ReadString(49025)
+            Dim listItem As VScodePrint.clsListItem = PaperSizeComboBox.SelectedItem
+            If listItem Is Nothing Then
+                options.HeaderFooter.Header.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                options.HeaderFooter.Header.Center.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.HeaderFooter.Header.Center.Value = x.Text
-                footerslist.HeaderFooter.Header.Center.Caption = x.ID
+                options.HeaderFooter.Header.Center.Value = listItem.Text
+                options.HeaderFooter.Header.Center.Caption = listItem.ID
             End If
         ElseIf sender Is DpiComboBox Then
-            Dim x As VScodePrint.clsListItem = DpiComboBox.SelectedItem
-            If x Is Nothing Then
-                footerslist.HeaderFooter.Header.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.HeaderFooter.Header.Right.Caption = StringTable.ReadString(49025)
+            Dim listItem As VScodePrint.clsListItem = DpiComboBox.SelectedItem
+            If listItem Is Nothing Then
+                options.HeaderFooter.Header.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                options.HeaderFooter.Header.Right.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.HeaderFooter.Header.Right.Value = x.Text
-                footerslist.HeaderFooter.Header.Right.Caption = x.ID
+                options.HeaderFooter.Header.Right.Value = listItem.Text
+                options.HeaderFooter.Header.Right.Caption = listItem.ID
             End If
         End If
     End Sub
@@ -123,35 +123,35 @@ Partial Friend Class PrintSettingsForm
 
         If FormatCommand.SuppressOptionEvents = True Then Exit Sub
 
-        Dim footerslist As DocumentPropertySync = FormatCommand.Options
+        Dim options As DocumentPropertySync = FormatCommand.Options
         ' The footer combos map to CollationComboBox for Middle, CenterComboBox for OddPages and
         ' DuplexComboBox for EvenPages.
         If sender Is CollationComboBox Then
-            Dim x As VScodePrint.clsListItem = CollationComboBox.SelectedItem
-            If x Is Nothing Then
-                footerslist.HeaderFooter.Footer.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.HeaderFooter.Footer.Left.Caption = StringTable.ReadString(49025)
+            Dim listItem As VScodePrint.clsListItem = CollationComboBox.SelectedItem
+            If listItem Is Nothing Then
+                options.HeaderFooter.Footer.Left.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                options.HeaderFooter.Footer.Left.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.HeaderFooter.Footer.Left.Value = x.Text
-                footerslist.HeaderFooter.Footer.Left.Caption = x.ID
+                options.HeaderFooter.Footer.Left.Value = listItem.Text
+                options.HeaderFooter.Footer.Left.Caption = listItem.ID
             End If
         ElseIf sender Is CenterComboBox Then
-            Dim x As VScodePrint.clsListItem = CenterComboBox.SelectedItem
-            If x Is Nothing Then
-                footerslist.HeaderFooter.Footer.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.HeaderFooter.Footer.Center.Caption = StringTable.ReadString(49025)
+            Dim listItem As VScodePrint.clsListItem = CenterComboBox.SelectedItem
+            If listItem Is Nothing Then
+                options.HeaderFooter.Footer.Center.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                options.HeaderFooter.Footer.Center.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.HeaderFooter.Footer.Center.Value = x.Text
-                footerslist.HeaderFooter.Footer.Center.Caption = x.ID
+                options.HeaderFooter.Footer.Center.Value = listItem.Text
+                options.HeaderFooter.Footer.Center.Caption = listItem.ID
             End If
         ElseIf sender Is DuplexComboBox Then
-            Dim x As VScodePrint.clsListItem = DuplexComboBox.SelectedItem
-            If x Is Nothing Then
-                footerslist.HeaderFooter.Footer.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
-                footerslist.HeaderFooter.Footer.Right.Caption = StringTable.ReadString(49025)
+            Dim listItem As VScodePrint.clsListItem = DuplexComboBox.SelectedItem
+            If listItem Is Nothing Then
+                options.HeaderFooter.Footer.Right.Value = CStr(CallByName(sender, StringTable.ReadString(26984), CallType.Get)) 'custom text
+                options.HeaderFooter.Footer.Right.Caption = StringTable.ReadString(49025)
             Else
-                footerslist.HeaderFooter.Footer.Right.Value = x.Text
-                footerslist.HeaderFooter.Footer.Right.Caption = x.ID
+                options.HeaderFooter.Footer.Right.Value = listItem.Text
+                options.HeaderFooter.Footer.Right.Caption = listItem.ID
             End If
         End If
     End Sub

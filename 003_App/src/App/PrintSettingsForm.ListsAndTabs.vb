@@ -7,7 +7,7 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub FillFontItemList()
 
-        Dim al As New SortedList, fi As clsFontItem, de As IDictionaryEnumerator, lb As ListBox
+        Dim itemsById As New SortedList, fi As clsFontItem, de As IDictionaryEnumerator, lb As ListBox
 
         lb = FontItemList
         lb.Items.Clear()
@@ -22,14 +22,14 @@ Partial Friend Class PrintSettingsForm
             fi = de.Value
             _controlGroups.Add(fi.FontFor, fi.FontFor, Nothing, Nothing)
             ' SortedList orders items by ID; a second item with the same ID makes Add throw.
-            al.Add(fi.ID, fi)
+            itemsById.Add(fi.ID, fi)
             FormatCommand.ProcessMessages()
         Loop
 
         ' Two passes: enabled items go first, then those with ShowDisabled set, each group in ID
         ' order.
-        For i As Integer = 0 To al.Count - 1
-            fi = al.GetByIndex(i)
+        For i As Integer = 0 To itemsById.Count - 1
+            fi = itemsById.GetByIndex(i)
             If fi.AllowColorMaintenance Then
                 If Not fi.ShowDisabled Then
                     Dim intIdx As Integer = lb.Items.Add(New ColorItem(fi.DisplayName, fi.FontFor))
@@ -37,8 +37,8 @@ Partial Friend Class PrintSettingsForm
             End If
             FormatCommand.ProcessMessages()
         Next
-        For i As Integer = 0 To al.Count - 1
-            fi = al.GetByIndex(i)
+        For i As Integer = 0 To itemsById.Count - 1
+            fi = itemsById.GetByIndex(i)
             If fi.AllowColorMaintenance Then
                 If fi.ShowDisabled Then
                     Dim intIdx As Integer = lb.Items.Add(New ColorItem(fi.DisplayName, fi.FontFor))
@@ -85,8 +85,8 @@ Partial Friend Class PrintSettingsForm
 
     Private Sub RestoreOptions()
 
-        Dim frmC As New RestoreOptionsForm
-        If frmC.ShowDialog = Windows.Forms.DialogResult.OK Then
+        Dim restoreForm As New RestoreOptionsForm
+        If restoreForm.ShowDialog = Windows.Forms.DialogResult.OK Then
             FormatCommand.Options.LoadPrintSettings()
             PopulateControls(True)
             ' With IsLoading set, the change handlers skip writing settings and reprinting while
@@ -105,8 +105,8 @@ Partial Friend Class PrintSettingsForm
             FormatCommand.ProcessMessages()
             Dim m As MsgBoxResult = FormatCommand.ShowMessage(StringTable.ReadString(50844), StringTable.ReadString(50853), MsgBoxStyle.Information)
         End If
-        frmC.Close()
-        frmC = Nothing
+        restoreForm.Close()
+        restoreForm = Nothing
 
     End Sub
 

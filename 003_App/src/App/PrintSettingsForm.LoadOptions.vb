@@ -178,9 +178,9 @@ Partial Class PrintSettingsForm
             StrikeoutCheckBox.Checked = FormatCommand.Options.FontStyleFlags.IsStrikeout
             ItalicCheckBox.Checked = FormatCommand.Options.FontStyleFlags.IsItalic
 
-        Catch sqlex As System.Exception
+        Catch ex As System.Exception
             Me.Cursor = Cursors.Default
-            FormatCommand.LogError(sqlex, message)
+            FormatCommand.LogError(ex, message)
         End Try
         _isLoaded = True
         FormatCommand.ProcessMessages()

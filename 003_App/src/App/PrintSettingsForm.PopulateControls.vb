@@ -7,8 +7,8 @@ Partial Friend Class PrintSettingsForm
 	''' True on later calls: the handlers are wired only when the flag is False, and each extra
 	''' False call would add every handler again, so it would run more than once per event.
 	''' </summary>
-	Friend Sub PopulateControls(Optional blnToggleStatusOnly As Boolean = False)
-		Dim sPrev As String = ""
+	Friend Sub PopulateControls(Optional handlersWired As Boolean = False)
+		Dim errorText As String = ""
 
 		Try
 			FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(49074), "")
@@ -116,7 +116,7 @@ Partial Friend Class PrintSettingsForm
 			' here. On later calls it does.
 			Me.NavigationTree.ExpandAll()
 
-			If Not blnToggleStatusOnly Then 'alleen eerste keer
+			If Not handlersWired Then 'alleen eerste keer
 
 				AddHandler Me.ColorUsingCombo.SelectedIndexChanged, AddressOf OnColorUsingChanged
 				AddHandler Me.CloseButton.Click, AddressOf ApplySettingsClick
@@ -369,7 +369,7 @@ Partial Friend Class PrintSettingsForm
 
 			' The steps after the one that failed do not run.
 			FormatCommand.SuppressOptionEvents = False
-			FormatCommand.LogError(exception, sPrev)
+			FormatCommand.LogError(exception, errorText)
 		End Try
 
 	End Sub

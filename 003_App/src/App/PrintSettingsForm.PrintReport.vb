@@ -12,13 +12,13 @@ Partial Friend Class PrintSettingsForm
 		
 		' This starts as c404032685f5b94ab0f358cd5ca22497a and changes only when PrinterComboBox
 		' has an item selected. With no selection, that first layout is used.
-		Dim I_preview As Defaults.MarkupKind
+		Dim selectedKind As Defaults.MarkupKind
 		Dim selectedItem As ColorItem
 		Dim codePrinter As CodeElementPrinter
 		
-		Dim msg As String = ""
+		Dim errorText As String = ""
 		
-		I_preview = Defaults.MarkupKind.c404032685f5b94ab0f358cd5ca22497a
+		selectedKind = Defaults.MarkupKind.c404032685f5b94ab0f358cd5ca22497a
 		' A new printer is created on every call, so no state carries over from one build to the
 		' next.
 		codePrinter = New CodeElementPrinter()
@@ -35,7 +35,7 @@ Partial Friend Class PrintSettingsForm
             ' If nothing is selected, the default kind set above stays in effect instead of a null
             ' item being dereferenced.
             If selectedItem IsNot Nothing Then
-                I_preview = selectedItem.Value
+                selectedKind = selectedItem.Value
             End If
 
             Try
@@ -57,7 +57,7 @@ Partial Friend Class PrintSettingsForm
                     ' Each layout kind fills _controlItems exactly once through this Else-If
                     ' chain. A kind that matches no branch leaves _controlItems empty, but a print
                     ' document is still built from it below.
-                    If I_preview = Defaults.MarkupKind.c404032685f5b94ab0f358cd5ca22497a Then
+                    If selectedKind = Defaults.MarkupKind.c404032685f5b94ab0f358cd5ca22497a Then
 
                         With _controlItems
 
@@ -95,7 +95,7 @@ Partial Friend Class PrintSettingsForm
                     Else
                         ' This list has no empty-string items. Its first and last IDs, 52507 and
                         ' 416, are only two of its 18 entries.
-                        If I_preview = Defaults.MarkupKind.c2eb632101e67dcce6bcb20218f463122 Then
+                        If selectedKind = Defaults.MarkupKind.c2eb632101e67dcce6bcb20218f463122 Then
                             With _controlItems
 
                                 .Add(StringTable.ReadString(52507))
@@ -119,7 +119,7 @@ Partial Friend Class PrintSettingsForm
 
                             End With
                         Else
-                            If I_preview = Defaults.MarkupKind.c7274d03c697838e7e5e7abe454ae31a5 Then
+                            If selectedKind = Defaults.MarkupKind.c7274d03c697838e7e5e7abe454ae31a5 Then
 
                                 With _controlItems
 
@@ -148,7 +148,7 @@ Partial Friend Class PrintSettingsForm
                                 ' c7274d03c697838e7e5e7abe454ae31a5 list. Only zero-based
                                 ' positions 2, 3, 7 and 13 differ: 54107 and 54164 replace the
                                 ' blank line and 53560, and 54183 replaces both 53694 entries.
-                                If I_preview = Defaults.MarkupKind.ca4b3f511f47b7723d96e913ba4b50bf2 Then
+                                If selectedKind = Defaults.MarkupKind.ca4b3f511f47b7723d96e913ba4b50bf2 Then
 
                                     With _controlItems
 
@@ -174,7 +174,7 @@ Partial Friend Class PrintSettingsForm
                                         .Add(StringTable.ReadString(416))
                                     End With
                                 Else
-                                    If I_preview = Defaults.MarkupKind.c18e27b9a948f8c0e2b7b0ac5fe0be1a2 Then
+                                    If selectedKind = Defaults.MarkupKind.c18e27b9a948f8c0e2b7b0ac5fe0be1a2 Then
 
                                         With _controlItems
                                             ' Several IDs here, such as 54629, 54770 and 54958,
@@ -221,7 +221,7 @@ Partial Friend Class PrintSettingsForm
                                             .Add(StringTable.ReadString(55379))
                                         End With
                                     Else
-                                        If I_preview = Defaults.MarkupKind.cede0e4c0a2665db20c2844f698257da9 Then
+                                        If selectedKind = Defaults.MarkupKind.cede0e4c0a2665db20c2844f698257da9 Then
                                             With _controlItems
                                                 ' IDs 465 and 416 recur throughout this block. Every
                                                 ' Add call appends a new item, so duplicates are
@@ -278,7 +278,7 @@ Partial Friend Class PrintSettingsForm
                                         Else
                                             ' Blank lines appear only after 56923 and after 56982,
                                             ' which keeps 56982 on its own between the two groups.
-                                            If I_preview = Defaults.MarkupKind.caa751027f059562a17adb63900fcdf07 Then
+                                            If selectedKind = Defaults.MarkupKind.caa751027f059562a17adb63900fcdf07 Then
                                                 With _controlItems
                                                     .Add(StringTable.ReadString(56668))
                                                     .Add(StringTable.ReadString(56687))
@@ -322,7 +322,7 @@ Partial Friend Class PrintSettingsForm
                                                 ' This is the last kind with a line list. Any other
                                                 ' MarkupKind value falls through with _controlItems
                                                 ' left empty.
-                                                If I_preview = Defaults.MarkupKind.c0d302594096825f75808915aa2e4364b Then
+                                                If selectedKind = Defaults.MarkupKind.c0d302594096825f75808915aa2e4364b Then
                                                     With _controlItems
                                                         .Add(StringTable.ReadString(58640))
                                                         .Add(StringTable.ReadString(58657))
@@ -372,18 +372,18 @@ Partial Friend Class PrintSettingsForm
                     ' Only these four kinds get a LoadEntries call. The ID arrays are independent
                     ' of the line lists above, so changing a line list does not change which
                     ' entries are loaded.
-                    If I_preview = Defaults.MarkupKind.c404032685f5b94ab0f358cd5ca22497a Then
+                    If selectedKind = Defaults.MarkupKind.c404032685f5b94ab0f358cd5ca22497a Then
                         LoadEntries({17})
                     Else
-                        If I_preview = Defaults.MarkupKind.c7274d03c697838e7e5e7abe454ae31a5 Then
+                        If selectedKind = Defaults.MarkupKind.c7274d03c697838e7e5e7abe454ae31a5 Then
                             ' This kind and ca4b3f511f47b7723d96e913ba4b50bf2 load the same two
                             ' entry IDs, 9 and 15.
                             LoadEntries({9, 15})
                         Else
-                            If I_preview = Defaults.MarkupKind.ca4b3f511f47b7723d96e913ba4b50bf2 Then
+                            If selectedKind = Defaults.MarkupKind.ca4b3f511f47b7723d96e913ba4b50bf2 Then
                                 LoadEntries({9, 15})
                             Else
-                                If I_preview = Defaults.MarkupKind.c2eb632101e67dcce6bcb20218f463122 Then
+                                If selectedKind = Defaults.MarkupKind.c2eb632101e67dcce6bcb20218f463122 Then
                                     LoadEntries({1})
                                 End If
                             End If
@@ -394,13 +394,13 @@ Partial Friend Class PrintSettingsForm
 
                 ' This assignment is reached only if every earlier step in the Try succeeded. If
                 ' any of them throws, the preview keeps whatever PrintDocument it already had.
-                PreviewControl.PrintDocument = codePrinter.BuildPrintDocument(I_preview, _entryMap, _controlItems)
+                PreviewControl.PrintDocument = codePrinter.BuildPrintDocument(selectedKind, _entryMap, _controlItems)
                 If directPrint Then
                     PreviewControl.Print(False)
                 End If
 
             Catch ex As Exception
-                FormatCommand.LogError(ex, msg)
+                FormatCommand.LogError(ex, errorText)
             Finally
                 ' Clearing the flag in Finally ensures that an exception does not leave the form
                 ' blocked from later rebuilds.

@@ -11,7 +11,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs)
 
-        Dim o As String = ""
+        Dim errorText As String = ""
 
         Try
 
@@ -44,7 +44,7 @@ Partial Class PrintSettingsForm
             End If
 
         Catch ex As System.Exception
-            FormatCommand.LogError(ex, o)
+            FormatCommand.LogError(ex, errorText)
         End Try
     End Sub
 
@@ -145,7 +145,7 @@ Partial Class PrintSettingsForm
                               ByVal sender As Object, _
                               ByVal e As System.EventArgs)
 
-        Dim o As String = ""
+        Dim errorText As String = ""
 
         If Not FormatCommand.SuppressOptionEvents Then
             Try
@@ -160,7 +160,7 @@ Partial Class PrintSettingsForm
                     FormatCommand.SuppressOptionEvents = False
                 End If
             Catch ex As System.Exception
-                FormatCommand.LogError(ex, o)
+                FormatCommand.LogError(ex, errorText)
             End Try
         End If
     End Sub
