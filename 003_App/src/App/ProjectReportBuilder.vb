@@ -7,7 +7,7 @@ Imports BelveNex.PrintPreview
 Namespace App
 ''' <summary>
 ''' Builds the project report into a caller-supplied print document. Call BuildProjectReport first:
-''' it sets printDocument, reportArea and TreeNodes, which every other builder here reads.
+''' it sets printDocument, reportArea and solutionTree, which every other builder here reads.
 ''' </summary>
 Friend Class ProjectReportBuilder : Implements IDisposable
     Private Const ValueColumnWidth As Int64 = 720
@@ -16,7 +16,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
     Private rowIndex As Integer = 0
     Private detailTable As RenderTable
     Private printDocument As BelveNex.PrintPreview.S1PrintDocument
-    Private TreeNodes As SolutionTreeLoader
+    Private solutionTree As SolutionTreeLoader
     Private disposedValue As Boolean
 
     Friend Sub New()
@@ -149,12 +149,12 @@ Friend Class ProjectReportBuilder : Implements IDisposable
         Try
             FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(73179), "")
 
-            Dim subRootNode As CheckableTreeView = TreeNodes.SolutionView
-            Dim node As TreeNode = TreeNodes.FindNodeByProject(subRootNode.Nodes(0), targetProject)
+            Dim solutionView As CheckableTreeView = solutionTree.SolutionView
+            Dim node As TreeNode = solutionTree.FindNodeByProject(solutionView.Nodes(0), targetProject)
             Dim treeNodeTag As FormatCommand.ControlProperties = node.Tag
             treeNodeTag.IsSelected = True
             node.Tag = treeNodeTag
-            subRootNode.Visible = True
+            solutionView.Visible = True
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Preview
 
             Dim textStyle As Style = printDocument.getStyle(BelveNex.PrintPreview.enFonts.biImprintShadow)
@@ -172,20 +172,20 @@ Friend Class ProjectReportBuilder : Implements IDisposable
             reportArea.Children.Add(titleParagraph)
 
             'Projektdetails
-            Dim i As Integer = 0
+            Dim level As Integer = 0
             InitDetailTable()
             ' The first pass only counts lines and stores them in the item tags. The second pass
             ' reads those stored counts to write rows and totals, so the two passes must run in
             ' this order.
-            AddTreeRows(subRootNode, node, node.Checked, i, True)
+            AddTreeRows(solutionView, node, node.Checked, level, True)
             ' AddTreeRows returns level one below the value it received, so the level is reset to
             ' 0 before each use.
-            i = 0
+            level = 0
             ' The header row goes between the passes, so it becomes row 0 of the table that
             ' InitDetailTable has just reset.
-            AddTableRow(i, StringTable.ReadString(73289), StringTable.ReadString(73316), True)
-            i = 0
-            AddTreeRows(subRootNode, node, node.Checked, i, False)
+            AddTableRow(level, StringTable.ReadString(73289), StringTable.ReadString(73316), True)
+            level = 0
+            AddTreeRows(solutionView, node, node.Checked, level, False)
 
             reportArea.Children.Add(detailTable)
             Return
@@ -205,7 +205,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
 
             Dim treeNodeTag As FormatCommand.ControlProperties
             Dim content As New System.Text.StringBuilder
-            Dim createInstanceAction As Boolean = False
+            Dim addRow As Boolean = False
             FormatCommand.ActiveProjectItem = Nothing
 
             Dim lineCount As Integer = treeNodeTag.LineNumber
@@ -224,7 +224,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                     lineCount = 0
                     AccumulateLineCounts(node, treeNodeTag, lineCount)
                 End If
-                createInstanceAction = True
+                addRow = True
 
                 'node is project
             ElseIf TypeOf treeNodeTag.DteObject Is Project Then
@@ -235,7 +235,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                     lineCount = 0
                     AccumulateLineCounts(node, treeNodeTag, lineCount)
                 End If
-                createInstanceAction = True
+                addRow = True
 
                 'node is projectItem
             ElseIf TypeOf treeNodeTag.DteObject Is ProjectItem Then
@@ -257,16 +257,16 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                         Next
                         treeNodeTag.LineNumber = lineCount
                         node.Tag = treeNodeTag
-                        createInstanceAction = True
+                        addRow = True
                     Catch ex As Exception
-                        ' On failure createInstanceAction stays False, so this item gets no row in
+                        ' On failure addRow stays False, so this item gets no row in
                         ' the second pass.
                         Dim msgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(StringTable.ReadString(9813), StringTable.ReadString(73555), MsgBoxStyle.Exclamation)
                     End Try
                 Else
                     ' Uses the count stored by the counting pass; no file is read here.
                     lineCount = treeNodeTag.LineNumber
-                    createInstanceAction = True
+                    addRow = True
                 End If
 
                 'node is folder
@@ -279,11 +279,11 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                     lineCount = 0
                     AccumulateLineCounts(node, treeNodeTag, lineCount)
                 End If
-                createInstanceAction = True
+                addRow = True
             End If
 
             ' if node is project_item, solution_folder...
-            If Not countOnly And createInstanceAction Then
+            If Not countOnly And addRow Then
                 content.Append(treeNodeTag.Caption)
                 If TypeOf treeNodeTag.DteObject Is ProjectItem AndAlso _
                     (FormatCommand.GetItemKind(CType(treeNodeTag.DteObject, ProjectItem)) = StringTable.ReadString(12999) Or _
@@ -324,8 +324,8 @@ Friend Class ProjectReportBuilder : Implements IDisposable
             Dim UniqueProjName As String = ""
             Dim grid As New BelveNex.PrintPreview.S1RenderGrid(reportArea)
             Dim textStyle As Style = printDocument.getStyle(BelveNex.PrintPreview.enFonts.biImprintShadow)
-            Dim render As RenderObject = reportArea.Paragraph(StringTable.ReadString(73772), textStyle, StringTable.ReadString(73809), StringTable.ReadString(73172))
-            render.Style.FontBold = True
+            Dim heading As RenderObject = reportArea.Paragraph(StringTable.ReadString(73772), textStyle, StringTable.ReadString(73809), StringTable.ReadString(73172))
+            heading.Style.FontBold = True
             With grid
                 .HeaderStyle.Parent = textStyle
                 .HeaderStyle.AmbientParent = textStyle
@@ -371,10 +371,10 @@ Friend Class ProjectReportBuilder : Implements IDisposable
 
             Dim UniqueProjName As String = ""
             Dim grid As New BelveNex.PrintPreview.S1RenderGrid(reportArea)
-            Dim currentStle As Style = reportArea.CurrentStyle
+            Dim currentStyle As Style = reportArea.CurrentStyle
             Dim textStyle As Style = printDocument.getStyle(BelveNex.PrintPreview.enFonts.biImprintShadow)
-            Dim render As RenderObject = reportArea.Paragraph(StringTable.ReadString(73919), textStyle, StringTable.ReadString(73809), StringTable.ReadString(73172))
-            render.Style.FontBold = True
+            Dim heading As RenderObject = reportArea.Paragraph(StringTable.ReadString(73919), textStyle, StringTable.ReadString(73809), StringTable.ReadString(73172))
+            heading.Style.FontBold = True
 
             If targetProject IsNot Nothing Then
                 With grid
@@ -435,7 +435,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
         Dim context As String = ""
         Try
             FormatCommand.Logger.BeginAction(FormName, StringTable.ReadString(74199), "")
-            TreeNodes = treeLoader
+            solutionTree = treeLoader
             Dim statusForm = New TitleBarForm
             ' ProcessMessages lets the status window paint before the long work below blocks the
             ' UI thread.
