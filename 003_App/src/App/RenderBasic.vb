@@ -167,16 +167,16 @@ Friend Class RenderBasic
                                ByVal firstLine As Integer,
                                ByVal lastLine As Integer)
 
-    Dim isContinued As Boolean
-    Dim lineComment As String
+    Dim isBold As Boolean
+    Dim backColor As String
     Dim lineText As String
     Dim lineNumber As Integer
-    Dim lineInfo As String
+    Dim foreColor As String
     Dim column As Integer
     Dim segment As Integer = 0
 
-    lineInfo = ""
-    lineComment = ""
+    foreColor = ""
+    backColor = ""
     column = 0
 
     Dim fontItem As clsFontItem
@@ -200,7 +200,7 @@ Friend Class RenderBasic
 
       ' segment restarts at 0 on every line and counts the pieces the parser returns for it. The
       ' loop ends when TryGetLineInfo returns False.
-      Do While parser.TryGetLineInfo(lineNumber, segment, column, lineText, lineInfo, lineComment, isContinued)
+      Do While parser.TryGetLineInfo(lineNumber, segment, column, lineText, foreColor, backColor, isBold)
         Me.mStyle = GetStyle4(fontItem, FormatCommand.Options.Fonts.ColorMode)
         If Me.mStyle Is Nothing Then
           ' Falls back to font 3 when font item 61 has no style in the current color mode.

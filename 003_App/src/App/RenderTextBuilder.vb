@@ -87,24 +87,24 @@ Friend Class RenderTextBuilder
     '/ The render procedure for RTF Document
     '/ </summary>
     Friend Sub RenderItem(ByRef item As EnvDTE.ProjectItem, ByVal parser As CodeWindowRtfParser)
-        Dim bld As Boolean = False
-        Dim fgColor As String, bgColor As String, cRTF As String
-        Dim ciRTF As Integer
+        Dim isBold As Boolean = False
+        Dim fgColor As String, bgColor As String, wordText As String
+        Dim leadingSpaces As Integer
         Dim Pos As Integer = 0
-        Dim Font As BelveNex.PrintPreview.clsFontItem
+        Dim fontItem As BelveNex.PrintPreview.clsFontItem
 
         fgColor = ""
         bgColor = ""
-        ciRTF = 0
+        leadingSpaces = 0
         Dim LastWord As C1.C1Preview.RenderObject = Nothing
 
         'Reset to first Line in RTF
         FormatCommand.CurrentPage = 1
-        cRTF = ""
+        wordText = ""
 
         _progressForm.StartProgress(FormatCommand.BorderSide.Lines, parser.LineCount, item.Name)
         If parser.ConvertProjectItem(item, Nothing) Then
-            Font = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
+            fontItem = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
             ' Each pass handles one source line. CurrentPage is the 1-based line counter here, and
             ' CurrentSourceLine passes the same number to TryGetLineInfo.
             While FormatCommand.CurrentPage <= parser.LineCount
@@ -114,19 +114,19 @@ Friend Class RenderTextBuilder
                 ' Pos is the word index within the line. The loop ends when the parser has no word
                 ' at that index, so an empty line gets only its number and header line.
                 While parser.TryGetLineInfo(FormatCommand.CurrentSourceLine, Pos, _
-                    ciRTF, cRTF, fgColor, bgColor, bld)
+                    leadingSpaces, wordText, fgColor, bgColor, isBold)
                     ' The same Comment font item is reused for every word, so its colours and
                     ' weight always come from the latest TryGetLineInfo call.
-                    With Font
+                    With fontItem
                         .Foreground = fgColor
                         .Background = bgColor
-                        .Bold = bld
+                        .Bold = isBold
                     End With
-                    _FontStyle = GetStyle4(Font, FormatCommand.Options.Fonts.ColorMode)
+                    _FontStyle = GetStyle4(fontItem, FormatCommand.Options.Fonts.ColorMode)
                     ' Falls back to the Default style when none can be built for the colour mode,
                     ' so RenderText always gets a style.
                     If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
-                    LastWord = RenderText(cRTF, _FontStyle)
+                    LastWord = RenderText(wordText, _FontStyle)
                     Pos = Pos + 1
                 End While
                 WriteHeaderLine(True)
@@ -143,7 +143,7 @@ Friend Class RenderTextBuilder
     '/ The render procedure for checking the text in selection type
     '/ </summary>
     Friend Sub RenderPage(ByVal text As String, ByVal noLineNumber As Boolean, ByVal parser As CodeWindowRtfParser)
-        Dim CTR As String = ""
+        Dim errorText As String = ""
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(74569), StringTable.ReadString(3836), "")
             Dim FgColor As String = ""
@@ -163,27 +163,27 @@ Friend Class RenderTextBuilder
             'Renders using rich text functions
             If FormatCommand.UseRichText Then
                 Dim Pos As Integer = 0
-                Dim FOnt As BelveNex.PrintPreview.clsFontItem
-                Dim bgColor As String, cRTF As String
-                Dim Bld As Boolean
-                Dim ciRTF As Integer
+                Dim fontItem As BelveNex.PrintPreview.clsFontItem
+                Dim bgColor As String, wordText As String
+                Dim isBold As Boolean
+                Dim leadingSpaces As Integer
                 fgColor = ""
                 bgColor = ""
-                ciRTF = 0
-                cRTF = ""
-                FOnt = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
+                leadingSpaces = 0
+                wordText = ""
+                fontItem = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
                 ' Reads words for the line number already held in CurrentSourceLine. Unlike
                 ' RenderItem, this method never sets or advances it.
                 While parser.TryGetLineInfo(FormatCommand.CurrentSourceLine, _
-                                            Pos, ciRTF, cRTF, fgColor, bgColor, Bld)
-                    With FOnt
+                                            Pos, leadingSpaces, wordText, fgColor, bgColor, isBold)
+                    With fontItem
                         .Foreground = fgColor
                         .Background = bgColor
-                        .Bold = Bld
+                        .Bold = isBold
                     End With
-                    _FontStyle = GetStyle4(FOnt, FormatCommand.Options.Fonts.ColorMode)
+                    _FontStyle = GetStyle4(fontItem, FormatCommand.Options.Fonts.ColorMode)
                     If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
-                    LastWord = RenderText(cRTF, _FontStyle)
+                    LastWord = RenderText(wordText, _FontStyle)
                     Pos = Pos + 1
                 End While
                 WriteHeaderLine(True)
@@ -193,7 +193,7 @@ Friend Class RenderTextBuilder
                 WriteHeaderLine(True)
             End If
         Catch ex As Exception
-            FormatCommand.LogError(ex, CTR)
+            FormatCommand.LogError(ex, errorText)
         End Try
     End Sub
 
