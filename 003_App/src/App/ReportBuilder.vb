@@ -6,75 +6,75 @@ Friend Class ReportBuilder
     Private m_cFilename As String = StringTable.ReadString(17869)
     Private Const m_sDefaultFont As String = "Trebuchet MS"
 
-    Private Sub SearchReplaceString(ByRef argrReport As RichTextBox, _
-        ByVal argSearchString As String, ByVal argReplaceString As String)
+    Private Sub SearchReplaceString(ByRef reportBox As RichTextBox, _
+        ByVal searchText As String, ByVal replacement As String)
 
         ' This routine is used for replacing Fields in the
         ' Word document. e.g. {DATE} are replaced by a userdefined string
 
-        Dim nLan As Integer = 1
+        Dim matchIndex As Integer = 1
 
-        Do While nLan >= 0
+        Do While matchIndex >= 0
             ' Find selects the match it returns, so each pass replaces one occurrence, and the
             ' loop ends once Find reports -1.
-            nLan = argrReport.Find(argSearchString, RichTextBoxFinds.None)
-            If nLan >= 0 Then
-                argrReport.SelectedText = argReplaceString
+            matchIndex = reportBox.Find(searchText, RichTextBoxFinds.None)
+            If matchIndex >= 0 Then
+                reportBox.SelectedText = replacement
             End If
         Loop
     End Sub
 
 
-    Friend Sub ExpandEnvironmentTokens(ByRef argrReport As RichTextBox)
+    Friend Sub ExpandEnvironmentTokens(ByRef reportBox As RichTextBox)
 
-        Dim lStartE As Integer
-        Dim lEndE As Integer
+        Dim tokenStart As Integer
+        Dim tokenEnd As Integer
         Dim sVariable As String = ""
         Dim sText As String = ""
         Dim sContent As String = ""
 
-        Dim bCodeCont As Boolean = True
+        Dim scanning As Boolean = True
 
-        lStartE = 1
-        Do While bCodeCont
+        tokenStart = 1
+        Do While scanning
 
-            lStartE = argrReport.Find(StringTable.ReadString(17514), lStartE, RichTextBoxFinds.None)
+            tokenStart = reportBox.Find(StringTable.ReadString(17514), tokenStart, RichTextBoxFinds.None)
 
-            If lStartE >= 0 Then
+            If tokenStart >= 0 Then
 
-                lEndE = argrReport.Find(StringTable.ReadString(17514), lStartE + 1, RichTextBoxFinds.None)
+                tokenEnd = reportBox.Find(StringTable.ReadString(17514), tokenStart + 1, RichTextBoxFinds.None)
 
                 ' An unpaired opening delimiter ends the scan, and the rest of the text is left as
                 ' it is.
-                If lEndE <= 0 Then
-                    bCodeCont = False
+                If tokenEnd <= 0 Then
+                    scanning = False
                 Else
                     ' The same delimiter opens and closes a token, and the offsets of one treat it
                     ' as a single character. With delimiters at 10 and 15, the name is the 4
                     ' characters from 11 and the whole token is the 6 characters from 10.
-                    If lEndE > (lStartE + 1) Then
+                    If tokenEnd > (tokenStart + 1) Then
                         'Get the Variable
-                        argrReport.SelectionStart = lStartE + 1
-                        argrReport.SelectionLength = lEndE - lStartE - 1
-                        sVariable = argrReport.SelectedText
+                        reportBox.SelectionStart = tokenStart + 1
+                        reportBox.SelectionLength = tokenEnd - tokenStart - 1
+                        sVariable = reportBox.SelectedText
                         'Select the Whole Expresion
 
-                        argrReport.SelectionStart = lStartE
-                        argrReport.SelectionLength = lEndE - lStartE + 1
+                        reportBox.SelectionStart = tokenStart
+                        reportBox.SelectionLength = tokenEnd - tokenStart + 1
                         'Analize the variable and put a text
                         sContent = Environ(sVariable)
                         If Not sContent Is Nothing Then
-                            argrReport.SelectedText = sContent
+                            reportBox.SelectedText = sContent
                         Else
                             ' When Environ gives Nothing, the token text stays and the next search
                             ' starts one past this delimiter.
-                            lStartE = lStartE + 1
+                            tokenStart = tokenStart + 1
                         End If
                     End If
                 End If
 
             Else
-                bCodeCont = False
+                scanning = False
             End If
 
         Loop
@@ -88,18 +88,18 @@ Friend Class ReportBuilder
         'Declare our variables.
         Dim oLayout As C1Preview.LayoutChangeNewPage
         Dim oPageLayout As C1Preview.PageLayout
-        Dim RArea As BelveNex.PrintPreview.S1RenderArea
+        Dim area As BelveNex.PrintPreview.S1RenderArea
         Dim bPrint As Boolean
-        Dim oSpec As C1Preview.RenderRichText
+        Dim richText As C1Preview.RenderRichText
         Dim rtb As RichTextBox
-        Dim sTextRich As String = ""
+        Dim errorText As String = ""
         Dim sContent As String = ""
         Dim sText As String = ""
         rtb = New RichTextBox
-        oSpec = Nothing
+        richText = Nothing
 
         bPrint = True
-        RArea = New BelveNex.PrintPreview.S1RenderArea(doc)
+        area = New BelveNex.PrintPreview.S1RenderArea(doc)
 
         Try
             Call FormatCommand.Logger.BeginAction(m_cFilename, StringTable.ReadString(3836), "")
@@ -110,7 +110,7 @@ Friend Class ReportBuilder
             oPageLayout.PageFooter = New C1Preview.RenderEmpty
 
             oLayout = New C1Preview.LayoutChangeNewPage(oPageLayout)
-            RArea.LayoutChangeBefore = oLayout
+            area.LayoutChangeBefore = oLayout
             oLayout.Nested = True
             oLayout.PageLayout = New C1Preview.PageLayout
             ' The new page takes the document's page settings but has an empty header and footer.
@@ -118,10 +118,10 @@ Friend Class ReportBuilder
             oLayout.PageLayout.PageFooter = New C1Preview.RenderEmpty
             oLayout.PageLayout.PageHeader = New C1Preview.RenderEmpty
 
-            RArea.BreakBefore = C1.C1Preview.BreakEnum.None
+            area.BreakBefore = C1.C1Preview.BreakEnum.None
             ' With double-sided printing, the page break after this area starts the following
             ' content on a new page.
-            If FormatCommand.Options.HeaderText.DoubleSideOption Then RArea.BreakAfter = C1.C1Preview.BreakEnum.Page
+            If FormatCommand.Options.HeaderText.DoubleSideOption Then area.BreakAfter = C1.C1Preview.BreakEnum.Page
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Cover
 
@@ -170,9 +170,9 @@ Friend Class ReportBuilder
 
                             ' The Rtf property is used, so the formatting of a rich-text file is
                             ' kept and plain text is carried as RTF.
-                            oSpec = New C1.C1Preview.RenderRichText(rtb.Rtf)
-                            RArea.Children.Add(oSpec)
-                            doc.Body.Children.Add(RArea)
+                            richText = New C1.C1Preview.RenderRichText(rtb.Rtf)
+                            area.Children.Add(richText)
+                            doc.Body.Children.Add(area)
 
                             ' Reached only after the page is added; on any failure OutputMode
                             ' stays Cover.
@@ -189,7 +189,7 @@ Friend Class ReportBuilder
 
         Catch ex As Exception
 
-            FormatCommand.LogError(ex, sTextRich)
+            FormatCommand.LogError(ex, errorText)
 
             'Indicate the failure of the function.
             bPrint = False
