@@ -82,37 +82,37 @@ Namespace App
 		End Sub ' AddProgressMessage
 
 		Friend Sub StartProgress(ByVal ControlType As FormatCommand.BorderSide, ByVal ItemCount As Integer, ByVal Item As String)
-			Dim cPBar As ProgressBar = Nothing
-			Dim cTextBoxItemCount = 1
-			Dim txtTextBox As TextBox = Nothing
+			Dim bar As ProgressBar = Nothing
+			Dim barMaximum = 1
+			Dim itemTextBox As TextBox = Nothing
 
 			Try
 				' Each kind drives the bar one level up: projectItem drives the project bar,
 				' Member drives the project item bar, and references drives the member bar.
 				Select Case ControlType
 					Case FormatCommand.BorderSide.projectItem
-						cPBar = ProjectProgressBar
-						txtTextBox = ProjectTextBox
+						bar = ProjectProgressBar
+						itemTextBox = ProjectTextBox
 					Case FormatCommand.BorderSide.Member
-						cPBar = ProjectItemProgressBar
-						txtTextBox = ProjectItemTextBox
+						bar = ProjectItemProgressBar
+						itemTextBox = ProjectItemTextBox
 					Case FormatCommand.BorderSide.references
-						cPBar = MemberProgressBar
-						txtTextBox = MemberTextBox
+						bar = MemberProgressBar
+						itemTextBox = MemberTextBox
 				End Select
 
-				cTextBoxItemCount = ItemCount
+				barMaximum = ItemCount
 
 				' Minimum is 1, so a count of 0 or 1 becomes 2 to keep Maximum above Minimum. For
 				' example, ItemCount 1 gives a range of 1 to 2.
-				If cTextBoxItemCount <= 1 Then
-					cTextBoxItemCount = 2
+				If barMaximum <= 1 Then
+					barMaximum = 2
 				End If
 
-				If Not cPBar Is Nothing Then
-					With cPBar
+				If Not bar Is Nothing Then
+					With bar
 						.Minimum = 1
-						.Maximum = cTextBoxItemCount
+						.Maximum = barMaximum
 						.Visible = True
 						.Value = 1
 						.Step = 1
@@ -120,7 +120,7 @@ Namespace App
 
 					' An empty Item keeps the text that is already shown.
 					If Not Item = "" Then
-						txtTextBox.Text = Item
+						itemTextBox.Text = Item
 					End If
 				End If
 
@@ -133,20 +133,20 @@ Namespace App
 		End Sub ' StartProgress
 
 		Friend Sub UpdateProgress(ByVal ControlType As FormatCommand.BorderSide, ByVal newItemCount As Integer, ByVal Item As String)
-			Dim cPBar As ProgressBar = Nothing
-			Dim txtTextBox As TextBox = Nothing
+			Dim bar As ProgressBar = Nothing
+			Dim itemTextBox As TextBox = Nothing
 
 			Try
 				Select Case ControlType
 					Case FormatCommand.BorderSide.projectItem
-						cPBar = ProjectProgressBar 'progressbar control object
-						txtTextBox = ProjectTextBox
+						bar = ProjectProgressBar 'progressbar control object
+						itemTextBox = ProjectTextBox
 					Case FormatCommand.BorderSide.Member
-						cPBar = ProjectItemProgressBar 'progressbar control object
-						txtTextBox = ProjectItemTextBox
+						bar = ProjectItemProgressBar 'progressbar control object
+						itemTextBox = ProjectItemTextBox
 					Case FormatCommand.BorderSide.references
-						cPBar = MemberProgressBar 'progressbar control object
-						txtTextBox = MemberTextBox
+						bar = MemberProgressBar 'progressbar control object
+						itemTextBox = MemberTextBox
 					' ReplaceStatus only changes the status line; no bar is picked, so the value
 					' step below is skipped.
 					Case FormatCommand.BorderSide.ReplaceStatus
@@ -160,11 +160,11 @@ Namespace App
 					newItemCount = 1
 				End If
 
-				If Not cPBar Is Nothing Then
+				If Not bar Is Nothing Then
 					' Counts equal to or above Maximum are ignored, so a bar never reaches full
 					' from this call. With Maximum 5, a count of 5 leaves the value at 4.
-					If newItemCount < cPBar.Maximum Then
-						cPBar.Value = newItemCount
+					If newItemCount < bar.Maximum Then
+						bar.Value = newItemCount
 					End If
 				End If
 

@@ -53,11 +53,11 @@ Friend Class RgbColor
     ''' </summary>
     Friend Shared Function FromOleColor(oleColor As UInt32) As RgbColor
         Dim intBlue, intGreen, intRed As Integer
-        Dim inputColor As UInt32 = 0
+        Dim colorRef As UInt32 = 0
         Dim result As UInt32
 
         ' Convert long (OLE_COLOR) variable to RGB
-        result = OleTranslateColor(oleColor, 0, inputColor)
+        result = OleTranslateColor(oleColor, 0, colorRef)
 
         ' A non-zero result means the translation failed. The call throws rather than return a
         ' wrong colour.
@@ -67,9 +67,9 @@ Friend Class RgbColor
 
         ' A COLORREF holds red in the lowest byte. For example, &H00FF8040 gives red 64, green 128
         ' and blue 255.
-        intRed = inputColor And &HFF
-        intGreen = (inputColor >> 8) And &HFF
-        intBlue = (inputColor >> 16) And &HFF
+        intRed = colorRef And &HFF
+        intGreen = (colorRef >> 8) And &HFF
+        intBlue = (colorRef >> 16) And &HFF
 
         Return New RgbColor(intRed, intGreen, intBlue)
     End Function

@@ -16,13 +16,13 @@ Partial Friend Class SendMailForm
     Private Sub SendButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SendButton.Click
 
         Dim result As Integer
-        Dim body As String = ""
+        Dim mailtoUrl As String = ""
 
         Try
             ' Each part is encoded separately so that "?", "&" and "=" in the user's text cannot
             ' be read as mailto separators.
-            body = "mailto:" & UrlEncode(ToTextBox.Text) & "?Subject=" & UrlEncode(SubjectTextBox.Text) & "&Body=" & UrlEncode(BodyTextBox.Text)
-            result = FormatCommand.ShellExecute(Me.Handle.ToInt32, "open", body, Nothing, "", 1)
+            mailtoUrl = "mailto:" & UrlEncode(ToTextBox.Text) & "?Subject=" & UrlEncode(SubjectTextBox.Text) & "&Body=" & UrlEncode(BodyTextBox.Text)
+            result = FormatCommand.ShellExecute(Me.Handle.ToInt32, "open", mailtoUrl, Nothing, "", 1)
         Catch ex As Exception
             FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.ErrorReport, StringTable.ReadString(42632)), ex.Message), "", MsgBoxStyle.Critical)
         End Try
@@ -71,7 +71,7 @@ Partial Friend Class SendMailForm
     Friend Sub ShowErrorReport(ByVal ex As System.Exception, ByVal methodName As String)
 
         Dim assemblyInfo As ApplicationServices.AssemblyInfo
-        Dim strEmail As String = ""
+        Dim mailBody As String = ""
         Dim tmpText As String = ""
 
         assemblyInfo = New ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())
@@ -94,19 +94,19 @@ Partial Friend Class SendMailForm
             FormatCommand.ProductName = assemblyInfo.AssemblyName
             FormatCommand.StatusMessage = String.Format("Ver. {0}.{1}.{2}.{3}", assemblyInfo.Version.Major, assemblyInfo.Version.Minor, assemblyInfo.Version.Build, assemblyInfo.Version.Revision)
             SubjectTextBox.Text = StringTable.ReadString(42647) & FormatCommand.ProductName & StringTable.ReadString(42698) & FormatCommand.StatusMessage
-            strEmail = SubjectTextBox.Text & vbCrLf
+            mailBody = SubjectTextBox.Text & vbCrLf
             If Not ex Is Nothing Then
-                strEmail = strEmail & StringTable.ReadString(42714) & ex.Message & vbCrLf
+                mailBody = mailBody & StringTable.ReadString(42714) & ex.Message & vbCrLf
             End If
 
             ' The method line is always written. A missing methodName appears empty.
-            strEmail = strEmail & StringTable.ReadString(42733) & methodName & vbCrLf
+            mailBody = mailBody & StringTable.ReadString(42733) & methodName & vbCrLf
 
             If Not ex Is Nothing Then
-                strEmail = strEmail & StringTable.ReadString(42748) & ex.StackTrace
+                mailBody = mailBody & StringTable.ReadString(42748) & ex.StackTrace
             End If
 
-            BodyTextBox.Text = strEmail
+            BodyTextBox.Text = mailBody
 
             With BodyTextBox
                 .Enabled = True

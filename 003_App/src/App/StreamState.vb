@@ -1,11 +1,11 @@
 Namespace App
     Friend Module StreamState
-        Private firstPath As String
-        Private secondPath As String
-        Private firstText As String
-        Private secondText As String
-        Private firstStream As System.IO.FileStream
-        Private secondStream As System.IO.FileStream
+        Private inputPath As String
+        Private outputPath As String
+        Private inputText As String
+        Private outputText As String
+        Private inputStream As System.IO.FileStream
+        Private outputStream As System.IO.FileStream
 
         ''' <summary>
         ''' Starts at 1, so a default value of 0 matches neither mode.
@@ -20,19 +20,19 @@ Namespace App
         ''' encrypts, Second decrypts.
         ''' </summary>
         Friend Sub FileEncrypt(ByVal inPath As String, ByVal outPath As String, ByVal key() As Byte, ByVal iv() As Byte, ByVal direction As Mode)
-            firstPath = inPath
-            secondPath = outPath
+            inputPath = inPath
+            outputPath = outPath
             Using rijndael As New System.Security.Cryptography.RijndaelManaged()
                 Dim transform As System.Security.Cryptography.ICryptoTransform = If(direction = Mode.First, rijndael.CreateEncryptor(key, iv), rijndael.CreateDecryptor(key, iv))
-                firstStream = New System.IO.FileStream(firstPath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-                secondStream = New System.IO.FileStream(secondPath, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                inputStream = New System.IO.FileStream(inputPath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                outputStream = New System.IO.FileStream(outputPath, System.IO.FileMode.Create, System.IO.FileAccess.Write)
                 Try
-                    Using crypto As New System.Security.Cryptography.CryptoStream(secondStream, transform, System.Security.Cryptography.CryptoStreamMode.Write)
-                        firstStream.CopyTo(crypto)
+                    Using crypto As New System.Security.Cryptography.CryptoStream(outputStream, transform, System.Security.Cryptography.CryptoStreamMode.Write)
+                        inputStream.CopyTo(crypto)
                     End Using
                 Finally
-                    firstStream.Close()
-                    secondStream.Close()
+                    inputStream.Close()
+                    outputStream.Close()
                 End Try
             End Using
         End Sub
