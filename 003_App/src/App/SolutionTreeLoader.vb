@@ -40,14 +40,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         Return m_trwSolution
     End Function
 
-    Friend Sub IndexNodesByLine(tvView As TreeNode, ByRef CollapsedNodes As SortedList)
+    Friend Sub IndexNodesByLine(parentNode As TreeNode, ByRef CollapsedNodes As SortedList)
         Dim tvNode As TreeNode
         Dim objItem As FormatCommand.ControlProperties
         Dim enmState As Tier
         Dim objElement As CodeElement
-        ' Only descendants of tvView are examined, depth first. The node passed in is not tested
+        ' Only descendants of parentNode are examined, depth first. The node passed in is not tested
         ' itself.
-        For Each tvNode In tvView.Nodes
+        For Each tvNode In parentNode.Nodes
             enmState = m_trwSolution.GetNodeCheckState(tvNode)
             objItem = CType(tvNode.Tag, FormatCommand.ControlProperties)
             If enmState = Tier.Tertiary Then
@@ -344,24 +344,24 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         RaiseEvent ProgressChanged(intNodeCount, FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Status, StringTable.ReadString(37955)))
     End Sub
 
-    Private Sub RemoveCollapsedNodes(tvView As TreeNode)
+    Private Sub RemoveCollapsedNodes(node As TreeNode)
         Dim tvNode As TreeNode
         Dim objItem As FormatCommand.ControlProperties
-        If tvView IsNot Nothing Then
-            objItem = CType(tvView.Tag, FormatCommand.ControlProperties)
+        If node IsNot Nothing Then
+            objItem = CType(node.Tag, FormatCommand.ControlProperties)
             If TypeOf objItem.Element Is ProjectItem AndAlso (FormatCommand.GetItemKind(CType(objItem.Element, ProjectItem)) = StringTable.ReadString(12999) _
                 Or FormatCommand.GetItemKind(CType(objItem.Element, ProjectItem)) = StringTable.ReadString(13076) _
                 Or FormatCommand.GetItemKind(CType(objItem.Element, ProjectItem)) = StringTable.ReadString(13153)) Then
                 ' An item of these kinds is removed when it has no children, or when its first and
                 ' last child are both the placeholder. With a single child, FirstNode and LastNode
                 ' are the same node.
-                If tvView.FirstNode Is Nothing Then
-                    tvView.Remove()
-                ElseIf tvView.FirstNode.Text = StringTable.ReadString(10914) And tvView.LastNode.Text = StringTable.ReadString(10914) Then
-                    tvView.Remove()
+                If node.FirstNode Is Nothing Then
+                    node.Remove()
+                ElseIf node.FirstNode.Text = StringTable.ReadString(10914) And node.LastNode.Text = StringTable.ReadString(10914) Then
+                    node.Remove()
                 End If
             End If
-            For Each tvNode In tvView.Nodes
+            For Each tvNode In node.Nodes
                 RemoveCollapsedNodes(tvNode)
             Next
         End If
@@ -573,7 +573,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         Next member
 
                     ElseIf objElementKind = vsCMElement.vsCMElementFunction Then
-                        Dim functionname As String = ""
+                        Dim parameterList As String = ""
                         Dim parameter As CodeParameter
                         Dim FunctionCodeElement As CodeFunction
 
@@ -582,18 +582,18 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                         ' The label is each parameter's name and type joined by separators. A
                         ' function with no parameters gets an empty list.
                         For Each parameter In FunctionCodeElement.Parameters
-                            If functionname = "" Then
-                                functionname = parameter.Name & StringTable.ReadString(38108) & parameter.Type.AsString
+                            If parameterList = "" Then
+                                parameterList = parameter.Name & StringTable.ReadString(38108) & parameter.Type.AsString
                             Else
-                                functionname = functionname & StringTable.ReadString(38117) & parameter.Name & StringTable.ReadString(38108) & parameter.Type.AsString
+                                parameterList = parameterList & StringTable.ReadString(38117) & parameter.Name & StringTable.ReadString(38108) & parameter.Type.AsString
                             End If
                         Next parameter
-                        ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, FunctionCodeElement.Name & StringTable.ReadString(38122) & functionname & StringTable.ReadString(33077), 0, enmState)
+                        ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, FunctionCodeElement.Name & StringTable.ReadString(38122) & parameterList & StringTable.ReadString(33077), 0, enmState)
 
                         ' Create the new item and assign to ctlChildNode.Tag.
                         objItem.Caption = FunctionCodeElement.Name
                         objItem.ElementKind = FunctionCodeElement.Kind
-                        objItem.Signature = functionname
+                        objItem.Signature = parameterList
                         objItem.Element = FunctionCodeElement
                         objItem.IsCodeElement = True
                         objItem.FullName = FormatCommand.BuildMethodSignature(objProject, objCodeElement)
@@ -611,14 +611,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
 
                     ElseIf objElementKind = vsCMElement.vsCMElementProperty Then
                         Dim PropertyCodeElement As CodeProperty
-                        Dim functionname As String
+                        Dim parameterList As String
 
                         PropertyCodeElement = CType(objCodeElement, CodeProperty)
                         ' Properties use the same label layout as functions, with an empty
                         ' parameter list.
-                        functionname = ""
+                        parameterList = ""
 
-                        ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, PropertyCodeElement.Name & StringTable.ReadString(38122) & functionname & StringTable.ReadString(33077), 0, enmState)
+                        ctlChildNode = m_trwSolution.AddCheckableNode(tnParentNode.Nodes, PropertyCodeElement.Name & StringTable.ReadString(38122) & parameterList & StringTable.ReadString(33077), 0, enmState)
 
                         ' Create the new item and assign to ctlChildNode.Tag.
                         objItem.Caption = PropertyCodeElement.Name
@@ -724,19 +724,19 @@ Friend Class SolutionTreeLoader : Implements IDisposable
             'Add a placeholder node below the item in the solution tree,
             'we just don't populate this hidden node, to increase speed of loading
             If TypeOf objProjectItem Is EnvDTE.ProjectItem Then
-                Dim objFolderNode As TreeNode
-                Dim objProjectTag As FormatCommand.ControlProperties
+                Dim placeholderNode As TreeNode
+                Dim placeholderTag As FormatCommand.ControlProperties
                 ' Every project item gets a placeholder child that is never filled in. Its
                 ' FullName is the placeholder text, so PruneItemNode can find it by name, and
                 ' SolutionLoading False marks the item as not yet loaded.
-                objFolderNode = parent.Nodes.Add(StringTable.ReadString(10914))
-                objProjectTag = New FormatCommand.ControlProperties
-                objProjectTag.Caption = StringTable.ReadString(38211)
-                objProjectTag.ElementKind = EnvDTE.vsCMElement.vsCMElementOther
-                objProjectTag.SolutionLoading = False
-                objProjectTag.ElementGroup = 1
-                objProjectTag.FullName = StringTable.ReadString(10914)
-                objFolderNode.Tag = objProjectTag
+                placeholderNode = parent.Nodes.Add(StringTable.ReadString(10914))
+                placeholderTag = New FormatCommand.ControlProperties
+                placeholderTag.Caption = StringTable.ReadString(38211)
+                placeholderTag.ElementKind = EnvDTE.vsCMElement.vsCMElementOther
+                placeholderTag.SolutionLoading = False
+                placeholderTag.ElementGroup = 1
+                placeholderTag.FullName = StringTable.ReadString(10914)
+                placeholderNode.Tag = placeholderTag
             End If
 
             ' The status text updates at counts 100, 200 and so on. The count is only tested in
@@ -802,19 +802,19 @@ Friend Class SolutionTreeLoader : Implements IDisposable
     End Function
 
     ''' <summary>
-    ''' The returned list holds all descendants in pre-order, but not tvView itself.
+    ''' The returned list holds all descendants in pre-order, but not parentNode itself.
     ''' </summary>
-    Public Function GetAllNodes(tvView As TreeNode) As List(Of TreeNode)
+    Public Function GetAllNodes(parentNode As TreeNode) As List(Of TreeNode)
         Dim list As New List(Of TreeNode)
-        CollectNodes(tvView, list)
+        CollectNodes(parentNode, list)
         Return list
     End Function
 
-    Friend Sub CollectNodes(tvView As TreeNode, CollapsedNodes As List(Of TreeNode))
+    Friend Sub CollectNodes(parentNode As TreeNode, nodes As List(Of TreeNode))
         Dim tvNode As TreeNode
-        For Each tvNode In tvView.Nodes
-            CollapsedNodes.Add(tvNode)
-            CollectNodes(tvNode, CollapsedNodes)
+        For Each tvNode In parentNode.Nodes
+            nodes.Add(tvNode)
+            CollectNodes(tvNode, nodes)
         Next
     End Sub
 
