@@ -29,18 +29,18 @@ Namespace App
 
         Dim mOutLine As Outline
         Dim m_fnt As Style
-        Dim PrintState As ProgressForm
+        Dim mProgress As ProgressForm
         Dim m_strTextLine As String
 
-        Dim RenderHelper As IndexBuilder
-        Dim LineWriter As OutlineParser
+        Dim mIndexBuilder As IndexBuilder
+        Dim mParser As OutlineParser
 
         Dim mLocalRenderSourceCode As S1RenderSourceCode
         Dim mOutlinesByLine As SortedList
 
         Private mclsCurrentMethodReturnValue As FormatCommand.PrintNode
 
-        Dim clsSEHComments As ConnectionAnalyser
+        Dim mConnectionAnalyser As ConnectionAnalyser
 
         Private Const FormName As String = "clsRenderBasic"
 
@@ -58,22 +58,22 @@ Namespace App
 
             MyBase.New(renderSource, frmProgress, outlinesByLine)
 
-            PrintState = frmProgress
+            mProgress = frmProgress
 
             mLocalRenderSourceCode = renderSource
 
             mFontMap = colFonts
 
-            RenderHelper = clsIndex
+            mIndexBuilder = clsIndex
 
             mOutlinesByLine = outlinesByLine
 
             mblnCurrentAreaIsCode = False
             mblnCurrentAreaIsComment = False
 
-            LineWriter = New OutlineParser
+            mParser = New OutlineParser
 
-            clsSEHComments = New ConnectionAnalyser
+            mConnectionAnalyser = New ConnectionAnalyser
 
         End Sub
 
@@ -86,7 +86,7 @@ Namespace App
         Private Function IsFunctionBlockLine(ByVal strTextLine As String, _
                 ByRef strPartialTextLine As String) As Boolean
 
-            Dim mblnFunctionBlock As Boolean
+            Dim isBlock As Boolean
 
             Dim strWork As String = strTextLine.Replace(StringTable.ReadString(465), "").Replace(StringTable.ReadString(3822), "").Replace(StringTable.ReadString(3272), "").Replace(StringTable.ReadString(10511), "")
 
@@ -94,9 +94,9 @@ Namespace App
 
             Dim p As Integer
 
-            Dim mintPareStack As Integer
-            mintPareStack = 0
-            mblnFunctionBlock = True
+            Dim balance As Integer
+            balance = 0
+            isBlock = True
             Dim lastCloserPos As Integer
 
             If strTextLine.StartsWith(StringTable.ReadString(72826)) Then
@@ -104,14 +104,14 @@ Namespace App
                 For p = 0 To chars.Length - 1
                     ' Option Compare Text makes this comparison case-insensitive.
                     If CStr(chars(p)) = StringTable.ReadString(462) Then
-                        mintPareStack = mintPareStack + 1
+                        balance = balance + 1
                     Else
                         If CStr(chars(p)) = StringTable.ReadString(33077) Then
-                            mintPareStack = mintPareStack - 1
+                            balance = balance - 1
                         End If
                     End If
                 Next
-                If mintPareStack = 0 Then
+                If balance = 0 Then
                     lastCloserPos = strWork.LastIndexOf(StringTable.ReadString(33077))
                     If (lastCloserPos > 0) Then
                         If (lastCloserPos + 1) < strWork.Length Then
@@ -121,21 +121,21 @@ Namespace App
                         End If
                     End If
                 Else
-                    mblnFunctionBlock = False
+                    isBlock = False
                 End If
             Else
-                mblnFunctionBlock = False
+                isBlock = False
             End If
 
-            Return mblnFunctionBlock
+            Return isBlock
 
         End Function
 
         Private Sub BufferOutLineCommand(ByVal bPrintCodeBeforeLine As Boolean, _
             ByRef bufferedLines As ArrayList, _
-            ByRef cmdNEW As FormatCommand.SortOrder, _
+            ByRef sortOrder As FormatCommand.SortOrder, _
             ByVal bPrintCodeAfterLine As Boolean, _
-            ByVal clsParser As CodeWindowRtfParser)
+            ByVal rtfParser As CodeWindowRtfParser)
 
             Dim buf As String = ""
 
@@ -143,12 +143,12 @@ Namespace App
 
                 Call FormatCommand.Logger.BeginAction(StringTable.ReadString(72553), StringTable.ReadString(72582), "")
 
-                Dim SaveintLineNumber As Integer, blnFoundStaticFunction As Boolean
+                Dim savedSourceLine As Integer, blnFoundStaticFunction As Boolean
                 Dim intLineNumber As Integer
                 Dim blnPrintIntoOutline As Boolean, blnPrintAtStartOfLine As Boolean
                 Dim blnIsConstant As Boolean
 
-                Dim strImageCodeText() As String
+                Dim fields() As String
                 Dim elementKind As vsCMElement
                 Dim markup As Defaults.MarkupKind
                 Dim strPartText As String
@@ -161,21 +161,21 @@ Namespace App
 
                 ' CurrentSourceLine and CurrentPage follow each replayed line number, and both are
                 ' set back to this saved CurrentSourceLine value afterwards.
-                SaveintLineNumber = FormatCommand.CurrentSourceLine
+                savedSourceLine = FormatCommand.CurrentSourceLine
 
                 If bPrintCodeAfterLine Then
 
                     If bufferedLines.Count > 0 Then
 
                         For i As Integer = 0 To bufferedLines.Count - 1
-                            strImageCodeText = Split(bufferedLines.Item(i).ToString(), StringTable.ReadString(3272))
+                            fields = Split(bufferedLines.Item(i).ToString(), StringTable.ReadString(3272))
                             ' CInt throws on a non-numeric field; the handler logs it and the
                             ' remaining lines are not replayed.
-                            elementKind = CType(CInt(strImageCodeText(1)), vsCMElement)
-                            markup = CType(CInt(strImageCodeText(2)), Defaults.MarkupKind)
-                            strPartText = strImageCodeText(3) & StringTable.ReadString(3272)
+                            elementKind = CType(CInt(fields(1)), vsCMElement)
+                            markup = CType(CInt(fields(2)), Defaults.MarkupKind)
+                            strPartText = fields(3) & StringTable.ReadString(3272)
 
-                            intLineNumber = CInt(strImageCodeText(0))
+                            intLineNumber = CInt(fields(0))
 
                             FormatCommand.CurrentPage = intLineNumber
 
@@ -184,18 +184,18 @@ Namespace App
                             ' blnReplaying is True here, so EmitLine neither rebuffers the line
                             ' nor adds index entries for it. The ByRef flags are shared by all
                             ' replayed lines, so state left by one line carries into the next.
-                            Call EmitLine(markup, intLineNumber, strPartText, elementKind, "", blnPrintIntoOutline, blnPrintAtStartOfLine, blnIsConstant, blnFoundStaticFunction, True, cmdNEW, bPrintCodeAfterLine, clsParser)
+                            Call EmitLine(markup, intLineNumber, strPartText, elementKind, "", blnPrintIntoOutline, blnPrintAtStartOfLine, blnIsConstant, blnFoundStaticFunction, True, sortOrder, bPrintCodeAfterLine, rtfParser)
                         Next
-                        FormatCommand.CurrentSourceLine = SaveintLineNumber
-                        FormatCommand.CurrentPage = SaveintLineNumber
+                        FormatCommand.CurrentSourceLine = savedSourceLine
+                        FormatCommand.CurrentPage = savedSourceLine
                     End If
                 End If
 
-                ' cmdNEW is the caller's sortOrder. When lines were replayed, the first replayed
+                ' sortOrder is the caller's own. When lines were replayed, the first replayed
                 ' line has already drawn any pending divider. When they were not, the divider is
                 ' dropped, so the current line never draws it.
                 If (bufferedLines.Count > 0) Then
-                    cmdNEW = FormatCommand.SortOrder.None2
+                    sortOrder = FormatCommand.SortOrder.None2
                 End If
                 ' Buffered lines are discarded whether or not they were replayed. If the loop
                 ' throws, this is skipped and the lines stay buffered for the next call.
@@ -281,7 +281,7 @@ Namespace App
             ByVal blnInOutline As Boolean, _
             ByRef sortOrder As FormatCommand.SortOrder, _
             ByVal blnCollapse As Boolean, _
-            ByVal IndentContext As CodeWindowRtfParser)
+            ByVal rtfParser As CodeWindowRtfParser)
 
             Dim intIndex As Integer
             Dim blnBold As Boolean
@@ -293,7 +293,7 @@ Namespace App
             Dim objOptions As RenderOptions
             Dim objRender As RenderObject
             Dim strLine As String, strWork As String
-            Dim q As FormatCommand.PrintNode
+            Dim node As FormatCommand.PrintNode
             Dim colItems As ArrayList
             Dim strCheck As String
             Dim objParser As OutlineParser
@@ -360,7 +360,7 @@ Namespace App
                             ' mOutLine still holds the outline of the last line that reached the
                             ' lookup below, because buffered lines exit before it is refreshed. A
                             ' fresh parser reads the whole joined block from its start and leaves
-                            ' LineWriter untouched; only InCommentBlock is kept and colItems is
+                            ' mParser untouched; only InCommentBlock is kept and colItems is
                             ' thrown away.
                             objParser.Parse(kind, chrWork, intWorkPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
                             mblnCurrentAreaIsComment = objParser.InBlockComment
@@ -378,7 +378,7 @@ Namespace App
                     ' Buffered comment lines are flushed before the current line, so they print
                     ' above it.
                     If Not blnReplaying Then
-                        BufferOutLineCommand(blnInOutline, mcolComment, sortOrder, blnCollapse, IndentContext)
+                        BufferOutLineCommand(blnInOutline, mcolComment, sortOrder, blnCollapse, rtfParser)
                     End If
 
                     mblnCurrentAreaIsComment = False
@@ -430,7 +430,7 @@ Namespace App
                             strLine = strLine & StringTable.ReadString(72696)
                             chrBanner = strLine.ToCharArray()
                             intBannerPos = 0
-                            LineWriter.Parse(kind, chrBanner, intBannerPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                            mParser.Parse(kind, chrBanner, intBannerPos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
                         Else
                             If mintFirstTextColumn > 1 Then
                                 ' Example: code starting in column 5 puts four spaces before the
@@ -442,26 +442,26 @@ Namespace App
 
                             ' The hidden region becomes one Assignment node holding the banner,
                             ' followed by an EndBlock that ends the line.
-                            q = New FormatCommand.PrintNode
-                            q.Title = strLine
-                            q.ItemKind = FormatCommand.ItemKind.Assignment
-                            q.IsExpanded = False
-                            q.IsEnabled = False
-                            colItems.Add(q)
+                            node = New FormatCommand.PrintNode
+                            node.Title = strLine
+                            node.ItemKind = FormatCommand.ItemKind.Assignment
+                            node.IsExpanded = False
+                            node.IsEnabled = False
+                            colItems.Add(node)
 
-                            q = New FormatCommand.PrintNode
-                            q.Title = ""
-                            q.ItemKind = FormatCommand.ItemKind.EndBlock
-                            q.IsExpanded = False
-                            q.IsEnabled = False
-                            colItems.Add(q)
+                            node = New FormatCommand.PrintNode
+                            node.Title = ""
+                            node.ItemKind = FormatCommand.ItemKind.EndBlock
+                            node.IsExpanded = False
+                            node.IsEnabled = False
+                            colItems.Add(node)
 
                             colItems.TrimToSize()
                         End If
                     Else
                         chrLine = strLine.ToCharArray()
                         intLinePos = 0
-                        LineWriter.Parse(kind, chrLine, intLinePos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
+                        mParser.Parse(kind, chrLine, intLinePos, colItems, isExpanded, isEnabled, element, blnInOutline, mOutLine, mLocalRenderSourceCode.CurrentIndentLevel, mLocalRenderSourceCode.IndentSize)
                     End If
 
                     ' With collapsing disabled, the first item that is not EndOfItems decides.
@@ -470,9 +470,9 @@ Namespace App
                     If Not FormatCommand.Options.CollapseSettings.Enabled Then
                         intIndex = -1
                         Do While True
-                            q = FetchNextItem(colItems, intIndex)
-                            If q.ItemKind <> FormatCommand.ItemKind.EndOfItems Then
-                                If q.ItemKind = FormatCommand.ItemKind.EndOfInput Then
+                            node = FetchNextItem(colItems, intIndex)
+                            If node.ItemKind <> FormatCommand.ItemKind.EndOfItems Then
+                                If node.ItemKind = FormatCommand.ItemKind.EndOfInput Then
                                     Exit Sub
                                 End If
                                 Exit Do
@@ -506,7 +506,7 @@ Namespace App
                             ' TryGetLineInfo is keyed on FormatCommand.CurrentSourceLine, which is
                             ' why BufferOutLineCommand points CurrentSourceLine at each buffered
                             ' line number before replaying it. intPart counts the parts from 0.
-                            Do While IndentContext.TryGetLineInfo(FormatCommand.CurrentSourceLine, intPart, intStart, strPart, strForeground, strBackground, blnBold)
+                            Do While rtfParser.TryGetLineInfo(FormatCommand.CurrentSourceLine, intPart, intStart, strPart, strForeground, strBackground, blnBold)
 
                                 With objFontItem
                                     .Foreground = strForeground
@@ -526,8 +526,8 @@ Namespace App
                                 If intPart = 0 Then
                                     strIndent = ""
                                     If mLocalRenderSourceCode.CurrentIndentLevel > 0 Then
-                                        If IndentContext.FindDominantIndent() > FormatCommand.Options.TabSize Then
-                                            strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * IndentContext.FindDominantIndent())
+                                        If rtfParser.FindDominantIndent() > FormatCommand.Options.TabSize Then
+                                            strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * rtfParser.FindDominantIndent())
                                         Else
                                             strIndent = StringTable.ReadString(465).PadLeft(mLocalRenderSourceCode.CurrentIndentLevel * FormatCommand.Options.TabSize)
                                         End If
@@ -548,22 +548,22 @@ Namespace App
                                     End If
                                 End If
 
-                                IndentContext.Column = 0
+                                rtfParser.Column = 0
 
                                 chrPart = strPart.ToCharArray()
                                 intPartPos = 0
                                 colParts = New ArrayList
-                                LineWriter.Parse(chrPart, intPartPos, colParts)
+                                mParser.Parse(chrPart, intPartPos, colParts)
 
                                 intIndex = -1
-                                q = FetchNextItem(colParts, intIndex)
+                                node = FetchNextItem(colParts, intIndex)
                                 Do While True
                                     ' Directive ends the part's simple token list.
-                                    If q.ItemKind = FormatCommand.ItemKind.Directive Then
+                                    If node.ItemKind = FormatCommand.ItemKind.Directive Then
                                         Exit Do
                                     End If
-                                    objRender = RenderText(q.Title, m_fnt)
-                                    q = FetchNextItem(colParts, intIndex)
+                                    objRender = RenderText(node.Title, m_fnt)
+                                    node = FetchNextItem(colParts, intIndex)
                                 Loop
 
                                 ' Index entries come from the first part only and never from
@@ -571,15 +571,15 @@ Namespace App
                                 ' for that part.
                                 If Not blnReplaying And intPart = 0 Then
                                     intIndex = -1
-                                    q = FetchNextItem(colItems, intIndex)
+                                    node = FetchNextItem(colItems, intIndex)
                                     Do While True
-                                        Select Case q.ItemKind
+                                        Select Case node.ItemKind
                                             Case FormatCommand.ItemKind.Directive, FormatCommand.ItemKind.EndBlock, FormatCommand.ItemKind.Tab
                                                 Exit Do
                                             Case FormatCommand.ItemKind.Link2
-                                                RenderHelper.AddEntry(q.Title, objRender)
+                                                mIndexBuilder.AddEntry(node.Title, objRender)
                                         End Select
-                                        q = FetchNextItem(colItems, intIndex)
+                                        node = FetchNextItem(colItems, intIndex)
                                     Loop
                                 End If
 
@@ -612,22 +612,22 @@ Namespace App
 
                         buf = StringTable.ReadString(72768)
 
-                        q = FetchNextItem(colItems, intIndex)
+                        node = FetchNextItem(colItems, intIndex)
 
                         m_fnt = GetStyle3(CType(3, enFonts))
 
                         Do While True
 
-                            strWork = q.Title
+                            strWork = node.Title
 
-                            If q.IsEnabled Then
+                            If node.IsEnabled Then
                                 isExpanded = True
                             End If
                             ' isExpanded leaves the method holding the IsExpanded of the last
                             ' token visited.
-                            isExpanded = q.IsExpanded
+                            isExpanded = node.IsExpanded
 
-                            Select Case q.ItemKind
+                            Select Case node.ItemKind
 
                                 Case FormatCommand.ItemKind.Directive
                                     ' This kind ends the walk without writing a line end.
@@ -635,7 +635,7 @@ Namespace App
 
                                 Case FormatCommand.ItemKind.EndBlock, FormatCommand.ItemKind.Tab
                                     ' Of these two kinds only EndBlock writes the line end.
-                                    If q.ItemKind = FormatCommand.ItemKind.EndBlock Then
+                                    If node.ItemKind = FormatCommand.ItemKind.EndBlock Then
                                         WriteHeaderLine(True)
                                     End If
                                     If Not objOptions Is Nothing Then
@@ -651,34 +651,34 @@ Namespace App
 
                                 Case FormatCommand.ItemKind.Assignment
                                     m_fnt = GetStyle3(CType(57, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
 
                                 Case FormatCommand.ItemKind.Comment
                                     m_fnt = GetStyle3(CType(26, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
                                     m_fnt = GetStyle3(CType(1, enFonts))
                                     ' Exit Do below leaves only this inner loop. The outer walk
                                     ' then fetches the item after the terminator and carries on.
                                     Do While True
-                                        q = FetchNextItem(colItems, intIndex)
-                                        If q.ItemKind = FormatCommand.ItemKind.EndBlock Or q.ItemKind = FormatCommand.ItemKind.Tab Or q.ItemKind = FormatCommand.ItemKind.Directive Then
-                                            WriteHeaderLine(q.ItemKind = FormatCommand.ItemKind.EndBlock)
+                                        node = FetchNextItem(colItems, intIndex)
+                                        If node.ItemKind = FormatCommand.ItemKind.EndBlock Or node.ItemKind = FormatCommand.ItemKind.Tab Or node.ItemKind = FormatCommand.ItemKind.Directive Then
+                                            WriteHeaderLine(node.ItemKind = FormatCommand.ItemKind.EndBlock)
                                             Exit Do
                                         End If
-                                        objRender = RenderText(q.Title, m_fnt)
+                                        objRender = RenderText(node.Title, m_fnt)
                                     Loop
 
                                 Case FormatCommand.ItemKind.EndOfItems
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
 
                                 Case FormatCommand.ItemKind.Token9
                                     m_fnt = GetStyle3(CType(26, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
 
                                 Case FormatCommand.ItemKind.EndOfInput
                                     strTitle = ""
                                     If blnCollapse Then
-                                        strTitle = q.Title
+                                        strTitle = node.Title
                                         strTitle = Replace(strTitle, StringTable.ReadString(465), "")
                                         ' Mirrors the marker check near the top: the title starts
                                         ' a new page and gets the line number withheld there.
@@ -687,8 +687,8 @@ Namespace App
                                             RenderLineNumber(True)
                                         End If
                                         m_fnt = GetStyle3(CType(5, enFonts))
-                                        If q.Title <> "" Then
-                                            chrTitle = q.Title.ToCharArray()
+                                        If node.Title <> "" Then
+                                            chrTitle = node.Title.ToCharArray()
                                             ' Each character is drawn with its own RenderText
                                             ' call.
                                             For i = 0 To chrTitle.Length - 1
@@ -701,8 +701,8 @@ Namespace App
                                     ' set. The path is the text between the markers, with one
                                     ' leading and one trailing StringTable.ReadString(67715)
                                     ' removed.
-                                    If FormatCommand.ContainsText(q.Title, StringTable.ReadString(72797)) Then
-                                        strImagePath = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(FormatCommand.GetTextAfter(q.Title, StringTable.ReadString(72806)), StringTable.ReadString(72817)), StringTable.ReadString(110))
+                                    If FormatCommand.ContainsText(node.Title, StringTable.ReadString(72797)) Then
+                                        strImagePath = FormatCommand.GetTextBefore(FormatCommand.GetTextAfter(FormatCommand.GetTextAfter(node.Title, StringTable.ReadString(72806)), StringTable.ReadString(72817)), StringTable.ReadString(110))
 
                                         If FormatCommand.StartsWithIgnoreCase(strImagePath, StringTable.ReadString(67715)) Then
                                             strImagePath = FormatCommand.GetTextAfter(strImagePath, StringTable.ReadString(67715))
@@ -739,50 +739,50 @@ Namespace App
 
                                 Case FormatCommand.ItemKind.Label2
                                     m_fnt = GetStyle3(CType(28, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
 
                                 Case FormatCommand.ItemKind.Other
                                     m_fnt = GetStyle3(CType(24, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
 
                                 Case FormatCommand.ItemKind.Operator
                                     ' A keyword gets style 23 and no index entry unless the
                                     ' current return-value title is one of these two strings.
                                     ' Every other identifier is indexed.
-                                    If FormatCommand.Settings.Find(q.Title, kind) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(1239) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(71017) Then
+                                    If FormatCommand.Settings.Find(node.Title, kind) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(1239) And mclsCurrentMethodReturnValue.Title <> StringTable.ReadString(71017) Then
                                         m_fnt = GetStyle3(CType(23, enFonts))
-                                        objRender = RenderText(q.Title, m_fnt)
+                                        objRender = RenderText(node.Title, m_fnt)
                                     Else
                                         m_fnt = GetStyle3(CType(22, enFonts))
-                                        objRender = RenderText(q.Title, m_fnt)
-                                        RenderHelper.AddEntry(q.Title, objRender)
+                                        objRender = RenderText(node.Title, m_fnt)
+                                        mIndexBuilder.AddEntry(node.Title, objRender)
                                     End If
 
                                 Case FormatCommand.ItemKind.Link2
                                     m_fnt = GetStyle3(CType(22, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
-                                    RenderHelper.AddEntry(q.Title, objRender)
+                                    objRender = RenderText(node.Title, m_fnt)
+                                    mIndexBuilder.AddEntry(node.Title, objRender)
 
                                 Case FormatCommand.ItemKind.Keyword
                                     m_fnt = GetStyle3(CType(25, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
 
                                 Case FormatCommand.ItemKind.Whitespace
                                     m_fnt = GetStyle3(CType(1, enFonts))
-                                    objRender = RenderText(q.Title, m_fnt)
+                                    objRender = RenderText(node.Title, m_fnt)
 
                                 Case Else
                                     m_fnt = GetStyle3(CType(22, enFonts))
                                     ' Empty titles of unlisted kinds draw nothing.
-                                    If q.Title <> "" Then
-                                        objRender = RenderText(q.Title, m_fnt)
+                                    If node.Title <> "" Then
+                                        objRender = RenderText(node.Title, m_fnt)
                                     End If
 
                             End Select
 
                             ' buf is the context passed to LogError if a later step throws.
                             buf = StringTable.ReadString(72768)
-                            q = FetchNextItem(colItems, intIndex)
+                            node = FetchNextItem(colItems, intIndex)
 
                         Loop
 
@@ -805,8 +805,8 @@ Namespace App
         Protected Overridable Sub DisposeResources(ByVal disposing As Boolean)
             If Not disposedValue Then
                 If disposing Then
-                    clsSEHComments = Nothing
-                    LineWriter = Nothing
+                    mConnectionAnalyser = Nothing
+                    mParser = Nothing
                 End If
             End If
             disposedValue = True
