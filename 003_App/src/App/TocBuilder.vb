@@ -24,133 +24,133 @@ Friend Class TocBuilder
     ''' handled before children, because each child hangs its bookmark under the parent's
     ''' OutlineEntry.
     ''' </summary>
-    Private Sub Load_PDoc_to_View_Recursively(ByVal PD As S1MultiDocument, ByVal _tvPnode As TreeNode,
-                                              ByVal blChk As Boolean, ByVal blMustToc As Boolean, ByVal blSkipfunction As Boolean)
+    Private Sub AddTocEntries(ByVal multiDocument As S1MultiDocument, ByVal node As TreeNode,
+                                              ByVal isChecked As Boolean, ByVal includeProperties As Boolean, ByVal includeFunctions As Boolean)
         Const cFncNm As String = ""
         Try
             FormatCommand.Logger.BeginAction(_Rpt, StringTable.ReadString(38840), "")
-            Dim sbDspNm As New Text.StringBuilder, i As Integer = 1
+            Dim displayName As New Text.StringBuilder, i As Integer = 1
             Dim sCurItmId As String = "", curElement As EnvDTE.CodeElement = Nothing
             Dim ciParent As TreeNode = Nothing
             Dim parentOutlineNode As C1.C1Preview.OutlineNode = Nothing
             Dim parentProperties As FormatCommand.ControlProperties = Nothing
             ' Every tree node's Tag must hold a ControlProperties. A missing Tag throws, and the
             ' Catch then skips this node and its whole subtree.
-            Dim otcur As FormatCommand.ControlProperties = CType(_tvPnode.Tag, FormatCommand.ControlProperties)
+            Dim nodeProperties As FormatCommand.ControlProperties = CType(node.Tag, FormatCommand.ControlProperties)
 
             ' The bookmark parent comes from the tree parent's OutlineEntry. The root has no
             ' parent, so parentOutlineNode stays Nothing, and only the Solution branch works there.
-            ciParent = _tvPnode.Parent
+            ciParent = node.Parent
             If ciParent IsNot Nothing Then
                 parentProperties = CType(ciParent.Tag, FormatCommand.ControlProperties)
                 parentOutlineNode = parentProperties.Node
             End If
             ' A node with no anchor of its own borrows the first anchor found depth-first in its
             ' subtree. Its link then jumps to where that descendant is printed.
-            If otcur.Anchor Is Nothing Then
-                Dim anchoredNode As TreeNode = FindNodeWithAnchor(_tvPnode)
+            If nodeProperties.Anchor Is Nothing Then
+                Dim anchoredNode As TreeNode = FindNodeWithAnchor(node)
                 If anchoredNode IsNot Nothing Then
                     Dim anchorProperties As FormatCommand.ControlProperties = CType(anchoredNode.Tag, FormatCommand.ControlProperties)
-                    otcur.Anchor = anchorProperties.Anchor
+                    nodeProperties.Anchor = anchorProperties.Anchor
                 End If
             End If
             ' With no anchor anywhere below, only a message is shown. The children are still
             ' visited afterwards.
-            If otcur.Anchor Is Nothing Then
-                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(38861), _tvPnode.FullPath))
+            If nodeProperties.Anchor Is Nothing Then
+                FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(38861), node.FullPath))
             Else
                 With _docPrint
-                    sbDspNm.Append(otcur.Caption)
+                    displayName.Append(nodeProperties.Caption)
                     ' Items of this kind get a line only when they have child nodes, so empty ones
                     ' leave no entry.
-                    If TypeOf otcur.Element Is EnvDTE.ProjectItem AndAlso FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(12999) Then
-                        If _tvPnode.FirstNode IsNot Nothing AndAlso otcur.Anchor IsNot Nothing Then
-                            Dim rt As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
-                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                            Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                            otcur.Node = parentOutlineNode.Children(ci)
+                    If TypeOf nodeProperties.Element Is EnvDTE.ProjectItem AndAlso FormatCommand.GetItemKind(CType(nodeProperties.Element, ProjectItem)) = StringTable.ReadString(12999) Then
+                        If node.FirstNode IsNot Nothing AndAlso nodeProperties.Anchor IsNot Nothing Then
+                            Dim rt As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
+                            Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
+                            nodeProperties.Node = parentOutlineNode.Children(ci)
                             ' Children read OutlineEntry back from this Tag, so the Tag must be
                             ' stored before recursing.
-                            _tvPnode.Tag = otcur
+                            node.Tag = nodeProperties
                         End If
-                    ElseIf TypeOf otcur.Element Is EnvDTE.Solution Or TypeOf otcur.Element Is EnvDTE.SolutionClass Then
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
-                                  New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
+                    ElseIf TypeOf nodeProperties.Element Is EnvDTE.Solution Or TypeOf nodeProperties.Element Is EnvDTE.SolutionClass Then
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                  New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
 
-                        Dim solutionOutlineNode As New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name))
-                        otcur.Node = PD.Outlines(PD.Outlines.Add(solutionOutlineNode))
-                        _tvPnode.Tag = otcur
+                        Dim solutionOutlineNode As New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name))
+                        nodeProperties.Node = multiDocument.Outlines(multiDocument.Outlines.Add(solutionOutlineNode))
+                        node.Tag = nodeProperties
                         Dim totalIndex As Integer
                         ' Adds a bookmark back to the anchor that BuildToc placed at the start of
                         ' the body.
                         solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(Me._C1Anchor.Name, New C1.C1Preview.C1LinkTargetAnchor(Me._C1Anchor.Name)))
                         ' The totals bookmark exists only when a TotalAnchor was set, and it nests
                         ' under the solution node.
-                        If Not otcur.TotalAnchor Is Nothing Then
-                            Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
-                            totalIndex = solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
-                                                                              New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
+                        If Not nodeProperties.TotalAnchor Is Nothing Then
+                            Dim totalFormat As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            totalIndex = solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(totalFormat, displayName.ToString()),
+                                                                              New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.TotalAnchor.Name)))
                         End If
-                    ElseIf TypeOf otcur.Element Is EnvDTE.Project Then
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
-                                                           New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.Node = parentOutlineNode.Children(ci)
-                        _tvPnode.Tag = otcur
+                    ElseIf TypeOf nodeProperties.Element Is EnvDTE.Project Then
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                                           New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
+                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
+                        nodeProperties.Node = parentOutlineNode.Children(ci)
+                        node.Tag = nodeProperties
 
-                        If Not otcur.TotalAnchor Is Nothing Then
-                            Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                        If Not nodeProperties.TotalAnchor Is Nothing Then
+                            Dim totalFormat As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
                             ' A project's totals bookmark is added as a sibling after the
                             ' project's own entry, not as its child.
-                            parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
-                                                                          New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
+                            parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(totalFormat, displayName.ToString()),
+                                                                          New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.TotalAnchor.Name)))
                         End If
-                    ElseIf TypeOf otcur.Element Is EnvDTE.ProjectItem AndAlso (FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(12999) _
-                        Or FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(13153) Or FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(38923) _
-                        Or FormatCommand.GetItemKind(CType(otcur.Element, ProjectItem)) = StringTable.ReadString(13076)) Then
+                    ElseIf TypeOf nodeProperties.Element Is EnvDTE.ProjectItem AndAlso (FormatCommand.GetItemKind(CType(nodeProperties.Element, ProjectItem)) = StringTable.ReadString(12999) _
+                        Or FormatCommand.GetItemKind(CType(nodeProperties.Element, ProjectItem)) = StringTable.ReadString(13153) Or FormatCommand.GetItemKind(CType(nodeProperties.Element, ProjectItem)) = StringTable.ReadString(38923) _
+                        Or FormatCommand.GetItemKind(CType(nodeProperties.Element, ProjectItem)) = StringTable.ReadString(13076)) Then
                         ' These item kinds get no totals line and are listed only when they have
                         ' children.
-                        If _tvPnode.FirstNode IsNot Nothing Then
-                            If Not otcur.Anchor Is Nothing Then
-                                Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
-                                                                                    New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                                Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                                otcur.Node = parentOutlineNode.Children(ci)
-                                _tvPnode.Tag = otcur
+                        If node.FirstNode IsNot Nothing Then
+                            If Not nodeProperties.Anchor Is Nothing Then
+                                Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                                                                    New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
+                                Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
+                                nodeProperties.Node = parentOutlineNode.Children(ci)
+                                node.Tag = nodeProperties
                             End If
                         End If
-                    ElseIf TypeOf otcur.Element Is EnvDTE.ProjectItem Then
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
-                                                          New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.Node = parentOutlineNode.Children(ci)
-                        _tvPnode.Tag = otcur
+                    ElseIf TypeOf nodeProperties.Element Is EnvDTE.ProjectItem Then
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                                          New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
+                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
+                        nodeProperties.Node = parentOutlineNode.Children(ci)
+                        node.Tag = nodeProperties
 
-                        If Not otcur.TotalAnchor Is Nothing Then
-                            Dim sDspTotal As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
-                            parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(sDspTotal, sbDspNm.ToString()),
-                                                                          New C1.C1Preview.C1LinkTargetAnchor(otcur.TotalAnchor.Name)))
+                        If Not nodeProperties.TotalAnchor Is Nothing Then
+                            Dim totalFormat As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
+                            parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(totalFormat, displayName.ToString()),
+                                                                          New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.TotalAnchor.Name)))
                         End If
 
 
-                    ElseIf TypeOf otcur.Element Is EnvDTE.CodeFunction Or TypeOf otcur.Element Is EnvDTE.CodeProperty Then
-                        ' And binds tighter than Or. Properties are listed only when blMustToc is
-                        ' set, and functions only when blSkipfunction is set. Without an entry,
+                    ElseIf TypeOf nodeProperties.Element Is EnvDTE.CodeFunction Or TypeOf nodeProperties.Element Is EnvDTE.CodeProperty Then
+                        ' And binds tighter than Or. Properties are listed only when includeProperties is
+                        ' set, and functions only when includeFunctions is set. Without an entry,
                         ' OutlineEntry is left as it was, and children use that value as their
                         ' parent.
-                        If blMustToc And TypeOf otcur.Element Is EnvDTE.CodeProperty Or blSkipfunction And TypeOf otcur.Element Is EnvDTE.CodeFunction Then
-                            Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                            otcur.Node = parentOutlineNode.Children(ci)
-                            Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
-                                    New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                            _tvPnode.Tag = otcur
+                        If includeProperties And TypeOf nodeProperties.Element Is EnvDTE.CodeProperty Or includeFunctions And TypeOf nodeProperties.Element Is EnvDTE.CodeFunction Then
+                            Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
+                            nodeProperties.Node = parentOutlineNode.Children(ci)
+                            Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                    New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
+                            node.Tag = nodeProperties
                         End If
                     Else
-                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(sbDspNm.ToString(), New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)))
-                        otcur.Node = parentOutlineNode.Children(ci)
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(sbDspNm.ToString(),
-                                                  New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(otcur.Anchor.Name)), _tvPnode.Level + 1)
-                        _tvPnode.Tag = otcur
+                        Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
+                        nodeProperties.Node = parentOutlineNode.Children(ci)
+                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                                  New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
+                        node.Tag = nodeProperties
 
                     End If
                 End With
@@ -158,8 +158,8 @@ Friend Class TocBuilder
 
             ' Each child call has its own Try, so a failing child skips only its own subtree. Its
             ' later siblings are still processed.
-            For Each tv As TreeNode In _tvPnode.Nodes
-                Load_PDoc_to_View_Recursively(PD, tv, blChk, blMustToc, blSkipfunction)
+            For Each tv As TreeNode In node.Nodes
+                AddTocEntries(multiDocument, tv, isChecked, includeProperties, includeFunctions)
             Next
         Catch ex As Exception
             FormatCommand.LogError(ex, cFncNm)
@@ -188,10 +188,10 @@ Friend Class TocBuilder
         End If
     End Function
     Friend Sub WriteIndentedNode(ByVal node As TreeNode, ByVal Level As Integer)
-        Dim otcur As FormatCommand.ControlProperties = CType(node.Tag, FormatCommand.ControlProperties)
+        Dim nodeProperties As FormatCommand.ControlProperties = CType(node.Tag, FormatCommand.ControlProperties)
         ' Indents three spaces per level, so Level 2 gives six spaces ahead of the node text and
         ' its suffix.
-        Dim rtd As New C1.C1Preview.RenderText(String.Format(StringTable.ReadString(37345), New String(" "c, Level * 3), node.Text, otcur.Suffix))
+        Dim rtd As New C1.C1Preview.RenderText(String.Format(StringTable.ReadString(37345), New String(" "c, Level * 3), node.Text, nodeProperties.Suffix))
         Dim ci = _docPrint.Body.Children.Add(rtd)
         If node.Nodes.Count > 0 Then
             Level += 1
@@ -205,9 +205,9 @@ Friend Class TocBuilder
     ''' Any exception is logged and swallowed, so the document may be left with a partly built
     ''' contents page.
     ''' </summary>
-    Friend Sub BuildToc(ByVal PD As S1MultiDocument, ByVal document As S1PrintDocument, ByVal sourceTree As TreeView,
+    Friend Sub BuildToc(ByVal multiDocument As S1MultiDocument, ByVal document As S1PrintDocument, ByVal sourceTree As TreeView,
                               ByVal frmPreview As PreviewForm,
-                              ByVal blSkipnonMustToc As Boolean, ByVal blSkipfunction As Boolean)
+                              ByVal includeFunctions As Boolean, ByVal includeProperties As Boolean)
         Const cFncNm As String = ""
         Try
             FormatCommand.Logger.BeginAction(_Rpt, StringTable.ReadString(3836), "")
@@ -238,7 +238,7 @@ Friend Class TocBuilder
                     ' throws before the contents element is added.
                     _rendertoc.LevelSpacing = CType(StringTable.ReadString(39011), C1.C1Preview.Unit)
                     ci = .Body.Children.Add(_rendertoc)
-                    Load_PDoc_to_View_Recursively(PD, rootNode, rootNode.Checked, blSkipfunction, blSkipnonMustToc)
+                    AddTocEntries(multiDocument, rootNode, rootNode.Checked, includeProperties, includeFunctions)
                 End If
             End With
         Catch ex As Exception
