@@ -6,7 +6,7 @@ Friend Class TranslationDictionary
     Private m_AppName As String
     Private AccessDbConn As OleDb.OleDbConnection
     Private AccessDbDSLoaded As Boolean
-    Private rlmKey As String
+    Private _languageCode As String
     Public Sub New()
         ' m_AppName is used as the action source in every log entry.
         m_AppName = StringTable.ReadString(22584)
@@ -31,7 +31,7 @@ Friend Class TranslationDictionary
     Friend Function FormatMessage(ByVal code As FormatCommand.ErrorCode2, ByVal ParamArray args As Object()) As String
         Dim ParamArrayString As String
         Dim I As Integer
-        Dim TargetString As String = Translate(StringTable.ReadString(20477) & CStr(CInt(code)), rlmKey)
+        Dim TargetString As String = Translate(StringTable.ReadString(20477) & CStr(CInt(code)), _languageCode)
         Dim J As Integer = 0
         ' With no arguments, UBound gives -1 and the loop is skipped. The message still gets the
         ' replacement below and is trimmed.
@@ -55,14 +55,14 @@ Friend Class TranslationDictionary
 
     Friend Function Translate(ByVal Key As String) As String
         ' This overload does not trim Key; Translate2 does.
-        Translate = Translate(StringTable.ReadString(20524) & Key, rlmKey)
+        Translate = Translate(StringTable.ReadString(20524) & Key, _languageCode)
     End Function
     Friend Function GetQualifiedText(ByVal FormName As String, ByVal Key As String) As String
-        Return Translate(FormName & StringTable.ReadString(1239) & Key.Trim, rlmKey)
+        Return Translate(FormName & StringTable.ReadString(1239) & Key.Trim, _languageCode)
     End Function
 
     Friend Function Translate2(ByVal Key As String) As String
-        Return Translate(StringTable.ReadString(20524) & Key.Trim, rlmKey)
+        Return Translate(StringTable.ReadString(20524) & Key.Trim, _languageCode)
     End Function
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining Or System.Runtime.CompilerServices.MethodImplOptions.NoOptimization)>
     Friend Function Translate(ByVal Key As String, ByVal Language As String) As String
@@ -70,12 +70,12 @@ Friend Class TranslationDictionary
         Dim Source As Entry
         Dim CmdText As String = ""
         Dim dbCmd As OleDb.OleDbCommand
-        Dim RlmDbPath As String
+        Dim databasePath As String
         Dim KeyArray() As String
         Try
 
             FormatCommand.Logger.BeginAction(m_AppName, StringTable.ReadString(20539), "")
-            ' rlmKey must be set before a lookup that finds an entry. Otherwise Language.IndexOf
+            ' _languageCode must be set before a lookup that finds an entry. Otherwise Language.IndexOf
             ' throws, the outer Catch logs it and "" is returned.
             If Me.ContainsKey(Key.Trim) Then
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(20560))
@@ -108,8 +108,8 @@ Friend Class TranslationDictionary
             Else
                 dbCmd = New OleDb.OleDbCommand
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(20656))
-                RlmDbPath = IO.Path.Combine(My.Application.Info.DirectoryPath, StringTable.ReadString(20695))
-                AccessDbConn = New OleDb.OleDbConnection(StringTable.ReadString(20744) & RlmDbPath & StringTable.ReadString(20835))
+                databasePath = IO.Path.Combine(My.Application.Info.DirectoryPath, StringTable.ReadString(20695))
+                AccessDbConn = New OleDb.OleDbConnection(StringTable.ReadString(20744) & databasePath & StringTable.ReadString(20835))
                 Try
                     AccessDbConn.Open()
 
@@ -150,7 +150,7 @@ Friend Class TranslationDictionary
     ''' Containers get no lookup and keep their Text. Controls with an empty Name are
     ''' skipped together with their children.
     ''' </summary>
-    Friend Function TranslateControls(ByVal MasterSourceName As String, ByVal Owner As System.Windows.Forms.Control, Optional ByVal ChngOnlyOwnerCtrlText As Boolean = False) As Boolean
+    Friend Function TranslateControls(ByVal MasterSourceName As String, ByVal Owner As System.Windows.Forms.Control, Optional ByVal skipDatabaseLoad As Boolean = False) As Boolean
         Dim Member As String = ""
         Dim Value As String = ""
         TranslateControls = True
@@ -158,7 +158,7 @@ Friend Class TranslationDictionary
         Try
             FormatCommand.Logger.BeginAction(m_AppName, StringTable.ReadString(21340), "")
             ' Recursive calls pass True, so the database load runs once, at the top level.
-            If Not ChngOnlyOwnerCtrlText Then
+            If Not skipDatabaseLoad Then
                 Me.LoadFromDatabase(MasterSourceName)
             End If
             If FormatCommand.IsPreviewing Then Return False
@@ -194,53 +194,53 @@ Friend Class TranslationDictionary
     ''' <summary>
     ''' The table name becomes the key prefix. Rows whose name column is null are skipped.
     ''' </summary>
-    Private Sub AccessDb_Execute(ByVal CmptName As DataTable)
+    Private Sub AddEntriesFromTable(ByVal table As DataTable)
         Dim Member As String = ""
         Dim MemberKey As String = ""
         Dim dR As DataRow
-        Dim FullName As String
-        Dim MemberShort As String
-        Dim AppV As String
-        Dim AppE As String
+        Dim entryText As String
+        Dim caption As String
+        Dim tooltip As String
+        Dim hint As String
         Dim CmdText As String = ""
         Try
             FormatCommand.Logger.BeginAction(m_AppName, StringTable.ReadString(21682), "")
-            For Each dR In CmptName.Rows
+            For Each dR In table.Rows
                 If Not IsDBNull(dR(StringTable.ReadString(21727))) Then
                     ' CallByName reads a property of the cell value by name at run time.
                     Member = CStr(CallByName(dR(StringTable.ReadString(21727)), StringTable.ReadString(21732), CallType.Get))
-                    MemberKey = CmptName.TableName & StringTable.ReadString(1239) & Member
+                    MemberKey = table.TableName & StringTable.ReadString(1239) & Member
                     ' The first loaded entry for a key wins. Later rows with the same key are only
                     ' logged.
                     If Me.ContainsKey(MemberKey) Then
-                        FormatCommand.Logger.AppendLog(StringTable.ReadString(21741) & CmptName.TableName & StringTable.ReadString(21796) & Member & StringTable.ReadString(10782))
+                        FormatCommand.Logger.AppendLog(StringTable.ReadString(21741) & table.TableName & StringTable.ReadString(21796) & Member & StringTable.ReadString(10782))
                     Else
                         If IsDBNull(dR(StringTable.ReadString(21807))) Then
-                            FullName = ""
+                            entryText = ""
                         Else
-                            FullName = Me.RemoveNonUseFuls(CmptName, dR(StringTable.ReadString(21807)).ToString.Trim)
+                            entryText = Me.ResolveReference(table, dR(StringTable.ReadString(21807)).ToString.Trim)
                         End If
                         If IsDBNull(dR(StringTable.ReadString(21822))) Then
                             ' A missing column value falls back to the full text, so every field
                             ' of the entry holds something.
-                            MemberShort = FullName
+                            caption = entryText
                         Else
-                            MemberShort = Me.RemoveNonUseFuls(CmptName, dR(StringTable.ReadString(21822)).ToString.Trim)
+                            caption = Me.ResolveReference(table, dR(StringTable.ReadString(21822)).ToString.Trim)
                         End If
                         If IsDBNull(dR(StringTable.ReadString(21835))) Then
-                            AppV = FullName
+                            tooltip = entryText
                         Else
-                            AppV = RemoveNonUseFuls(CmptName, dR(StringTable.ReadString(21835)).ToString.Trim)
+                            tooltip = ResolveReference(table, dR(StringTable.ReadString(21835)).ToString.Trim)
                         End If
                         If IsDBNull(dR(StringTable.ReadString(21848))) Then
-                            AppE = FullName
+                            hint = entryText
                         Else
-                            AppE = Me.RemoveNonUseFuls(CmptName, dR(StringTable.ReadString(21848)).ToString.Trim)
+                            hint = Me.ResolveReference(table, dR(StringTable.ReadString(21848)).ToString.Trim)
                         End If
                         Try
                             ' The column values map to Text, Caption, Tooltip and Hint in this
                             ' order.
-                            Me.AddEntry(MemberKey, FullName, MemberShort, AppV, AppE)
+                            Me.AddEntry(MemberKey, entryText, caption, tooltip, hint)
                         Catch Excp As Exception
 
                         End Try
@@ -256,7 +256,7 @@ Friend Class TranslationDictionary
     ''' removed, not just the outer ones. The referenced entry must already be loaded; otherwise the
     ''' value is wrapped again instead of translated.
     ''' </summary>
-    Private Function RemoveNonUseFuls(ByVal CmptName As DataTable, ByVal value As String) As String
+    Private Function ResolveReference(ByVal table As DataTable, ByVal value As String) As String
         Dim Result = value
         Dim SubString As String
         If (value.StartsWith(StringTable.ReadString(21863)) And value.EndsWith(StringTable.ReadString(21866))) Then
@@ -314,8 +314,8 @@ Friend Class TranslationDictionary
         Dim AccessDataAdapter As New OleDb.OleDbDataAdapter
         Dim AccessDbCmd As OleDb.OleDbCommand
         Dim AccessDBDataSet As DataSet
-        Dim RlmDbPath As String = ""
-        Dim CmptName As DataTable
+        Dim databasePath As String = ""
+        Dim table As DataTable
         LoadFromDatabase = True
         Dim CmdText As String = ""
         Try
@@ -325,8 +325,8 @@ Friend Class TranslationDictionary
                 ' and the whole load is skipped.
                 If Me.GetQualifiedText(MasterSourceName, StringTable.ReadString(20918)).Trim = "" Then
                     If FormatCommand.IsPreviewing Then Return False
-                    RlmDbPath = IO.Path.Combine(My.Application.Info.DirectoryPath, StringTable.ReadString(20695))
-                    AccessDbConn = New OleDb.OleDbConnection(StringTable.ReadString(20744) & RlmDbPath & StringTable.ReadString(20835))
+                    databasePath = IO.Path.Combine(My.Application.Info.DirectoryPath, StringTable.ReadString(20695))
+                    AccessDbConn = New OleDb.OleDbConnection(StringTable.ReadString(20744) & databasePath & StringTable.ReadString(20835))
                     AccessDBDataSet = New DataSet
                     AccessDBDataSet.Clear()
                     ' The three shared tables are read once until Reset. They load before the form
@@ -339,8 +339,8 @@ Friend Class TranslationDictionary
                             AccessDataAdapter.Fill(AccessDBDataSet, StringTable.ReadString(22171))
                             ' Each Fill goes into a fresh DataSet, so Tables(0) is the table just
                             ' filled.
-                            CmptName = AccessDBDataSet.Tables(0)
-                            AccessDb_Execute(CmptName)
+                            table = AccessDBDataSet.Tables(0)
+                            AddEntriesFromTable(table)
                             AccessDbDSLoaded = True
                         Catch Excp As Exception
                             MsgBox(StringTable.ReadString(22184) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
@@ -355,8 +355,8 @@ Friend Class TranslationDictionary
                             AccessDBDataSet = New DataSet
                             AccessDBDataSet.Clear()
                             Dim NumberOfRecords = AccessDataAdapter.Fill(AccessDBDataSet, StringTable.ReadString(22431))
-                            CmptName = AccessDBDataSet.Tables(0)
-                            AccessDb_Execute(CmptName)
+                            table = AccessDBDataSet.Tables(0)
+                            AddEntriesFromTable(table)
                             AccessDbDSLoaded = True
                         Catch Excp As Exception
                             MsgBox(StringTable.ReadString(22184) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
@@ -369,8 +369,8 @@ Friend Class TranslationDictionary
                             AccessDBDataSet = New DataSet
                             AccessDBDataSet.Clear()
                             Dim NumberOfRecords = AccessDataAdapter.Fill(AccessDBDataSet, StringTable.ReadString(22519))
-                            CmptName = AccessDBDataSet.Tables(0)
-                            AccessDb_Execute(CmptName)
+                            table = AccessDBDataSet.Tables(0)
+                            AddEntriesFromTable(table)
                             AccessDbDSLoaded = True
                         Catch Excp As Exception
                             MsgBox(StringTable.ReadString(22184) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
@@ -386,8 +386,8 @@ Friend Class TranslationDictionary
                         ' Naming the table MasterSourceName makes its keys match
                         ' GetQualifiedText(MasterSourceName, control name).
                         Dim NumberOfRecords = AccessDataAdapter.Fill(AccessDBDataSet, MasterSourceName)
-                        CmptName = AccessDBDataSet.Tables(0)
-                        AccessDb_Execute(CmptName)
+                        table = AccessDBDataSet.Tables(0)
+                        AddEntriesFromTable(table)
                         AccessDbConn.Close()
                     End If
                 End If
@@ -413,10 +413,10 @@ Friend Class TranslationDictionary
 
     Friend Property LanguageCode As String
         Get
-            Return rlmKey
+            Return _languageCode
         End Get
         Set
-            rlmKey = Value
+            _languageCode = Value
         End Set
     End Property
 End Class
