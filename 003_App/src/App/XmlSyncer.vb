@@ -105,11 +105,11 @@ Namespace App
             Dim nodePath As String
             Dim errorMessage As String = ""
             nodePath = ""
-            Dim bDone As Boolean = False
-            ' bGet is local, so the whole-document reference pass runs once per sibling list that
-            ' holds a leaf reference element, not once per document. Later passes find equal
-            ' values and write nothing.
-            Dim bGet As Boolean = False
+            Dim failed As Boolean = False
+            ' referencesSynced is local, so the whole-document reference pass runs once per sibling
+            ' list that holds a leaf reference element, not once per document. Later passes find
+            ' equal values and write nothing.
+            Dim referencesSynced As Boolean = False
             Try
 
                 FormatCommand.Logger.BeginAction(ModuleName, StringTable.ReadString(37053), "")
@@ -125,7 +125,7 @@ Namespace App
 
                             'sub 
                             If CompareDocuments(sourceDocument, compareDocument, node.ChildNodes, compareNodes) = False Then
-                                bDone = True
+                                failed = True
                             End If
                         Else
 
@@ -133,8 +133,8 @@ Namespace App
                             GetNodePath(sourceDocument, node, nodePath)
 
                             If node.Name = StringTable.ReadString(37068) Then
-                                If bGet = False Then
-                                    bGet = True
+                                If referencesSynced = False Then
+                                    referencesSynced = True
                                     ' Reference elements are paired by their key attribute across
                                     ' the whole document, which pairs elements that a name path
                                     ' cannot tell apart.
@@ -193,9 +193,9 @@ Namespace App
                 End If
             Catch ex As Exception
                 FormatCommand.LogError(ex, errorMessage)
-                bDone = True
+                failed = True
             End Try
-            Return Not bDone
+            Return Not failed
         End Function
 
         ''' <summary>
