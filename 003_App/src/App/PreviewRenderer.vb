@@ -139,7 +139,7 @@ Friend Class PreviewRenderer
         Dim oItemType As Defaults.MarkupKind
         Dim iFunctionType As vsCMElement
         Dim bCleanUpCode As Boolean
-        Dim strBanner As String
+        Dim strText As String
         Dim aParts() As String
         Dim I As Integer
 
@@ -149,7 +149,7 @@ Friend Class PreviewRenderer
             bCleanUpCode = False
             bInHTMLBlock = False
             bInCPPComment = False
-            strBanner = ""
+            strText = ""
             ' The loop below points CurrentSourceLine and CurrentPage at each buffered line's
             ' number. It does this because the colour lookup and the mColAttributes lookup in
             ' EmitLine key on CurrentSourceLine.
@@ -161,14 +161,14 @@ Friend Class PreviewRenderer
                         aParts = Split(colLines(I).ToString(), StringTable.ReadString(3272))
                         iFunctionType = CType(CInt(aParts(1)), vsCMElement)
                         oItemType = CType(CInt(aParts(2)), Defaults.MarkupKind)
-                        strBanner = aParts(3) & StringTable.ReadString(3272)
+                        strText = aParts(3) & StringTable.ReadString(3272)
                         iLineNumber = CInt(aParts(0))
                         FormatCommand.CurrentPage = iLineNumber
                         FormatCommand.CurrentSourceLine = iLineNumber
                         ' bGenerateHyperlink is always True here, so EmitLine skips both buffering
                         ' branches. As a result, the replay cannot add to colLines or call back
                         ' into this method while the loop walks it.
-                        EmitLine(oItemType, iLineNumber, strBanner, iFunctionType, "", bInCPPComment, bInHTMLBlock, bCleanUpCode, bGenerateHyperlink, True, eSortOrder, bRenderCommentsInBlackFont, oRtfParser)
+                        EmitLine(oItemType, iLineNumber, strText, iFunctionType, "", bInCPPComment, bInHTMLBlock, bCleanUpCode, bGenerateHyperlink, True, eSortOrder, bRenderCommentsInBlackFont, oRtfParser)
                     Next I
                     FormatCommand.CurrentSourceLine = iSavedSourceLine
                     FormatCommand.CurrentPage = iSavedSourceLine
@@ -270,7 +270,7 @@ Friend Class PreviewRenderer
     ''' </summary>
     Friend Sub EmitLine(ByVal oItemType As Defaults.MarkupKind, _
                         ByVal iLineNumber As Integer, _
-                        ByVal strBanner As String, _
+                        ByVal strText As String, _
                         ByVal iFunctionType As vsCMElement, _
                         ByVal strData As String, _
                         ByRef bInCPPComment As Boolean, _
@@ -340,7 +340,7 @@ Friend Class PreviewRenderer
             bUnused = False
 
             If Not FormatCommand.IsPreviewing Then
-                strLine = FormatCommand.WrapText(strBanner, FormatCommand.Options.WrapColumn, Defaults.MarkupKind.Text2)
+                strLine = FormatCommand.WrapText(strText, FormatCommand.Options.WrapColumn, Defaults.MarkupKind.Text2)
                 moSyntaxStyle = GetStyle3(CType(3, enFonts))
 
                 If Not bGenerateHyperlink Then
