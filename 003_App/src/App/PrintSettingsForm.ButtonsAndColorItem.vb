@@ -38,7 +38,7 @@ Namespace App
 
             Me.Cursor = Cursors.WaitCursor
             With New XmlSyncer
-                Dim x As Boolean = .SyncFiles(sPath, FormatCommand.GetAppDataFolder())
+                .SyncFiles(sPath, FormatCommand.GetAppDataFolder())
             End With
 
 

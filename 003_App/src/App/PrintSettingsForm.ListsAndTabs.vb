@@ -32,7 +32,7 @@ Partial Friend Class PrintSettingsForm
             fi = itemsById.GetByIndex(i)
             If fi.AllowColorMaintenance Then
                 If Not fi.ShowDisabled Then
-                    Dim intIdx As Integer = lb.Items.Add(New ColorItem(fi.DisplayName, fi.FontFor))
+                    lb.Items.Add(New ColorItem(fi.DisplayName, fi.FontFor))
                 End If
             End If
             FormatCommand.ProcessMessages()
@@ -41,7 +41,7 @@ Partial Friend Class PrintSettingsForm
             fi = itemsById.GetByIndex(i)
             If fi.AllowColorMaintenance Then
                 If fi.ShowDisabled Then
-                    Dim intIdx As Integer = lb.Items.Add(New ColorItem(fi.DisplayName, fi.FontFor))
+                    lb.Items.Add(New ColorItem(fi.DisplayName, fi.FontFor))
                 End If
             End If
             FormatCommand.ProcessMessages()
@@ -103,7 +103,7 @@ Partial Friend Class PrintSettingsForm
                 SelectTabForNode(_optionsTreeNode)
             End If
             FormatCommand.ProcessMessages()
-            Dim m As MsgBoxResult = FormatCommand.ShowMessage(StringTable.ReadString(50844), StringTable.ReadString(50853), MsgBoxStyle.Information)
+            FormatCommand.ShowMessage(StringTable.ReadString(50844), StringTable.ReadString(50853), MsgBoxStyle.Information)
         End If
         restoreForm.Close()
         restoreForm = Nothing

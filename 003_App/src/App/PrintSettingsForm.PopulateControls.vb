@@ -269,7 +269,6 @@ Partial Friend Class PrintSettingsForm
 			Dim fonts As New System.Drawing.Text.InstalledFontCollection
 
 			Dim n1 As Integer
-			Dim s As String = ""
 
 			Me.EncodingComboBox.Items.Clear()
 			For n1 = 0 To fonts.Families.Length - 1

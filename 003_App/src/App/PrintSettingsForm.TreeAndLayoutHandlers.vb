@@ -216,11 +216,9 @@ Partial Class PrintSettingsForm
         '------------------------------------------------
 
         If Not FormatCommand.SuppressOptionEvents Then
-            Dim o As String = ""
             ' Leading and trailing blanks are trimmed. The title is stored without refreshing the
             ' preview.
-            o = FooterTextBox.Text.Trim
-            FormatCommand.Options.DocumentTitle = o
+            FormatCommand.Options.DocumentTitle = FooterTextBox.Text.Trim
 
 
         End If
@@ -252,9 +250,8 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
 
         If Not FormatCommand.SuppressOptionEvents Then
-            Dim v As Decimal = LineSpacingInput.Value
             ' Unlike the margins, this re-renders even when the value is unchanged.
-            FormatCommand.Options.LineNumbering.Interval = v
+            FormatCommand.Options.LineNumbering.Interval = LineSpacingInput.Value
             PrintReport(False, Defaults.MarkupKind.Standard)
         End If
 

@@ -246,9 +246,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                         FormatCommand.CurrentProject = FormatCommand.ActiveProjectItem.ContainingProject
                         FormatCommand.ActiveSolution = CType(FormatCommand.CurrentProject.DTE, DTE).Solution
 
-                        Dim fullenNameProject As String = FormatCommand.CurrentProject.FullName
-                        Dim uniqueNameProject As String = FormatCommand.CurrentProject.UniqueName
-                        Dim keyProject As String = FormatCommand.GetTextBefore(fullenNameProject, uniqueNameProject)
+                        Dim keyProject As String = FormatCommand.GetTextBefore(FormatCommand.CurrentProject.FullName, FormatCommand.CurrentProject.UniqueName)
 
                         ' Each file of a multi-file item replaces lineCount, so the stored count
                         ' comes from the item's last file.
@@ -261,7 +259,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                     Catch ex As Exception
                         ' On failure addRow stays False, so this item gets no row in
                         ' the second pass.
-                        Dim msgBoxResult As MsgBoxResult = FormatCommand.ShowMessage(StringTable.ReadString(9813), StringTable.ReadString(73555), MsgBoxStyle.Exclamation)
+                        FormatCommand.ShowMessage(StringTable.ReadString(9813), StringTable.ReadString(73555), MsgBoxStyle.Exclamation)
                     End Try
                 Else
                     ' Uses the count stored by the counting pass; no file is read here.

@@ -342,8 +342,7 @@ Friend Class RenderBasic
 
               Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
 
-              Dim parsed As Boolean
-              parsed = Me.mDefaults.ParseLine(statementChars, subPosition, subItems, False, Me.mContext.Markup)
+              Me.mDefaults.ParseLine(statementChars, subPosition, subItems, False, Me.mContext.Markup)
 
               ' parseFirst is False because the tokens were already parsed into subItems just
               ' above. The recursive call also clears subItems.
@@ -358,7 +357,7 @@ Friend Class RenderBasic
 
               ' Skips the statement plus one character for the terminator, so the next ReadUntil
               ' starts on the continued lines.
-              Dim advanced As Integer = scanner.Advance(statementText.Length + 1)
+              scanner.Advance(statementText.Length + 1)
 
               ' ExportOptions and DrawConnectingLines are switched for the continued lines and
               ' restored only after the closing tokens. Any new exit path in between has to
@@ -583,8 +582,7 @@ Friend Class RenderBasic
               ' conditionPosition forward. RenderLine forces it to the end only when no items come
               ' back.
               Do While conditionPosition < conditionChars.Length
-                Dim conditionParsed As Boolean
-                conditionParsed = Me.mDefaults.ParseLine(conditionChars, conditionPosition, conditionItems, False, Me.mContext.Markup)
+                Me.mDefaults.ParseLine(conditionChars, conditionPosition, conditionItems, False, Me.mContext.Markup)
                 Call RenderLine(conditionChars, conditionPosition, conditionResult, conditionMode, False, conditionItems, Me.mContext.Markup, isVisible)
               Loop
 

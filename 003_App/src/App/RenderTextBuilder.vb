@@ -96,7 +96,6 @@ Friend Class RenderTextBuilder
         fgColor = ""
         bgColor = ""
         leadingSpaces = 0
-        Dim LastWord As C1.C1Preview.RenderObject = Nothing
 
         'Reset to first Line in RTF
         FormatCommand.CurrentPage = 1
@@ -126,7 +125,7 @@ Friend Class RenderTextBuilder
                     ' Falls back to the Default style when none can be built for the colour mode,
                     ' so RenderText always gets a style.
                     If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
-                    LastWord = RenderText(wordText, _FontStyle)
+                    RenderText(wordText, _FontStyle)
                     Pos = Pos + 1
                 End While
                 WriteHeaderLine(True)
@@ -147,7 +146,6 @@ Friend Class RenderTextBuilder
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(74569), StringTable.ReadString(3836), "")
             Dim FgColor As String = ""
-            Dim LastWord As C1.C1Preview.RenderObject = Nothing
             Dim outText As String = "", TextStyle As String = ""
             ' Pending window messages are handled before IsPreviewing is checked, so a change made
             ' by the UI is seen here.
@@ -183,13 +181,13 @@ Friend Class RenderTextBuilder
                     End With
                     _FontStyle = GetStyle4(fontItem, FormatCommand.Options.Fonts.ColorMode)
                     If _FontStyle Is Nothing Then _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Default)
-                    LastWord = RenderText(wordText, _FontStyle)
+                    RenderText(wordText, _FontStyle)
                     Pos = Pos + 1
                 End While
                 WriteHeaderLine(True)
             Else
                 _FontStyle = GetStyle3(BelveNex.PrintPreview.enFonts.Text)
-                LastWord = RenderText(outText, _FontStyle)
+                RenderText(outText, _FontStyle)
                 WriteHeaderLine(True)
             End If
         Catch ex As Exception

@@ -212,7 +212,7 @@ Partial Class RestoreOptionsForm
     ''' </summary>
     Private Sub ApplicationOptionsRestoreForm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
-        Dim _blnIsVisible As Boolean = FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.resourceCatalog, Me, True)
+        FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.resourceCatalog, Me, True)
 
         ' Assigned after ApplyCulture so that any caption it puts on the form is replaced.
         Me.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.resourceCatalog, "APO")

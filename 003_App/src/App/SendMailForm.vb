@@ -15,14 +15,13 @@ Partial Friend Class SendMailForm
 
     Private Sub SendButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SendButton.Click
 
-        Dim result As Integer
         Dim mailtoUrl As String = ""
 
         Try
             ' Each part is encoded separately so that "?", "&" and "=" in the user's text cannot
             ' be read as mailto separators.
             mailtoUrl = "mailto:" & UrlEncode(ToTextBox.Text) & "?Subject=" & UrlEncode(SubjectTextBox.Text) & "&Body=" & UrlEncode(BodyTextBox.Text)
-            result = FormatCommand.ShellExecute(Me.Handle.ToInt32, "open", mailtoUrl, Nothing, "", 1)
+            FormatCommand.ShellExecute(Me.Handle.ToInt32, "open", mailtoUrl, Nothing, "", 1)
         Catch ex As Exception
             FormatCommand.ShowMessage(String.Format(FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.ErrorReport, StringTable.ReadString(42632)), ex.Message), "", MsgBoxStyle.Critical)
         End Try

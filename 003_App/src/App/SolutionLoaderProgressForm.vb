@@ -60,7 +60,7 @@ Partial Class SolutionLoaderProgressForm
 
 #Region " On Show Event Handling"
     Private Sub Form_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-        Dim applied As Boolean = FormatCommand.Messages.ApplyTranslation( _
+        FormatCommand.Messages.ApplyTranslation( _
                 FormatCommand.SymbolKind.SolutionLoaderProgress, Me, True)
     End Sub
     Private Sub PicFormTitle_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PicFormTitle.Click

@@ -81,12 +81,10 @@ Friend Class SolutionTreeLoader : Implements IDisposable
 
     Friend Sub CopyNodesToCopyTree()
         Dim tvNode As TreeNode
-        Dim tvNodeClone As TreeNode
         m_tvView.Nodes.Clear()
 
         For Each tvNode In m_trwSolution.Nodes
-            tvNodeClone = CType(tvNode.Clone, TreeNode)
-            Dim intIndex As Integer = m_tvView.Nodes.Add(tvNodeClone)
+            m_tvView.Nodes.Add(CType(tvNode.Clone, TreeNode))
         Next tvNode
     End Sub
 
@@ -693,9 +691,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
             strExtension = Path.GetExtension(strPathName).ToLower.Replace(StringTable.ReadString(1239), "")
 
             strImageKey = String.Format(StringTable.ReadString(38157), strExtension, StringTable.ReadString(38172))
-            Dim strLowerType As String
-            strLowerType = strExtension
-            Select Case strLowerType
+            Select Case strExtension
                 Case StringTable.ReadString(38185)
                     If _objImageList.Images.ContainsKey(strImageKey) Then
                         ImageIndex = _objImageList.Images.IndexOfKey(strImageKey)

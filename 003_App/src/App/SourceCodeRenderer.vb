@@ -311,7 +311,7 @@ Namespace App
             Dim colParts As ArrayList
             Dim chrPart() As Char
             Dim intPartPos As Integer
-            Dim strIndent As String, strAfterIndent As String, strAfterStart As String
+            Dim strIndent As String
             Dim strTitle As String, strImagePath As String
 
             Try
@@ -538,12 +538,10 @@ Namespace App
                                     ' indent, intStart 10 cuts 8 characters and intStart 3 cuts 3.
                                     ' At level 0 the indent is empty and the part is kept whole.
                                     If intStart >= strIndent.Length And strIndent.Length <= strPart.Length Then
-                                        strAfterIndent = strPart.Substring(strIndent.Length)
-                                        strPart = strAfterIndent
+                                        strPart = strPart.Substring(strIndent.Length)
                                     Else
                                         If intStart > 0 And intStart <= strPart.Length Then
-                                            strAfterStart = strPart.Substring(intStart)
-                                            strPart = strAfterStart
+                                            strPart = strPart.Substring(intStart)
                                         End If
                                     End If
                                 End If

@@ -65,7 +65,7 @@ Friend Class TocBuilder
                     ' leave no entry.
                     If TypeOf nodeProperties.Element Is EnvDTE.ProjectItem AndAlso FormatCommand.GetItemKind(CType(nodeProperties.Element, ProjectItem)) = StringTable.ReadString(12999) Then
                         If node.FirstNode IsNot Nothing AndAlso nodeProperties.Anchor IsNot Nothing Then
-                            Dim rt As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                            _rendertoc.AddItem(displayName.ToString(),
                                      New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
                             Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
                             nodeProperties.Node = parentOutlineNode.Children(ci)
@@ -74,13 +74,12 @@ Friend Class TocBuilder
                             node.Tag = nodeProperties
                         End If
                     ElseIf TypeOf nodeProperties.Element Is EnvDTE.Solution Or TypeOf nodeProperties.Element Is EnvDTE.SolutionClass Then
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                        _rendertoc.AddItem(displayName.ToString(),
                                   New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
 
                         Dim solutionOutlineNode As New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name))
                         nodeProperties.Node = multiDocument.Outlines(multiDocument.Outlines.Add(solutionOutlineNode))
                         node.Tag = nodeProperties
-                        Dim totalIndex As Integer
                         ' Adds a bookmark back to the anchor that BuildToc placed at the start of
                         ' the body.
                         solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(Me._C1Anchor.Name, New C1.C1Preview.C1LinkTargetAnchor(Me._C1Anchor.Name)))
@@ -88,11 +87,11 @@ Friend Class TocBuilder
                         ' under the solution node.
                         If Not nodeProperties.TotalAnchor Is Nothing Then
                             Dim totalFormat As String = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.TotalQuantity, StringTable.ReadString(38910))
-                            totalIndex = solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(totalFormat, displayName.ToString()),
+                            solutionOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(String.Format(totalFormat, displayName.ToString()),
                                                                               New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.TotalAnchor.Name)))
                         End If
                     ElseIf TypeOf nodeProperties.Element Is EnvDTE.Project Then
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                        _rendertoc.AddItem(displayName.ToString(),
                                                            New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
                         Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
                         nodeProperties.Node = parentOutlineNode.Children(ci)
@@ -112,7 +111,7 @@ Friend Class TocBuilder
                         ' children.
                         If node.FirstNode IsNot Nothing Then
                             If Not nodeProperties.Anchor Is Nothing Then
-                                Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                                _rendertoc.AddItem(displayName.ToString(),
                                                                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
                                 Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
                                 nodeProperties.Node = parentOutlineNode.Children(ci)
@@ -120,7 +119,7 @@ Friend Class TocBuilder
                             End If
                         End If
                     ElseIf TypeOf nodeProperties.Element Is EnvDTE.ProjectItem Then
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                        _rendertoc.AddItem(displayName.ToString(),
                                                           New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
                         Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
                         nodeProperties.Node = parentOutlineNode.Children(ci)
@@ -141,14 +140,14 @@ Friend Class TocBuilder
                         If includeProperties And TypeOf nodeProperties.Element Is EnvDTE.CodeProperty Or includeFunctions And TypeOf nodeProperties.Element Is EnvDTE.CodeFunction Then
                             Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
                             nodeProperties.Node = parentOutlineNode.Children(ci)
-                            Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                            _rendertoc.AddItem(displayName.ToString(),
                                     New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
                             node.Tag = nodeProperties
                         End If
                     Else
                         Dim ci As Int32 = parentOutlineNode.Children.Add(New C1.C1Preview.OutlineNode(displayName.ToString(), New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)))
                         nodeProperties.Node = parentOutlineNode.Children(ci)
-                        Dim rt1 As C1.C1Preview.RenderTocItem = _rendertoc.AddItem(displayName.ToString(),
+                        _rendertoc.AddItem(displayName.ToString(),
                                                   New C1.C1Preview.C1Hyperlink(New C1.C1Preview.C1LinkTargetAnchor(nodeProperties.Anchor.Name)), node.Level + 1)
                         node.Tag = nodeProperties
 
@@ -192,7 +191,7 @@ Friend Class TocBuilder
         ' Indents three spaces per level, so Level 2 gives six spaces ahead of the node text and
         ' its suffix.
         Dim rtd As New C1.C1Preview.RenderText(String.Format(StringTable.ReadString(37345), New String(" "c, Level * 3), node.Text, nodeProperties.Suffix))
-        Dim ci = _docPrint.Body.Children.Add(rtd)
+        _docPrint.Body.Children.Add(rtd)
         If node.Nodes.Count > 0 Then
             Level += 1
             For Each childNode As TreeNode In node.Nodes
@@ -219,7 +218,7 @@ Friend Class TocBuilder
             Dim reBegin As New C1.C1Preview.RenderEmpty()
             _C1Anchor = New C1.C1Preview.C1Anchor(FormatCommand.Messages.ResolveText(StringTable.ReadString(35268)))
 
-            Dim ci As Integer = reBegin.Anchors.Add(_C1Anchor)
+            reBegin.Anchors.Add(_C1Anchor)
             With _docPrint
                 .Body.Children.Insert(0, reBegin)
                 .SetPageHeaderFooter(String.Format(StringTable.ReadString(39000),
@@ -237,7 +236,7 @@ Friend Class TocBuilder
                     ' The spacing text must convert to a C1Preview Unit. If it doesn't, the cast
                     ' throws before the contents element is added.
                     _rendertoc.LevelSpacing = CType(StringTable.ReadString(39011), C1.C1Preview.Unit)
-                    ci = .Body.Children.Add(_rendertoc)
+                    .Body.Children.Add(_rendertoc)
                     AddTocEntries(multiDocument, rootNode, rootNode.Checked, includeProperties, includeFunctions)
                 End If
             End With

@@ -122,7 +122,7 @@ Friend Class TranslationDictionary
                         With dbCmd
                             .CommandText = StringTable.ReadString(20935) & KeyArray(0).Trim & StringTable.ReadString(20962) & KeyArray(1).Trim & StringTable.ReadString(21059)
                         End With
-                        Dim N = dbCmd.ExecuteNonQuery
+                        dbCmd.ExecuteNonQuery()
                         AccessDbConn.Close()
                     End If
                 Catch Excp As Exception
@@ -354,7 +354,7 @@ Friend Class TranslationDictionary
                         Try
                             AccessDBDataSet = New DataSet
                             AccessDBDataSet.Clear()
-                            Dim NumberOfRecords = AccessDataAdapter.Fill(AccessDBDataSet, StringTable.ReadString(22431))
+                            AccessDataAdapter.Fill(AccessDBDataSet, StringTable.ReadString(22431))
                             table = AccessDBDataSet.Tables(0)
                             AddEntriesFromTable(table)
                             AccessDbDSLoaded = True
@@ -368,7 +368,7 @@ Friend Class TranslationDictionary
                         Try
                             AccessDBDataSet = New DataSet
                             AccessDBDataSet.Clear()
-                            Dim NumberOfRecords = AccessDataAdapter.Fill(AccessDBDataSet, StringTable.ReadString(22519))
+                            AccessDataAdapter.Fill(AccessDBDataSet, StringTable.ReadString(22519))
                             table = AccessDBDataSet.Tables(0)
                             AddEntriesFromTable(table)
                             AccessDbDSLoaded = True
@@ -385,7 +385,7 @@ Friend Class TranslationDictionary
                         AccessDBDataSet.Clear()
                         ' Naming the table MasterSourceName makes its keys match
                         ' GetQualifiedText(MasterSourceName, control name).
-                        Dim NumberOfRecords = AccessDataAdapter.Fill(AccessDBDataSet, MasterSourceName)
+                        AccessDataAdapter.Fill(AccessDBDataSet, MasterSourceName)
                         table = AccessDBDataSet.Tables(0)
                         AddEntriesFromTable(table)
                         AccessDbConn.Close()
