@@ -76,7 +76,7 @@ Namespace App
                         ' Counts the font items whose background is neither of the two string
                         ' table values. A warning is shown only when more than one such item
                         ' exists.
-                        Enumerator = CType(FormatCommand.Options.Fonts.EditorFontItems, DictionaryBase).GetEnumerator()
+                        Enumerator = FormatCommand.Options.Fonts.EditorFontItems.GetEnumerator()
                         customBackgroundCount = 0
                         While Enumerator.MoveNext()
                             fontItem = CType(Enumerator.Value, BelveNex.PrintPreview.clsFontItem)

@@ -230,7 +230,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
             ElseIf TypeOf treeNodeTag.DteObject Is Project Then
                 context = StringTable.ReadString(73445)
                 FormatCommand.CurrentProject = CType(treeNodeTag.DteObject, Project)
-                FormatCommand.ActiveSolution = CType(FormatCommand.CurrentProject.DTE, DTE).Solution
+                FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
                 If Not countOnly Then
                     lineCount = 0
                     AccumulateLineCounts(node, treeNodeTag, lineCount)
@@ -244,7 +244,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                     Try
                         FormatCommand.ActiveProjectItem = CType(treeNodeTag.DteObject, ProjectItem)
                         FormatCommand.CurrentProject = FormatCommand.ActiveProjectItem.ContainingProject
-                        FormatCommand.ActiveSolution = CType(FormatCommand.CurrentProject.DTE, DTE).Solution
+                        FormatCommand.ActiveSolution = FormatCommand.CurrentProject.DTE.Solution
 
                         Dim keyProject As String = FormatCommand.GetTextBefore(FormatCommand.CurrentProject.FullName, FormatCommand.CurrentProject.UniqueName)
 
@@ -405,7 +405,7 @@ Friend Class ProjectReportBuilder : Implements IDisposable
                             For Each projectReference As VSLangProj.Reference In vsProject.References
                                 ' A reference type other than the two cases keeps the type text of
                                 ' the previous reference.
-                                Select Case CType(projectReference.Type, VSLangProj.prjReferenceType)
+                                Select Case projectReference.Type
                                     Case prjReferenceType.prjReferenceTypeActiveX
                                         vsProjectType = StringTable.ReadString(74144)
                                     Case prjReferenceType.prjReferenceTypeAssembly
