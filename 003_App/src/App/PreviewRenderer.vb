@@ -493,13 +493,13 @@ Friend Class PreviewRenderer
                         If Not bLineConnected Then
                             If Not ShouldHideOutline(moOutline) Then
                                 bLineConnected = True
-                                ' Type 1 is the default for a shown line, and the ParseTokens result
-                                ' raises it to 2, 3 or 4. For ClosesAndOpensBlock and ClosesBlock
-                                ' the line is drawn one level further out. After drawing, OpensBlock
-                                ' and ClosesAndOpensBlock add one level back. The net change for the
-                                ' next line is +1 for OpensBlock, 0 for ClosesAndOpensBlock and -1
-                                ' for ClosesBlock.
-                                moCurrentRenderer.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
+                                ' None is the default for a shown line, and the ParseTokens result
+                                ' raises it to Open, Close or OpenClose. For ClosesAndOpensBlock and
+                                ' ClosesBlock the line is drawn one level further out. After
+                                ' drawing, OpensBlock and ClosesAndOpensBlock add one level back.
+                                ' The net change for the next line is +1 for OpensBlock, 0 for
+                                ' ClosesAndOpensBlock and -1 for ClosesBlock.
+                                moCurrentRenderer.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
                                 ' An attribute stored under CurrentSourceLine makes
                                 ' ParseTokens treat the line as inside a comment.
                                 If mColAttributes.ContainsKey(FormatCommand.CurrentSourceLine) Then
@@ -509,14 +509,14 @@ Friend Class PreviewRenderer
                                 If oRenderOptions Is Nothing Then
                                 Else
                                     If oRenderOptions.OpensBlock Then
-                                        moCurrentRenderer.CurrentLineConnectionType = CType(2, BasPrintPreviewMain.LineConnectionType)
+                                        moCurrentRenderer.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Open
                                     Else
                                         If oRenderOptions.ClosesAndOpensBlock Then
-                                            moCurrentRenderer.CurrentLineConnectionType = CType(4, BasPrintPreviewMain.LineConnectionType)
+                                            moCurrentRenderer.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.OpenClose
                                             moCurrentRenderer.CurrentIndentLevel -= 1
                                         Else
                                             If oRenderOptions.ClosesBlock Then
-                                                moCurrentRenderer.CurrentLineConnectionType = CType(3, BasPrintPreviewMain.LineConnectionType)
+                                                moCurrentRenderer.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.Close
                                                 moCurrentRenderer.CurrentIndentLevel -= 1
                                             End If
                                         End If
@@ -758,15 +758,15 @@ Friend Class PreviewRenderer
                                         ' lines are finished first so the image follows them.
                                         If File.Exists(strImagePath) Then
                                             moCurrentRenderer.FinaliseSourceCodeLines()
-                                            ' An alignment value other than 1, 2 or 3 leaves
+                                            ' An alignment other than Left, Center or Right leaves
                                             ' eAlign as already set in this call, or at its zero
                                             ' default.
                                             Select Case FormatCommand.Options.PrintOptions.Alignment
-                                                Case 2
+                                                Case FormatCommand.ReferenceKind.Center
                                                     eAlign = FlowAlignEnum.Center
-                                                Case 1
+                                                Case FormatCommand.ReferenceKind.Left
                                                     eAlign = FlowAlignEnum.Near
-                                                Case 3
+                                                Case FormatCommand.ReferenceKind.Right
                                                     eAlign = FlowAlignEnum.Far
                                             End Select
                                             moCurrentRenderer.RenderImage(strImagePath, eAlign)

@@ -361,7 +361,7 @@ Partial Friend Class PrintSettingsForm
 			' OnNodeSelected.
 			Me.NavigationTree.SelectedNode = Me.NavigationTree.Nodes(0)
 
-			Me.PreviewControl.ZoomMode = CType(0, C1.Win.C1Preview.ZoomModeEnum)
+			Me.PreviewControl.ZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom
 			FormatCommand.SuppressOptionEvents = False
 
 		Catch exception As Exception

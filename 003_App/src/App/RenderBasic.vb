@@ -269,7 +269,7 @@ Friend Class RenderBasic
       If mIsFirst Then
         mIsFirst = False
       End If
-      Me.mRenderSource.CurrentLineConnectionType = CType(1, BasPrintPreviewMain.LineConnectionType)
+      Me.mRenderSource.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
 
       If items Is Nothing Then
 

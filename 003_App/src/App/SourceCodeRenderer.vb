@@ -723,13 +723,13 @@ Namespace App
                                             mLocalRenderSourceCode.FinaliseSourceCodeLines()
                                             ' Any other setting leaves alignment at its zero
                                             ' default.
-                                            Select Case CInt(FormatCommand.Options.PrintOptions.Alignment)
-                                                Case 2
-                                                    alignment = CType(2, FlowAlignEnum)
-                                                Case 1
-                                                    alignment = CType(1, FlowAlignEnum)
-                                                Case 3
-                                                    alignment = CType(3, FlowAlignEnum)
+                                            Select Case FormatCommand.Options.PrintOptions.Alignment
+                                                Case FormatCommand.ReferenceKind.Center
+                                                    alignment = FlowAlignEnum.Center
+                                                Case FormatCommand.ReferenceKind.Left
+                                                    alignment = FlowAlignEnum.Near
+                                                Case FormatCommand.ReferenceKind.Right
+                                                    alignment = FlowAlignEnum.Far
                                             End Select
                                             mLocalRenderSourceCode.RenderImage(strImagePath, alignment)
                                         End If
