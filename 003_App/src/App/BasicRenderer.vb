@@ -112,7 +112,7 @@ Friend Class BasicRenderer
                         intTempLineID = CInt(arrAggregations(0))
 
                         FormatCommand.CurrentSourceLine = intTempLineID
-                        FormatCommand.CurrentPage = intTempLineID
+                        FormatCommand.CurrentLineNumber = intTempLineID
 
                         Select Case eMarkupKind
                             Case Defaults.MarkupKind.Code
@@ -124,7 +124,7 @@ Friend Class BasicRenderer
                     Next
 
                     FormatCommand.CurrentSourceLine = intSavedLineID
-                    FormatCommand.CurrentPage = intSavedLineID
+                    FormatCommand.CurrentLineNumber = intSavedLineID
 
                 End If
 
@@ -201,7 +201,7 @@ Friend Class BasicRenderer
 
                     arrAggregations = Split(mcolPreColonLines(cnt).ToString, StringTable.ReadString(3272))
                     FormatCommand.CurrentSourceLine = CInt(arrAggregations(0))
-                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                    FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
                     strPrintText = arrAggregations(1) & StringTable.ReadString(3272)
 
                     ' enumElementType and intCIDLevel are never assigned here. So every line is
@@ -213,7 +213,7 @@ Friend Class BasicRenderer
 
             End If
 
-            ' Only CurrentSourceLine is restored here. CurrentPage keeps the ID of the last replayed
+            ' Only CurrentSourceLine is restored here. CurrentLineNumber keeps the ID of the last replayed
             ' line.
             colPreColonLines.Clear()
             FormatCommand.CurrentSourceLine = intSavedLineID

@@ -181,7 +181,7 @@ Friend Class BasicSourceRenderer
                         ' the label lookup and for rtfParser.TryGetLineInfo. It must therefore point
                         ' at the replayed line until the loop ends, and it is restored afterwards.
                         FormatCommand.CurrentSourceLine = lineIndex
-                        FormatCommand.CurrentPage = lineIndex
+                        FormatCommand.CurrentLineNumber = lineIndex
                         '
                         RenderLine(kind, lineIndex, lineText, element, _
                             "", isExpanded, isEnabled, suppressLineNumber, isReplay, includeOutlines, lineState, collapseEnabled, rtfParser)
@@ -189,7 +189,7 @@ Friend Class BasicSourceRenderer
                     Next
                     '
                     FormatCommand.CurrentSourceLine = savedSourceLine
-                    FormatCommand.CurrentPage = savedSourceLine
+                    FormatCommand.CurrentLineNumber = savedSourceLine
                     '
                 End If
                 '

@@ -127,7 +127,7 @@ Partial Class CodeElementPrinter
 
                         For i As Integer = 0 To sourceLines.Length - 1
                             FormatCommand.CurrentSourceLine = i + 1
-                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                            FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
                             _previewRenderer.EmitLine(Defaults.MarkupKind.Code, FormatCommand.CurrentSourceLine, sourceLines(i) & StringTable.ReadString(3272), _
                                     vsCMElement.vsCMElementOther, "", isReadingCodeOneLineComment, isReadingCode, False, False, True, _sortOrder, collapseRegions, _rtfParser)
 

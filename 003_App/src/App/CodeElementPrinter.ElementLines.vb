@@ -132,7 +132,7 @@ Partial Friend Class CodeElementPrinter
                 End Try
 
                 FormatCommand.CurrentSourceLine = StartLine
-                FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
                 ' LineNumber is one past the last line to print, so the loop's test is exclusive.
                 If SelectedCodeElement Is Nothing Then
                     LineNumber = CurrentLine + 1
@@ -256,7 +256,7 @@ Partial Friend Class CodeElementPrinter
                                         If FormatCommand.Options.LineNumbering.RestartMode = FormatCommand.TextAlignment.PerMember Then
                                             ' With per-member numbering, line numbers restart at 1
                                             ' at this member.
-                                            FormatCommand.CurrentPage = 1
+                                            FormatCommand.CurrentLineNumber = 1
                                         End If
                                     End If
                                     If PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty Then
@@ -287,7 +287,7 @@ Partial Friend Class CodeElementPrinter
                         End If
                     End If
 
-                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                    FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
 
                     ' Bookmarks are made only for lines whose member entry has a declaration,
                     ' anchoring the member's signature to the current render position.
@@ -346,7 +346,7 @@ Partial Friend Class CodeElementPrinter
                     LoadFontStyle(enFonts.Text)
 
                     FormatCommand.CurrentSourceLine = FormatCommand.CurrentSourceLine + 1
-                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                    FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
                 End While
 
                 ' Hands the next unprinted line back to the caller, including any jump made past a

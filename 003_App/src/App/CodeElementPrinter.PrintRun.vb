@@ -118,7 +118,7 @@ Partial Friend Class CodeElementPrinter
             ' Page, line and column counters start at 1 for each run. Language and project are
             ' reset so the first printed item sets them.
             FormatCommand.CurrentSourceLine = 1
-            FormatCommand.CurrentPage = 1
+            FormatCommand.CurrentLineNumber = 1
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.None
             FormatCommand.CurrentProject = Nothing
             FormatCommand.CurrentLine = 1

@@ -252,7 +252,7 @@ Partial Friend Class CodeElementPrinter
                                     ' at 1 for each file.
                                     If FormatCommand.Options.LineNumbering.Enabled = True Then
                                         If FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerFile OrElse FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerItem Then
-                                            FormatCommand.CurrentPage = 1
+                                            FormatCommand.CurrentLineNumber = 1
                                         End If
                                     End If
 
@@ -454,11 +454,11 @@ Partial Friend Class CodeElementPrinter
 
                                                                 ' This restarts paging for PerFile and PerItem
                                                                 ' positions even when line numbering is disabled.
-                                                                ' CurrentPage takes CurrentSourceLine, which is set to 1
+                                                                ' CurrentLineNumber takes CurrentSourceLine, which is set to 1
                                                                 ' just before.
                                                                 If FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerFile Or FormatCommand.Options.LineNumbering.Position = FormatCommand.TextAlignment.PerItem Then
                                                                     FormatCommand.CurrentSourceLine = 1
-                                                                    FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                                                                    FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
                                                                 End If
 
                                                                 ' In Appended summary mode the page state is reset

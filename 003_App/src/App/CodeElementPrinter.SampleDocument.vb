@@ -75,7 +75,7 @@ Namespace App
                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementClass
                 oRenderSourceCode.ProcessingMarkupLanguage = False
 
-                FormatCommand.CurrentPage = 1
+                FormatCommand.CurrentLineNumber = 1
                 FormatCommand.IncludeKindPending = False
                 ' toPrint is a VB Collection, so indexing starts at 1. An empty collection skips
                 ' the loop but still yields a document with the header and footer.
@@ -110,7 +110,7 @@ Namespace App
                             ElseIf rawSourceLine.IndexOf(StringTable.ReadString(1503)) >= 0 Then
                                 ' Line numbering restarts at 1 only when numbering is enabled and
                                 ' its mode is Restart.
-                                If FormatCommand.Options.LineNumbering.Enabled And FormatCommand.Options.LineNumbering.Mode = FormatCommand.TextAlignment.Restart Then FormatCommand.CurrentPage = 1
+                                If FormatCommand.Options.LineNumbering.Enabled And FormatCommand.Options.LineNumbering.Mode = FormatCommand.TextAlignment.Restart Then FormatCommand.CurrentLineNumber = 1
                                 findIncludeKind = True
                                 specialKindBefore = EnvDTE.vsCMElement.vsCMElementFunction
                                 Select Case FormatCommand.Options.Entries(1).Alignment
@@ -199,11 +199,11 @@ Namespace App
                     oRenderSourceCode.ProcessingMarkupLanguage = True
                     Dim bufferIndex = 0
 
-                    ' For these views the per-line loop never touches CurrentPage, so the
-                    ' renderer's line numbering starts at the 1 set before the loop. CurrentPage
+                    ' For these views the per-line loop never touches CurrentLineNumber, so the
+                    ' renderer's line numbering starts at the 1 set before the loop. CurrentLineNumber
                     ' then becomes 2 while the buffer is processed.
-                    oRenderSourceCode.CurrentLineNumber = FormatCommand.CurrentPage
-                    FormatCommand.CurrentPage = 2
+                    oRenderSourceCode.CurrentLineNumber = FormatCommand.CurrentLineNumber
+                    FormatCommand.CurrentLineNumber = 2
                     ' As with the token loop, RenderLine must advance bufferIndex for this
                     ' loop to end.
                     While bufferIndex < s.Length

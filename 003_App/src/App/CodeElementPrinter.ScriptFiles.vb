@@ -100,7 +100,7 @@ Partial Friend Class CodeElementPrinter
                         For n = 0 To aryCode.Length - 1
 
                             FormatCommand.CurrentSourceLine = n + 1
-                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                            FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
 
                             ' Lines longer than 10000 characters are re-split and emitted piece by
                             ' piece. PrintCurrentItem is set to False here and nothing sets it

@@ -168,9 +168,9 @@ Partial Friend Class CodeElementPrinter
 
                 ' CurrentSourceLine is seeded with the first selected line's number and advanced as
                 ' lines are printed. It is the document line number used as the key into
-                ' _outlinesByLine. CurrentPage is kept equal to it throughout.
+                ' _outlinesByLine. CurrentLineNumber is kept equal to it throughout.
                 FormatCommand.CurrentSourceLine = nStartingLineNumber
-                FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
 
                 ' HTML is detected from the project item, while the other branches test
                 ' CurrentLanguage set earlier. Each branch sets the indent width again, overriding
@@ -446,11 +446,11 @@ Partial Friend Class CodeElementPrinter
                         If IsOutlineCollapsed() And Not FormatCommand.Options.CollapseSettings.HeadersOnly Then
                             s = s + (_outline.EndLine - _outline.StartLine) + 1
                             FormatCommand.CurrentSourceLine = _outline.EndLine + 1
-                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                            FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
                         Else
                             s += 1
                             FormatCommand.CurrentSourceLine += 1
-                            FormatCommand.CurrentPage = FormatCommand.CurrentSourceLine
+                            FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
                         End If
 
                     End While

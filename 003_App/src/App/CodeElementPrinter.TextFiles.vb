@@ -159,7 +159,7 @@ Namespace App
                     End If
 
                     If FormatCommand.IsOutlineView Then ' outliner view
-                        _renderBasic.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _rtfParser, FormatCommand.CurrentPage, _rtfParser.LineCount)
+                        _renderBasic.RenderProjectItem(pProjectItem, lLineStart, lProjItemFull, lConnectionMode, True, lPrintItems, lCodeItemType, FormatCommand.Options.CollapseSettings.CollapseRegions, _rtfParser, FormatCommand.CurrentLineNumber, _rtfParser.LineCount)
 
                         Call UpdateClosedOutline()
                         Logger.UpdateProgress(FormatCommand.BorderSide.Detail, lRowCount, "")
@@ -167,11 +167,11 @@ Namespace App
                         lProjItemFull = ""
                     Else
                         ' text view
-                        FormatCommand.CurrentPage = 1
-                        ' CurrentLineNumber takes the value 1 here, and CurrentPage moves on to 2
+                        FormatCommand.CurrentLineNumber = 1
+                        ' _renderSource.CurrentLineNumber takes the value 1 here, and FormatCommand.CurrentLineNumber moves on to 2
                         ' only afterwards.
-                        _renderSource.CurrentLineNumber = FormatCommand.CurrentPage
-                        FormatCommand.CurrentPage = 2
+                        _renderSource.CurrentLineNumber = FormatCommand.CurrentLineNumber
+                        FormatCommand.CurrentLineNumber = 2
 
                         ' This loop ends only when RenderLine moves lLineStart to the end of
                         ' lChars, because nothing else in the body changes it.

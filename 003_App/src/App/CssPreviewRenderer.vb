@@ -117,7 +117,7 @@ Namespace App
 
             Dim aRObject As C1.C1Preview.RenderObject = Nothing
 
-            FormatCommand.CurrentPage = firstLine
+            FormatCommand.CurrentLineNumber = firstLine
             sReadText = ""
 
             aProgressForm.StartProgress(FormatCommand.BorderSide.Primary, objRtfParser.LineCount, ProjectItem.Name)
@@ -158,7 +158,7 @@ Namespace App
                     Loop
 
                     WriteHeaderLine(True)
-                    aProgressForm.UpdateProgress(FormatCommand.BorderSide.Primary, FormatCommand.CurrentPage, "")
+                    aProgressForm.UpdateProgress(FormatCommand.BorderSide.Primary, FormatCommand.CurrentLineNumber, "")
                     ' Cancellation is checked only after a whole line, so a started line always
                     ' gets its header line.
                     If FormatCommand.IsPreviewing Then Exit For

@@ -120,7 +120,7 @@ Partial Module FormatCommand
     Friend CurrentCulture As Globalization.CultureInfo
     Friend PageWidth As Integer
     Friend CurrentSourceLine As Integer
-    Friend CurrentPage As Integer
+    Friend CurrentLineNumber As Integer
     Friend HelpFilePath As String
 
     Friend TraceFilePath As String = ""

@@ -248,7 +248,7 @@ Friend Class OutlineRenderer
                 If FormatCommand.Options.LineNumbering.isLineNumberRendered Then
 
                     S1RenderSourceCode.LineNumberStyle = GetStyle3(BelveNex.PrintPreview.enFonts.line_number)
-                    S1RenderSourceCode.CurrentLineNumber = FormatCommand.CurrentPage
+                    S1RenderSourceCode.CurrentLineNumber = FormatCommand.CurrentLineNumber
 
                 Else
                     ' -1 marks the line as having no number.
@@ -256,11 +256,11 @@ Friend Class OutlineRenderer
 
                 End If
 
-                FormatCommand.Logger.AppendLog(String.Format("LineNumber = {0}", FormatCommand.CurrentPage))
+                FormatCommand.Logger.AppendLog(String.Format("LineNumber = {0}", FormatCommand.CurrentLineNumber))
 
                 ' The counters advance even when numbering is off, so numbering stays in step if
                 ' it is later turned on.
-                FormatCommand.CurrentPage = FormatCommand.CurrentPage + 1
+                FormatCommand.CurrentLineNumber = FormatCommand.CurrentLineNumber + 1
                 FormatCommand.CodeSegmentLineNumber = FormatCommand.CodeSegmentLineNumber + 1
                 FormatCommand.CurrentlyDimmedColumn = FormatCommand.CurrentlyDimmedColumn + 1
 

@@ -150,7 +150,7 @@ Friend Class PreviewRenderer
             bInHTMLBlock = False
             bInCPPComment = False
             strText = ""
-            ' The loop below points CurrentSourceLine and CurrentPage at each buffered line's
+            ' The loop below points CurrentSourceLine and CurrentLineNumber at each buffered line's
             ' number. It does this because the colour lookup and the mColAttributes lookup in
             ' EmitLine key on CurrentSourceLine.
             iSavedSourceLine = FormatCommand.CurrentSourceLine
@@ -163,7 +163,7 @@ Friend Class PreviewRenderer
                         oItemType = CType(CInt(aParts(2)), Defaults.MarkupKind)
                         strText = aParts(3) & StringTable.ReadString(3272)
                         iLineNumber = CInt(aParts(0))
-                        FormatCommand.CurrentPage = iLineNumber
+                        FormatCommand.CurrentLineNumber = iLineNumber
                         FormatCommand.CurrentSourceLine = iLineNumber
                         ' bGenerateHyperlink is always True here, so EmitLine skips both buffering
                         ' branches. As a result, the replay cannot add to colLines or call back
@@ -171,7 +171,7 @@ Friend Class PreviewRenderer
                         EmitLine(oItemType, iLineNumber, strText, iFunctionType, "", bInCPPComment, bInHTMLBlock, bCleanUpCode, bGenerateHyperlink, True, eSortOrder, bRenderCommentsInBlackFont, oRtfParser)
                     Next I
                     FormatCommand.CurrentSourceLine = iSavedSourceLine
-                    FormatCommand.CurrentPage = iSavedSourceLine
+                    FormatCommand.CurrentLineNumber = iSavedSourceLine
                 End If
             End If
 
@@ -183,7 +183,7 @@ Friend Class PreviewRenderer
             colLines.Clear()
         Catch ex As Exception
             ' An exception inside the loop is only logged. It also skips the restore of
-            ' CurrentSourceLine and CurrentPage and the Clear of colLines.
+            ' CurrentSourceLine and CurrentLineNumber and the Clear of colLines.
             FormatCommand.LogError(ex, strSection)
         End Try
     End Sub

@@ -181,7 +181,7 @@ Friend Class RenderBasic
 
     Dim fontItem As clsFontItem
     Dim rendered As C1.C1Preview.RenderObject = Nothing
-    FormatCommand.CurrentPage = firstLine
+    FormatCommand.CurrentLineNumber = firstLine
 
     lineText = ""
     fontItem = FormatCommand.Options.Fonts.CustomFontItems.Font(CType(61, enFonts))
@@ -211,7 +211,7 @@ Friend Class RenderBasic
       Loop
 
       Call WriteHeaderLine(True)
-      mProgress.UpdateProgress(FormatCommand.BorderSide.Top, FormatCommand.CurrentPage, "")
+      mProgress.UpdateProgress(FormatCommand.BorderSide.Top, FormatCommand.CurrentLineNumber, "")
       ' While previewing, only the first line is rendered.
       If FormatCommand.IsPreviewing Then
         Exit For

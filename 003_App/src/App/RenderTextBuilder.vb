@@ -98,17 +98,17 @@ Friend Class RenderTextBuilder
         leadingSpaces = 0
 
         'Reset to first Line in RTF
-        FormatCommand.CurrentPage = 1
+        FormatCommand.CurrentLineNumber = 1
         wordText = ""
 
         _progressForm.StartProgress(FormatCommand.BorderSide.Lines, parser.LineCount, item.Name)
         If parser.ConvertProjectItem(item, Nothing) Then
             fontItem = FormatCommand.Options.Fonts.CurrentFontItems.Font(BelveNex.PrintPreview.enFonts.Comment)
-            ' Each pass handles one source line. CurrentPage is the 1-based line counter here, and
+            ' Each pass handles one source line. CurrentLineNumber is the 1-based line counter here, and
             ' CurrentSourceLine passes the same number to TryGetLineInfo.
-            While FormatCommand.CurrentPage <= parser.LineCount
+            While FormatCommand.CurrentLineNumber <= parser.LineCount
                 Pos = 0
-                FormatCommand.CurrentSourceLine = FormatCommand.CurrentPage
+                FormatCommand.CurrentSourceLine = FormatCommand.CurrentLineNumber
                 RenderLineNumber(False)
                 ' Pos is the word index within the line. The loop ends when the parser has no word
                 ' at that index, so an empty line gets only its number and header line.
@@ -129,7 +129,7 @@ Friend Class RenderTextBuilder
                     Pos = Pos + 1
                 End While
                 WriteHeaderLine(True)
-                _progressForm.UpdateProgress(FormatCommand.BorderSide.Lines, FormatCommand.CurrentPage, "")
+                _progressForm.UpdateProgress(FormatCommand.BorderSide.Lines, FormatCommand.CurrentLineNumber, "")
                 ' Rendering stops after the current line once IsPreviewing is set, and the
                 ' remaining lines are not rendered.
                 If FormatCommand.IsPreviewing Then Exit While

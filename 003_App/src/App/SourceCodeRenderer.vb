@@ -159,7 +159,7 @@ Namespace App
                 blnPrintIntoOutline = False
                 strPartText = ""
 
-                ' CurrentSourceLine and CurrentPage follow each replayed line number, and both are
+                ' CurrentSourceLine and CurrentLineNumber follow each replayed line number, and both are
                 ' set back to this saved CurrentSourceLine value afterwards.
                 savedSourceLine = FormatCommand.CurrentSourceLine
 
@@ -177,7 +177,7 @@ Namespace App
 
                             intLineNumber = CInt(fields(0))
 
-                            FormatCommand.CurrentPage = intLineNumber
+                            FormatCommand.CurrentLineNumber = intLineNumber
 
                             FormatCommand.CurrentSourceLine = intLineNumber
 
@@ -187,7 +187,7 @@ Namespace App
                             Call EmitLine(markup, intLineNumber, strPartText, elementKind, "", blnPrintIntoOutline, blnPrintAtStartOfLine, blnIsConstant, blnFoundStaticFunction, True, sortOrder, bPrintCodeAfterLine, rtfParser)
                         Next
                         FormatCommand.CurrentSourceLine = savedSourceLine
-                        FormatCommand.CurrentPage = savedSourceLine
+                        FormatCommand.CurrentLineNumber = savedSourceLine
                     End If
                 End If
 
