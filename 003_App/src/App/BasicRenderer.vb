@@ -309,7 +309,7 @@ Friend Class BasicRenderer
                 Exit Sub
             End If
 
-            strLine = FormatCommand.WrapText(strText, FormatCommand.Options.TabSize, Defaults.MarkupKind.Text2)
+            strLine = FormatCommand.ExpandTabs(strText, FormatCommand.Options.TabSize, Defaults.MarkupKind.Text2)
             ' The passed blnEndParentheses value is always replaced by this test on strText.
             blnEndParentheses = strText.EndsWith(StringTable.ReadString(72682))
 

@@ -375,11 +375,11 @@ Friend Class BasicSourceRenderer
                     ' Kinds 1, 5 and 8 choose their own tab width. Any other kind leaves lineText
                     ' empty, and it later becomes the single separator entry.
                     Case 1
-                        lineText = FormatCommand.WrapText(sourceText, FormatCommand.Options.TabSize, Defaults.MarkupKind.Text2)
+                        lineText = FormatCommand.ExpandTabs(sourceText, FormatCommand.Options.TabSize, Defaults.MarkupKind.Text2)
                     Case 5
-                        lineText = FormatCommand.WrapText(sourceText, FormatCommand.Options.SecondTabSize, Defaults.MarkupKind.Text2)
+                        lineText = FormatCommand.ExpandTabs(sourceText, FormatCommand.Options.SecondTabSize, Defaults.MarkupKind.Text2)
                     Case 8
-                        lineText = FormatCommand.WrapText(sourceText, FormatCommand.Options.ThirdTabSize, Defaults.MarkupKind.Text2)
+                        lineText = FormatCommand.ExpandTabs(sourceText, FormatCommand.Options.ThirdTabSize, Defaults.MarkupKind.Text2)
                 End Select
                 '
                 currentStyle = GetStyle3(enFonts.Font3)

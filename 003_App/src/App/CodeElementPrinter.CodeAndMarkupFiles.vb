@@ -86,7 +86,7 @@ Partial Class CodeElementPrinter
                         CodeText = reader.ReadToEnd
                         reader.Close()
 
-                        CodeText = FormatCommand.WrapText(CodeText.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Code)
+                        CodeText = FormatCommand.ExpandTabs(CodeText.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Code)
 
                         result = ""
                         Logger.Show()
@@ -249,9 +249,9 @@ Partial Class CodeElementPrinter
                             CodeText = reader.ReadToEnd
                             reader.Close()
 
-                            ' The second Replace runs after WrapText, so it also covers text that
-                            ' WrapText produced.
-                            CodeText = FormatCommand.WrapText(CodeText.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Text2).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272))
+                            ' The second Replace runs after ExpandTabs, so it also covers text that
+                            ' ExpandTabs produced.
+                            CodeText = FormatCommand.ExpandTabs(CodeText.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Text2).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272))
 
                             result = ""
                             Logger.Show()

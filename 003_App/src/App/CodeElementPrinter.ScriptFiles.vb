@@ -65,7 +65,7 @@ Partial Friend Class CodeElementPrinter
 
                         ' Both break forms are replaced with the same string table entry, so the
                         ' text has one line-break form before it is wrapped and split.
-                        strAllText = FormatCommand.WrapText(strAllText.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Opening)
+                        strAllText = FormatCommand.ExpandTabs(strAllText.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Opening)
 
                         strType = ""
 

@@ -63,7 +63,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' Both replacements map to the same string, 3272. Each line is also given that
                 ' string again when it is rendered below.
-                sSourceCode = FormatCommand.WrapText(sText, 0, Defaults.MarkupKind.Text2) _
+                sSourceCode = FormatCommand.ExpandTabs(sText, 0, Defaults.MarkupKind.Text2) _
                                                                            .Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)) _
                                                                            .Replace(StringTable.ReadString(10511), StringTable.ReadString(3272))
 
@@ -338,7 +338,7 @@ Partial Friend Class CodeElementPrinter
                         ' Each line is wrapped again on its own and given the line terminator
                         ' before special characters are replaced. The renderers therefore receive
                         ' one terminated line at a time.
-                        sSourceCode = FormatCommand.WrapText(sLines(s), 0, Defaults.MarkupKind.Text2) & StringTable.ReadString(3272)
+                        sSourceCode = FormatCommand.ExpandTabs(sLines(s), 0, Defaults.MarkupKind.Text2) & StringTable.ReadString(3272)
 
                         sSourceCode = ReplaceSpecialCharacters(sSourceCode)
 

@@ -114,7 +114,7 @@ Namespace App
                 If lIsLoadSuccess Then
                     ' Two different sequences are mapped to the same replacement, and one more
                     ' copy is appended so the text always ends with it.
-                    lsString = FormatCommand.WrapText(lsString, 0, Defaults.MarkupKind.Text2).Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272)) & StringTable.ReadString(3272)
+                    lsString = FormatCommand.ExpandTabs(lsString, 0, Defaults.MarkupKind.Text2).Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)).Replace(StringTable.ReadString(10511), StringTable.ReadString(3272)) & StringTable.ReadString(3272)
                     Dim lRowCount As Integer = lsString.Length
 
                     lProjItemFull = ""
@@ -281,9 +281,9 @@ Namespace App
                         lsString = sr.ReadToEnd()
                         sr.Close()
 
-                        ' Unlike the preview path, the first replacement runs before WrapText and
+                        ' Unlike the preview path, the first replacement runs before ExpandTabs and
                         ' the second after, and nothing is appended at the end.
-                        lsString = FormatCommand.WrapText(lsString.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Text2) _
+                        lsString = FormatCommand.ExpandTabs(lsString.Replace(StringTable.ReadString(3822), StringTable.ReadString(3272)), 0, Defaults.MarkupKind.Text2) _
                             .Replace(StringTable.ReadString(10511), StringTable.ReadString(3272))
                         Call Logger.Show()
                         Call Logger.BringToFront()

@@ -532,8 +532,8 @@ Partial Module FormatCommand
         ' In EditPoint.GetLines the end line is exclusive, so this reads the single line
         ' lineNumber.
         lineText = editPoint.GetLines(lineNumber, lineNumber + 1)
-        ' The indent is measured on the result of WrapText, not on the raw line from the editor.
-        lineText = WrapText(lineText, 0, Defaults.MarkupKind.Text2)
+        ' The indent is measured on the result of ExpandTabs, not on the raw line from the editor.
+        lineText = ExpandTabs(lineText, 0, Defaults.MarkupKind.Text2)
 
         REM NEW WAY OF CALCULATING LENGTH - THIS WAY CRAP WON'T HAPPEN IF STUFF AT START OF STRING
         If indent > 0 Then

@@ -221,7 +221,7 @@ Partial Module FormatCommand
         Return Environment.ExpandEnvironmentVariables(sEnvVariable)
 
     End Function
-    Friend Function WrapText(ByVal sValue As String, Optional ByVal Tab As Integer = 0, Optional ByVal markupKind As Defaults.MarkupKind = Defaults.MarkupKind.Text2) As String
+    Friend Function ExpandTabs(ByVal sValue As String, Optional ByVal Tab As Integer = 0, Optional ByVal markupKind As Defaults.MarkupKind = Defaults.MarkupKind.Text2) As String
         Dim column As Integer
         Dim sChar As String
         Dim intCounter As Integer

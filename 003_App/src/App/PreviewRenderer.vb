@@ -340,7 +340,7 @@ Friend Class PreviewRenderer
             bUnused = False
 
             If Not FormatCommand.IsPreviewing Then
-                strLine = FormatCommand.WrapText(strText, FormatCommand.Options.WrapColumn, Defaults.MarkupKind.Text2)
+                strLine = FormatCommand.ExpandTabs(strText, FormatCommand.Options.WrapColumn, Defaults.MarkupKind.Text2)
                 moSyntaxStyle = GetStyle3(CType(3, enFonts))
 
                 If Not bGenerateHyperlink Then

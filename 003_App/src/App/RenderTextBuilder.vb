@@ -154,7 +154,7 @@ Friend Class RenderTextBuilder
 
             ' outText is used only on the plain-text path. The rich-text path takes its words from
             ' the parser.
-            outText = FormatCommand.WrapText(text, FormatCommand.Options.MaxLineLength, Defaults.MarkupKind.Text2)
+            outText = FormatCommand.ExpandTabs(text, FormatCommand.Options.MaxLineLength, Defaults.MarkupKind.Text2)
 
             If Not (noLineNumber) Then RenderLineNumber(True)
             _LastWordFont = Nothing

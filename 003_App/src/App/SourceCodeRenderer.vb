@@ -333,7 +333,7 @@ Namespace App
                     ' Only Opening lines take their wrapped text; for every other kind strLine
                     ' stays empty here.
                     If kind = Defaults.MarkupKind.Opening Then
-                        strLine = FormatCommand.WrapText(text, FormatCommand.Options.WrapWidth, Defaults.MarkupKind.Text2)
+                        strLine = FormatCommand.ExpandTabs(text, FormatCommand.Options.WrapWidth, Defaults.MarkupKind.Text2)
                     End If
 
                     m_fnt = GetStyle3(CType(3, enFonts))
