@@ -198,7 +198,7 @@ Partial Friend Class CodeElementPrinter
 
                                 FormatCommand.CurrentLanguage = FormatCommand.GetItemLanguage(FormatCommand.ActiveProjectItem)
 
-                                ' First match wins. A file that IsSupportedLanguage accepts gets
+                                ' First match wins. A file for which IsUnsupportedLanguage is True gets
                                 ' DefaultIndent even if the XML, XAML, CSS or C++ test would also
                                 ' match, and a JavaScript file already takes JavaScriptIndent in
                                 ' the J# test above.
@@ -209,7 +209,7 @@ Partial Friend Class CodeElementPrinter
                                     _renderSource.IndentSize = FormatCommand.Options.CSharpIndent
                                 ElseIf FormatCommand.IsJSharpFile(prjItem) = True Or FormatCommand.IsJavaScriptFile(prjItem) = True Then
                                     _renderSource.IndentSize = FormatCommand.Options.JavaScriptIndent
-                                ElseIf FormatCommand.IsSupportedLanguage(prjItem) = True Then
+                                ElseIf FormatCommand.IsUnsupportedLanguage(prjItem) = True Then
                                     _renderSource.IndentSize = FormatCommand.Options.DefaultIndent
                                 ElseIf FormatCommand.IsXmlFile(prjItem) = True Then
                                     _renderSource.IndentSize = FormatCommand.Options.XmlIndent
@@ -375,7 +375,7 @@ Partial Friend Class CodeElementPrinter
                                             Me.WriteLog(StringTable.ReadString(10067))
                                         End If
 
-                                    ElseIf FormatCommand.IsSupportedLanguage(prjItem) = True Then
+                                    ElseIf FormatCommand.IsUnsupportedLanguage(prjItem) = True Then
                                         FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(12097), prjItem.Name))
                                         FormatCommand.ActiveProjectItem = prjItem
                                         FormatCommand.CurrentProject = FormatCommand.GetContainingProject(FormatCommand.ActiveProjectItem)

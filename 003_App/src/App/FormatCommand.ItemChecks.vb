@@ -35,9 +35,9 @@ Partial Module FormatCommand
         End If
 
         Try
-            ' IsSupportedLanguage is True only for T-SQL, multi-language and unknown items, so
+            ' IsUnsupportedLanguage is True only for T-SQL, multi-language and unknown items, so
             ' True here rejects the item.
-            If IsSupportedLanguage(ProjectItem) Then
+            If IsUnsupportedLanguage(ProjectItem) Then
                 acceptIt = False
             ElseIf IsCssFile(ProjectItem) Then
                 acceptIt = True
@@ -380,12 +380,12 @@ Partial Module FormatCommand
 
     End Function
 
-    Friend Function IsSupportedLanguage(ByVal ProjItem As EnvDTE.ProjectItem) As Boolean
-        IsSupportedLanguage = False
+    Friend Function IsUnsupportedLanguage(ByVal ProjItem As EnvDTE.ProjectItem) As Boolean
+        IsUnsupportedLanguage = False
         If ProjItem IsNot Nothing Then
             Select Case GetItemLanguage(ProjItem)
                 Case LanguageKind.TSQL, LanguageKind.MULTI_LANGUAGE, LanguageKind.UNKNOWN
-                    IsSupportedLanguage = True
+                    IsUnsupportedLanguage = True
             End Select
         End If
     End Function
