@@ -14,7 +14,7 @@ Partial Friend Class CodeElementPrinter
 
     ''' <summary>
     ''' Runs one print job for the configured PrintTarget and then previews, prints or exports it,
-    ''' depending on ProjectSettings. When a run succeeds, the final document holds the cover (if
+    ''' depending on OutputAction. When a run succeeds, the final document holds the cover (if
     ''' any), then the table of contents (if any), then the body documents, then the summary (if
     ''' any). A run that fails shows a message and produces no output.
     ''' </summary>
@@ -53,10 +53,10 @@ Partial Friend Class CodeElementPrinter
                 Exit Sub
             End If
 
-            ' A run requested while IsPreviewing is set does nothing except reset ProjectSettings
+            ' A run requested while IsPreviewing is set does nothing except reset OutputAction
             ' to NoAction.
             If (FormatCommand.IsPreviewing) Then
-                FormatCommand.ProjectSettings = FormatCommand.Corner.NoAction
+                FormatCommand.OutputAction = FormatCommand.Corner.NoAction
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(4149))
                 Cursor.Current = Cursors.Default
                 WriteLog(StringTable.ReadString(3836), StringTable.ReadString(4228))
@@ -134,14 +134,14 @@ Partial Friend Class CodeElementPrinter
             _indexBuilder.Reset()
 
             ' Maps the scope to an output action: None exports, SelectedProject prints,
-            ' ActiveDocument previews. Any other scope leaves ProjectSettings as it was, and the
+            ' ActiveDocument previews. Any other scope leaves OutputAction as it was, and the
             ' Finally block sets it to NoAction at the end of each run.
             If scope = FormatCommand.ScopeKind.None Then
-                FormatCommand.ProjectSettings = FormatCommand.Corner.Export
+                FormatCommand.OutputAction = FormatCommand.Corner.Export
             ElseIf scope = FormatCommand.ScopeKind.SelectedProject Then
-                FormatCommand.ProjectSettings = FormatCommand.Corner.Print
+                FormatCommand.OutputAction = FormatCommand.Corner.Print
             ElseIf scope = FormatCommand.ScopeKind.ActiveDocument Then
-                FormatCommand.ProjectSettings = FormatCommand.Corner.Preview
+                FormatCommand.OutputAction = FormatCommand.Corner.Preview
             End If
 
             ' The target is read once, so the Select below uses one value even if preferences
@@ -792,7 +792,7 @@ Partial Friend Class CodeElementPrinter
 
                 ' Only Preview shows the form. Print and Export call Generate instead, so the
                 ' pages exist before Print or Save uses the document.
-                If FormatCommand.ProjectSettings = FormatCommand.Corner.Preview Then
+                If FormatCommand.OutputAction = FormatCommand.Corner.Preview Then
                     Preview.Show()
                 Else
                     Preview.Refresh()
@@ -804,12 +804,12 @@ Partial Friend Class CodeElementPrinter
                 End If
                 Cursor.Current = Cursors.WaitCursor
 
-                If FormatCommand.ProjectSettings = FormatCommand.Corner.Print Or _
-                  FormatCommand.ProjectSettings = FormatCommand.Corner.Export Then
+                If FormatCommand.OutputAction = FormatCommand.Corner.Print Or _
+                  FormatCommand.OutputAction = FormatCommand.Corner.Export Then
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.None
                     FormatCommand.IsPreviewing = False
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Body
-                    If FormatCommand.ProjectSettings = FormatCommand.Corner.Print Then
+                    If FormatCommand.OutputAction = FormatCommand.Corner.Print Then
                         _previewControl.Document = _multiDocument
                         ' After printing, the preview form is disposed straight away, because
                         ' Print mode never shows it.
@@ -817,7 +817,7 @@ Partial Friend Class CodeElementPrinter
 
                         Preview.Dispose()
                         Preview = Nothing
-                    ElseIf FormatCommand.ProjectSettings = FormatCommand.Corner.Export Then
+                    ElseIf FormatCommand.OutputAction = FormatCommand.Corner.Export Then
                         If Not FormatCommand.Dte.Solution Is Nothing Then
                             _previewControl.Document = _multiDocument
                             ' Exports under the solution file name without its folder or
@@ -870,7 +870,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.IsReportClosed = False
 
             FormatCommand.OutputMode = FormatCommand.BorderStyle2.None
-            FormatCommand.ProjectSettings = FormatCommand.Corner.NoAction
+            FormatCommand.OutputAction = FormatCommand.Corner.NoAction
 
             _isPrinting = False
             _rtfParser = Nothing

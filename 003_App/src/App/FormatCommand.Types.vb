@@ -408,7 +408,7 @@ Partial Module FormatCommand
         TopRight = 1
         BottomLeft = 2
         BottomRight = 3
-        ' What a run does with its document (FormatCommand.ProjectSettings)
+        ' What a run does with its document (FormatCommand.OutputAction)
         NoAction = TopLeft
         Preview = 4
         Print = 5

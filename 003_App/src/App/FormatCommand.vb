@@ -125,7 +125,7 @@ Partial Module FormatCommand
 
     Friend TraceFilePath As String = ""
     Friend FontItemList As New clsFontItems()
-    Friend ProjectSettings As Corner
+    Friend OutputAction As Corner
     Friend OutputMode As BorderStyle2
 
     Friend CurrentProject As EnvDTE.Project
