@@ -305,7 +305,7 @@ Friend Class BasicRenderer
             ' None.
             mS1RenderSourceCode.CurrentLineConnectionType = BasPrintPreviewMain.LineConnectionType.None
 
-            If FormatCommand.IsPreviewing Then
+            If FormatCommand.CancelRequested Then
                 Exit Sub
             End If
 

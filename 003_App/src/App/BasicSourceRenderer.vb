@@ -296,7 +296,7 @@ Friend Class BasicSourceRenderer
 
     ''' <summary>
     ''' Renders one source line, or queues it when it belongs to a block comment. Nothing at all
-    ''' happens while FormatCommand.IsPreviewing is True. lineState is reset to None2 once it has
+    ''' happens while FormatCommand.CancelRequested is True. lineState is reset to None2 once it has
     ''' been applied, and the caller sees that reset because the parameter is ByRef.
     ''' </summary>
     Friend Sub RenderLine( _
@@ -369,7 +369,7 @@ Friend Class BasicSourceRenderer
             ProcessMessages()
             skipLine = False
             lineDone = False
-            If Not (FormatCommand.IsPreviewing) Then
+            If Not (FormatCommand.CancelRequested) Then
                 '
                 Select Case kind
                     ' Kinds 1, 5 and 8 choose their own tab width. Any other kind leaves lineText

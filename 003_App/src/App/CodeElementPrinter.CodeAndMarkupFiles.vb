@@ -138,7 +138,7 @@ Partial Class CodeElementPrinter
 
                             ' Leaving with Return from inside Try still runs Finally, so ExitScope
                             ' is called, but ShowProgressBars after the loop is skipped.
-                            If FormatCommand.IsPreviewing Then Return
+                            If FormatCommand.CancelRequested Then Return
 
                         Next
 
@@ -298,7 +298,7 @@ Partial Class CodeElementPrinter
                                     Logger.UpdateProgress(FormatCommand.BorderSide.RenderSourceCodeInfo, charIndex, "")
                                 End If
 
-                                If FormatCommand.IsPreviewing Then Return
+                                If FormatCommand.CancelRequested Then Return
                             Loop
 
                             Call Logger.ShowProgressBars(FormatCommand.BorderSide.RenderSourceCodeInfo)

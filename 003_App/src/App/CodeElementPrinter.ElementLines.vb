@@ -172,7 +172,7 @@ Partial Friend Class CodeElementPrinter
                 FormatCommand.CurrentSourceLine = StartLine
                 ' CurrentSourceLine walks the element's lines. The loop also stops as soon as a
                 ' preview is showing.
-                While (Not FormatCommand.IsPreviewing) _
+                While (Not FormatCommand.CancelRequested) _
                     AndAlso (FormatCommand.CurrentSourceLine < LineNumber)
                     ' Progress is reported every tenth line; LineOffset starts at 1, so the first
                     ' report comes on the tenth pass.

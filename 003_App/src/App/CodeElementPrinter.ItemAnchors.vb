@@ -169,7 +169,7 @@ Partial Friend Class CodeElementPrinter
     ''' Raised by the progress window's Completed event; completedState is not used.
     ''' </summary>
     Private Sub OnLoggerCompleted(ByVal completedState As Boolean) Handles Logger.Completed
-        MarkInitialized()
+        RequestCancel()
     End Sub
 
 End Class

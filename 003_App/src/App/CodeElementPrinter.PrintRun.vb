@@ -53,9 +53,9 @@ Partial Friend Class CodeElementPrinter
                 Exit Sub
             End If
 
-            ' A run requested while IsPreviewing is set does nothing except reset OutputAction
+            ' A run requested while CancelRequested is set does nothing except reset OutputAction
             ' to NoAction.
-            If (FormatCommand.IsPreviewing) Then
+            If (FormatCommand.CancelRequested) Then
                 FormatCommand.OutputAction = FormatCommand.Corner.NoAction
                 FormatCommand.Logger.AppendLog(StringTable.ReadString(4149))
                 Cursor.Current = Cursors.Default
@@ -124,7 +124,7 @@ Partial Friend Class CodeElementPrinter
             FormatCommand.CurrentLine = 1
             FormatCommand.CurrentColumn = 1
             FormatCommand.IsCancelled = False
-            FormatCommand.IsPreviewing = False
+            FormatCommand.CancelRequested = False
 
             FormatCommand.CurrentLanguage = FormatCommand.LanguageKind.UNKNOWN
 
@@ -701,7 +701,7 @@ Partial Friend Class CodeElementPrinter
                     End If
                 End If
 
-                FormatCommand.IsPreviewing = False
+                FormatCommand.CancelRequested = False
 
                 FormatCommand.OutputMode = FormatCommand.BorderStyle2.Contents
                 Cursor.Current = Cursors.Hand
@@ -721,7 +721,7 @@ Partial Friend Class CodeElementPrinter
                 End If
 
                 If Not _renderSource Is Nothing Then
-                    If Not FormatCommand.IsPreviewing Then
+                    If Not FormatCommand.CancelRequested Then
                         ' The NoContents targets skip the TOC entirely. Every other target builds
                         ' it when TocSettings.Enabled is set.
                         If FormatCommand.Options.CollapseSettings.PrintTarget = FormatCommand.PrintTag.NoContents Or _
@@ -807,7 +807,7 @@ Partial Friend Class CodeElementPrinter
                 If FormatCommand.OutputAction = FormatCommand.Corner.Print Or _
                   FormatCommand.OutputAction = FormatCommand.Corner.Export Then
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.None
-                    FormatCommand.IsPreviewing = False
+                    FormatCommand.CancelRequested = False
                     FormatCommand.OutputMode = FormatCommand.BorderStyle2.Body
                     If FormatCommand.OutputAction = FormatCommand.Corner.Print Then
                         _previewControl.Document = _multiDocument
@@ -865,7 +865,7 @@ Partial Friend Class CodeElementPrinter
             PromptBeforeSave = _savedPromptBeforeSave
 
             FormatCommand.HelpTopic = ""
-            FormatCommand.IsPreviewing = False
+            FormatCommand.CancelRequested = False
             FormatCommand.IsAddInLoaded = False
             FormatCommand.IsReportClosed = False
 

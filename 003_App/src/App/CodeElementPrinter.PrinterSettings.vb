@@ -172,8 +172,8 @@ Partial Friend Class CodeElementPrinter
         End Try
     End Sub
 
-    Private Sub MarkInitialized()
-        FormatCommand.IsPreviewing = True
+    Private Sub RequestCancel()
+        FormatCommand.CancelRequested = True
     End Sub
 
     Private Sub SaveSetting(userName As String, serialNumber As String)

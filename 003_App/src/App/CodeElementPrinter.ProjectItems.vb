@@ -66,7 +66,7 @@ Partial Friend Class CodeElementPrinter
             wndDocument = Nothing
 
             ' While a preview is shown the call does nothing except open and close its log scope.
-            If Not FormatCommand.IsPreviewing Then
+            If Not FormatCommand.CancelRequested Then
 
                 '***************************************************************
                 'Print the Project Item name 
@@ -479,7 +479,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' The loop never changes intLine itself. It ends
                                                                 ' only when PrintCodeElement advances intLine
                                                                 ' through its argument until it reaches intEndLine,
-                                                                ' or when IsPreviewing turns True, so any change to
+                                                                ' or when CancelRequested turns True, so any change to
                                                                 ' how PrintCodeElement takes intLine must keep that
                                                                 ' advance.
                                                                 intLine = 1
@@ -487,7 +487,7 @@ Partial Friend Class CodeElementPrinter
 
                                                                 ' Write Code lines
                                                                 Do While True
-                                                                    If FormatCommand.IsPreviewing = True Then
+                                                                    If FormatCommand.CancelRequested = True Then
                                                                         Exit Do
                                                                     End If
 
@@ -532,7 +532,7 @@ Partial Friend Class CodeElementPrinter
                                                                 ' A preview started during the loop also suppresses
                                                                 ' the appended summary. The file's own document has
                                                                 ' already been added above.
-                                                                If Not FormatCommand.IsPreviewing Then
+                                                                If Not FormatCommand.CancelRequested Then
                                                                     If FormatCommand.Options.CollapseSettings.SummaryMode = FormatCommand.ContentAlignment2.Appended Then
                                                                         ' The summary is a separate document that takes the
                                                                         ' Landscape preference, whereas the file document is

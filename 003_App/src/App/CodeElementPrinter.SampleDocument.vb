@@ -138,7 +138,7 @@ Namespace App
                     End Select
 
 
-                    FormatCommand.IsPreviewing = False
+                    FormatCommand.CancelRequested = False
 
                     If selectedView = Defaults.MarkupKind.Pretty Then
                         oBasicRenderer.RenderLine(rawSourceLine, specialKind, "", findIncludeKind, True, False, False, False, False, orderKind, FormatCommand.Options.CollapseSettings.IsEnabled, oRtfParser)

@@ -127,7 +127,7 @@ Partial Friend Class CodeElementPrinter
 
                                     ' This leaves only the inner loop. The check after the outer
                                     ' loop then ends the whole method.
-                                    If (FormatCommand.IsPreviewing) Then
+                                    If (FormatCommand.CancelRequested) Then
                                         Exit For
                                     End If
 
@@ -146,9 +146,9 @@ Partial Friend Class CodeElementPrinter
                                 End If
                             End If
 
-                            ' IsPreviewing serves as cancellation. The method returns at once, so
+                            ' On CancelRequested the method returns at once, so
                             ' ShowProgressBars is skipped, but Finally still calls ExitScope.
-                            If (FormatCommand.IsPreviewing) Then
+                            If (FormatCommand.CancelRequested) Then
                                 Exit Sub
                             End If
 

@@ -189,7 +189,7 @@ Namespace App
 
                             ' Leaving here skips UpdateClosedOutline and the final progress
                             ' update, but the Finally block still closes the logger scope.
-                            If FormatCommand.IsPreviewing Then
+                            If FormatCommand.CancelRequested Then
                                 Exit Sub
                             End If
                         Loop
@@ -319,7 +319,7 @@ Namespace App
 
                             ' Stopping here skips ShowProgressBars for the detail bar, but the
                             ' Finally block still runs.
-                            If FormatCommand.IsPreviewing Then
+                            If FormatCommand.CancelRequested Then
                                 Exit Sub
                             End If
                         Next

@@ -322,7 +322,7 @@ Partial Friend Class CodeElementPrinter
                 builder = Nothing
 
                 ' Once previewing has begun, the remaining projects are not processed.
-                If FormatCommand.IsPreviewing Then
+                If FormatCommand.CancelRequested Then
                     Exit For
                 End If
             Next

@@ -187,7 +187,7 @@ Partial Friend Class CodeElementPrinter
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(1275), "")
-            If Not FormatCommand.IsPreviewing Then
+            If Not FormatCommand.CancelRequested Then
                 retObject = Me._renderSource.AppendText(sText, Me._previewStyle)
             End If
         Catch ex As Exception
@@ -216,7 +216,7 @@ Partial Friend Class CodeElementPrinter
             If sText = "" Then
                 Return Me._renderSource.AppendText()
             End If
-            If Not FormatCommand.IsPreviewing Then
+            If Not FormatCommand.CancelRequested Then
                 retObject = Me._renderSource.AppendText(sText, style)
             End If
         Catch ex As Exception

@@ -161,7 +161,7 @@ Namespace App
                     aProgressForm.UpdateProgress(FormatCommand.BorderSide.Primary, FormatCommand.CurrentLineNumber, "")
                     ' Cancellation is checked only after a whole line, so a started line always
                     ' gets its header line.
-                    If FormatCommand.IsPreviewing Then Exit For
+                    If FormatCommand.CancelRequested Then Exit For
                 Next
                 objRtfParser = Nothing
 
@@ -191,7 +191,7 @@ Namespace App
 
                 ' A cancel request handled by ProcessMessages stops rendering before any token is
                 ' drawn, and the tokens list is left filled.
-                If FormatCommand.IsPreviewing Then Exit Sub
+                If FormatCommand.CancelRequested Then Exit Sub
 
                 aSource.CurrentLineConnectionType = S1.BasPrintPreviewMain.LineConnectionType.Solid
 

@@ -110,7 +110,7 @@ Partial Module FormatCommand
     Friend IsBusy As Boolean
     Friend IsAddInLoaded As Boolean
     Friend IsPrinting As Boolean
-    Friend IsPreviewing As Boolean
+    Friend CancelRequested As Boolean
     ''' <summary>Set when the error report is closed, so one run shows it once (SendMailForm).</summary>
     Friend IsReportClosed As Boolean
     Friend IsInitialized As Boolean

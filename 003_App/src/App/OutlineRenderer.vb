@@ -86,7 +86,7 @@ Friend Class OutlineRenderer
             Return S1RenderSourceCode.AppendText()
         End If
 
-        If Not FormatCommand.IsPreviewing Then
+        If Not FormatCommand.CancelRequested Then
             RenderText = S1RenderSourceCode.AppendText(pText, NewStyle)
         End If
 
@@ -96,7 +96,7 @@ Friend Class OutlineRenderer
 
         RenderText = New RenderEmpty
 
-        If Not FormatCommand.IsPreviewing Then
+        If Not FormatCommand.CancelRequested Then
             RenderText = S1RenderSourceCode.AppendText(pText, pNewStyle)
         End If
 
@@ -138,7 +138,7 @@ Friend Class OutlineRenderer
 
             If drawDivider = True Then
 
-                If FormatCommand.IsPreviewing Then
+                If FormatCommand.CancelRequested Then
                     ' Leaving here skips the reset below, so pLineType keeps its value while
                     ' previewing.
                     Exit Sub
@@ -177,7 +177,7 @@ Friend Class OutlineRenderer
 
     Friend Sub WriteHeaderLine(pRenderFooter As Boolean)
 
-        If Not (FormatCommand.IsPreviewing) Then
+        If Not (FormatCommand.CancelRequested) Then
             RenderText(StringTable.ReadString(465), GetStyle3(BelveNex.PrintPreview.enFonts.regular))
             If pRenderFooter Then S1RenderSourceCode.NewLine()
             S1RenderSourceCode.ContinuationLine = False

@@ -266,7 +266,7 @@ Friend Class PreviewRenderer
     ''' Renders one line. It wraps the text, buffers or flushes comment-block lines, finds the
     ''' line's outline, draws the line number and divider, parses the text into nodes, and then
     ''' draws them either in the code window's colours or in syntax styles. Nothing is rendered
-    ''' while FormatCommand.IsPreviewing is True.
+    ''' while FormatCommand.CancelRequested is True.
     ''' </summary>
     Friend Sub EmitLine(ByVal oItemType As Defaults.MarkupKind, _
                         ByVal iLineNumber As Integer, _
@@ -339,7 +339,7 @@ Friend Class PreviewRenderer
             bSkipRender = False
             bUnused = False
 
-            If Not FormatCommand.IsPreviewing Then
+            If Not FormatCommand.CancelRequested Then
                 strLine = FormatCommand.ExpandTabs(strText, FormatCommand.Options.WrapColumn, Defaults.MarkupKind.Text2)
                 moSyntaxStyle = GetStyle3(CType(3, enFonts))
 

@@ -213,7 +213,7 @@ Friend Class RenderBasic
       Call WriteHeaderLine(True)
       mProgress.UpdateProgress(FormatCommand.BorderSide.Top, FormatCommand.CurrentLineNumber, "")
       ' While previewing, only the first line is rendered.
-      If FormatCommand.IsPreviewing Then
+      If FormatCommand.CancelRequested Then
         Exit For
       End If
 

@@ -130,9 +130,9 @@ Friend Class RenderTextBuilder
                 End While
                 WriteHeaderLine(True)
                 _progressForm.UpdateProgress(FormatCommand.BorderSide.Lines, FormatCommand.CurrentLineNumber, "")
-                ' Rendering stops after the current line once IsPreviewing is set, and the
+                ' Rendering stops after the current line once CancelRequested is set, and the
                 ' remaining lines are not rendered.
-                If FormatCommand.IsPreviewing Then Exit While
+                If FormatCommand.CancelRequested Then Exit While
             End While
             parser = Nothing
         End If
@@ -147,10 +147,10 @@ Friend Class RenderTextBuilder
             FormatCommand.Logger.BeginAction(StringTable.ReadString(74569), StringTable.ReadString(3836), "")
             Dim FgColor As String = ""
             Dim outText As String = "", TextStyle As String = ""
-            ' Pending window messages are handled before IsPreviewing is checked, so a change made
+            ' Pending window messages are handled before CancelRequested is checked, so a change made
             ' by the UI is seen here.
             ProcessMessages()
-            If FormatCommand.IsPreviewing Then Exit Sub
+            If FormatCommand.CancelRequested Then Exit Sub
 
             ' outText is used only on the plain-text path. The rich-text path takes its words from
             ' the parser.

@@ -143,7 +143,7 @@ Namespace App
                     progressForm = Nothing
                 End If
                 ' The progress form's Cancel stops this run only.
-                IsPreviewing = False
+                CancelRequested = False
             End Try
         End Sub
 
@@ -158,9 +158,9 @@ Namespace App
                     FormatProject(solutionProject)
                     ' When IsPrinting is also set, the flag is cleared and the next project still
                     ' runs. Otherwise the remaining projects are skipped.
-                    If IsPreviewing Then
+                    If CancelRequested Then
                         If IsPrinting Then
-                            IsPreviewing = False
+                            CancelRequested = False
                         Else
                             'shortcutting remaining projects if previous project failed big time.
                             Exit For
@@ -282,9 +282,9 @@ Namespace App
                 For Each childItem As ProjectItem In items
                     FormatProjectItem(childItem)
                     FormatProjectItems(childItem.ProjectItems)
-                    ' IsPreviewing acts as a stop flag, so the remaining items of this project
+                    ' CancelRequested acts as a stop flag, so the remaining items of this project
                     ' are skipped once it is set.
-                    If IsPreviewing Then
+                    If CancelRequested Then
                         Exit For
                     Else
                         ProcessMessages()

@@ -54,7 +54,7 @@ Partial Class SolutionLoaderProgressForm
     ' Aborting the Load
     Private Sub BtnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         ' Cancelling only sets this shared flag; the form stays open.
-        FormatCommand.IsPreviewing = True
+        FormatCommand.CancelRequested = True
     End Sub
 #End Region
 

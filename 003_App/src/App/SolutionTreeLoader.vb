@@ -338,7 +338,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         FormatCommand.IsReady = False
         _frmProgress.Hide()
         ' The progress form's Cancel stops this load only.
-        FormatCommand.IsPreviewing = False
+        FormatCommand.CancelRequested = False
         RaiseEvent ProgressChanged(intNodeCount, FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.Status, StringTable.ReadString(37955)))
     End Sub
 
@@ -428,7 +428,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
             FormatCommand.Logger.BeginAction(StringTable.ReadString(27709), StringTable.ReadString(37995), "")
 
             ' Nothing is added while previewing.
-            If FormatCommand.IsPreviewing Then
+            If FormatCommand.CancelRequested Then
                 Exit Sub
             End If
 

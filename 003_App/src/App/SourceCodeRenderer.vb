@@ -327,8 +327,8 @@ Namespace App
 
                 ProcessMessages()
 
-                ' Nothing is rendered or buffered while FormatCommand.IsPreviewing is set.
-                If Not FormatCommand.IsPreviewing Then
+                ' Nothing is rendered or buffered while FormatCommand.CancelRequested is set.
+                If Not FormatCommand.CancelRequested Then
 
                     ' Only Opening lines take their wrapped text; for every other kind strLine
                     ' stays empty here.

@@ -114,7 +114,7 @@ Friend Class TranslationDictionary
                     AccessDbConn.Open()
 
                     ' A key with no "." makes KeyArray(1) throw. That lands in the inner Catch,
-                    ' which shows a message box and sets IsPreviewing, and that flag stops later
+                    ' which shows a message box and sets CancelRequested, and that flag stops later
                     ' loads.
                     KeyArray = Key.Split("."c)
                     If KeyArray(1) <> StringTable.ReadString(20918) Then
@@ -128,7 +128,7 @@ Friend Class TranslationDictionary
                 Catch Excp As Exception
                     MsgBox(StringTable.ReadString(21102) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
                     Result = StringTable.ReadString(21288)
-                    FormatCommand.IsPreviewing = True
+                    FormatCommand.CancelRequested = True
                 Finally
                     AccessDbConn.Close()
                 End Try
@@ -161,7 +161,7 @@ Friend Class TranslationDictionary
             If Not skipDatabaseLoad Then
                 Me.LoadFromDatabase(MasterSourceName)
             End If
-            If FormatCommand.IsPreviewing Then Return False
+            If FormatCommand.CancelRequested Then Return False
             For Each ctrl As Windows.Forms.Control In Owner.Controls
                 Member = ctrl.Name
                 Dim HasNestedControls = False
@@ -320,11 +320,11 @@ Friend Class TranslationDictionary
         Dim CmdText As String = ""
         Try
             FormatCommand.Logger.BeginAction(m_AppName, StringTable.ReadString(22093), "")
-            If Not FormatCommand.IsPreviewing Then
+            If Not FormatCommand.CancelRequested Then
                 ' A non-blank result for the form's marker key means this form is already loaded,
                 ' and the whole load is skipped.
                 If Me.GetQualifiedText(MasterSourceName, StringTable.ReadString(20918)).Trim = "" Then
-                    If FormatCommand.IsPreviewing Then Return False
+                    If FormatCommand.CancelRequested Then Return False
                     databasePath = IO.Path.Combine(My.Application.Info.DirectoryPath, StringTable.ReadString(20695))
                     AccessDbConn = New OleDb.OleDbConnection(StringTable.ReadString(20744) & databasePath & StringTable.ReadString(20835))
                     AccessDBDataSet = New DataSet
@@ -344,9 +344,9 @@ Friend Class TranslationDictionary
                             AccessDbDSLoaded = True
                         Catch Excp As Exception
                             MsgBox(StringTable.ReadString(22184) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
-                            ' A failed read sets IsPreviewing, which blocks the form table below
+                            ' A failed read sets CancelRequested, which blocks the form table below
                             ' and every later load and translation.
-                            FormatCommand.IsPreviewing = True
+                            FormatCommand.CancelRequested = True
                         End Try
 
                         AccessDbCmd = New OleDb.OleDbCommand(StringTable.ReadString(22372), AccessDbConn)
@@ -360,7 +360,7 @@ Friend Class TranslationDictionary
                             AccessDbDSLoaded = True
                         Catch Excp As Exception
                             MsgBox(StringTable.ReadString(22184) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
-                            FormatCommand.IsPreviewing = True
+                            FormatCommand.CancelRequested = True
                         End Try
 
                         AccessDbCmd = New OleDb.OleDbCommand(StringTable.ReadString(22456), AccessDbConn)
@@ -374,10 +374,10 @@ Friend Class TranslationDictionary
                             AccessDbDSLoaded = True
                         Catch Excp As Exception
                             MsgBox(StringTable.ReadString(22184) & Excp.Message, vbMsgBoxSetForeground + vbCritical)
-                            FormatCommand.IsPreviewing = True
+                            FormatCommand.CancelRequested = True
                         End Try
                     End If
-                    If Not FormatCommand.IsPreviewing Then
+                    If Not FormatCommand.CancelRequested Then
                         AccessDbCmd = New OleDb.OleDbCommand(
                         StringTable.ReadString(22548) & MasterSourceName & StringTable.ReadString(22579), AccessDbConn)
                         AccessDataAdapter.SelectCommand = AccessDbCmd

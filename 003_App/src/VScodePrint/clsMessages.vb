@@ -582,7 +582,7 @@ Public Class clsMessages
         strError = ""
         Try
             FormatCommand.Logger.BeginAction(strClassName, StringTable.ReadString(21340), "")
-            If FormatCommand.IsPreviewing Then Return False
+            If FormatCommand.CancelRequested Then Return False
             For Each objControl In ctrlParent.Controls
                 strName = objControl.Name
                 blSkip = False

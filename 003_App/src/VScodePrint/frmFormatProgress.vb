@@ -44,7 +44,7 @@ Public Class frmFormatProgress
 
     Private Sub cmdCancel_Click(sender As Object, e As EventArgs) Handles CancelButton.Click
 
-        FormatCommand.IsPreviewing = True
+        FormatCommand.CancelRequested = True
 
     End Sub
 
