@@ -745,7 +745,7 @@ Partial Friend Class CodeElementPrinter
                                 ' created at the start of the run whether or not the TOC is
                                 ' enabled. UseSolutionView selects the live solution tree instead
                                 ' of the copied one.
-                                l_toc.BuildToc(_multiDocument, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.ShowPageNumbers, FormatCommand.Options.TocSettings.ShowLeaders)
+                                l_toc.BuildToc(_multiDocument, _contentsDocument, l_tree, Preview, FormatCommand.Options.TocSettings.IncludeFunctions, FormatCommand.Options.TocSettings.IncludeProperties)
 
                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                 ' The TOC goes in at index 1 when a cover was inserted at index 0,

@@ -762,8 +762,8 @@ Partial Module FormatCommand
 
     Friend Structure TocOptions
         Friend Enabled As Boolean
-        Friend ShowLeaders As Boolean
-        Friend ShowPageNumbers As Boolean
+        Friend IncludeProperties As Boolean
+        Friend IncludeFunctions As Boolean
         Friend UseSolutionView As Boolean
     End Structure
 
