@@ -782,7 +782,7 @@ Partial Friend Class CodeElementPrinter
                     ' The preview copies orientation, paper size, printer and zoom from the saved
                     ' preferences, so printing from the preview uses the same page setup.
                     .Landscape = FormatCommand.Options.PageSetup.Orientation = FormatCommand.MeasureUnit.Landscape
-                    .PaperKInd = FormatCommand.Options.PageSetup.PaperSize
+                    .PaperKind = FormatCommand.Options.PageSetup.PaperSize
                     .PrinterName = FormatCommand.Options.ReportPrinter.Caption
                     .ZoomMode = FormatCommand.Options.Preview.ZoomMode
                     .ZoomFactor = FormatCommand.Options.Preview.Scale

@@ -28,7 +28,7 @@ Partial Class PreviewForm
         Me.PreviewControl.Landscape = False
         Me.PreviewControl.Name = StringTable.ReadString(27297)
         Me.PreviewControl.NavigationPanel = True
-        Me.PreviewControl.PaperKInd = System.Drawing.Printing.PaperKind.Custom
+        Me.PreviewControl.PaperKind = System.Drawing.Printing.PaperKind.Custom
         Me.PreviewControl.PrintDocument = Nothing
         Me.PreviewControl.S1MultiDocument = Nothing
         Me.PreviewControl.ShowToolBars = True

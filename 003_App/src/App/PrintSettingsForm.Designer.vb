@@ -1500,7 +1500,7 @@ Partial Class PrintSettingsForm
         Me.PreviewControl.Landscape = False
         Me.PreviewControl.Name = StringTable.ReadString(27297)
         Me.PreviewControl.NavigationPanel = True
-        Me.PreviewControl.PaperKInd = System.Drawing.Printing.PaperKind.Custom
+        Me.PreviewControl.PaperKind = System.Drawing.Printing.PaperKind.Custom
         Me.PreviewControl.PrintDocument = Nothing
         Me.PreviewControl.S1MultiDocument = Nothing
         Me.PreviewControl.ShowToolBars = True

@@ -46,7 +46,7 @@ Partial Class frmC1Controls
         Me.PrintPreviewControl.Location = New System.Drawing.Point(1, 12)
         Me.PrintPreviewControl.Name = "S1PrintPreviewControl1"
         Me.PrintPreviewControl.NavigationPanel = True
-        Me.PrintPreviewControl.PaperKInd = System.Drawing.Printing.PaperKind.Custom
+        Me.PrintPreviewControl.PaperKind = System.Drawing.Printing.PaperKind.Custom
         Me.PrintPreviewControl.PrintDocument = Nothing
         Me.PrintPreviewControl.S1MultiDocument = Nothing
         Me.PrintPreviewControl.ShowToolBars = True

@@ -19,7 +19,7 @@ Namespace BelveNex.PrintPreview
         Public Property AllowSave As Boolean
         Public Property ColorMode As Boolean
         Public Property Landscape As Boolean
-        Public Property PaperKInd As System.Drawing.Printing.PaperKind
+        Public Property PaperKind As System.Drawing.Printing.PaperKind
         Public Property PrinterName As String
         Public Property ExportDirectory As String
         Public Property ExportFileName As String
