@@ -647,7 +647,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
     ''' Creates one tree node per element reported by the solution enumerator and fills its tag with
     ''' the element, group and key.
     ''' </summary>
-    Private Sub m_SolutionHierarchy_NodeAdded(node As TreeNode, ByRef parent As TreeNode, element As Object, ElementName As String, ElementType As String, ByRef ImageIndex As Integer) Handles m_SolutionHierarchy.Changed
+    Private Sub m_SolutionHierarchy_NodeAdded(parentNode As TreeNode, ByRef newNode As TreeNode, element As Object, ElementName As String, canonicalName As String, ByRef closeIconIndex As Integer) Handles m_SolutionHierarchy.Changed
         Dim objItem As New FormatCommand.ControlProperties
         Dim objSolution As EnvDTE.Solution
         Dim objSolutionClass As EnvDTE.SolutionClass
@@ -657,16 +657,16 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         Dim strPathName As String
         Dim objProjectItem As EnvDTE.ProjectItem
         ' The first node raised becomes the single root, and every later node goes under the node
-        ' passed in. parent returns the new node to the enumerator.
+        ' passed in. newNode returns the new node to the enumerator.
         If m_trwSolution.Nodes.Count = 0 Then
-            parent = m_trwSolution.Nodes.Add(ElementName)
+            newNode = m_trwSolution.Nodes.Add(ElementName)
         Else
-            parent = node.Nodes.Add(ElementName)
+            newNode = parentNode.Nodes.Add(ElementName)
         End If
 
         ' -1 means no image. It stays -1 unless a project of one of the two recognised types has a
         ' matching key.
-        ImageIndex = -1
+        closeIconIndex = -1
         'Setup the object tag in both the node and the object
         objItem.Caption = ElementName
         objItem.IsServerItem = False
@@ -694,14 +694,14 @@ Friend Class SolutionTreeLoader : Implements IDisposable
             Select Case strExtension
                 Case StringTable.ReadString(38185)
                     If _objImageList.Images.ContainsKey(strImageKey) Then
-                        ImageIndex = _objImageList.Images.IndexOfKey(strImageKey)
+                        closeIconIndex = _objImageList.Images.IndexOfKey(strImageKey)
                     End If
                 Case StringTable.ReadString(38198)
                     If _objImageList.Images.ContainsKey(strImageKey) Then
-                        ImageIndex = _objImageList.Images.IndexOfKey(strImageKey)
+                        closeIconIndex = _objImageList.Images.IndexOfKey(strImageKey)
                     End If
                 Case Else
-                    ImageIndex = -1
+                    closeIconIndex = -1
             End Select
         ElseIf TypeOf element Is ProjectItem Then
             objProjectItem = CType(element, ProjectItem)
@@ -725,7 +725,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
                 ' Every project item gets a placeholder child that is never filled in. Its
                 ' FullName is the placeholder text, so PruneItemNode can find it by name, and
                 ' SolutionLoading False marks the item as not yet loaded.
-                placeholderNode = parent.Nodes.Add(StringTable.ReadString(10914))
+                placeholderNode = newNode.Nodes.Add(StringTable.ReadString(10914))
                 placeholderTag = New FormatCommand.ControlProperties
                 placeholderTag.Caption = StringTable.ReadString(38211)
                 placeholderTag.ElementKind = EnvDTE.vsCMElement.vsCMElementOther
@@ -756,7 +756,7 @@ Friend Class SolutionTreeLoader : Implements IDisposable
         intNodeCount += 1
 
         ' The tag is assigned last, after every branch has filled in the item.
-        parent.Tag = (objItem)
+        newNode.Tag = (objItem)
     End Sub
 
     ''' <summary>
