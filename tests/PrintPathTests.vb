@@ -47,7 +47,7 @@ Public Class PrintPathTests
 
     ' The image folder and alignment set through the Options dialog's own controls, on the dialog made as its job
     ' makes it (AddInCommandBars.ShowOptionsForm), are the values the renderers join an image's path to and align it
-    ' by (PrintOptions.ImageFolder / Alignment, BasicRenderer.vb:706-729, PreviewRenderer.vb:751-771): the centre
+    ' by (PrintOptions.ImageFolder / Alignment, BasicRenderer.vb:703-729, PreviewRenderer.vb:751-772): the centre
     ' button is FlowAlignEnum.Center.
     <Fact>
     Public Sub TheOptionsDialogSetsTheImageFolderAndAlignmentTheRenderersRead()
