@@ -100,12 +100,12 @@ Partial Friend Class CodeElementPrinter
         _generateProgressForm.BringToFront()
     End Sub
     Private Sub OnLongOperationProgress(ByVal sender As Object, ByVal e As C1.C1Preview.LongOperationEventArgs) Handles _multiDocument.LongOperation
-        If _multiDocument.BusyState = BusyStateEnum.Generating Then
+        If CType(_multiDocument, C1MultiDocument).BusyState = BusyStateEnum.Generating Then
             If Not _generateProgressForm Is Nothing Then
                 FormatCommand.IsBusy = False
                 If Not FormatCommand.Messages Is Nothing Then _generateProgressForm.SetProgress(String.Format(_progressTextFormat, e.Complete), Convert.ToSingle(CDec(e.Complete)))
                 If _generateProgressForm.Cancelled Then
-                    _multiDocument.Cancel = True
+                    CType(_multiDocument, C1MultiDocument).Cancel = True
                 End If
             End If
         End If

@@ -25,11 +25,11 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                 ' The three styles are children of the document's style, so anything they do not
                 ' set comes from it.
                 Dim stTitle As C1.C1Preview.Style =
-                    objDocument.Style.Children.Add()
+                    (CType(objDocument, C1PrintDocument)).Style.Children.Add()
                 Dim stProject As C1.C1Preview.Style =
-                    objDocument.Style.Children.Add()
+                    (CType(objDocument, C1PrintDocument)).Style.Children.Add()
                 Dim stFullname As C1.C1Preview.Style =
-                    objDocument.Style.Children.Add()
+                    (CType(objDocument, C1PrintDocument)).Style.Children.Add()
 
                 stTitle.BackColor = Color.WhiteSmoke
                 stTitle.Font = New Font(StringTable.ReadString(13507), 28)
@@ -69,7 +69,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                 ra.Children.Add(tbl)
 
                 ' Replaces any existing page overlay; nothing is set when Reserved is False.
-                objDocument.PageLayout.Overlay = ra
+                CType(objDocument, C1PrintDocument).PageLayout.Overlay = ra
             End If
 
         Catch ex As Exception
@@ -99,7 +99,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                     ra.Height = StringTable.ReadString(13685)
                     ' The image is added to the document dictionary under this name only once;
                     ' later calls reuse the stored image.
-                    Dim index As Int32 = objDocument.Dictionary.IndexOfName(StringTable.ReadString(13694))
+                    Dim index As Int32 = CType(objDocument, C1PrintDocument).Dictionary.IndexOfName(StringTable.ReadString(13694))
                     If index < 0 Then objDocument.AddImage(StringTable.ReadString(13694), FormatCommand.Options.FooterText.Title)
                     WaterImg.ImageName = StringTable.ReadString(13694)
                     WaterImg.Style.FlowAlign = FlowAlignEnum.Center
@@ -107,7 +107,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                     WaterImg.Y = StringTable.ReadString(13768)
                     ra.Children.Add(WaterImg)
                     ' Assigning replaces any watermark already set on the page layout.
-                    objDocument.PageLayout.Watermark = ra
+                    CType(objDocument, C1PrintDocument).PageLayout.Watermark = ra
                 End If
             End If
 
@@ -314,7 +314,7 @@ Partial Friend Class CodeElementPrinter : Implements System.IDisposable
                         objEmpty.Anchors.Add(objAnchor)
                         ' Inserted at index 0 of the body, so this anchor marks the very start of
                         ' the document rather than the place where the member's code is rendered.
-                        objDoc.Body.Children.Insert(0, objEmpty)
+                        CType(objDoc, C1PrintDocument).Body.Children.Insert(0, objEmpty)
                         objNodeInfo = objMemberNode.Tag
                         objNodeInfo.StartAnchor = objAnchor
                         objNodeInfo.ItemPath = objMemberNode.FullPath

@@ -279,8 +279,11 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
+                                            ' DirectCast needs S1PrintDocument to derive from
+                                            ' C1PrintDocument; otherwise it throws
+                                            ' InvalidCastException, which the outer handler logs.
                                             ' UserData carries the file path with the document.
-                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             ' The reference is dropped once the document is added,
                                             ' so the next item must build a new one.
@@ -310,7 +313,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
@@ -339,7 +342,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             ' C++ files pass False, so they ignore the
                                             ' StartOnNewPage preference that the other branches
                                             ' pass.
@@ -368,7 +371,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Logger.CurrentStatus = ""
@@ -393,7 +396,7 @@ Partial Friend Class CodeElementPrinter
                                             AddWatermark(_printDocument)
                                             AddReservedNotice(_printDocument)
                                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
-                                            _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                            DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                             AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                             _printDocument = Nothing
                                             Me.WriteLog(StringTable.ReadString(10067))
@@ -521,7 +524,7 @@ Partial Friend Class CodeElementPrinter
                                                                 _renderSource.FinaliseSourceCodeLines()
                                                                 AddWatermark(_printDocument)
                                                                 AddReservedNotice(_printDocument)
-                                                                _printDocument.UserData = FormatCommand.GetProjectItemFileName(prjItem)
+                                                                DirectCast(_printDocument, C1PrintDocument).UserData = FormatCommand.GetProjectItemFileName(prjItem)
                                                                 Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                                                                 AddDocument(_printDocument, FormatCommand.Options.PageSetup.Sheet.StartOnNewPage)
                                                                 _printDocument = Nothing

@@ -117,14 +117,14 @@ Friend Class CppOutlineParser
             If mbIn_Comment Then
                 sbToken = New StringBuilder
                 Do While True
-                    sChar = mclsTokenScanner.Peek()
+                    sChar = CStr(mclsTokenScanner.Peek())
                     Select Case sChar
                         ' Emit the text gathered so far, consume this character and mark it with
                         ' an EndBlock node, then start an empty builder. The block continues past
                         ' it.
                         Case StringTable.ReadString(3272)
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
-                            sChar = mclsTokenScanner.Read()
+                            sChar = CStr(mclsTokenScanner.Read())
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", pbIsExpanded, pbIsEnabled))
                             sbToken = New StringBuilder
                         ' Entry 70161 is peeked here but never read, so the main loop below sees
@@ -136,17 +136,17 @@ Friend Class CppOutlineParser
                         ' The first character is kept even when the next one does not complete the
                         ' closing pair, and scanning goes on.
                         Case StringTable.ReadString(70880)
-                            sChar = mclsTokenScanner.Read()
+                            sChar = CStr(mclsTokenScanner.Read())
                             sbToken.Append(sChar)
-                            If mclsTokenScanner.Peek() = StringTable.ReadString(23060) Then
-                                sChar = mclsTokenScanner.Read()
+                            If CStr(mclsTokenScanner.Peek()) = StringTable.ReadString(23060) Then
+                                sChar = CStr(mclsTokenScanner.Read())
                                 sbToken.Append(sChar)
                                 colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                                 mbIn_Comment = False
                                 Exit Do
                             End If
                         Case Else
-                            sChar = mclsTokenScanner.Read()
+                            sChar = CStr(mclsTokenScanner.Read())
                             sbToken.Append(sChar)
                     End Select
                 Loop
@@ -156,7 +156,7 @@ Friend Class CppOutlineParser
             ' character is classified. A character listed in more than one Case is handled by the
             ' earliest one.
             While True
-                sChar = mclsTokenScanner.Peek()
+                sChar = CStr(mclsTokenScanner.Peek())
                 Select Case sChar
                     Case StringTable.ReadString(70161)
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Directive, "", pbIsExpanded, pbIsEnabled))
@@ -164,19 +164,19 @@ Friend Class CppOutlineParser
                     ' Parsing stops at the first such character; whatever follows it in the buffer
                     ' is not tokenized in this call.
                     Case StringTable.ReadString(3272)
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", pbIsExpanded, pbIsEnabled))
                         Exit While
                     ' A run of repeated characters becomes one EndOfItems node.
                     Case StringTable.ReadString(465)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(465)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                 Case Else
                                     Exit Do
@@ -185,16 +185,16 @@ Friend Class CppOutlineParser
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfItems, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                     Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19895)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         ' sProcedure only labels the error log entry; it does not affect the
                         ' parse.
                         sProcedure = StringTable.ReadString(70883)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(19895), StringTable.ReadString(19898)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                 Case Else
                                     Exit Do
@@ -226,7 +226,7 @@ Friend Class CppOutlineParser
                         End If
                     Case StringTable.ReadString(413), StringTable.ReadString(416)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         ' From this character on, every node added in this call is built with
                         ' pbIsExpanded False.
@@ -234,7 +234,7 @@ Friend Class CppOutlineParser
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.[Operator], sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                     Case StringTable.ReadString(12872)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         ' This node and all later ones in this call are built with pbIsExpanded
                         ' False.
@@ -242,7 +242,7 @@ Friend Class CppOutlineParser
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Whitespace, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                     Case StringTable.ReadString(21866)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         ' Both branches add the same node. The difference is that pbIsEnabled is
                         ' cleared after the add, so this node keeps the old value and only later
@@ -258,7 +258,7 @@ Friend Class CppOutlineParser
                     Case StringTable.ReadString(21863)
                         bAllEndOfItems = True
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         For iIndex = colItems.Count - 1 To 0 Step -1
                             oNode = CType(colItems(iIndex), FormatCommand.PrintNode)
@@ -277,13 +277,13 @@ Friend Class CppOutlineParser
                     ' Other node.
                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(1239)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                 Case Else
                                     Exit Do
@@ -296,21 +296,21 @@ Friend Class CppOutlineParser
                         bIsLiteral = False
                         sProcedure = StringTable.ReadString(70924)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
-                        sChar = mclsTokenScanner.Peek()
+                        sChar = CStr(mclsTokenScanner.Peek())
                         If sChar = StringTable.ReadString(70307) Then
                             bIsLiteral = True
-                            sChar = mclsTokenScanner.Read()
+                            sChar = CStr(mclsTokenScanner.Read())
                             sbToken.Append(sChar)
                             Do While True
-                                sChar = mclsTokenScanner.Peek()
+                                sChar = CStr(mclsTokenScanner.Peek())
                                 Select Case sChar
                                     Case StringTable.ReadString(19880) To StringTable.ReadString(70310), StringTable.ReadString(19886) To StringTable.ReadString(70313), StringTable.ReadString(70259)
-                                        sChar = mclsTokenScanner.Read()
+                                        sChar = CStr(mclsTokenScanner.Read())
                                         sbToken.Append(sChar)
                                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
-                                        sChar = mclsTokenScanner.Read()
+                                        sChar = CStr(mclsTokenScanner.Read())
                                         sbToken.Append(sChar)
                                     Case Else
                                         Exit Do
@@ -326,12 +326,12 @@ Friend Class CppOutlineParser
                         End If
                     Case StringTable.ReadString(1239)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         If IsCollapsedOutline(poOutline) And sPrevious.Length = 2 And sPrevious.Equals(StringTable.ReadString(70316)) Then
-                            sChar = mclsTokenScanner.Read()
+                            sChar = CStr(mclsTokenScanner.Read())
                             sbToken.Append(sChar)
-                            sChar = mclsTokenScanner.Read()
+                            sChar = CStr(mclsTokenScanner.Read())
                             sbToken.Append(sChar)
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Assignment, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                         Else
@@ -347,18 +347,18 @@ Friend Class CppOutlineParser
                             sbToken.Append(StringTable.ReadString(38830))
                             mclsTokenScanner.Advance(StringTable.ReadString(38830).Length)
                             Do While True
-                                sChar = mclsTokenScanner.Peek()
+                                sChar = CStr(mclsTokenScanner.Peek())
                                 Select Case sChar
                                     Case StringTable.ReadString(3272)
                                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
-                                        sChar = mclsTokenScanner.Read()
+                                        sChar = CStr(mclsTokenScanner.Read())
                                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", pbIsExpanded, pbIsEnabled))
                                         Exit While
                                     Case StringTable.ReadString(70161)
                                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                                         Exit While
                                     Case Else
-                                        sChar = mclsTokenScanner.Read()
+                                        sChar = CStr(mclsTokenScanner.Read())
                                         sbToken.Append(sChar)
                                 End Select
                             Loop
@@ -371,43 +371,43 @@ Friend Class CppOutlineParser
                             ' the flag and returns to the main loop.
                             mbIn_Comment = True
                             Do While True
-                                sChar = mclsTokenScanner.Peek()
+                                sChar = CStr(mclsTokenScanner.Peek())
                                 Select Case sChar
                                     ' Unlike the form above, this character does not end the call.
                                     ' The gathered text is flushed, an EndBlock node is added, and
                                     ' the block continues.
                                     Case StringTable.ReadString(3272)
                                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
-                                        sChar = mclsTokenScanner.Read()
+                                        sChar = CStr(mclsTokenScanner.Read())
                                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", pbIsExpanded, pbIsEnabled))
                                         sbToken = New StringBuilder
                                     Case StringTable.ReadString(70161)
                                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                                         Exit While
                                     Case StringTable.ReadString(70880)
-                                        sChar = mclsTokenScanner.Read()
+                                        sChar = CStr(mclsTokenScanner.Read())
                                         sbToken.Append(sChar)
-                                        If mclsTokenScanner.Peek() = StringTable.ReadString(23060) Then
-                                            sChar = mclsTokenScanner.Read()
+                                        If CStr(mclsTokenScanner.Peek()) = StringTable.ReadString(23060) Then
+                                            sChar = CStr(mclsTokenScanner.Read())
                                             sbToken.Append(sChar)
                                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                                             mbIn_Comment = False
                                             Exit Do
                                         End If
                                     Case Else
-                                        sChar = mclsTokenScanner.Read()
+                                        sChar = CStr(mclsTokenScanner.Read())
                                         sbToken.Append(sChar)
                                 End Select
                             Loop
                         Else
                             sbToken = New StringBuilder
-                            sChar = mclsTokenScanner.Read()
+                            sChar = CStr(mclsTokenScanner.Read())
                             sbToken.Append(sChar)
                             colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                         End If
                     Case StringTable.ReadString(42090)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                     ' Runs to the next unescaped delimiter, which is included. A delimiter
@@ -416,14 +416,14 @@ Friend Class CppOutlineParser
                     ' node holding the text so far.
                     Case StringTable.ReadString(67715)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         sLastChar = ""
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(67715)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                     If sLastChar <> StringTable.ReadString(1236) Then
                                         Exit Do
@@ -432,7 +432,7 @@ Friend Class CppOutlineParser
                                 Case StringTable.ReadString(70161)
                                     Exit Do
                                 Case Else
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                     sLastChar = sChar
                             End Select
@@ -442,19 +442,19 @@ Friend Class CppOutlineParser
                     ' the run, and entry 70161 again stops it unconsumed.
                     Case StringTable.ReadString(10782)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(10782)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                     Exit Do
                                 Case StringTable.ReadString(70161)
                                     Exit Do
                                 Case Else
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                             End Select
                         Loop
@@ -462,16 +462,16 @@ Friend Class CppOutlineParser
                     Case StringTable.ReadString(34316)
                         bOnlyLetters = True
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                 Case StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(19895), StringTable.ReadString(19898)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                     bOnlyLetters = False
                                 Case Else
@@ -483,19 +483,19 @@ Friend Class CppOutlineParser
                     ' node.
                     Case StringTable.ReadString(21679), StringTable.ReadString(1239), StringTable.ReadString(34313), StringTable.ReadString(107), StringTable.ReadString(110), StringTable.ReadString(20587), StringTable.ReadString(70259), StringTable.ReadString(23060), StringTable.ReadString(17514), StringTable.ReadString(71017), StringTable.ReadString(71020), StringTable.ReadString(71023)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                     Case StringTable.ReadString(12872), StringTable.ReadString(413), StringTable.ReadString(416), StringTable.ReadString(21863), StringTable.ReadString(21866), StringTable.ReadString(462), StringTable.ReadString(33077), StringTable.ReadString(29824)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Whitespace, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                     ' Anything unmatched becomes a one-character Other node, so no character is
                     ' dropped.
                     Case Else
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Other, sbToken.ToString(), pbIsExpanded, pbIsEnabled))
                 End Select
@@ -540,7 +540,7 @@ Friend Class CppOutlineParser
             mclsTokenScanner = New TextScanner(pacSource, plPosition)
 
             While True
-                sChar = mclsTokenScanner.Peek()
+                sChar = CStr(mclsTokenScanner.Peek())
                 Select Case sChar
                     ' As in the first overload, entry 70161 is peeked and not read, and the
                     ' trailing Directive node marks the end of the list.
@@ -549,13 +549,13 @@ Friend Class CppOutlineParser
                         Exit While
                     Case StringTable.ReadString(465)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(465)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                 Case Else
                                     Exit Do
@@ -566,13 +566,13 @@ Friend Class CppOutlineParser
                     ' so the run always becomes a Link2 node.
                     Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19895)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(19895), StringTable.ReadString(19898)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                 Case Else
                                     Exit Do
@@ -581,13 +581,13 @@ Friend Class CppOutlineParser
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Link2, sbToken.ToString(), bIsExpanded, mbAccolade_is_following))
                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         Do While True
-                            sChar = mclsTokenScanner.Peek()
+                            sChar = CStr(mclsTokenScanner.Peek())
                             Select Case sChar
                                 Case StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(1239)
-                                    sChar = mclsTokenScanner.Read()
+                                    sChar = CStr(mclsTokenScanner.Read())
                                     sbToken.Append(sChar)
                                 Case Else
                                     Exit Do
@@ -598,7 +598,7 @@ Friend Class CppOutlineParser
                     ' characters the first overload marks as Keyword or Operator.
                     Case Else
                         sbToken = New StringBuilder
-                        sChar = mclsTokenScanner.Read()
+                        sChar = CStr(mclsTokenScanner.Read())
                         sbToken.Append(sChar)
                         colItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Whitespace, sbToken.ToString(), bIsExpanded, mbAccolade_is_following))
                 End Select
