@@ -10,7 +10,7 @@ Friend Class BasicCodeParser
     Implements IDisposable
 
     ''' <summary>
-    ''' Instance state such as mScanner, mbLineContinued and mbEndsWithKeyword lives on between
+    ''' Instance state such as mSP, mbLineContinued and mbEndsWithKeyword lives on between
     ''' ParseItems calls, so a line's result depends on the lines parsed before it with the same
     ''' instance.
     ''' </summary>
@@ -23,7 +23,7 @@ Friend Class BasicCodeParser
     ''' Replaced by every ParseItems call and released by ReleaseResources. It is Nothing before the
     ''' first parse and after disposal.
     ''' </summary>
-    Private mScanner As TextScanner
+    Private mSP As TextScanner
     Private mnOpenBraceCount As Integer
     ''' <summary>
     ''' Kept across ParseItems calls. It is set when the ReadString(107) character is seen and
@@ -139,16 +139,16 @@ Friend Class BasicCodeParser
     ''' <param name="sWord">Data to check.</param>
     ''' <returns>Boolean indicating result of test.</returns>
     Friend Overloads Function IsKeyword(ByVal sWord As String) As Boolean
-        ' Builds its own scanner, so mScanner and its cursor are left untouched.
+        ' Builds its own scanner, so mSP and its cursor are left untouched.
         Dim wordScanner As TextScanner = New TextScanner(sWord)
         Return wordScanner.EndsWithAny(maKeywords)
     End Function
     ''' <summary>
-    ''' Reads the scanner from the last ParseItems call, so mScanner must be set: not before the first
+    ''' Reads the scanner from the last ParseItems call, so mSP must be set: not before the first
     ''' parse and not after Dispose.
     ''' </summary>
     Friend Overloads Function IsKeyword() As Boolean
-        Return mScanner.EndsWithAny(maKeywords)
+        Return mSP.EndsWithAny(maKeywords)
     End Function
 
 #Region "Parse Methods"
@@ -181,17 +181,17 @@ Friend Class BasicCodeParser
             nLeading = 0
             sWord = ""
 
-            mScanner = New TextScanner(aChars, aPosition)
+            mSP = New TextScanner(aChars, aPosition)
             nLeading = 0
             ' Counts the run of leading characters without emitting any of them; the next step
             ' decides how many are kept.
             While True
-                sChar = mScanner.Peek()
+                sChar = mSP.Peek()
                 ' Because of Option Compare Text, these Case ranges and equality tests compare
                 ' case-insensitively in text sort order, not by character code.
                 Select Case sChar
                     Case StringTable.ReadString(465)
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         nLeading += 1
                     Case Else
                         Exit While
@@ -202,12 +202,12 @@ Friend Class BasicCodeParser
             ' by the main loop as one EndOfItems run. With aPosition 0, level 2 and size 4,
             ' nIndent is 8: ten leading characters leave a run of two, and six leave nothing.
             nIndent = nIndentLevel * nIndentSize
-            If nLeading > nIndent Then mScanner.Cursor = nIndent
+            If nLeading > nIndent Then mSP.Cursor = nIndent
 
             ' The loop ends only on the two characters handled first below. Every other case reads
             ' at least one character, so each pass moves the scanner forward.
             While True
-                sChar = mScanner.Peek()
+                sChar = mSP.Peek()
                 Select Case sChar
                     Case StringTable.ReadString(70161)
                         ' The terminator is peeked, not read, and this node has empty text.
@@ -215,7 +215,7 @@ Friend Class BasicCodeParser
                         Exit While
 
                     Case StringTable.ReadString(3272)
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", bIsExpanded, mbLineContinued))
                         ' The result is kept on the instance after the call returns. The scanner
                         ' has already read past the terminating character when this test runs.
@@ -224,15 +224,15 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(465)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         While True
                             ' Consecutive characters of this kind are kept together as one
                             ' EndOfItems node.
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(465)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                 Case Else
                                     Exit While
@@ -244,22 +244,22 @@ Friend Class BasicCodeParser
                          StringTable.ReadString(19886) To StringTable.ReadString(19889),
                          StringTable.ReadString(19895)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         ' When MatchesAhead succeeds, the rest of the line up to either terminator
                         ' becomes one EndOfInput node. The terminator is left for the outer loop
                         ' to handle.
-                        If mScanner.MatchesAhead(StringTable.ReadString(70164)) Then
+                        If mSP.MatchesAhead(StringTable.ReadString(70164)) Then
                             sLocation = StringTable.ReadString(70173)
                             While True
-                                sChar = mScanner.Peek()
+                                sChar = mSP.Peek()
                                 Select Case sChar
                                     Case StringTable.ReadString(3272)
                                         Exit While
                                     Case StringTable.ReadString(70161)
                                         Exit While
                                     Case Else
-                                        sChar = mScanner.Read()
+                                        sChar = mSP.Read()
                                         sb.Append(sChar)
                                 End Select
                             End While
@@ -267,7 +267,7 @@ Friend Class BasicCodeParser
                         Else
                             sLocation = StringTable.ReadString(70216)
                             While True
-                                sChar = mScanner.Peek()
+                                sChar = mSP.Peek()
                                 Select Case sChar
                                     ' After the first character, the
                                     ' ReadString(19892)–ReadString(2737) range and the
@@ -278,7 +278,7 @@ Friend Class BasicCodeParser
                                          StringTable.ReadString(19892) To StringTable.ReadString(2737),
                                          StringTable.ReadString(19895),
                                          StringTable.ReadString(19898)
-                                        sChar = mScanner.Read()
+                                        sChar = mSP.Read()
                                         sb.Append(sChar)
                                     Case Else
                                         Exit While
@@ -319,7 +319,7 @@ Friend Class BasicCodeParser
                     Case StringTable.ReadString(107)
                         sb = New StringBuilder()
                         sb.Append(sChar)
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         ' Set before the node is built, so this Continuation node and every later
                         ' one carry True until a ReadString(110) character clears it.
                         mbLineContinued = True
@@ -327,7 +327,7 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(110)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         ' While a continuation is open, this character closes it as a Continuation
                         ' node carrying False. Otherwise it is a one-character Keyword node.
@@ -340,16 +340,16 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         ' A run started by a character in this range may go on with
                         ' ReadString(1239) characters. The whole run becomes one Other node.
                         While True
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(19892) To StringTable.ReadString(2737),
                                      StringTable.ReadString(1239)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                 Case Else
                                     Exit While
@@ -360,24 +360,24 @@ Friend Class BasicCodeParser
                     Case StringTable.ReadString(70259)
                         sLocation = StringTable.ReadString(70262)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
-                        sChar = mScanner.Peek()
+                        sChar = mSP.Peek()
                         ' Without the ReadString(70307) character after it, the marker alone
                         ' becomes an Other node.
                         If sChar = StringTable.ReadString(70307) Then
-                            sChar = mScanner.Read()
+                            sChar = mSP.Read()
                             sb.Append(sChar)
                             While True
-                                sChar = mScanner.Peek()
+                                sChar = mSP.Peek()
                                 Select Case sChar
                                     Case StringTable.ReadString(19880) To StringTable.ReadString(70310),
                                          StringTable.ReadString(19886) To StringTable.ReadString(70313),
                                          StringTable.ReadString(70259)
-                                        sChar = mScanner.Read()
+                                        sChar = mSP.Read()
                                         sb.Append(sChar)
                                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
-                                        sChar = mScanner.Read()
+                                        sChar = mSP.Read()
                                         sb.Append(sChar)
                                     Case Else
                                         Exit While
@@ -388,14 +388,14 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(1239)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         ' On a match, the marker and the next two characters form one Assignment
                         ' node. Otherwise the marker alone becomes an Other node.
-                        If IsCollapsedOutline(vsOutline) And mScanner.Equals(StringTable.ReadString(70316)) Then
-                            sChar = mScanner.Read()
+                        If IsCollapsedOutline(vsOutline) And mSP.Equals(StringTable.ReadString(70316)) Then
+                            sChar = mSP.Read()
                             sb.Append(sChar)
-                            sChar = mScanner.Read()
+                            sChar = mSP.Read()
                             sb.Append(sChar)
                             aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Assignment, sb.ToString(), bIsExpanded, mbLineContinued))
                         Else
@@ -404,19 +404,19 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(10782)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         ' Reads to the end of the line. The terminator is not consumed, so the
                         ' next pass ends the loop.
                         While True
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(3272)
                                     Exit While
                                 Case StringTable.ReadString(70161)
                                     Exit While
                                 Case Else
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                             End Select
                         End While
@@ -424,26 +424,26 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(42090)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, sb.ToString(), bIsExpanded, mbLineContinued))
                         ' This Read consumes one more character unless it ends the line. That
                         ' character appears in the output only as the start of the EndOfInput
                         ' text, and only when MatchesAhead succeeds.
-                        sChar = mScanner.Peek()
-                        If sChar <> StringTable.ReadString(3272) AndAlso sChar <> StringTable.ReadString(70161) Then sChar = mScanner.Read()
-                        If sChar <> StringTable.ReadString(3272) AndAlso sChar <> StringTable.ReadString(70161) AndAlso mScanner.MatchesAhead(StringTable.ReadString(70164)) Then
+                        sChar = mSP.Peek()
+                        If sChar <> StringTable.ReadString(3272) AndAlso sChar <> StringTable.ReadString(70161) Then sChar = mSP.Read()
+                        If sChar <> StringTable.ReadString(3272) AndAlso sChar <> StringTable.ReadString(70161) AndAlso mSP.MatchesAhead(StringTable.ReadString(70164)) Then
                             sb = New StringBuilder()
                             sb.Append(sChar)
                             While True
-                                sChar = mScanner.Peek()
+                                sChar = mSP.Peek()
                                 Select Case sChar
                                     Case StringTable.ReadString(3272)
                                         Exit While
                                     Case StringTable.ReadString(70161)
                                         Exit While
                                     Case Else
-                                        sChar = mScanner.Read()
+                                        sChar = mSP.Read()
                                         sb.Append(sChar)
                                 End Select
                             End While
@@ -452,7 +452,7 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(67715)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         sLastChar = ""
                         ' The run ends at the closing delimiter, taking two more characters when
@@ -460,15 +460,15 @@ Friend Class BasicCodeParser
                         ' character, which is left unread, so an unclosed run still ends the outer
                         ' loop on the next pass.
                         While True
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(67715)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
-                                    If mScanner.MatchesAhead(StringTable.ReadString(70321)) Then
-                                        sChar = mScanner.Read()
+                                    If mSP.MatchesAhead(StringTable.ReadString(70321)) Then
+                                        sChar = mSP.Read()
                                         sb.Append(sChar)
-                                        sChar = mScanner.Read()
+                                        sChar = mSP.Read()
                                         sb.Append(sChar)
                                         Exit While
                                     End If
@@ -476,7 +476,7 @@ Friend Class BasicCodeParser
                                 Case StringTable.ReadString(70161)
                                     Exit While
                                 Case Else
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                     sLastChar = sChar
                             End Select
@@ -486,23 +486,23 @@ Friend Class BasicCodeParser
                     Case StringTable.ReadString(34316)
                         bCommentOnly = True
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Comment, sb.ToString(), bIsExpanded, mbLineContinued))
                         ' The marker is its own Comment node. The characters right after it go
                         ' into a separate Whitespace node, which is added even when it is empty.
                         sb = New StringBuilder()
                         While True
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(19880) To StringTable.ReadString(19883),
                                      StringTable.ReadString(19886) To StringTable.ReadString(19889)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                 Case StringTable.ReadString(19892) To StringTable.ReadString(2737),
                                      StringTable.ReadString(19895),
                                      StringTable.ReadString(19898)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                     bCommentOnly = False
                                 Case Else
@@ -515,7 +515,7 @@ Friend Class BasicCodeParser
                         ' Any character not matched above becomes a one-character Whitespace node,
                         ' which keeps the loop advancing.
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Whitespace, sb.ToString(), bIsExpanded, mbLineContinued))
                 End Select
@@ -557,9 +557,9 @@ Friend Class BasicCodeParser
             sWord = ""
             bIsExpanded = False
 
-            mScanner = New TextScanner(aChars, aPosition)
+            mSP = New TextScanner(aChars, aPosition)
             While True
-                sChar = mScanner.Peek()
+                sChar = mSP.Peek()
                 Select Case sChar
                     Case StringTable.ReadString(70161)
                         aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Directive, "", bIsExpanded, mbLineContinued))
@@ -567,13 +567,13 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(465)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         While True
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(465)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                 Case Else
                                     Exit While
@@ -585,17 +585,17 @@ Friend Class BasicCodeParser
                          StringTable.ReadString(19886) To StringTable.ReadString(19889),
                          StringTable.ReadString(19895)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         While True
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(19880) To StringTable.ReadString(19883),
                                      StringTable.ReadString(19886) To StringTable.ReadString(19889),
                                      StringTable.ReadString(19892) To StringTable.ReadString(2737),
                                      StringTable.ReadString(19895),
                                      StringTable.ReadString(19898)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                 Case Else
                                     Exit While
@@ -607,14 +607,14 @@ Friend Class BasicCodeParser
 
                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         While True
-                            sChar = mScanner.Peek()
+                            sChar = mSP.Peek()
                             Select Case sChar
                                 Case StringTable.ReadString(19892) To StringTable.ReadString(2737),
                                      StringTable.ReadString(1239)
-                                    sChar = mScanner.Read()
+                                    sChar = mSP.Read()
                                     sb.Append(sChar)
                                 Case Else
                                     Exit While
@@ -624,7 +624,7 @@ Friend Class BasicCodeParser
 
                     Case Else
                         sb = New StringBuilder()
-                        sChar = mScanner.Read()
+                        sChar = mSP.Read()
                         sb.Append(sChar)
                         aItems.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Whitespace, sb.ToString(), bIsExpanded, mbLineContinued))
                 End Select
@@ -649,9 +649,9 @@ Friend Class BasicCodeParser
         ' False, so any later call does nothing.
         If Not mbIsDisposing Then
             If disposing Then
-                If mScanner IsNot Nothing Then
-                    mScanner.Dispose()
-                    mScanner = Nothing
+                If mSP IsNot Nothing Then
+                    mSP.Dispose()
+                    mSP = Nothing
                 End If
             End If
         End If

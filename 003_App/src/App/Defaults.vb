@@ -15,7 +15,7 @@ Friend Class Defaults
     Private detectedKind As MarkupKind
     Private nParseState As ConnectionMode
     Private sbToken As StringBuilder
-    Private oScanner As TextScanner
+    Private oEnumerator As TextScanner
     Private oTokens As List(Of PrintItem)
     Private disposedValue As Boolean
 
@@ -70,9 +70,9 @@ Friend Class Defaults
     Private Function ParseDocType() As Boolean
         Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oScanner.Advance(StringTable.ReadString(71057).Length)
+        oEnumerator.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71062))
-        oScanner.Advance(StringTable.ReadString(71062).Length)
+        oEnumerator.Advance(StringTable.ReadString(71062).Length)
         nParseState = ConnectionMode.DocType
         Return bDone
     End Function
@@ -86,17 +86,17 @@ Friend Class Defaults
         sbToken = New StringBuilder
 
         ' IsAtEnd stops the loop when the scanner reports its end, even if no NullChar was seen.
-        Do While Not bDone AndAlso Not oScanner.IsAtEnd
-            cCurrent = oScanner.Peek()
+        Do While Not bDone AndAlso Not oEnumerator.IsAtEnd
+            cCurrent = oEnumerator.Peek()
             If IsHtmlAttributeKeyChar(cCurrent) Then
-                oScanner.Read()
+                oEnumerator.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     ' Unlike the other content parsers, a line break here does not return True.
                     ' The loop goes on within the same call with a fresh token.
                     Case ControlChars.Cr
-                        oScanner.Read()
+                        oEnumerator.Read()
                         AddLineEnd(FontKey.DocTypeText, sbToken)
                         sbToken = New StringBuilder
                     Case ControlChars.NullChar
@@ -111,15 +111,15 @@ Friend Class Defaults
                         If inQuote Then
                             If cCurrent = quoteChar Then
                                 inQuote = Not inQuote
-                                oScanner.Read()
+                                oEnumerator.Read()
                                 sbToken.Append(cCurrent)
                             Else
-                                oScanner.Read()
+                                oEnumerator.Read()
                                 sbToken.Append(cCurrent)
                             End If
                         Else
                             inQuote = Not inQuote
-                            oScanner.Read()
+                            oEnumerator.Read()
                             sbToken.Append(cCurrent)
                             quoteChar = cCurrent
                         End If
@@ -127,7 +127,7 @@ Friend Class Defaults
                     ' DocType, so the next pass's ParseWhitespace consumes it.
                     Case " "c
                         If inQuote Then
-                            oScanner.Read()
+                            oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
@@ -136,7 +136,7 @@ Friend Class Defaults
                         End If
                     Case ">"c
                         If inQuote Then
-                            oScanner.Read()
+                            oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
@@ -147,7 +147,7 @@ Friend Class Defaults
                         'Check for an open bracket
                     Case "["c
                         If inQuote Then
-                            oScanner.Read()
+                            oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             inAttr = True
@@ -157,7 +157,7 @@ Friend Class Defaults
                             Exit Do
                         End If
                     Case Else
-                        oScanner.Read()
+                        oEnumerator.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
@@ -173,9 +173,9 @@ Friend Class Defaults
     Private Function ParseDeclaration1() As Boolean
         Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oScanner.Advance(StringTable.ReadString(71057).Length)
+        oEnumerator.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71077))
-        oScanner.Advance(StringTable.ReadString(71077).Length)
+        oEnumerator.Advance(StringTable.ReadString(71077).Length)
         nParseState = ConnectionMode.Declaration
         Return bDone
     End Function
@@ -183,9 +183,9 @@ Friend Class Defaults
     Private Function ParseDeclaration2() As Boolean
         Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oScanner.Advance(StringTable.ReadString(71057).Length)
+        oEnumerator.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71092))
-        oScanner.Advance(StringTable.ReadString(71092).Length)
+        oEnumerator.Advance(StringTable.ReadString(71092).Length)
         nParseState = ConnectionMode.Declaration
         Return bDone
     End Function
@@ -193,9 +193,9 @@ Friend Class Defaults
     Private Function ParseDeclaration3() As Boolean
         Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oScanner.Advance(StringTable.ReadString(71057).Length)
+        oEnumerator.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71107))
-        oScanner.Advance(StringTable.ReadString(71107).Length)
+        oEnumerator.Advance(StringTable.ReadString(71107).Length)
         nParseState = ConnectionMode.Declaration
         Return bDone
     End Function
@@ -207,14 +207,14 @@ Friend Class Defaults
         sbToken = New StringBuilder
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             If IsHtmlStringKeyChar(cCurrent) Then
-                oScanner.Read()
+                oEnumerator.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        oScanner.Read()
+                        oEnumerator.Read()
                         AddLineEnd(FontKey.DocTypeText, sbToken)
                         sbToken = New StringBuilder
                         ' In a declaration a line break does end the call. inQuote carries over,
@@ -230,21 +230,21 @@ Friend Class Defaults
                         If inQuote Then
                             If cCurrent = quoteChar Then
                                 inQuote = Not inQuote
-                                oScanner.Read()
+                                oEnumerator.Read()
                                 sbToken.Append(cCurrent)
                             Else
-                                oScanner.Read()
+                                oEnumerator.Read()
                                 sbToken.Append(cCurrent)
                             End If
                         Else
                             inQuote = Not inQuote
-                            oScanner.Read()
+                            oEnumerator.Read()
                             sbToken.Append(cCurrent)
                             quoteChar = cCurrent
                         End If
                     Case " "c
                         If inQuote Then
-                            oScanner.Read()
+                            oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
@@ -267,11 +267,11 @@ Friend Class Defaults
                         Exit Do
                     Case Else
                         If inQuote Then
-                            oScanner.Read()
+                            oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.DocTypeText, sbToken.ToString)
-                            oScanner.Read()
+                            oEnumerator.Read()
                             AddDescriptorItem(FontKey.DocTypeText, CStr(cCurrent))
                             nParseState = ConnectionMode.Declaration
                             Exit Do
@@ -286,9 +286,9 @@ Friend Class Defaults
     Private Function ParseDeclaration4() As Boolean
         Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71057))
-        oScanner.Advance(StringTable.ReadString(71057).Length)
+        oEnumerator.Advance(StringTable.ReadString(71057).Length)
         AddDescriptorItem(FontKey.DocTypeKeyword, StringTable.ReadString(71120))
-        oScanner.Advance(StringTable.ReadString(71120).Length)
+        oEnumerator.Advance(StringTable.ReadString(71120).Length)
         nParseState = ConnectionMode.Declaration
         Return bDone
     End Function
@@ -305,14 +305,14 @@ Friend Class Defaults
         sbToken = New StringBuilder
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             If IsHtmlKeyChar(cCurrent) Then
-                cCurrent = oScanner.Read()
+                cCurrent = oEnumerator.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         AddLineEnd(FontKey.AttributeName, sbToken)
                         nParseState = ConnectionMode.AttributeValue
                         Exit Do
@@ -326,7 +326,7 @@ Friend Class Defaults
                     ' string.
                     Case "="c, "/"c, ">"c, "?"c, " "c, "%"c
                         If inQuote Then
-                            cCurrent = oScanner.Read()
+                            cCurrent = oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             ' An empty name is not emitted, as when '=' directly follows
@@ -336,7 +336,7 @@ Friend Class Defaults
                             End If
                             Select Case cCurrent
                                 Case "="c
-                                    cCurrent = oScanner.Read()
+                                    cCurrent = oEnumerator.Read()
                                     AddDescriptorItem(FontKey.EqualSign, StringTable.ReadString(21679))
                                     nParseState = ConnectionMode.AttributeValue
                                 Case " "c
@@ -347,7 +347,7 @@ Friend Class Defaults
                             Exit Do
                         End If
                     Case Else
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
@@ -367,14 +367,14 @@ Friend Class Defaults
         quoteChar = ControlChars.NullChar
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             If Char.IsLetterOrDigit(cCurrent) Then
-                cCurrent = oScanner.Read()
+                cCurrent = oEnumerator.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         AddLineEnd(FontKey.AttributeValue, sbToken)
                         nParseState = ConnectionMode.AttributeName
                         Exit Do
@@ -387,15 +387,15 @@ Friend Class Defaults
                         If inQuote Then
                             If cCurrent = quoteChar Then
                                 inQuote = Not inQuote
-                                cCurrent = oScanner.Read()
+                                cCurrent = oEnumerator.Read()
                                 sbToken.Append(cCurrent)
                             Else
-                                cCurrent = oScanner.Read()
+                                cCurrent = oEnumerator.Read()
                                 sbToken.Append(cCurrent)
                             End If
                         Else
                             inQuote = Not inQuote
-                            cCurrent = oScanner.Read()
+                            cCurrent = oEnumerator.Read()
                             sbToken.Append(cCurrent)
                             quoteChar = cCurrent
                         End If
@@ -403,7 +403,7 @@ Friend Class Defaults
                     ' AttributeName for the next attribute.
                     Case " "c
                         If inQuote Then
-                            cCurrent = oScanner.Read()
+                            cCurrent = oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.AttributeValue, sbToken.ToString)
@@ -414,7 +414,7 @@ Friend Class Defaults
                     ' matches them as part of the tag ending.
                     Case "/"c, ">"c, "%"c, "?"c
                         If inQuote Then
-                            cCurrent = oScanner.Read()
+                            cCurrent = oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.AttributeValue, sbToken.ToString)
@@ -422,7 +422,7 @@ Friend Class Defaults
                             Exit Do
                         End If
                     Case Else
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
@@ -444,36 +444,36 @@ Friend Class Defaults
 
         If bParseCode Then
             sbToken.Append(StringTable.ReadString(71137))
-            oScanner.Advance(StringTable.ReadString(71137).Length)
+            oEnumerator.Advance(StringTable.ReadString(71137).Length)
             ' Text2 is treated as no kind found. Only a real detection replaces detectedKind, so a
             ' kind set earlier by a directive survives a code block whose text yields Text2.
-            If FormatCommand.ParseVersionKind(oScanner.ToString()) <> MarkupKind.Text2 Then
-                detectedKind = FormatCommand.ParseVersionKind(oScanner.ToString())
+            If FormatCommand.ParseVersionKind(oEnumerator.ToString()) <> MarkupKind.Text2 Then
+                detectedKind = FormatCommand.ParseVersionKind(oEnumerator.ToString())
             End If
             ' CType between two enums converts by underlying value, so the members of MarkupKind
             ' must stay in the same numeric order as TextScanner.ScanMode. Reordering either enum
             ' silently changes the scanning mode here and in ParseDirective and ParseExpression.
-            oScanner.Mode = CType(detectedKind, TextScanner.ScanMode)
-            sCode = oScanner.ReadUntil(StringTable.ReadString(71152))
+            oEnumerator.Mode = CType(detectedKind, TextScanner.ScanMode)
+            sCode = oEnumerator.ReadUntil(StringTable.ReadString(71152))
             ' From here every emitted item carries the detected kind, because AddDescriptorItem
             ' stamps each item with activeKind.
             activeKind = detectedKind
             ' When ReadUntil returns nothing, the scanner's whole text is emitted as the block
             ' body and the scanner is advanced by that length.
             If String.IsNullOrEmpty(sCode) Then
-                sCode = oScanner.ToString()
+                sCode = oEnumerator.ToString()
                 AddDescriptorItem(FontKey.CodeBlock, StringTable.ReadString(71137) & sCode & StringTable.ReadString(71152))
                 nParseState = ConnectionMode.None2
-                oScanner.Advance(oScanner.ToString().Length)
+                oEnumerator.Advance(oEnumerator.ToString().Length)
             Else
                 AddDescriptorItem(FontKey.CodeBlock, StringTable.ReadString(71137) & sCode & StringTable.ReadString(71152))
                 nParseState = ConnectionMode.None2
-                oScanner.SkipPast(StringTable.ReadString(71152))
+                oEnumerator.SkipPast(StringTable.ReadString(71152))
             End If
         Else
             AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(107))
             AddDescriptorItem(FontKey.ElementName, StringTable.ReadString(67685))
-            oScanner.Advance(StringTable.ReadString(71137).Length)
+            oEnumerator.Advance(StringTable.ReadString(71137).Length)
             nParseState = ConnectionMode.AttributeName
         End If
 
@@ -491,17 +491,17 @@ Friend Class Defaults
 
         If Not bContinue Then
             AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71171))
-            oScanner.Advance(StringTable.ReadString(71171).Length)
+            oEnumerator.Advance(StringTable.ReadString(71171).Length)
             inQuote = False
         End If
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             Select Case cCurrent
                 ' A line break ends the call while the state stays Comment, so the next line
                 ' resumes here with bContinue True.
                 Case ControlChars.Cr
-                    cCurrent = oScanner.Read()
+                    cCurrent = oEnumerator.Read()
                     AddLineEnd(FontKey.Comment, sbToken)
                     bDone = True
                     Exit Do
@@ -513,16 +513,16 @@ Friend Class Defaults
                 Case Else
                     ' The closing string is left unread and handed to ParseTagEnd through the
                     ' TagEnd state.
-                    If oScanner.MatchesAhead(StringTable.ReadString(71180)) Then
+                    If oEnumerator.MatchesAhead(StringTable.ReadString(71180)) Then
                         If inQuote Then
-                            oScanner.Advance(StringTable.ReadString(71180).Length)
+                            oEnumerator.Advance(StringTable.ReadString(71180).Length)
                         Else
                             AddDescriptorItem(FontKey.Comment, sbToken.ToString)
                             nParseState = ConnectionMode.TagEnd
                             Exit Do
                         End If
                     Else
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         sbToken.Append(cCurrent)
                     End If
             End Select
@@ -541,15 +541,15 @@ Friend Class Defaults
 
         If Not bContinue Then
             AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71187))
-            oScanner.Advance(StringTable.ReadString(71187).Length)
+            oEnumerator.Advance(StringTable.ReadString(71187).Length)
             inQuote = False
         End If
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             Select Case cCurrent
                 Case ControlChars.Cr
-                    cCurrent = oScanner.Read()
+                    cCurrent = oEnumerator.Read()
                     AddLineEnd(FontKey.Comment, sbToken)
                     bDone = True
                     Exit Do
@@ -559,16 +559,16 @@ Friend Class Defaults
                     bDone = True
                     Exit Do
                 Case Else
-                    If oScanner.MatchesAhead(StringTable.ReadString(71196)) Then
+                    If oEnumerator.MatchesAhead(StringTable.ReadString(71196)) Then
                         If inQuote Then
-                            oScanner.Advance(StringTable.ReadString(71196).Length)
+                            oEnumerator.Advance(StringTable.ReadString(71196).Length)
                         Else
                             AddDescriptorItem(FontKey.Comment, sbToken.ToString)
                             nParseState = ConnectionMode.TagEnd
                             Exit Do
                         End If
                     Else
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         sbToken.Append(cCurrent)
                     End If
             End Select
@@ -584,14 +584,14 @@ Friend Class Defaults
         sbToken = New StringBuilder
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             If IsHtmlEntityKeyChar(cCurrent) Then
-                cCurrent = oScanner.Read()
+                cCurrent = oEnumerator.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         AddLineEnd(FontKey.AttributeName, sbToken)
                         bDone = True
                         Exit Do
@@ -603,7 +603,7 @@ Friend Class Defaults
                     ' '>' is left unread for ParseTagEnd to match.
                     Case ">"c
                         If inQuote Then
-                            cCurrent = oScanner.Read()
+                            cCurrent = oEnumerator.Read()
                             sbToken.Append(cCurrent)
                         Else
                             AddDescriptorItem(FontKey.ElementName, sbToken.ToString)
@@ -634,46 +634,46 @@ Friend Class Defaults
 
         If Not bDone Then
             sbToken = New StringBuilder
-            If oScanner.MatchesAhead(StringTable.ReadString(71205)) Then
+            If oEnumerator.MatchesAhead(StringTable.ReadString(71205)) Then
                 AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(71205))
-                oScanner.Advance(StringTable.ReadString(71205).Length)
+                oEnumerator.Advance(StringTable.ReadString(71205).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71210)) Then
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71210)) Then
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71210))
-                oScanner.Advance(StringTable.ReadString(71210).Length)
+                oEnumerator.Advance(StringTable.ReadString(71210).Length)
                 nParseState = ConnectionMode.ClosingTagName
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71215)) Then
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71215)) Then
                 ' This branch emits and reads its string but leaves the state at TagEnd, so the
                 ' next call starts with another tag-end check.
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71215))
-                oScanner.Advance(StringTable.ReadString(71215).Length)
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(110)) Then
+                oEnumerator.Advance(StringTable.ReadString(71215).Length)
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(110)) Then
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(110))
-                oScanner.Advance(StringTable.ReadString(110).Length)
+                oEnumerator.Advance(StringTable.ReadString(110).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71180)) Then
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71180)) Then
                 ' A comment's closing string is matched here rather than in ParseComment, which
                 ' stops in front of it. It keeps the Comment style.
                 AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71180))
-                oScanner.Advance(StringTable.ReadString(71180).Length)
+                oEnumerator.Advance(StringTable.ReadString(71180).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71196)) Then
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71196)) Then
                 AddDescriptorItem(FontKey.Comment, StringTable.ReadString(71196))
-                oScanner.Advance(StringTable.ReadString(71196).Length)
+                oEnumerator.Advance(StringTable.ReadString(71196).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71220)) Then
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71220)) Then
                 AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(71220))
-                oScanner.Advance(StringTable.ReadString(71220).Length)
+                oEnumerator.Advance(StringTable.ReadString(71220).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71225)) Then
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71225)) Then
                 AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(71225))
-                oScanner.Advance(StringTable.ReadString(71225).Length)
+                oEnumerator.Advance(StringTable.ReadString(71225).Length)
                 nParseState = ConnectionMode.None2
-            ElseIf oScanner.MatchesAhead(StringTable.ReadString(71230)) Then
+            ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71230)) Then
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71210))
                 AddDescriptorItem(FontKey.ElementName, StringTable.ReadString(67685))
                 AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(110))
-                oScanner.Advance(StringTable.ReadString(71152).Length)
+                oEnumerator.Advance(StringTable.ReadString(71152).Length)
                 nParseState = ConnectionMode.None2
             Else
                 nParseState = ConnectionMode.None2
@@ -689,14 +689,14 @@ Friend Class Defaults
         sbToken = New StringBuilder
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             If IsHtmlEntityKeyChar(cCurrent) Then
-                cCurrent = oScanner.Read()
+                cCurrent = oEnumerator.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         AddLineEnd(FontKey.AttributeName, sbToken)
                         bDone = True
                         Exit Do
@@ -710,12 +710,12 @@ Friend Class Defaults
                     Case ">"c
                         AddDescriptorItem(FontKey.ElementName, sbToken.ToString)
                         AddDescriptorItem(FontKey.TagClose, StringTable.ReadString(110))
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         nParseState = ConnectionMode.None2
                         Exit Do
                     ' Non-name characters such as spaces are kept as part of the closing name.
                     Case Else
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         sbToken.Append(cCurrent)
                 End Select
             End If
@@ -731,7 +731,7 @@ Friend Class Defaults
     Private Function ParseOpeningTag() As Boolean
         Dim bDone As Boolean = False
         AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(71247))
-        oScanner.Advance(StringTable.ReadString(71247).Length)
+        oEnumerator.Advance(StringTable.ReadString(71247).Length)
         bDone = ParseWhitespace()
         nParseState = ConnectionMode.ElementName
         Return bDone
@@ -750,10 +750,10 @@ Friend Class Defaults
         If bParseCode Then
             sbToken = New StringBuilder
             sbToken.Append(StringTable.ReadString(71252))
-            oScanner.Advance(StringTable.ReadString(71252).Length)
-            oScanner.Mode = CType(activeKind, TextScanner.ScanMode)
-            sCode = oScanner.ReadUntil(StringTable.ReadString(71220))
-            oScanner.SkipPast(StringTable.ReadString(71220))
+            oEnumerator.Advance(StringTable.ReadString(71252).Length)
+            oEnumerator.Mode = CType(activeKind, TextScanner.ScanMode)
+            sCode = oEnumerator.ReadUntil(StringTable.ReadString(71220))
+            oEnumerator.SkipPast(StringTable.ReadString(71220))
             ' The directive body sets detectedKind, which later code blocks fall back on.
             ' activeKind itself is not changed here.
             detectedKind = FormatCommand.ParseVersionKind(sCode)
@@ -762,7 +762,7 @@ Friend Class Defaults
         Else
             AddDescriptorItem(FontKey.ExpressionDelimiter, StringTable.ReadString(71259))
             AddDescriptorItem(FontKey.AttributeValue, StringTable.ReadString(71264))
-            oScanner.Advance(StringTable.ReadString(71252).Length)
+            oEnumerator.Advance(StringTable.ReadString(71252).Length)
             nParseState = ConnectionMode.ElementName
         End If
 
@@ -781,17 +781,17 @@ Friend Class Defaults
         sbToken = New StringBuilder
         sExpression = ""
 
-        oScanner.Advance(StringTable.ReadString(71259).Length)
-        nStart = oScanner.Position
-        nEnd = oScanner.IndexOfInMode(StringTable.ReadString(71220), CType(activeKind, TextScanner.ScanMode))
+        oEnumerator.Advance(StringTable.ReadString(71259).Length)
+        nStart = oEnumerator.Position
+        nEnd = oEnumerator.IndexOfInMode(StringTable.ReadString(71220), CType(activeKind, TextScanner.ScanMode))
         ' With no closing string found in the current mode, the expression runs to the scanner's
         ' end.
         If nEnd = -1 Then
-            nEnd = oScanner.SeekEnd()
+            nEnd = oEnumerator.SeekEnd()
             sClose = ""
         End If
-        sExpression = oScanner.ReadRange(nStart, nEnd)
-        oScanner.Cursor = nEnd + sClose.Length
+        sExpression = oEnumerator.ReadRange(nStart, nEnd)
+        oEnumerator.Cursor = nEnd + sClose.Length
         AddDescriptorItem(FontKey.Expression, StringTable.ReadString(71259) & sExpression & sClose)
         nParseState = ConnectionMode.None2
 
@@ -807,7 +807,7 @@ Friend Class Defaults
 
         If Not bContinue Then
             AddDescriptorItem(FontKey.Delimiter, StringTable.ReadString(107))
-            oScanner.Advance(StringTable.ReadString(107).Length)
+            oEnumerator.Advance(StringTable.ReadString(107).Length)
         End If
         nParseState = ConnectionMode.ElementName
 
@@ -823,41 +823,41 @@ Friend Class Defaults
         Dim bResult As Boolean
         Dim bDone As Boolean = False
 
-        If oScanner.MatchesAhead(StringTable.ReadString(71247)) Then
+        If oEnumerator.MatchesAhead(StringTable.ReadString(71247)) Then
             bDone = ParseOpeningTag()
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71171)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71171)) Then
             nParseState = ConnectionMode.Comment
             bDone = ParseComment(False)
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71187)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71187)) Then
             nParseState = ConnectionMode.ServerComment
             bDone = ParseServerComment(False)
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71210)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71210)) Then
             ' The scanner is not moved here; ParseTagEnd reads the string on the next step.
             nParseState = ConnectionMode.TagEnd
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71252)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71252)) Then
             nParseState = ConnectionMode.Directive
             bDone = ParseDirective(bParseCode)
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71259)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71259)) Then
             nParseState = ConnectionMode.Expression
             bDone = ParseExpression()
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71057)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71057)) Then
             bDone = ParseElementStart(bParseCode)
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71225)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71225)) Then
             nParseState = ConnectionMode.TagEnd
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71267)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71267)) Then
             nParseState = ConnectionMode.CodeBlock
             bResult = ParseCodeBlock(bParseCode)
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71284)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71284)) Then
             bDone = ParseDocType()
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71305)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71305)) Then
             bDone = ParseDeclaration2()
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71326)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71326)) Then
             bDone = ParseDeclaration1()
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71347)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71347)) Then
             bDone = ParseDeclaration3()
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(71366)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(71366)) Then
             bDone = ParseDeclaration4()
-        ElseIf oScanner.MatchesAhead(StringTable.ReadString(107)) Then
+        ElseIf oEnumerator.MatchesAhead(StringTable.ReadString(107)) Then
             bDone = ParseElementStart(False)
         Else
             nParseState = ConnectionMode.None2
@@ -877,10 +877,10 @@ Friend Class Defaults
         sbToken = New StringBuilder
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             Select Case cCurrent
                 Case ControlChars.Cr
-                    cCurrent = oScanner.Read()
+                    cCurrent = oEnumerator.Read()
                     AddLineEnd(FontKey.Text, sbToken)
                     bDone = True
                     Exit Do
@@ -897,7 +897,7 @@ Friend Class Defaults
                         nParseState = ConnectionMode.TagStart
                         Exit Do
                     End If
-                    cCurrent = oScanner.Read()
+                    cCurrent = oEnumerator.Read()
                     sbToken.Append(cCurrent)
             End Select
         Loop
@@ -916,14 +916,14 @@ Friend Class Defaults
         sbToken = New StringBuilder
 
         Do While Not bDone
-            cCurrent = oScanner.Peek()
+            cCurrent = oEnumerator.Peek()
             If cCurrent.Equals(" "c) Then
-                cCurrent = oScanner.Read()
+                cCurrent = oEnumerator.Read()
                 sbToken.Append(cCurrent)
             Else
                 Select Case cCurrent
                     Case ControlChars.Cr
-                        cCurrent = oScanner.Read()
+                        cCurrent = oEnumerator.Read()
                         AddLineEnd(FontKey.Whitespace, sbToken)
                         bDone = True
                     Case ControlChars.NullChar
@@ -1036,7 +1036,7 @@ Friend Class Defaults
 
         Dim bDone As Boolean = False
         activeKind = nKind
-        oScanner = New TextScanner(rCharacterBuffer, rPosition)
+        oEnumerator = New TextScanner(rCharacterBuffer, rPosition)
         oTokens = New List(Of PrintItem)
 
         While Not bDone
@@ -1079,7 +1079,7 @@ Friend Class Defaults
         rTokenBuffer = oTokens
         ' The position handed back is where the scanner stopped: if the call stopped at index 12
         ' of a 40-character buffer, 12 is returned. Each call also hands back a new token list.
-        rPosition = oScanner.Position
+        rPosition = oEnumerator.Position
         Return bDone
     End Function
 
@@ -1116,9 +1116,9 @@ Friend Class Defaults
     Protected Overridable Sub ReleaseResources(ByVal disposing As Boolean)
         If Not disposedValue Then
             If disposing Then
-                If oScanner IsNot Nothing Then
-                    oScanner.Dispose()
-                    oScanner = Nothing
+                If oEnumerator IsNot Nothing Then
+                    oEnumerator.Dispose()
+                    oEnumerator = Nothing
                 End If
             End If
         End If

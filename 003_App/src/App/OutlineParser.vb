@@ -13,7 +13,7 @@ Namespace App
         ' This class parses through a section of code text.
         Private Const ClassName As String = "clsParseSharp"
         Private _userCancelled As Boolean
-        Private _scanner As TextScanner
+        Private co_Parse As TextScanner
         Private _level As Integer
         Private _defaultNodeEnabled As Boolean
         ''' <summary>
@@ -98,15 +98,15 @@ Namespace App
                 assignText = ""
                 ' A new scanner is made each call, so no read position carries over. Only
                 ' _inBlockComment does.
-                _scanner = New TextScanner(chars, position)
+                co_Parse = New TextScanner(chars, position)
 
                 ' Count the leading indentation.
                 count = 0
                 While True
-                    token = CStr(_scanner.Peek())
+                    token = CStr(co_Parse.Peek())
                     Select Case token
                         Case StringTable.ReadString(465)
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             count = count + 1
                         Case Else
                             Exit While
@@ -125,28 +125,28 @@ Namespace App
                 If _inBlockComment Then
                     buffer = New Text.StringBuilder()
                     While True
-                        token = CStr(_scanner.Peek())
+                        token = CStr(co_Parse.Peek())
                         Select Case token
                             Case StringTable.ReadString(3272)
                                 items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
-                                token = CStr(_scanner.Read())
+                                token = CStr(co_Parse.Read())
                                 items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", isExpanded, isEnabled))
                                 buffer = New Text.StringBuilder()
                             Case StringTable.ReadString(70161)
                                 items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
                                 Exit While
                             Case StringTable.ReadString(70880)
-                                token = CStr(_scanner.Read())
+                                token = CStr(co_Parse.Read())
                                 buffer.Append(token)
-                                If CStr(_scanner.Peek()) = StringTable.ReadString(23060) Then
-                                    token = CStr(_scanner.Read())
+                                If CStr(co_Parse.Peek()) = StringTable.ReadString(23060) Then
+                                    token = CStr(co_Parse.Read())
                                     buffer.Append(token)
                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
                                     _inBlockComment = False
                                     Exit While
                                 End If
                             Case Else
-                                token = CStr(_scanner.Read())
+                                token = CStr(co_Parse.Read())
                                 buffer.Append(token)
                         End Select
                     End While
@@ -156,10 +156,10 @@ Namespace App
                 ' first, it is dropped when ignoreCode is set.
                 count = 0
                 While True
-                    token = CStr(_scanner.Peek())
+                    token = CStr(co_Parse.Peek())
                     Select Case token
                         Case StringTable.ReadString(465)
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             count = count + 1
                         Case Else
                             Exit While
@@ -176,26 +176,26 @@ Namespace App
                 ' on entry 70161, entry 3272, or the comment exits below; every other token is
                 ' consumed.
                 Do While True
-                    token = CStr(_scanner.Peek())
+                    token = CStr(co_Parse.Peek())
                     Select Case token
                         Case StringTable.ReadString(70161)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Directive, "", isExpanded, isEnabled))
                             Exit Do
 
                         Case StringTable.ReadString(3272)
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", isExpanded, isEnabled))
                             Exit Do
 
                         Case StringTable.ReadString(465)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(465)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                     Case Else
                                         Exit While
@@ -208,16 +208,16 @@ Namespace App
                         ' code. Changing the Option line changes which tokens start a word here.
                         Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19895)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             ' errorInfo names the step in progress. LogError receives whichever
                             ' value was set last.
                             errorInfo = StringTable.ReadString(70883)
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(19895), StringTable.ReadString(19898)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                     Case Else
                                         Exit While
@@ -258,7 +258,7 @@ Namespace App
 
                         Case StringTable.ReadString(413), StringTable.ReadString(416)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             ' isExpanded is ByVal. Clearing it affects this node and every later
                             ' node in this call, but not the caller.
@@ -267,7 +267,7 @@ Namespace App
 
                         Case StringTable.ReadString(12872)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             ' Like entry 416, this turns expansion off for the rest of this call.
                             isExpanded = False
@@ -275,7 +275,7 @@ Namespace App
 
                         Case StringTable.ReadString(21866)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             ' isEnabled is ByRef, so clearing it carries into the caller's
                             ' following calls. The node added here still keeps the value it had
@@ -290,7 +290,7 @@ Namespace App
                         Case StringTable.ReadString(21863)
                             onlyIndents = True
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             ' The backward scan covers the whole list passed in, not just this
                             ' call's nodes. An empty list counts as only indentation, so the token
@@ -313,15 +313,15 @@ Namespace App
 
                         Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             ' A run that starts in this range may continue through entry 1239 as
                             ' well, but may not start with it.
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(1239)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                     Case Else
                                         Exit While
@@ -333,21 +333,21 @@ Namespace App
                             isQualified = False
                             errorInfo = StringTable.ReadString(70924)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
-                            token = CStr(_scanner.Peek())
+                            token = CStr(co_Parse.Peek())
                             If token = StringTable.ReadString(70307) Then
                                 isQualified = True
-                                token = CStr(_scanner.Read())
+                                token = CStr(co_Parse.Read())
                                 buffer.Append(token)
                                 While True
-                                    token = CStr(_scanner.Peek())
+                                    token = CStr(co_Parse.Peek())
                                     Select Case token
                                         Case StringTable.ReadString(19880) To StringTable.ReadString(70310), StringTable.ReadString(19886) To StringTable.ReadString(70313), StringTable.ReadString(70259)
-                                            token = CStr(_scanner.Read())
+                                            token = CStr(co_Parse.Read())
                                             buffer.Append(token)
                                         Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
-                                            token = CStr(_scanner.Read())
+                                            token = CStr(co_Parse.Read())
                                             buffer.Append(token)
                                         Case Else
                                             Exit While
@@ -364,12 +364,12 @@ Namespace App
 
                         Case StringTable.ReadString(1239)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             If IsCollapsed(outline) And assignText.Length = 2 And assignText.Equals(StringTable.ReadString(70316)) Then
-                                token = CStr(_scanner.Read())
+                                token = CStr(co_Parse.Read())
                                 buffer.Append(token)
-                                token = CStr(_scanner.Read())
+                                token = CStr(co_Parse.Read())
                                 buffer.Append(token)
                                 items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Assignment, buffer.ToString(), isExpanded, isEnabled))
                             Else
@@ -380,54 +380,54 @@ Namespace App
                             ' MatchesAhead only looks, and Advance then skips the whole marker.
                             ' Without the Advance, the marker's first token would be read again by
                             ' this Case.
-                            If _scanner.MatchesAhead(StringTable.ReadString(38830)) Then
+                            If co_Parse.MatchesAhead(StringTable.ReadString(38830)) Then
                                 ' Line comment: the rest of the line is comment text.
                                 buffer = New Text.StringBuilder()
                                 buffer.Append(StringTable.ReadString(38830))
-                                _scanner.Advance(StringTable.ReadString(38830).Length)
+                                co_Parse.Advance(StringTable.ReadString(38830).Length)
                                 ' A line comment runs to the end. Both exits leave the outer Do,
                                 ' so nothing after a line comment is classified in this call.
                                 While True
-                                    token = CStr(_scanner.Peek())
+                                    token = CStr(co_Parse.Peek())
                                     Select Case token
                                         Case StringTable.ReadString(3272)
                                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
-                                            token = CStr(_scanner.Read())
+                                            token = CStr(co_Parse.Read())
                                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", isExpanded, isEnabled))
                                             Exit Do
                                         Case StringTable.ReadString(70161)
                                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
                                             Exit Do
                                         Case Else
-                                            token = CStr(_scanner.Read())
+                                            token = CStr(co_Parse.Read())
                                             buffer.Append(token)
                                     End Select
                                 End While
                             Else
-                                If _scanner.MatchesAhead(StringTable.ReadString(38835)) Then
+                                If co_Parse.MatchesAhead(StringTable.ReadString(38835)) Then
                                     ' Block comment: it may continue on the following lines.
                                     buffer = New Text.StringBuilder()
                                     buffer.Append(StringTable.ReadString(38835))
-                                    _scanner.Advance(StringTable.ReadString(38835).Length)
+                                    co_Parse.Advance(StringTable.ReadString(38835).Length)
                                     ' The flag is set before scanning, so if the line ends before
                                     ' the closing pair, the next call resumes inside the comment.
                                     _inBlockComment = True
                                     While True
-                                        token = CStr(_scanner.Peek())
+                                        token = CStr(co_Parse.Peek())
                                         Select Case token
                                             Case StringTable.ReadString(3272)
                                                 items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
-                                                token = CStr(_scanner.Read())
+                                                token = CStr(co_Parse.Read())
                                                 items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndBlock, "", isExpanded, isEnabled))
                                                 buffer = New Text.StringBuilder()
                                             Case StringTable.ReadString(70161)
                                                 items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
                                                 Exit Do
                                             Case StringTable.ReadString(70880)
-                                                token = CStr(_scanner.Read())
+                                                token = CStr(co_Parse.Read())
                                                 buffer.Append(token)
-                                                If CStr(_scanner.Peek()) = StringTable.ReadString(23060) Then
-                                                    token = CStr(_scanner.Read())
+                                                If CStr(co_Parse.Peek()) = StringTable.ReadString(23060) Then
+                                                    token = CStr(co_Parse.Read())
                                                     buffer.Append(token)
                                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
                                                     _inBlockComment = False
@@ -437,13 +437,13 @@ Namespace App
                                                     Exit While
                                                 End If
                                             Case Else
-                                                token = CStr(_scanner.Read())
+                                                token = CStr(co_Parse.Read())
                                                 buffer.Append(token)
                                         End Select
                                     End While
                                 Else
                                     buffer = New Text.StringBuilder()
-                                    token = CStr(_scanner.Read())
+                                    token = CStr(co_Parse.Read())
                                     buffer.Append(token)
                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, buffer.ToString(), isExpanded, isEnabled))
                                 End If
@@ -451,13 +451,13 @@ Namespace App
 
                         Case StringTable.ReadString(42090)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, buffer.ToString(), isExpanded, isEnabled))
 
                         Case StringTable.ReadString(67715)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             lastChar = ""
                             ' Quoted run. It ends at the next entry-67715 token unless the
@@ -467,10 +467,10 @@ Namespace App
                             ' the last quote. An unclosed run stops before entry 70161 without
                             ' consuming it.
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(67715)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                         If Not (lastChar = StringTable.ReadString(1236)) Then
                                             Exit While
@@ -479,7 +479,7 @@ Namespace App
                                     Case StringTable.ReadString(70161)
                                         Exit While
                                     Case Else
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                         lastChar = token
                                 End Select
@@ -488,22 +488,22 @@ Namespace App
 
                         Case StringTable.ReadString(10782)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             ' Same as the quoted run above, but with no escape. The first matching
                             ' entry-10782 token closes it, and an unclosed run stops at entry
                             ' 70161.
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(10782)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                         Exit While
                                     Case StringTable.ReadString(70161)
                                         Exit While
                                     Case Else
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                 End Select
                             End While
@@ -512,16 +512,16 @@ Namespace App
                         Case StringTable.ReadString(34316)
                             onlyLetters = True
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(19895), StringTable.ReadString(19898)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                         onlyLetters = False
                                     Case Else
@@ -534,7 +534,7 @@ Namespace App
                         ' earlier Cases, so they reach this Case only if those Cases are removed.
                         Case StringTable.ReadString(21679), StringTable.ReadString(1239), StringTable.ReadString(34313), StringTable.ReadString(107), StringTable.ReadString(110), StringTable.ReadString(20587), StringTable.ReadString(70259), StringTable.ReadString(23060), StringTable.ReadString(17514), StringTable.ReadString(71017), StringTable.ReadString(71020), StringTable.ReadString(71023)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Keyword, buffer.ToString(), isExpanded, isEnabled))
 
@@ -543,7 +543,7 @@ Namespace App
                         ' Case.
                         Case StringTable.ReadString(12872), StringTable.ReadString(413), StringTable.ReadString(416), StringTable.ReadString(21863), StringTable.ReadString(21866), StringTable.ReadString(462), StringTable.ReadString(33077), StringTable.ReadString(29824)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Whitespace, buffer.ToString(), isExpanded, isEnabled))
 
@@ -551,7 +551,7 @@ Namespace App
                         ' unknown input never stops the loop.
                         Case Else
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Other, buffer.ToString(), isExpanded, isEnabled))
                     End Select
@@ -583,12 +583,12 @@ Namespace App
                 FormatCommand.Logger.BeginAction(StringTable.ReadString(71389), StringTable.ReadString(70150), "")
                 token = ""
                 expanded = False
-                _scanner = New TextScanner(chars, position)
+                co_Parse = New TextScanner(chars, position)
 
                 ' The loop ends only at entry 70161. Unlike the full Parse, entry 3272 is not
                 ' special here and falls to the default Whitespace Case.
                 Do While True
-                    token = CStr(_scanner.Peek())
+                    token = CStr(co_Parse.Peek())
                     Select Case token
                         Case StringTable.ReadString(70161)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Directive, "", expanded, _defaultNodeEnabled))
@@ -596,13 +596,13 @@ Namespace App
 
                         Case StringTable.ReadString(465)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(465)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                     Case Else
                                         Exit While
@@ -612,13 +612,13 @@ Namespace App
 
                         Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19895)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(19880) To StringTable.ReadString(19883), StringTable.ReadString(19886) To StringTable.ReadString(19889), StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(19895), StringTable.ReadString(19898)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                     Case Else
                                         Exit While
@@ -628,13 +628,13 @@ Namespace App
 
                         Case StringTable.ReadString(19892) To StringTable.ReadString(2737)
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             While True
-                                token = CStr(_scanner.Peek())
+                                token = CStr(co_Parse.Peek())
                                 Select Case token
                                     Case StringTable.ReadString(19892) To StringTable.ReadString(2737), StringTable.ReadString(1239)
-                                        token = CStr(_scanner.Read())
+                                        token = CStr(co_Parse.Read())
                                         buffer.Append(token)
                                     Case Else
                                         Exit While
@@ -646,7 +646,7 @@ Namespace App
                         ' Other.
                         Case Else
                             buffer = New Text.StringBuilder()
-                            token = CStr(_scanner.Read())
+                            token = CStr(co_Parse.Read())
                             buffer.Append(token)
                             items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.Whitespace, buffer.ToString(), expanded, _defaultNodeEnabled))
                     End Select
