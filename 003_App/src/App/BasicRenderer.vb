@@ -493,11 +493,11 @@ Friend Class BasicRenderer
                 strBackground = ""
                 intIndentLen = 0
                 strLineText = ""
-                objFontStyle = FormatCommand.Options.Fonts.CustomFontItems.Font(enFonts.Font61)
+                objFontStyle = FormatCommand.Options.Fonts.CustomFontItems.Font(CType(61, enFonts))
 
                 If ShouldHideOutline(mOutline) And Not FormatCommand.Options.CollapseSettings.PrintCollapsed Then
                     strLineText = strLine.Replace(StringTable.ReadString(3272), "").Trim
-                    mstlCurrentStyle = GetStyle3(enFonts.Font4)
+                    mstlCurrentStyle = GetStyle3(CType(4, enFonts))
                     rcrdRenderObject = RenderText(strLineText, mstlCurrentStyle)
                 Else
 
@@ -514,7 +514,7 @@ Friend Class BasicRenderer
                         mstlCurrentStyle = GetStyle4(objFontStyle, FormatCommand.Options.Fonts.ColorMode)
                         ' Falls back to font 3 when no style can be built from the editor colours.
                         If mstlCurrentStyle Is Nothing Then
-                            mstlCurrentStyle = GetStyle3(enFonts.Font3)
+                            mstlCurrentStyle = GetStyle3(CType(3, enFonts))
                         End If
 
                         ' Only the first segment carries the leading indent, so only that one is
@@ -604,7 +604,7 @@ Friend Class BasicRenderer
 
                 strErrorText = StringTable.ReadString(72768)
                 recItem = FetchNextItem(colItems, intItemIndex)
-                mstlCurrentStyle = GetStyle3(enFonts.Font3)
+                mstlCurrentStyle = GetStyle3(CType(3, enFonts))
 
                 Do While True
 
@@ -613,7 +613,7 @@ Friend Class BasicRenderer
                     ' This title test runs before the kind switch. A matching item is drawn word
                     ' by word in font 5 and ends the line, whatever its kind.
                     If FormatCommand.StartsWithIgnoreCase(LTrim(UCase(strTest)), StringTable.ReadString(70164)) Then
-                        mstlCurrentStyle = GetStyle3(enFonts.Font5)
+                        mstlCurrentStyle = GetStyle3(CType(5, enFonts))
                         ' Splitting on single spaces yields an empty word for each repeated space.
                         ' Each word, empty or not, is followed by the 465 string.
                         arrWords = recItem.Title.Split(" "c)
@@ -656,15 +656,15 @@ Friend Class BasicRenderer
                             Exit Do
 
                         Case FormatCommand.ItemKind.Assignment
-                            mstlCurrentStyle = GetStyle3(enFonts.Font4)
+                            mstlCurrentStyle = GetStyle3(CType(4, enFonts))
                             rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.EndOfItems
-                            mstlCurrentStyle = GetStyle3(enFonts.Font3)
+                            mstlCurrentStyle = GetStyle3(CType(3, enFonts))
                             rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.Continuation
-                            mstlCurrentStyle = GetStyle3(enFonts.Font1)
+                            mstlCurrentStyle = GetStyle3(CType(1, enFonts))
                             rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.EndOfInput
@@ -676,7 +676,7 @@ Friend Class BasicRenderer
                                     BeginNewPage()
                                     RenderLineNumber(True)
                                 End If
-                                mstlCurrentStyle = GetStyle3(enFonts.Font5)
+                                mstlCurrentStyle = GetStyle3(CType(5, enFonts))
                                 If recItem.Title <> "" Then
                                     arrWords = recItem.Title.Split(" "c)
                                     For intCnt = 0 To arrWords.Length - 1
@@ -731,14 +731,14 @@ Friend Class BasicRenderer
                             End If
 
                         Case FormatCommand.ItemKind.Label2
-                            mstlCurrentStyle = GetStyle3(enFonts.Font28)
+                            mstlCurrentStyle = GetStyle3(CType(28, enFonts))
                             arrWords = recItem.Title.Split(" "c)
                             For intCnt = 0 To arrWords.Length - 1
                                 rcrdRenderObject = RenderText(arrWords(intCnt) & StringTable.ReadString(465), mstlCurrentStyle)
                             Next
 
                         Case FormatCommand.ItemKind.Other
-                            mstlCurrentStyle = GetStyle3(enFonts.Font24)
+                            mstlCurrentStyle = GetStyle3(CType(24, enFonts))
                             rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.[Operator]
@@ -747,29 +747,29 @@ Friend Class BasicRenderer
                             ' case, and in every other case, it is printed in font 22 and added to
                             ' the index.
                             If FormatCommand.Settings.Find(recItem.Title, Defaults.MarkupKind.Code) And mrecCurrentCID.Title <> StringTable.ReadString(1239) And mrecCurrentCID.Title <> StringTable.ReadString(71017) Then
-                                mstlCurrentStyle = GetStyle3(enFonts.Font23)
+                                mstlCurrentStyle = GetStyle3(CType(23, enFonts))
                                 rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                             Else
-                                mstlCurrentStyle = GetStyle3(enFonts.Font22)
+                                mstlCurrentStyle = GetStyle3(CType(22, enFonts))
                                 rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                                 mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
                             End If
 
                         Case FormatCommand.ItemKind.Link2
-                            mstlCurrentStyle = GetStyle3(enFonts.Font22)
+                            mstlCurrentStyle = GetStyle3(CType(22, enFonts))
                             rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
                             mIndexBuilder.AddEntry(recItem.Title, rcrdRenderObject)
 
                         Case FormatCommand.ItemKind.Keyword
-                            mstlCurrentStyle = GetStyle3(enFonts.Font1)
+                            mstlCurrentStyle = GetStyle3(CType(1, enFonts))
                             rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case FormatCommand.ItemKind.Whitespace
-                            mstlCurrentStyle = GetStyle3(enFonts.Font1)
+                            mstlCurrentStyle = GetStyle3(CType(1, enFonts))
                             rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                         Case Else
-                            mstlCurrentStyle = GetStyle3(enFonts.Font22)
+                            mstlCurrentStyle = GetStyle3(CType(22, enFonts))
                             ' The style is still set for an empty title, but nothing is rendered
                             ' for it.
                             If recItem.Title <> "" Then

@@ -382,7 +382,7 @@ Friend Class BasicSourceRenderer
                         lineText = FormatCommand.ExpandTabs(sourceText, FormatCommand.Options.ThirdTabSize, Defaults.MarkupKind.Text2)
                 End Select
                 '
-                currentStyle = GetStyle3(enFonts.Font3)
+                currentStyle = GetStyle3(CType(3, enFonts))
                 ' Queuing applies only on the first pass. Replayed lines must fall through, or
                 ' they would be queued again.
                 If Not (isReplay) Then
@@ -608,12 +608,12 @@ Friend Class BasicSourceRenderer
                         background = ""
                         startColumn = 0
                         segmentText = ""
-                        rtfFont = FormatCommand.Options.Fonts.CurrentFontItems.Font(enFonts.Font61)
+                        rtfFont = FormatCommand.Options.Fonts.CurrentFontItems.Font(CType(61, enFonts))
                         If ShouldHideOutline(currentOutline) Then
                             ' A hidden outline is drawn as its banner in style 4, with the
                             ' separator removed.
                             segmentText = lineText.Replace(StringTable.ReadString(3272), "").Trim
-                            currentStyle = GetStyle3(enFonts.Font4)
+                            currentStyle = GetStyle3(CType(4, enFonts))
                             renderObj = RenderText(segmentText, currentStyle)
                         Else
                             ' Keyed by CurrentSourceLine, so replayed lines depend on
@@ -628,7 +628,7 @@ Friend Class BasicSourceRenderer
                                     FormatCommand.Options.Fonts.ColorMode)
                                 If Me.currentStyle Is Nothing Then
                                     Me.currentStyle = _
-                                        Me.GetStyle3(enFonts.Font3)
+                                        Me.GetStyle3(CType(3, enFonts))
                                 End If
                                 'Pad with proper white spaces if necessary
                                 If segmentIndex = 0 Then
@@ -726,7 +726,7 @@ Friend Class BasicSourceRenderer
                         ' Plain path: only the leading characters beyond level × TabSize are drawn
                         ' as padding. Example: 10 leading characters at level 2 with TabSize 4
                         ' give 2. No excess means no padding.
-                        currentStyle = GetStyle3(enFonts.Font3)
+                        currentStyle = GetStyle3(CType(3, enFonts))
                         If (leadingSpaces > 0) Then
                             padding = ""
                             If renderSource.CurrentIndentLevel > 0 Then
@@ -766,16 +766,16 @@ Friend Class BasicSourceRenderer
                                     End If
                                     Exit While
                                 Case FormatCommand.ItemKind.Assignment
-                                    currentStyle = GetStyle3(enFonts.Font57)
+                                    currentStyle = GetStyle3(CType(57, enFonts))
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
                                 Case FormatCommand.ItemKind.Comment
-                                    currentStyle = GetStyle3(enFonts.Font26)
+                                    currentStyle = GetStyle3(CType(26, enFonts))
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
-                                    currentStyle = GetStyle3(enFonts.Font1)
+                                    currentStyle = GetStyle3(CType(1, enFonts))
                                     ' The rest of the line is drawn in style 1 up to an EndBlock,
                                     ' Tab or Directive token. That token is consumed here, so the
                                     ' outer loop continues after it and never takes the EndBlock/Tab
@@ -806,7 +806,7 @@ Friend Class BasicSourceRenderer
                                       node.Title, _
                                       currentStyle)
                                 Case FormatCommand.ItemKind.Token9
-                                    currentStyle = GetStyle3(enFonts.Font26)
+                                    currentStyle = GetStyle3(CType(26, enFonts))
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
@@ -825,7 +825,7 @@ Friend Class BasicSourceRenderer
                                             BeginNewPage()
                                             RenderLineNumber(True)
                                         End If
-                                        currentStyle = GetStyle3(enFonts.Font5)
+                                        currentStyle = GetStyle3(CType(5, enFonts))
                                         If Not (node.Title = "") Then
                                             chars = node.Title.ToCharArray
                                             For charIndex = 0 To chars.Length - 1
@@ -879,12 +879,12 @@ Friend Class BasicSourceRenderer
                                         End If
                                     End If
                                 Case FormatCommand.ItemKind.Label2
-                                    currentStyle = GetStyle3(enFonts.Font28)
+                                    currentStyle = GetStyle3(CType(28, enFonts))
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
                                 Case FormatCommand.ItemKind.Other
-                                    currentStyle = GetStyle3(enFonts.Font24)
+                                    currentStyle = GetStyle3(CType(24, enFonts))
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
@@ -896,12 +896,12 @@ Friend Class BasicSourceRenderer
                                     If FormatCommand.Settings.Find(node.Title, kind) _
                                        And previousNode.Title <> StringTable.ReadString(1239) _
                                        And previousNode.Title <> StringTable.ReadString(71017) Then
-                                        currentStyle = GetStyle3(enFonts.Font23)
+                                        currentStyle = GetStyle3(CType(23, enFonts))
                                         renderObj = RenderText( _
                                           node.Title, _
                                           currentStyle)
                                     Else
-                                        currentStyle = GetStyle3(enFonts.Font22)
+                                        currentStyle = GetStyle3(CType(22, enFonts))
                                         renderObj = RenderText( _
                                            node.Title, _
                                            currentStyle)
@@ -910,7 +910,7 @@ Friend Class BasicSourceRenderer
                                            renderObj)
                                     End If
                                 Case FormatCommand.ItemKind.Link2
-                                    currentStyle = GetStyle3(enFonts.Font22)
+                                    currentStyle = GetStyle3(CType(22, enFonts))
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
@@ -919,17 +919,17 @@ Friend Class BasicSourceRenderer
                                        node.Title, _
                                        renderObj)
                                 Case FormatCommand.ItemKind.Keyword
-                                    currentStyle = GetStyle3(enFonts.Font25)
+                                    currentStyle = GetStyle3(CType(25, enFonts))
                                     renderObj = RenderText( _
                                        node.Title, _
                                        currentStyle)
                                 Case FormatCommand.ItemKind.Whitespace
-                                    currentStyle = GetStyle3(enFonts.Font1)
+                                    currentStyle = GetStyle3(CType(1, enFonts))
                                     renderObj = RenderText( _
                                       node.Title, _
                                       currentStyle)
                                 Case Else
-                                    currentStyle = GetStyle3(enFonts.Font22)
+                                    currentStyle = GetStyle3(CType(22, enFonts))
                                     ' Empty titles are skipped so they create no render object.
                                     If Not (node.Title = "") Then
                                         renderObj = RenderText(node.Title, currentStyle)

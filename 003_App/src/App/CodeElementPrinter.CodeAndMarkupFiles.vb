@@ -105,7 +105,7 @@ Partial Class CodeElementPrinter
                         ' first line is emitted.
                         Call ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
 
-                        Call LoadFontStyle(enFonts.Font1)
+                        Call LoadFontStyle(CType(1, enFonts))
                         Dim srcLineIndex As Integer = 0
                         Dim cachedResultLine As String = ""
 
@@ -146,7 +146,7 @@ Partial Class CodeElementPrinter
                         result = ""
                     Else
 
-                        Call LoadFontStyle(enFonts.Font1)
+                        Call LoadFontStyle(CType(1, enFonts))
                         ' Each render object is followed by UpdateClosedOutline, and this order is
                         ' kept for both the title and the path entry.
                         CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
@@ -268,7 +268,7 @@ Partial Class CodeElementPrinter
 
                             Call ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
 
-                            Call LoadFontStyle(enFonts.Font1)
+                            Call LoadFontStyle(CType(1, enFonts))
 
                             Dim tokens As List(Of IniScanner.Token) = Nothing
                             Dim isReadingCode As Boolean = True
@@ -305,7 +305,7 @@ Partial Class CodeElementPrinter
                             result = ""
                         Else
 
-                            Call LoadFontStyle(enFonts.Font1)
+                            Call LoadFontStyle(CType(1, enFonts))
                             Dim titleObj As C1.C1Preview.RenderObject = CreateRenderObject(FormatCommand.Messages.ResolveText(StringTable.ReadString(12712)), _previewStyle)
                             UpdateClosedOutline()
                             ' The file path is inserted into the format string so the output names

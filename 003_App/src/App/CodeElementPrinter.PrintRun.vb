@@ -690,7 +690,7 @@ Partial Friend Class CodeElementPrinter
                             ' OutputMode tells the shared code which part of the document is being
                             ' produced: summary, cover, contents or body.
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.Summary
-                            objPrintDoc.Body.Children.Add(_indexBuilder.CreateRenderArea(objPrintDoc, _renderSource.getStyle(enFonts.Font70)))
+                            objPrintDoc.Body.Children.Add(_indexBuilder.CreateRenderArea(objPrintDoc, _renderSource.getStyle(CType(70, enFonts))))
 
                             Logger.CurrentStatus = FormatCommand.Messages.ResolveText(StringTable.ReadString(5202))
                             _multiDocument.AddDocument(objPrintDoc, False)

@@ -77,7 +77,7 @@ Partial Friend Class CodeElementPrinter
                             _renderSource.IndentSize = FormatCommand.Options.INDENT_SIZE
 
                             Call ApplyHeaderFooter(FormatCommand.BuildFooter(), FormatCommand.BuildHeader(), 0, False, False)
-                            LoadFontStyle(BelveNex.PrintPreview.enFonts.Font1)
+                            LoadFontStyle(CType(1, BelveNex.PrintPreview.enFonts))
 
                         End With
 
@@ -163,7 +163,7 @@ Partial Friend Class CodeElementPrinter
 
                         ' When the file does not exist, two messages are rendered into the preview
                         ' instead of code, and the second one carries the file name.
-                        LoadFontStyle(BelveNex.PrintPreview.enFonts.Font1)
+                        LoadFontStyle(CType(1, BelveNex.PrintPreview.enFonts))
 
                         Dim ro As C1.C1Preview.RenderObject
 

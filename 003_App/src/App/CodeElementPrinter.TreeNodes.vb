@@ -65,7 +65,7 @@ Partial Friend Class CodeElementPrinter
 
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.NoLineNumbers
 
-                            DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_indexBuilder.CreateRenderArea(print_doc, _renderSource.getStyle(enFonts.Font70)))
+                            DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_indexBuilder.CreateRenderArea(print_doc, _renderSource.getStyle(CType(70, enFonts))))
 
                             AddWatermark(print_doc)
 
@@ -104,7 +104,7 @@ Partial Friend Class CodeElementPrinter
 
                             FormatCommand.OutputMode = FormatCommand.BorderStyle2.NoLineNumbers
 
-                            Dim i As Integer = DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_indexBuilder.CreateRenderArea(print_doc, _renderSource.getStyle(enFonts.Font70)))
+                            Dim i As Integer = DirectCast(print_doc, C1.C1Preview.C1PrintDocument).Body.Children.Add(_indexBuilder.CreateRenderArea(print_doc, _renderSource.getStyle(CType(70, enFonts))))
 
                             _multiDocument.AddDocument(print_doc, False)
 
