@@ -12,29 +12,29 @@ Namespace App
     Friend Class OutlineParser
         ' This class parses through a section of code text.
         Private Const ClassName As String = "clsParseSharp"
-        Private _userCancelled As Boolean
+        Private cb_UserCancel As Boolean
         Private co_Parse As TextScanner
-        Private _level As Integer
+        Private cl_Level As Integer
         Private _defaultNodeEnabled As Boolean
         ''' <summary>
         ''' This flag carries state between calls. A block comment left open at the end of one Parse
         ''' call is continued at the start of the next, so one instance must be used for consecutive
         ''' lines of the same text and not shared across texts.
         ''' </summary>
-        Private _inBlockComment As Boolean
-        Private _lines() As String
-        Private _currentLine As Integer
+        Private cb_InBlockComment As Boolean
+        Private ca_line() As String
+        Private ci_currentline As Integer
 
         ''' <summary>
         ''' All flags start cleared. In particular, no block comment is open before the first call.
         ''' </summary>
         Public Sub New()
-            _level = 0
-            _inBlockComment = False
-            _userCancelled = False
+            cl_Level = 0
+            cb_InBlockComment = False
+            cb_UserCancel = False
             _defaultNodeEnabled = False
-            _currentLine = 0
-            _level = 0
+            ci_currentline = 0
+            cl_Level = 0
         End Sub
 
         ''' <summary>
@@ -58,7 +58,7 @@ Namespace App
         ''' </summary>
         Friend ReadOnly Property InBlockComment() As Boolean
             Get
-                Return _inBlockComment
+                Return cb_InBlockComment
             End Get
         End Property
 
@@ -97,7 +97,7 @@ Namespace App
                 FormatCommand.Logger.BeginAction(StringTable.ReadString(71389), StringTable.ReadString(70150), "")
                 assignText = ""
                 ' A new scanner is made each call, so no read position carries over. Only
-                ' _inBlockComment does.
+                ' cb_InBlockComment does.
                 co_Parse = New TextScanner(chars, position)
 
                 ' Count the leading indentation.
@@ -122,7 +122,7 @@ Namespace App
                 lastIndex = -1
 
                 ' Continue a block comment that was started on an earlier line.
-                If _inBlockComment Then
+                If cb_InBlockComment Then
                     buffer = New Text.StringBuilder()
                     While True
                         token = CStr(co_Parse.Peek())
@@ -142,7 +142,7 @@ Namespace App
                                     token = CStr(co_Parse.Read())
                                     buffer.Append(token)
                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
-                                    _inBlockComment = False
+                                    cb_InBlockComment = False
                                     Exit While
                                 End If
                             Case Else
@@ -411,7 +411,7 @@ Namespace App
                                     co_Parse.Advance(StringTable.ReadString(38835).Length)
                                     ' The flag is set before scanning, so if the line ends before
                                     ' the closing pair, the next call resumes inside the comment.
-                                    _inBlockComment = True
+                                    cb_InBlockComment = True
                                     While True
                                         token = CStr(co_Parse.Peek())
                                         Select Case token
@@ -430,7 +430,7 @@ Namespace App
                                                     token = CStr(co_Parse.Read())
                                                     buffer.Append(token)
                                                     items.Add(New FormatCommand.PrintNode(FormatCommand.ItemKind.EndOfInput, buffer.ToString(), isExpanded, isEnabled))
-                                                    _inBlockComment = False
+                                                    cb_InBlockComment = False
                                                     ' Only this inner loop ends on a closed comment. The
                                                     ' outer Do goes on, so code after the comment on the
                                                     ' same line is still classified.
