@@ -88,7 +88,7 @@ Partial Module FormatCommand
         ' Row layout: columns 0-7 hold the offset, 11-58 the hex pairs, 60-75 the characters and
         ' 76-77 CR LF, 78 chars in all, as the capacity estimate assumes.
         Dim hexLine(77) As Char
-        Dim rowOffset, hexColumn, i, charColumn As Integer
+        Dim bIndex, stOff, i, chIndex As Integer
         Dim value As Byte
 
         ' An empty array gives an empty string because the row loop never runs.
@@ -108,49 +108,49 @@ Partial Module FormatCommand
         hexLine(76) = Chr(13)
         hexLine(77) = Chr(10)
 
-        For rowOffset = 0 To dataLen - 1 Step DumpRowWidth
+        For bIndex = 0 To dataLen - 1 Step DumpRowWidth
 
-            hexLine(0) = ToHexDigit(rowOffset >> 28)
-            hexLine(1) = ToHexDigit(rowOffset >> 24)
-            hexLine(2) = ToHexDigit(rowOffset >> 20)
+            hexLine(0) = ToHexDigit(bIndex >> 28)
+            hexLine(1) = ToHexDigit(bIndex >> 24)
+            hexLine(2) = ToHexDigit(bIndex >> 20)
             ' The shift is 16 only because DumpRowWidth is 16. This digit always needs a shift of
             ' 16, so changing DumpRowWidth corrupts the offset column.
-            hexLine(3) = ToHexDigit(rowOffset >> DumpRowWidth)
-            hexLine(4) = ToHexDigit(rowOffset >> 12)
-            hexLine(5) = ToHexDigit(rowOffset >> 8)
-            hexLine(6) = ToHexDigit(rowOffset >> 4)
-            hexLine(7) = ToHexDigit(rowOffset >> 0)
+            hexLine(3) = ToHexDigit(bIndex >> DumpRowWidth)
+            hexLine(4) = ToHexDigit(bIndex >> 12)
+            hexLine(5) = ToHexDigit(bIndex >> 8)
+            hexLine(6) = ToHexDigit(bIndex >> 4)
+            hexLine(7) = ToHexDigit(bIndex >> 0)
 
-            hexColumn = 11
-            charColumn = 60
+            stOff = 11
+            chIndex = 60
             For i = 0 To DumpMask
 
                 ' On a short last row the unused hex and character cells are blanked so the
                 ' previous row does not show through.
-                If (rowOffset + i >= dataLen) Then
-                    hexLine(hexColumn) = Chr(32)
-                    hexLine(hexColumn + 1) = Chr(32)
-                    hexLine(charColumn) = Chr(32)
+                If (bIndex + i >= dataLen) Then
+                    hexLine(stOff) = Chr(32)
+                    hexLine(stOff + 1) = Chr(32)
+                    hexLine(chIndex) = Chr(32)
                 Else
-                    value = bytes(rowOffset + i)
-                    hexLine(hexColumn) = ToHexDigit(value >> 4) 'high word
-                    hexLine(hexColumn + 1) = ToHexDigit(value) 'low word
+                    value = bytes(bIndex + i)
+                    hexLine(stOff) = ToHexDigit(value >> 4) 'high word
+                    hexLine(stOff + 1) = ToHexDigit(value) 'low word
 
 
                     ' Bytes below 32, including CR and LF, are shown as a dot so they cannot break
                     ' the row. Other bytes are shown as the character with that code point, not
                     ' decoded as text.
                     If (value < 32) Then
-                        hexLine(charColumn) = "·"c 'Punkt
+                        hexLine(chIndex) = "·"c 'Punkt
                     Else
-                        hexLine(charColumn) = ChrW(value) 'character
+                        hexLine(chIndex) = ChrW(value) 'character
                     End If
                 End If
 
                 ' Bytes 0 to 8 start at columns 11, 14, ... 35. The wider step after byte 8 moves
                 ' bytes 9 to 15 to columns 39 ... 57, ending before the text column at 60.
-                hexColumn += If(i = 8, 4, 3)
-                charColumn += 1
+                stOff += If(i = 8, 4, 3)
+                chIndex += 1
 
             Next
             result.Append(hexLine)
