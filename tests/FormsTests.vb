@@ -23,13 +23,7 @@ Public Class FormsTests
         FormatCommand.Options = New DocumentPropertySync()
         FormatCommand.Messages = New VScodePrint.clsMessages()
         ' The add-in's error reports are modal forms; the timer ticks in their message loop and closes each one.
-        Using timer As New Timer With {.Interval = 200}, dialog As New PrintSettingsForm()
-            AddHandler timer.Tick, Sub()
-                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
-                                           If form.Modal Then form.Close()
-                                       Next
-                                   End Sub
-            timer.Start()
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
             dialog.LoadOptions()
             FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
             dialog.PopulateControls(False)

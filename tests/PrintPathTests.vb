@@ -56,13 +56,7 @@ Public Class PrintPathTests
         Dim folder As String = System.IO.Path.GetTempPath()
         ' With no settings loaded (README: hidden texts), filling the dialog shows the add-in's error reports (modal forms,
         ' closed by a timer) and stops before PopulateControls' last step; its Catch clears the flag its handlers skip under.
-        Using timer As New Timer With {.Interval = 200}, dialog As New PrintSettingsForm()
-            AddHandler timer.Tick, Sub()
-                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
-                                           If form.Modal Then form.Close()
-                                       Next
-                                   End Sub
-            timer.Start()
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
             dialog.LoadOptions()
             FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
             dialog.PopulateControls(False)

@@ -48,13 +48,7 @@ Public Class SettingsTests
             Dim notes As String = IO.Path.Combine(folder, "notes.txt")
             IO.File.WriteAllText(notes, "notes")
             ' The add-in's messages are modal forms; the timer ticks in their message loop and closes each one.
-            Using timer As New Timer With {.Interval = 200}, dialog As New RestoreOptionsForm()
-                AddHandler timer.Tick, Sub()
-                                           For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
-                                               If form.Modal Then form.Close()
-                                           Next
-                                       End Sub
-                timer.Start()
+            Using timer As Timer = StartClosingModalForms(), dialog As New RestoreOptionsForm()
                 dialog.Show()
                 CType(dialog.Controls.Find("chkDefaultOptions", True)(0), CheckBox).Checked = False
                 dialog.Controls.Find("txtFilename", True)(0).Text = notes

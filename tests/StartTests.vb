@@ -41,13 +41,7 @@ Public Class StartTests
         FormatCommand.Options = New DocumentPropertySync()
         Dim initialized As Boolean
         ' The add-in's error report is a modal form; the timer closes it.
-        Using timer As New Timer With {.Interval = 200}
-            AddHandler timer.Tick, Sub()
-                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
-                                           If form.Modal Then form.Close()
-                                       Next
-                                   End Sub
-            timer.Start()
+        Using timer As Timer = StartClosingModalForms()
             initialized = New AddInCommandBars().InitializeAddIn()
         End Using
         Assert.False(initialized)

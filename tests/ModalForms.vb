@@ -1,0 +1,16 @@
+' The add-in's messages and error reports are modal forms. The timer this returns ticks in their message loop and
+' closes each one, so a test runs on past them as a user clicking OK would.
+Friend Module ModalForms
+
+    Friend Function StartClosingModalForms() As Timer
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                       If form.Modal Then form.Close()
+                                   Next
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
+End Module
