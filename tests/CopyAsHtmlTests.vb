@@ -19,4 +19,11 @@ Public Class CopyAsHtmlTests
         Assert.True(prefs.AddCopyEditMenu)
     End Sub
 
+    ' The clipboard helpers beside SetHtml: GetSource gives back the plain string on the clipboard.
+    <Fact>
+    Public Sub GetSourceReturnsThePlainStringOnTheClipboard()
+        Clipboard.SetDataObject(New DataObject(DataFormats.StringFormat, "Public Sub Go()"), True)
+        Assert.Equal("Public Sub Go()", VScodePrint.clsClipboard.GetSource())
+    End Sub
+
 End Class

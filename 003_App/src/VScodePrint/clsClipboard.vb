@@ -78,7 +78,7 @@ Public Class clsClipboard
               Not data.GetDataPresent(DataFormats.StringFormat) Then
             Return Nothing
         Else
-            GetSource = DirectCast(data.GetData(DataFormats.Rtf), String)
+            GetSource = DirectCast(data.GetData(DataFormats.StringFormat), String)
             data = Nothing
             Exit Function
         End If
