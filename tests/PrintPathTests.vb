@@ -96,6 +96,26 @@ Public Class PrintPathTests
         Assert.Equal(New RgbColor(0, 0, 255).ToString(), parser.GetColorTable().GetColor(first.ForegroundColor).ToString())
     End Sub
 
+    ' The print path's member cache takes a type's lines up to its first procedure; its scan stops at a compiler
+    ' directive (#If) among them, so the range starts after that line and never past its own end.
+    <Fact>
+    Public Sub ATypesLineRangeStartsAfterItsCompilerDirective()
+        Dim dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "linerange-" & Guid.NewGuid().ToString("N"))
+        My.Computer.FileSystem.CopyDirectory(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample"), dir)
+        Try
+            System.IO.File.WriteAllLines(System.IO.Path.Combine(dir, "VbLib", "Shapes.vb"), {"Namespace Shapes", "Public Class Area",
+                "#If DEBUG Then", "    Public Width As Integer", "#End If", "    Public Function Compute() As Integer", "        Return 1",
+                "    End Function", "End Class", "End Namespace"})
+            Dim dte As New VsHost.HostDte(System.IO.Path.Combine(dir, "Sample.sln"))
+            Dim area As EnvDTE.CodeElement = CType(dte.Solution.Projects.Item(1).ProjectItems.Item("Shapes.vb").FileCodeModel.CodeElements.Item(1), EnvDTE.CodeNamespace).Members.Item(1)
+            Dim first, last As Integer
+            Call New VScodePrint.clsProjectItemMembers().FindElementLineRange(area, first, last)
+            Assert.Equal({4, 5}, {first, last})
+        Finally
+            System.IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
     ' The host with a document table that holds no document.
     Private Class DocumentTableHost
         Inherits VsHost.HostDte

@@ -67,7 +67,8 @@ Public Class clsProjectItemMembers
                     ' GetLines takes an exclusive end line, so this reads only line intStartPos.
                     strAllText = objRealPt.GetLines(intStartPos, intStartPos + 1)
                     ' Only lines whose first non-blank character is "<" or "#" can match.
-                    Dim myMatches As MatchCollection = Regex.Matches(strAllText, "^\s*(<|#)[^>]+(>)?", RegexOptions.IgnoreCase)
+                    ' The last group is the word that follows it, which the Select below compares.
+                    Dim myMatches As MatchCollection = Regex.Matches(strAllText, "^\s*(<|#)(\w+)", RegexOptions.IgnoreCase)
                     Dim blnNeedExit As Boolean = False
                     For Each m As Match In myMatches
                         If m.Groups.Count > 1 Then
