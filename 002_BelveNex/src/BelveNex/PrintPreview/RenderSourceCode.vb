@@ -937,18 +937,19 @@ Public Class S1RenderSourceCode
     End Sub
 
     Private Sub CreateIcons()
-        Dim sIconMargin As String
-        Dim sIconSize As String
-        Dim sIconHalfSize As String
-        Dim sIconTop As String
+        Dim sIconMargin As Double
+        Dim sIconSize As Double
+        Dim sIconHalfSize As Double
+        Dim sIconTop As Double
 
         ' The shapes are built only once. Later calls, including those from the TextStyle setter,
         ' leave the existing shapes unchanged.
         If rndOutlineMarker Is Nothing Then
-            sIconSize = StringTable.ReadString(16058)
-            sIconHalfSize = StringTable.ReadString(16069)
-            sIconMargin = StringTable.ReadString(15846)
-            sIconTop = StringTable.ReadString(16080)
+            ' Each measure is read as a length and kept in twips, so a corner is the sum of two lengths.
+            sIconSize = CType(StringTable.ReadString(16058), Unit).ConvertUnit(UnitTypeEnum.Twip)
+            sIconHalfSize = CType(StringTable.ReadString(16069), Unit).ConvertUnit(UnitTypeEnum.Twip)
+            sIconMargin = CType(StringTable.ReadString(15846), Unit).ConvertUnit(UnitTypeEnum.Twip)
+            sIconTop = CType(StringTable.ReadString(16080), Unit).ConvertUnit(UnitTypeEnum.Twip)
 
             rndOutlineMarker = New C1.C1Preview.RenderPolygon
 
