@@ -74,7 +74,7 @@ Namespace MessageComposer
         End Function
 
         Private Sub Form_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-            Me._rtinHeader.Rtf = "test"
+            Me._rtinHeader.Text = "test"
         End Sub
 
         Friend Sub ShowError(ByVal ex As Exception, ByVal addMsgText As String)
