@@ -32,6 +32,47 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' The margins the Options dialog loads (LoadOptions, again as RestoreOptions reloads them with its handlers live) stay
+    ' as loaded, and the box that shows a margin, edited, changes that margin: top, bottom, left and right each their own.
+    <Fact>
+    Public Sub EachMarginBoxOfTheOptionsDialogChangesTheMarginItShows()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
+            dialog.LoadOptions()
+            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
+            dialog.PopulateControls(False)
+            Dim margins As Decimal() = {1.25D, 2.5D, 3.75D, 4.5D}
+            With FormatCommand.Options.PageSetup.PageMargins
+                .Top = margins(0) : .Bottom = margins(1) : .Left = margins(2) : .Right = margins(3)
+            End With
+            dialog.LoadOptions()
+            Assert.Equal(margins, PageMargins())
+            Dim boxes As List(Of NumericUpDown) = Nested(Of NumericUpDown)(dialog)
+            For Each margin In margins
+                boxes.Single(Function(box) box.Value = margin).Value = margin + 10
+            Next
+            Assert.Equal(margins.Select(Function(margin) margin + 10), PageMargins())
+        End Using
+    End Sub
+
+    ' The page margins the settings hold, in the order top, bottom, left, right.
+    Private Shared Function PageMargins() As Decimal()
+        With FormatCommand.Options.PageSetup.PageMargins
+            Return {.Top, .Bottom, .Left, .Right}
+        End With
+    End Function
+
+    ' The controls of one kind on a form, through the nested containers.
+    Private Shared Function Nested(Of T As Control)(ByVal parent As Control) As List(Of T)
+        Dim found As New List(Of T)
+        For Each c As Control In parent.Controls
+            If TypeOf c Is T Then found.Add(CType(c, T))
+            found.AddRange(Nested(Of T)(c))
+        Next
+        Return found
+    End Function
+
     ' The controls lying outside their parent or over a sibling, through the nested containers.
     Private Shared Function Faults(ByVal parent As Control, ByVal overlay As Control) As List(Of String)
         Dim found As New List(Of String)

@@ -300,12 +300,12 @@ Partial Friend Class PrintSettingsForm
                     End Try
             End Select
             ' This runs even when Units matches neither case. The unconverted control values are
-            ' then written back. PointSizeNumeric feeds Top and BottomMarginUpDown feeds Left.
+            ' then written back. Each control feeds the margin LoadOptions shows in it.
             With FormatCommand.Options
-                .PageSetup.PageMargins.Bottom = BottomMarginInput.Value
-                .PageSetup.PageMargins.Top = PointSizeNumeric.Value
-                .PageSetup.PageMargins.Right = RightMarginInput.Value
-                .PageSetup.PageMargins.Left = BottomMarginUpDown.Value
+                .PageSetup.PageMargins.Bottom = PointSizeNumeric.Value
+                .PageSetup.PageMargins.Top = BottomMarginInput.Value
+                .PageSetup.PageMargins.Right = BottomMarginUpDown.Value
+                .PageSetup.PageMargins.Left = RightMarginInput.Value
             End With
         Catch ex As Exception
             FormatCommand.LogError(ex, source)

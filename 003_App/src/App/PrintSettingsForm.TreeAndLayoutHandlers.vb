@@ -182,11 +182,12 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
 
         If Not FormatCommand.SuppressOptionEvents Then
+            ' PointSizeNumeric shows the bottom margin (LoadOptions), so its value is the bottom margin.
             Dim v As Decimal = PointSizeNumeric.Value
             ' The margin is written and the preview rebuilt only when the value differs. The same
             ' pattern applies to the other margins.
-            If Not FormatCommand.Options.PageSetup.PageMargins.Top = v Then
-                FormatCommand.Options.PageSetup.PageMargins.Top = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Bottom = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Bottom = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -233,9 +234,10 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
 
         If Not FormatCommand.SuppressOptionEvents Then
+            ' RightMarginInput shows the left margin (LoadOptions), so its value is the left margin.
             Dim v As Decimal = RightMarginInput.Value
-            If Not FormatCommand.Options.PageSetup.PageMargins.Right = v Then
-                FormatCommand.Options.PageSetup.PageMargins.Right = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Left = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Left = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -265,9 +267,10 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
 
         If Not FormatCommand.SuppressOptionEvents Then
+            ' BottomMarginUpDown shows the right margin (LoadOptions), so its value is the right margin.
             Dim v As Decimal = BottomMarginUpDown.Value
-            If Not FormatCommand.Options.PageSetup.PageMargins.Left = v Then
-                FormatCommand.Options.PageSetup.PageMargins.Left = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Right = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Right = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
@@ -282,9 +285,10 @@ Partial Class PrintSettingsForm
                               ByVal e As System.EventArgs)
 
         If Not FormatCommand.SuppressOptionEvents Then
+            ' BottomMarginInput shows the top margin (LoadOptions), so its value is the top margin.
             Dim v As Decimal = BottomMarginInput.Value
-            If Not FormatCommand.Options.PageSetup.PageMargins.Bottom = v Then
-                FormatCommand.Options.PageSetup.PageMargins.Bottom = v
+            If Not FormatCommand.Options.PageSetup.PageMargins.Top = v Then
+                FormatCommand.Options.PageSetup.PageMargins.Top = v
                 PrintReport(False, Defaults.MarkupKind.Standard)
             End If
         End If
