@@ -56,6 +56,26 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' Switching the Options dialog's margin unit from centimetres to inches converts each margin, one over 5 cm too.
+    <Fact>
+    Public Sub SwitchingTheMarginUnitToInchesConvertsEachMargin()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
+            dialog.LoadOptions()
+            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
+            dialog.PopulateControls(False)
+            With FormatCommand.Options.PageSetup.PageMargins
+                .Top = 6 : .Bottom = 7 : .Left = 8 : .Right = 9 : .Unit = StringTable.ReadString(32393)
+            End With
+            FormatCommand.SuppressOptionEvents = True   ' as the dialog's Load fills it (OnFormLoad)
+            dialog.LoadOptions()
+            FormatCommand.SuppressOptionEvents = False
+            dialog.ColorNameCombo.SelectedIndex = 0     ' inches
+            Assert.Equal({6 * 0.394D, 7 * 0.394D, 8 * 0.394D, 9 * 0.394D}, PageMargins())
+        End Using
+    End Sub
+
     ' The page margins the settings hold, in the order top, bottom, left, right.
     Private Shared Function PageMargins() As Decimal()
         With FormatCommand.Options.PageSetup.PageMargins

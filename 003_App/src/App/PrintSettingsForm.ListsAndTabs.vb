@@ -236,15 +236,11 @@ Partial Friend Class PrintSettingsForm
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(27930), StringTable.ReadString(50912), "")
-            ' Each Maximum is changed before its value is converted. NumericUpDown clamps Value to
-            ' a new Maximum, so when the limit drops to 5, a 12.7 is first clamped to 5 and then
-            ' becomes 5 * 0.394 = 1.97.
+            ' Each value is converted before its Maximum drops to 5. NumericUpDown clamps Value to a
+            ' new Maximum, so a 10 converts to 3.94; only a value over 5 after conversion (12.7 gives
+            ' 5.0038) is clamped to 5.
             Select Case FormatCommand.Options.PageSetup.PageMargins.Unit
                 Case StringTable.ReadString(2214)
-                    BottomMarginInput.Maximum = 5
-                    PointSizeNumeric.Maximum = 5
-                    RightMarginInput.Maximum = 5
-                    BottomMarginUpDown.Maximum = 5
                     Try
                         ' If conversion or assignment fails, the control falls back to its Minimum
                         ' rather than keeping the old unit's value.
@@ -267,6 +263,10 @@ Partial Friend Class PrintSettingsForm
                     Catch ex As Exception
                         BottomMarginUpDown.Value = BottomMarginUpDown.Minimum
                     End Try
+                    BottomMarginInput.Maximum = 5
+                    PointSizeNumeric.Maximum = 5
+                    RightMarginInput.Maximum = 5
+                    BottomMarginUpDown.Maximum = 5
                 Case StringTable.ReadString(32393)
                     ' The limit is raised to 12.7 before multiplying, so the largest value of 5
                     ' converts to 5 * 2.54 = 12.7 and still fits.
