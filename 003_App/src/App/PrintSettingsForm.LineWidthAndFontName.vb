@@ -61,6 +61,7 @@ Partial Friend Class PrintSettingsForm
                 PrintReport(False, Defaults.MarkupKind.Standard)
                 FormatCommand.SuppressOptionEvents = False
             Catch ex As System.Exception
+                FormatCommand.SuppressOptionEvents = False
                 FormatCommand.LogError(ex, methodName)
             End Try
         End If
