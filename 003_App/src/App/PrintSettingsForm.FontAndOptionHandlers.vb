@@ -153,6 +153,7 @@ Partial Friend Class PrintSettingsForm
                 PrintReport(False, kind)
                 FormatCommand.SuppressOptionEvents = False
             Catch ex As Exception
+                FormatCommand.SuppressOptionEvents = False
                 FormatCommand.LogError(ex, ErrLoc)
             End Try
         End If
@@ -196,6 +197,7 @@ Partial Friend Class PrintSettingsForm
                 PrintReport(False, Defaults.MarkupKind.Standard)
                 FormatCommand.SuppressOptionEvents = False
             Catch ex As Exception
+                FormatCommand.SuppressOptionEvents = False
                 FormatCommand.LogError(ex, ErrLoc)
             End Try
         End If
@@ -331,6 +333,7 @@ Partial Friend Class PrintSettingsForm
                 PrintReport(False, Defaults.MarkupKind.Standard)
                 FormatCommand.SuppressOptionEvents = False
             Catch ex As Exception
+                FormatCommand.SuppressOptionEvents = False
                 FormatCommand.LogError(ex, ErrLoc)
             End Try
         End If
