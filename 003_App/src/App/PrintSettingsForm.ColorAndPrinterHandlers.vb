@@ -24,6 +24,7 @@ Partial Friend Class PrintSettingsForm
             PrintReport(False, Defaults.MarkupKind.Normal)
             FormatCommand.SuppressOptionEvents = False
         Catch ex As Exception
+            FormatCommand.SuppressOptionEvents = False
             FormatCommand.LogError(ex, errorText)
         End Try
     End Sub

@@ -160,6 +160,7 @@ Partial Class PrintSettingsForm
                     FormatCommand.SuppressOptionEvents = False
                 End If
             Catch ex As System.Exception
+                FormatCommand.SuppressOptionEvents = False
                 FormatCommand.LogError(ex, errorText)
             End Try
         End If
