@@ -32,6 +32,22 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' Opening the Options dialog (AddInCommandBars.ShowOptionsForm) keeps the colour mode the settings hold, and its fill
+    ' runs to the end: the layouts' list is filled.
+    <Fact>
+    Public Sub OpeningTheOptionsDialogKeepsTheColourModeAndFillsItsLists()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        FormatCommand.Options.Fonts.ColorUsing = enColorUsing.CUSTOM_FONTS_AND_COLORS
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
+            dialog.LoadOptions()
+            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
+            dialog.PopulateControls(False)
+            Assert.Equal(enColorUsing.CUSTOM_FONTS_AND_COLORS, FormatCommand.Options.Fonts.ColorUsing)
+            Assert.Equal(8, dialog.PrinterComboBox.Items.Count)
+        End Using
+    End Sub
+
     ' The margins the Options dialog loads (LoadOptions, again as RestoreOptions reloads them with its handlers live) stay
     ' as loaded, and the box that shows a margin, edited, changes that margin: top, bottom, left and right each their own.
     <Fact>

@@ -54,8 +54,8 @@ Public Class PrintPathTests
         FormatCommand.Options = New DocumentPropertySync()
         FormatCommand.Messages = New VScodePrint.clsMessages()
         Dim folder As String = System.IO.Path.GetTempPath()
-        ' With no settings loaded (README: hidden texts), filling the dialog shows the add-in's error reports (modal forms,
-        ' closed by a timer) and stops before PopulateControls' last step; its Catch clears the flag its handlers skip under.
+        ' With no settings loaded (README: hidden texts), the first LoadOptions stops partway and shows the add-in's error
+        ' report (a modal form, closed by a timer); PopulateControls then fills the dialog and clears the flag its handlers skip under.
         Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
             dialog.LoadOptions()
             FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)

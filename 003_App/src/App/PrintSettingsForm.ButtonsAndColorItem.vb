@@ -58,6 +58,8 @@ Namespace App
             Dim customBackgroundCount As Integer
             Dim fontItem As BelveNex.PrintPreview.clsFontItem
             Dim Enumerator As IDictionaryEnumerator
+            ' While the dialog is filled (PopulateControls) the list is set with the flag raised; the stored mode stays.
+            If FormatCommand.SuppressOptionEvents Then Exit Sub
             ' Apply only acts when the add-in is not loaded. Otherwise nothing changes.
             If Not FormatCommand.IsAddInLoaded Then
                 c = CType(ColorUsingCombo.SelectedItem, ColorItem)
