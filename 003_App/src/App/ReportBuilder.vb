@@ -70,6 +70,10 @@ Friend Class ReportBuilder
                             ' starts one past this delimiter.
                             tokenStart = tokenStart + 1
                         End If
+                    Else
+                        ' An empty token stays as it is, and the next search starts at its
+                        ' closing delimiter.
+                        tokenStart = tokenStart + 1
                     End If
                 End If
 
