@@ -42,4 +42,25 @@ Public Class SolutionEnumeratorTests
         Assert.Contains("item|AssemblyInfo.cs|CsLib/Properties/AssemblyInfo.cs|Properties", nodes)
     End Sub
 
+    ' Expanding a node of the custom-selection tree (SolutionTreeLoader.PruneItemNode, as BeforeExpand calls it) drops
+    ' that node's own placeholder. A folder may be expanded again; its file keeps its node and its own placeholder. The
+    ' check whether the folder is open asks the host for a hidden view kind (README: hidden texts); the error report it
+    ' shows is closed by the timer.
+    <Fact>
+    Public Sub ExpandingAFolderTwiceKeepsItsFilesAndDropsOnlyItsOwnPlaceholder()
+        FormatCommand.Dte = New VsHost.HostDte(System.IO.Path.Combine(_dir, "Sample.sln"))
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        Using timer As Timer = StartClosingModalForms(), loader As New SolutionTreeLoader(New System.Windows.Forms.ImageList())
+            Dim tree = CType(loader.CreateTree(New System.Windows.Forms.ImageList()), CheckableTreeView)
+            loader.LoadSolution(tree, False, False)
+            Dim project = tree.Nodes(0).Nodes.Cast(Of System.Windows.Forms.TreeNode)().First(Function(n) n.Text = "VbLib")
+            Dim folder = project.Nodes.Cast(Of System.Windows.Forms.TreeNode)().First(Function(n) n.Text = "My Project")
+            loader.PruneItemNode(folder)
+            loader.PruneItemNode(folder)
+            Dim file = folder.Nodes.Cast(Of System.Windows.Forms.TreeNode)().Single()
+            Assert.Equal("AssemblyInfo.vb", file.Text)
+            Assert.Equal(StringTable.ReadString(10914), file.Nodes.Cast(Of System.Windows.Forms.TreeNode)().Single().Text)
+        End Using
+    End Sub
+
 End Class

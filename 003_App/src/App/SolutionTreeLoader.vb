@@ -124,12 +124,12 @@ Friend Class SolutionTreeLoader : Implements IDisposable
             If Not objItem.SolutionLoading Then
                 If TypeOf objItem.Element Is ProjectItem Then
                     objProjectItem = CType(objItem.Element, ProjectItem)
-                    tvDummyNode = FindNodeByName(tvNode, StringTable.ReadString(10914))
+                    tvDummyNode = tvNode.Nodes.Cast(Of TreeNode)().FirstOrDefault(Function(tvChild) CType(tvChild.Tag, FormatCommand.ControlProperties).FullName = StringTable.ReadString(10914))
                     If tvDummyNode IsNot Nothing Then
                         ' The placeholder is added as the item's first child when the node is
-                        ' created, so FirstNode is removed here. The search above only confirms
-                        ' that such a node exists somewhere below.
-                        tvNode.FirstNode.Remove()
+                        ' created, but sorting may move it; only the item's own children are
+                        ' searched, so the placeholders of its subfolders and files stay.
+                        tvDummyNode.Remove()
                     End If
                     If FormatCommand.IsDocumentCheckable(objProjectItem) Then
                         LoadProjectItemNodes(tvNode, objProjectItem)
