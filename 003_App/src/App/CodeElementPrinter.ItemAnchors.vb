@@ -27,6 +27,7 @@ Partial Friend Class CodeElementPrinter
             ' otherwise no anchor is added.
             node = _nodeLocator.FindNodeByProjectItem(_nodeLocator.SolutionView.Nodes(0), projitem)
             If Not node Is Nothing Then
+                nodeInfo = CType(node.Tag, FormatCommand.ControlProperties)
                 If nodeInfo.StartAnchor Is Nothing Then
 
                     '--- 创建一个目录
