@@ -250,6 +250,9 @@ Partial Friend Class CodeElementPrinter
                                     _sortOrder = FormatCommand.SortOrder.TypeLevel
                                 Case vsCMElement.vsCMElementFunction
                                     _sortOrder = FormatCommand.SortOrder.MethodLevel
+                                    FormatCommand.MemberLevel = 1
+                                    Logger.StartProgress(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, MemberEntry.Name)
+                                    Me.WriteLog(String.Format(StringTable.ReadString(8469), MemberEntry.Name))
                                 Case vsCMElement.vsCMElementProperty
                                     _sortOrder = FormatCommand.SortOrder.PropertyLevel
                                     If FormatCommand.Options.LineNumbering.Enabled Then
