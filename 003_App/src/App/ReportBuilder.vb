@@ -35,7 +35,7 @@ Friend Class ReportBuilder
 
         Dim scanning As Boolean = True
 
-        tokenStart = 1
+        tokenStart = 0
         Do While scanning
 
             tokenStart = reportBox.Find(StringTable.ReadString(17514), tokenStart, RichTextBoxFinds.None)
