@@ -1,4 +1,4 @@
-' The contents page a print run builds (TocBuilder.BuildToc) from the tree of what it prints.
+' What a print run renders: the contents page (TocBuilder.BuildToc) from the tree of what it prints, and the source lines.
 Public Class RenderTests
 
     ' The tree holds what the solution tree holds (SolutionTreeLoader): solution, project, file, then the file's code
@@ -33,6 +33,37 @@ Public Class RenderTests
         ' Greet lies in a class (depth 4), Compute in a module inside a namespace (depth 5).
         Assert.Contains("Greet", lines)
         Assert.Contains("Compute", lines)
+    End Sub
+
+    ' The Basic renderer holds back a run of directive lines (ending with one of its parser's keywords, hidden entries
+    ' such as 8464) and replays it with the line that ends the run, here with the flag the selected-text print passes
+    ' (CollapseSettings.CollapseEnabled) off. Each line lies in a collapsed outline and prints as its outline's
+    ' banner, so the parser, which splits on hidden characters, is not reached.
+    <Fact>
+    Public Sub TheBasicRendererPrintsADirectiveRunAndTheLineThatEndsIt()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Options.Entries = New FormatCommand.ElementFormat(15) {}
+        For Each font In [Enum].GetNames(GetType(enFonts))
+            FormatCommand.Options.Fonts.CurrentFontItems.Add(New clsFontItem(font, 0, font, "DejaVu Sans Mono", 10, "Black", "Transparent", False, False, False, True, False, False))
+        Next
+        Dim doc As New S1PrintDocument(FormatCommand.Options.Fonts, False)
+        Dim source As New S1RenderSourceCode(doc)
+        Dim outlines As New SortedList
+        Dim renderer As New BasicRenderer(Nothing, source, New SortedList, Nothing, outlines)
+        Dim lines = {"#Const A = 1 " & StringTable.ReadString(8464), "x = 1", "y = 2"}
+        For i = 1 To lines.Length
+            outlines.Add(i, New Outline With {.StartLine = i, .EndLine = i, .IsCollapsed = True, .BannerText = "Line" & i})
+            FormatCommand.CurrentSourceLine = i
+            renderer.RenderLine(lines(i - 1), EnvDTE.vsCMElement.vsCMElementOther, "", False, False, False, False, False, False, FormatCommand.SortOrder.None2, False, Nothing)
+        Next
+        source.Generate(doc)
+        Dim table = doc.Body.Children.OfType(Of RenderTable)().Single(), printed = ""
+        For row = 0 To table.Rows.Count - 1
+            For col = 0 To table.Cols.Count - 1
+                If TypeOf table.Cells(row, col).RenderObject Is RenderParagraph Then printed &= CType(table.Cells(row, col).RenderObject, RenderParagraph).Text
+            Next
+        Next
+        Assert.Equal({"Line1", "Line2", "Line3"}, printed.Split({StringTable.ReadString(465)}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
     Private Shared Function AddNode(nodes As TreeNodeCollection, element As Object, caption As String) As TreeNode

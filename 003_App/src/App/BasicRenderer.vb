@@ -173,7 +173,7 @@ Friend Class BasicRenderer
             strBanner = ""
             intSavedLineID = FormatCommand.CurrentSourceLine
 
-            If blnCollapseEnabled Then
+            If colPreColonLines.Count > 0 Then
 
                 ' The loop bound comes from the parameter, but the items come from
                 ' mcolPreColonLines. The one call shown passes that same list.
