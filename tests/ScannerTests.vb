@@ -22,4 +22,15 @@ Public Class ScannerTests
         Assert.Equal(text.Length, pos)
     End Sub
 
+    ' A comment (opened by the hidden entry 38835) whose line ends with a star keeps its line break: the star takes
+    ' only itself, so the carriage return still ends the line.
+    <Fact>
+    Public Sub IniScannerKeepsTheLineBreakAfterACommentLineEndingWithAStar()
+        Dim text = (StringTable.ReadString(38835) & " a *" & vbCr & "b").ToCharArray()
+        Dim tokens As List(Of App.IniScanner.Token) = Nothing
+        Call New App.IniScanner().Tokenize(text, 0, tokens)
+        Dim comment = CInt(App.IniScanner.TokenKind.Comment), blank = CInt(App.IniScanner.TokenKind.Blank), last = CInt(App.IniScanner.TokenKind.Newline)
+        Assert.Equal({comment & "=" & StringTable.ReadString(38835) & " a *", blank & "=", comment & "=b", last & "="}, tokens.Select(Function(t) CInt(t.Kind) & "=" & t.Text))
+    End Sub
+
 End Class

@@ -298,7 +298,7 @@ Friend Class IniScanner
                         addRemainingDataToList(TokenKind.Comment, m_data)
                         done = True
 
-                    ' Two characters are consumed here whether or not the closing character
+                    ' The star is consumed, and the closing character only when it
                     ' follows. The comparison with the string-table text follows Option Compare
                     ' Text.
                     Case "*"c
@@ -309,9 +309,6 @@ Friend Class IniScanner
                             m_data.Append(c)
                             addToList(TokenKind.Comment, m_data.ToString)
                             done = True
-                        Else
-                            c = m_scanner.Read()
-                            m_data.Append(c)
                         End If
 
                         Exit Select
