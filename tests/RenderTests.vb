@@ -66,6 +66,23 @@ Public Class RenderTests
         Assert.Equal({"Line1", "Line2", "Line3"}, printed.Split({StringTable.ReadString(465)}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
+    ' An If statement's condition is parsed and rendered in the kind its own text names (FormatCommand.ParseVersionKind;
+    ' the names are hidden entries, so the text here is made of them).
+    <Fact>
+    Public Sub RenderBasicRendersAnIfConditionInTheKindItsTextNames()
+        FormatCommand.Options = New DocumentPropertySync()
+        For Each font In [Enum].GetNames(GetType(enFonts))
+            FormatCommand.Options.Fonts.CurrentFontItems.Add(New clsFontItem(font, 0, font, "DejaVu Sans Mono", 10, "Black", "Transparent", False, False, False, True, False, False))
+        Next
+        Dim doc As New S1PrintDocument(FormatCommand.Options.Fonts, False)
+        Dim renderer As New RenderBasic(Nothing, New S1RenderSourceCode(doc), New SortedList, New IndexBuilder, New SortedList)
+        Dim condition = String.Concat({67733, 21679, 67742, 19733}.Select(Function(n) StringTable.ReadString(n)))
+        Dim items As New List(Of Defaults.PrintItem) From {New Defaults.PrintItem(Defaults.FontKey.IfStatement, condition, Defaults.MarkupKind.Text2)}
+        FormatCommand.ExportOptions = Defaults.MarkupKind.Text2
+        renderer.RenderLine({}, 0, "", Defaults.ConnectionMode.None2, False, items, Defaults.MarkupKind.Text2, True)
+        Assert.Equal(Defaults.MarkupKind.Opening, FormatCommand.ExportOptions)
+    End Sub
+
     Private Shared Function AddNode(nodes As TreeNodeCollection, element As Object, caption As String) As TreeNode
         Dim node = nodes.Add(caption)
         node.Tag = New FormatCommand.ControlProperties With {.Element = element, .Caption = caption, .Anchor = New C1Anchor(caption)}

@@ -562,7 +562,6 @@ Friend Class RenderBasic
               Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
 
             Case Defaults.FontKey.IfStatement
-              Dim conditionKey As String = ""
               Dim conditionText As String = ""
               Dim conditionItems As List(Of Defaults.PrintItem) = Nothing
               Dim conditionResult As String = ""
@@ -571,7 +570,7 @@ Friend Class RenderBasic
               conditionText = item.Text
               Dim conditionMode As Defaults.ConnectionMode = Defaults.ConnectionMode.None2
 
-              Me.mContext.Markup = FormatCommand.ParseVersionKind(conditionKey)
+              Me.mContext.Markup = FormatCommand.ParseVersionKind(conditionText)
               FormatCommand.ExportOptions = Me.mContext.Markup
 
               Me.mDefaults.ParseState = Defaults.ConnectionMode.None2
