@@ -330,11 +330,7 @@ Namespace App
                 ' Nothing is rendered or buffered while FormatCommand.CancelRequested is set.
                 If Not FormatCommand.CancelRequested Then
 
-                    ' Only Opening lines take their wrapped text; for every other kind strLine
-                    ' stays empty here.
-                    If kind = Defaults.MarkupKind.Opening Then
-                        strLine = FormatCommand.ExpandTabs(text, FormatCommand.Options.WrapWidth, Defaults.MarkupKind.Text2)
-                    End If
+                    strLine = FormatCommand.ExpandTabs(text, FormatCommand.Options.WrapWidth, Defaults.MarkupKind.Text2)
 
                     m_fnt = GetStyle3(CType(3, enFonts))
 
