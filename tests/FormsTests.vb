@@ -48,7 +48,7 @@ Public Class FormsTests
         End Using
     End Sub
 
-    ' The margins the Options dialog loads (LoadOptions, again as RestoreOptions reloads them with its handlers live) stay
+    ' The margins the Options dialog loads (LoadOptions, again here with its handlers live) stay
     ' as loaded, and the box that shows a margin, edited, changes that margin: top, bottom, left and right each their own.
     <Fact>
     Public Sub EachMarginBoxOfTheOptionsDialogChangesTheMarginItShows()

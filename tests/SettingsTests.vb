@@ -61,4 +61,61 @@ Public Class SettingsTests
         End Try
     End Sub
 
+    ' Restoring (the Options dialog's restore button) settings the program saved in centimetres keeps their unit and
+    ' margins: the reload fills the unit and margin boxes without their handlers converting and writing them back.
+    ' The load here stops before the margins (README), so the settings keep the ones saved.
+    <Fact>
+    Public Sub RestoringCentimetreSettingsKeepsTheirMargins()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "restore-" & Guid.NewGuid().ToString("N"))
+        Dim previous As String = Environment.CurrentDirectory
+        IO.Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        Dim saved As String = IO.Path.Combine(folder, "saved.xml")
+        ' The timer applies the restore dialog to the saved file and closes every other modal form. Mono closes a modal
+        ' form as soon as a button gives it a result, before the button's Click runs, so Apply's own Click gives it.
+        Using timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                           If TypeOf form Is RestoreOptionsForm Then
+                                               CType(form.Controls.Find("chkDefaultOptions", True)(0), CheckBox).Checked = False
+                                               form.Controls.Find("txtFilename", True)(0).Text = saved
+                                               CType(form, RestoreOptionsForm).ApplyButton.DialogResult = DialogResult.None
+                                               form.BeginInvoke(New Action(AddressOf CType(form, RestoreOptionsForm).ApplyButton.PerformClick))
+                                           ElseIf form.Modal Then
+                                               form.Close()
+                                           End If
+                                       Next
+                                   End Sub
+            timer.Start()
+            Try
+                FormatCommand.Messages = New VScodePrint.clsMessages()
+                FormatCommand.Options = New DocumentPropertySync()
+                Dim margins As Decimal() = {3D, 4D, 2.5D, 2D}
+                With FormatCommand.Options
+                    .PageSetup.PageMargins.Unit = StringTable.ReadString(32393)
+                    .PageSetup.PageMargins.Top = margins(0) : .PageSetup.PageMargins.Bottom = margins(1)
+                    .PageSetup.PageMargins.Left = margins(2) : .PageSetup.PageMargins.Right = margins(3)
+                    .Entries = New FormatCommand.ElementFormat(15) {} : .ExcludePatterns = "" : .SmartFormat.Label = "" : .IsDirty = True
+                    FormatCommand.PageDocument = New Xml.XmlDocument()
+                    FormatCommand.PageDocument.LoadXml("<" & StringTable.ReadString(32340) & "/>")
+                    .SaveSettingsFile(StringTable.ReadString(25856), saved)
+                End With
+                Using dialog As New PrintSettingsForm()
+                    dialog.LoadOptions()
+                    FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
+                    dialog.PopulateControls(False)
+                    dialog.Show()
+                    Application.DoEvents()
+                    dialog.BrowseButton2.PerformClick()
+                    With FormatCommand.Options.PageSetup.PageMargins
+                        Assert.Equal({StringTable.ReadString(32393), margins(0), margins(1), margins(2), margins(3)}, {.Unit, .Top, .Bottom, .Left, .Right})
+                    End With
+                End Using
+            Finally
+                Environment.CurrentDirectory = previous
+                IO.Directory.Delete(folder, True)
+            End Try
+        End Using
+    End Sub
+
 End Class

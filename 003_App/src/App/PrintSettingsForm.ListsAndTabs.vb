@@ -89,10 +89,13 @@ Partial Friend Class PrintSettingsForm
         If restoreForm.ShowDialog = Windows.Forms.DialogResult.OK Then
             FormatCommand.Options.LoadPrintSettings()
             PopulateControls(True)
-            ' With IsLoading set, the change handlers skip writing settings and reprinting while
+            ' With both flags set, the change handlers skip writing settings and reprinting while
             ' controls are refilled. The single PrintReport below then covers the whole reload.
+            ' The unit and margin handlers check SuppressOptionEvents alone, as in OnFormLoad.
             FormatCommand.IsLoading = True
+            FormatCommand.SuppressOptionEvents = True
             LoadOptions()
+            FormatCommand.SuppressOptionEvents = False
             FormatCommand.IsLoading = False
             PrintReport(False, Defaults.MarkupKind.None)
             ' This comes after IsLoading is cleared because SelectTabForNode does nothing while
