@@ -250,9 +250,6 @@ Partial Friend Class CodeElementPrinter
                                     _sortOrder = FormatCommand.SortOrder.TypeLevel
                                 Case vsCMElement.vsCMElementFunction
                                     _sortOrder = FormatCommand.SortOrder.MethodLevel
-                                    FormatCommand.MemberLevel = 1
-                                    Logger.StartProgress(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, MemberEntry.Name)
-                                    Me.WriteLog(String.Format(StringTable.ReadString(8469), MemberEntry.Name))
                                 Case vsCMElement.vsCMElementProperty
                                     _sortOrder = FormatCommand.SortOrder.PropertyLevel
                                     If FormatCommand.Options.LineNumbering.Enabled Then
@@ -262,12 +259,12 @@ Partial Friend Class CodeElementPrinter
                                             FormatCommand.CurrentLineNumber = 1
                                         End If
                                     End If
-                                    If PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty Then
-                                        FormatCommand.MemberLevel = 1
-                                        Logger.StartProgress(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, MemberEntry.Name)
-                                        Me.WriteLog(String.Format(StringTable.ReadString(8469), MemberEntry.Name))
-                                    End If
                             End Select
+                            If PrintCodeElType = vsCMElement.vsCMElementFunction Or PrintCodeElType = vsCMElement.vsCMElementProperty Then
+                                FormatCommand.MemberLevel = 1
+                                Logger.StartProgress(FormatCommand.BorderSide.Member, ElementEndLine - ElementStartLine + 2, MemberEntry.Name)
+                                Me.WriteLog(String.Format(StringTable.ReadString(8469), MemberEntry.Name))
+                            End If
                         End If
                     Else
                         ' In C# a line without a member entry keeps InElement from the previous
