@@ -39,7 +39,6 @@ Partial Friend Class CodeElementPrinter
 
                     '--- 插入到前面位置
                     document.Body.Children.Insert(0, rndEmpty)
-                    nodeInfo = CType(node.Tag, FormatCommand.ControlProperties)
                     nodeInfo.StartAnchor = anch
                     nodeInfo.ItemPath = node.FullPath
                     ' Tag is assigned back so the node keeps the updated properties whatever kind
