@@ -24,9 +24,7 @@ Public Class FormsTests
         FormatCommand.Messages = New VScodePrint.clsMessages()
         ' The add-in's error reports are modal forms; the timer ticks in their message loop and closes each one.
         Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
-            dialog.LoadOptions()
-            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
-            dialog.PopulateControls(False)
+            FillOptionsDialog(dialog)
             dialog.EnableCheckBox.Checked = Not FormatCommand.Options.AlternateLines.IsEnabled
             Assert.Equal(dialog.EnableCheckBox.Checked, FormatCommand.Options.AlternateLines.IsEnabled)
         End Using
@@ -40,9 +38,7 @@ Public Class FormsTests
         FormatCommand.Messages = New VScodePrint.clsMessages()
         FormatCommand.Options.Fonts.ColorUsing = enColorUsing.CUSTOM_FONTS_AND_COLORS
         Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
-            dialog.LoadOptions()
-            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
-            dialog.PopulateControls(False)
+            FillOptionsDialog(dialog)
             Assert.Equal(enColorUsing.CUSTOM_FONTS_AND_COLORS, FormatCommand.Options.Fonts.ColorUsing)
             Assert.Equal(8, dialog.PrinterComboBox.Items.Count)
         End Using
@@ -55,9 +51,7 @@ Public Class FormsTests
         FormatCommand.Options = New DocumentPropertySync()
         FormatCommand.Messages = New VScodePrint.clsMessages()
         Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
-            dialog.LoadOptions()
-            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
-            dialog.PopulateControls(False)
+            FillOptionsDialog(dialog)
             Dim margins As Decimal() = {1.25D, 2.5D, 3.75D, 4.5D}
             With FormatCommand.Options.PageSetup.PageMargins
                 .Top = margins(0) : .Bottom = margins(1) : .Left = margins(2) : .Right = margins(3)
@@ -78,9 +72,7 @@ Public Class FormsTests
         FormatCommand.Options = New DocumentPropertySync()
         FormatCommand.Messages = New VScodePrint.clsMessages()
         Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
-            dialog.LoadOptions()
-            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
-            dialog.PopulateControls(False)
+            FillOptionsDialog(dialog)
             With FormatCommand.Options.PageSetup.PageMargins
                 .Top = 6 : .Bottom = 7 : .Left = 8 : .Right = 9 : .Unit = StringTable.ReadString(32393)
             End With

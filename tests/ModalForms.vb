@@ -13,4 +13,12 @@ Friend Module ModalForms
         Return timer
     End Function
 
+    ' Fills the Options dialog as AddInCommandBars.ShowOptionsForm does before it shows it; with no settings loaded, the
+    ' fill's error reports are modal forms.
+    Friend Sub FillOptionsDialog(ByVal dialog As PrintSettingsForm)
+        dialog.LoadOptions()
+        FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
+        dialog.PopulateControls(False)
+    End Sub
+
 End Module

@@ -57,9 +57,7 @@ Public Class PrintPathTests
         ' With no settings loaded (README: hidden texts), the first LoadOptions stops partway and shows the add-in's error
         ' report (a modal form, closed by a timer); PopulateControls then fills the dialog and clears the flag its handlers skip under.
         Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
-            dialog.LoadOptions()
-            FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
-            dialog.PopulateControls(False)
+            FillOptionsDialog(dialog)
             dialog.FilePathTextBox.Text = folder
             Dim bar As ToolBar = dialog.AlignmentToolBar
             GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _

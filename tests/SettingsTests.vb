@@ -101,9 +101,7 @@ Public Class SettingsTests
                     .SaveSettingsFile(StringTable.ReadString(25856), saved)
                 End With
                 Using dialog As New PrintSettingsForm()
-                    dialog.LoadOptions()
-                    FormatCommand.Messages.ApplyTranslation(FormatCommand.SymbolKind.OptionsForm, dialog, True)
-                    dialog.PopulateControls(False)
+                    FillOptionsDialog(dialog)
                     dialog.Show()
                     Application.DoEvents()
                     dialog.BrowseButton2.PerformClick()
