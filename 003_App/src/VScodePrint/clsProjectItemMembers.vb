@@ -160,8 +160,11 @@ Public Class clsProjectItemMembers
                                 ' not stored. Instead, a fresh entry with start line -1 goes to
                                 ' GetCodeElement4RowObjFindBorder and is added under the line it
                                 ' returns, if that key is still free.
+                                ' The fresh entry starts as a copy of clsMem, so the search and the
+                                ' stored entry keep the element's name, kind and other data.
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -201,6 +204,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = objCodeClass.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -227,6 +231,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = objCodeClass.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -253,6 +258,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = objCodeStruct.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -280,6 +286,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = objCodeInterface.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -302,6 +309,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = varDelegate.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -355,6 +363,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = objCodeFunc.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -404,6 +413,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = objCodeProp.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
@@ -446,6 +456,7 @@ Public Class clsProjectItemMembers
                                 clsMem.strDocumentName = objCodeElement.ProjectItem.Name
                                 If m_htMembers.ContainsKey(clsMem.intStartLine) Then
                                     Dim cf As New FormatCommand.CodeElementInfo
+                                    cf = clsMem
                                     cf.intStartLine = -1
                                     GetCodeElement4RowObjFindBorder(cf)
                                     If Not m_htMembers.ContainsKey(cf.intStartLine) Then
