@@ -113,13 +113,15 @@ Public Class clsClipboard
         sb.Append(App.StringTable.ReadString(74754))
         ' StartFragment is the header length, measured before the opening text and html are
         ' appended.
+        ' Start (where the html begins) is the header length too; EndHtml, taken at the end, is
+        ' the whole length.
         Dim StartFragment As Integer = sb.Length
-        Dim EndHtml As Integer = sb.Length
+        Start = sb.Length
         sb.Append(App.StringTable.ReadString(74801))
         sb.Append(html)
         sb.Append(App.StringTable.ReadString(74844))
         EndFragment = sb.Length
-        Start = sb.Length
+        Dim EndHtml As Integer = sb.Length
         ' Each replacement is limited to the first StartFragment characters, so placeholders are
         ' only replaced in the header and never inside the supplied html.
         sb.Replace(App.StringTable.ReadString(74883), StartFragment.ToString(App.StringTable.ReadString(74904)), 0, StartFragment)
