@@ -757,7 +757,8 @@ Friend Class CodeWindowRtfParser
                         Exit While
                     End If
                     nAttempts += 1
-                    If sRtf IsNot Nothing Then
+                    ' An empty read (no rich text on the clipboard yet) copies again.
+                    If sRtf <> "" Then
                         msSourceText = sText
                         Exit While
                     End If
