@@ -66,6 +66,18 @@ Public Class RulesTests
         End Using
     End Sub
 
+    ' An error raised while the message resources are not loaded (FormatCommand.Messages is Nothing) still shows the
+    ' error report (FormatCommand.LogError), with the error in its body.
+    <Fact>
+    Public Sub TheErrorReportShowsWhileTheMessagesAreNotLoaded()
+        FormatCommand.Messages = Nothing
+        FormatCommand.IsReportClosed = False
+        Using timer As Timer = StartClosingModalForms(), mail As New SendMailForm()
+            mail.ShowErrorReport(New Exception("Disk full"), "Save")
+            Assert.Contains("Disk full", mail.BodyTextBox.Text)
+        End Using
+    End Sub
+
     ' A header or footer field that holds the new-line token prints as two lines (FormatCommand.BuildFooter, as the print jobs call it).
     <Fact>
     Public Sub TheNewLineTokenOfAFooterFieldBecomesALineBreak()

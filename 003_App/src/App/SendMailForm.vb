@@ -89,7 +89,7 @@ Partial Friend Class SendMailForm
             Else
                 tmpText = System.IO.Path.GetFileNameWithoutExtension(assemblyInfo.AssemblyName)
             End If
-            Me.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.ErrorReport, "Error")
+            If FormatCommand.Messages IsNot Nothing Then Me.Text = FormatCommand.Messages.GetTextByEnum(FormatCommand.SymbolKind.ErrorReport, "Error")
             FormatCommand.ProductName = assemblyInfo.AssemblyName
             FormatCommand.StatusMessage = String.Format("Ver. {0}.{1}.{2}.{3}", assemblyInfo.Version.Major, assemblyInfo.Version.Minor, assemblyInfo.Version.Build, assemblyInfo.Version.Revision)
             SubjectTextBox.Text = StringTable.ReadString(42647) & FormatCommand.ProductName & StringTable.ReadString(42698) & FormatCommand.StatusMessage
