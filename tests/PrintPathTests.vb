@@ -94,6 +94,21 @@ Public Class PrintPathTests
         Assert.Equal(New RgbColor(0, 0, 255).ToString(), parser.GetColorTable().GetColor(first.ForegroundColor).ToString())
     End Sub
 
+    ' A destination group marked \* in the copied rich text (here the writer's generator name) holds no text of the
+    ' code: the parser's lines are the code's lines alone.
+    <Fact>
+    Public Sub TheRtfParserSkipsTheMarkedDestinationGroupsOfTheCopiedRichText()
+        Dim rtf As String = "{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\fnil\fcharset0 Consolas;}}{\*\generator Riched20 10.0;}" &
+            "\viewkind4\uc1\pard\f0\fs20 Module A\par" & vbCrLf & "End Module\par" & vbCrLf & "}"
+        Dim parser As New CodeWindowRtfParser()
+        parser.ParseRtfText(rtf)
+        Dim lines As New List(Of String)
+        For Each line As VScodePrint.clsLine In parser.TokenLines.Lines
+            lines.Add(String.Concat(line.LineTokens.Cast(Of VScodePrint.clsLineToken).Select(Function(token) token.GetContent(True, 0))))
+        Next
+        Assert.Equal({"Module A", "End Module"}, lines.Where(Function(line) line <> "").Select(Function(line) line.Trim()))
+    End Sub
+
     ' The print path's member cache takes a type's lines up to its first procedure; its scan stops at a compiler
     ' directive (#If) among them, so the range starts after that line and never past its own end.
     <Fact>

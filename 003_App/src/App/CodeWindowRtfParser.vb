@@ -838,6 +838,11 @@ Friend Class CodeWindowRtfParser
             Case "'"c
                 Return ParseHexEncodedChar(rtf, [next])
 
+            ' \* marks a destination group (such as the generator's name) that holds no text of
+            ' the document: the group is skipped to its closing brace, as the font table is.
+            Case "*"c
+                Return SkipGroup(rtf, [next])
+
             Case Else
                 Return 0
         End Select
