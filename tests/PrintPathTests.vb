@@ -109,6 +109,16 @@ Public Class PrintPathTests
         Assert.Equal({"Module A", "End Module"}, lines.Where(Function(line) line <> "").Select(Function(line) line.Trim()))
     End Sub
 
+    ' The copied rich text's colours are named as the print path writes them: each channel is two hex digits, so black,
+    ' red and orange keep their zeros, and a colour listed by name gets its own name.
+    <Fact>
+    Public Sub TheRtfColourTableNamesColoursWithChannelsBelowSixteen()
+        Dim parser As New CodeWindowRtfParser()
+        parser.ParseRtfText("{\rtf1\ansi{\colortbl ;\red0\green0\blue0;\red255\green0\blue0;\red128\green128\blue0;\red255\green128\blue0;}" &
+            "\pard\cf1 A\par" & vbCrLf & "}")
+        Assert.Equal({"Black", "Red", "Olive", "FF8000"}, {1, 2, 3, 4}.Select(Function(key) parser.GetColorTable().GetColor(key).ToString()))
+    End Sub
+
     ' The print path's member cache takes a type's lines up to its first procedure; its scan stops at a compiler
     ' directive (#If) among them, so the range starts after that line and never past its own end.
     <Fact>

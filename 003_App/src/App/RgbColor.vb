@@ -10,14 +10,14 @@ Friend Class RgbColor
     Friend Sub New(red As Integer, green As Integer, blue As Integer)
         ' Channels are written as hex in red, green, blue order. The listed values are replaced by
         ' a colour name, and any other value stays as the hex text.
-        _value = String.Format("{0,2:X}{1,2:X}{2,2:X}", red, green, blue)
+        _value = String.Format("{0:X2}{1:X2}{2:X2}", red, green, blue)
 
         Select Case _value
             Case "000000"
                 _value = "Black"
-            Case "FF0000"
+            Case "0000FF"
                 _value = "Blue"
-            Case "FF"
+            Case "FF0000"
                 _value = "Red"
             Case "C0C0C0"
                 _value = "Silver"
@@ -27,11 +27,11 @@ Friend Class RgbColor
                 _value = "Maroon"
             Case "008000"
                 _value = "Green"
-            Case "008080"
+            Case "808000"
                 _value = "Olive"
             Case "80"
                 _value = "Brown"
-            Case "808000"
+            Case "008080"
                 _value = "Teal"
             Case "FFFF00"
                 _value = "Yellow"
@@ -39,7 +39,7 @@ Friend Class RgbColor
                 _value = "Purple"
             Case "FF00FF"
                 _value = "Fuchsia"
-            Case "FF8000"
+            Case "000080"
                 _value = "Navy"
             Case "00FF00"
                 _value = "Lime"
