@@ -119,6 +119,28 @@ Public Class PrintPathTests
         Assert.Equal({"Black", "Red", "Olive", "FF8000"}, {1, 2, 3, 4}.Select(Function(key) parser.GetColorTable().GetColor(key).ToString()))
     End Sub
 
+    ' The project report's detail table (ProjectReportBuilder, as the project-details print runs it) fills the printable
+    ' width: its indent columns, the remainder and the value column add up to it, so the table ends at the right margin.
+    <Fact>
+    Public Sub TheProjectReportsDetailTableFillsThePrintableWidth()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        FormatCommand.Dte = New VsHost.HostDte(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample", "Sample.sln"))
+        Using timer As Timer = StartClosingModalForms(), loader As New SolutionTreeLoader(New ImageList())
+            loader.LoadSolution(CType(loader.CreateTree(New ImageList()), CheckableTreeView), False, False)
+            Dim doc As New S1PrintDocument(FormatCommand.Options.Fonts, False)
+            Dim project = FormatCommand.Dte.Solution.Projects.Cast(Of EnvDTE.Project)().First(Function(p) p.Name = "VbLib")
+            Call New ProjectReportBuilder().BuildProjectReport(project, doc, loader)
+            Dim table = doc.Body.Children.OfType(Of S1RenderArea)().Single().Children.OfType(Of RenderTable)().Last()
+            Dim page = doc.PageLayout.PageSettings, width As Double = 0
+            For i = 0 To table.Cols.Count - 1
+                width += table.Cols(i).Width.ConvertUnit(UnitTypeEnum.Twip)
+            Next
+            Assert.Equal(CLng(page.Width.ConvertUnit(UnitTypeEnum.Twip)) - CLng(page.LeftMargin.ConvertUnit(UnitTypeEnum.Twip)) -
+                         CLng(page.RightMargin.ConvertUnit(UnitTypeEnum.Twip)), CLng(width))
+        End Using
+    End Sub
+
     ' The print path's member cache takes a type's lines up to its first procedure; its scan stops at a compiler
     ' directive (#If) among them, so the range starts after that line and never past its own end.
     <Fact>

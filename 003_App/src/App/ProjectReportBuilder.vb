@@ -39,8 +39,8 @@ Friend Class ProjectReportBuilder : Implements IDisposable
         detailTable.Style.Padding.Bottom = CType(StringTable.ReadString(73172), Unit)
 
         ' Example: printable width 9360 and value column 720 give colDiff 8640. A text width of
-        ' 500 gives colCount 17 and a remainder of 140. The loop sets columns 0 to 17, column 18
-        ' gets 140 and column 19 is the value column.
+        ' 500 gives colCount 17 and a remainder of 140. The loop sets columns 0 to 16, column 17
+        ' gets 140 and column 18 is the value column.
         Dim colDiff As Int64 = PrintableWidth - ValueColumnWidth
         Dim textWidth As Int64 = CLng(reportArea.CalcText(StringTable.ReadString(70313), detailTable.Style))
         ' Integer division throws if the measured text width is zero.
@@ -49,11 +49,11 @@ Friend Class ProjectReportBuilder : Implements IDisposable
         detailTable.RowSizingMode = TableSizingModeEnum.Auto
 
         Dim i As Integer
-        For i = 0 To colCount
+        For i = 0 To colCount - 1
             detailTable.Cols(i).Width = New Unit(textWidth, UnitTypeEnum.Twip)
             detailTable.Cols(i).SizingMode = TableSizingModeEnum.Fixed
         Next
-        ' After the loop, i is colCount + 1, so this is the column just past the last indent
+        ' After the loop, i is colCount, so this is the column just past the last indent
         ' column.
         detailTable.Cols(i).Width = New Unit(restColTextwidth, UnitTypeEnum.Twip)
         detailTable.Cols(i).SizingMode = TableSizingModeEnum.Fixed
