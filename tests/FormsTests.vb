@@ -84,6 +84,25 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' A margin stored at the top of its box's range (20) loads into the Options dialog, and the load goes on past the margins.
+    <Fact>
+    Public Sub MarginsAtTheTopOfTheirRangeLoadAndTheDialogLoadGoesOn()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
+            FillOptionsDialog(dialog)
+            With FormatCommand.Options.PageSetup.PageMargins
+                .Top = 20 : .Bottom = 20 : .Left = 20 : .Right = 20
+            End With
+            FormatCommand.Options.LineNumbering.Enabled = Not dialog.IncludeHeadersCheckBox.Checked
+            FormatCommand.SuppressOptionEvents = True   ' as the dialog's Load fills it (OnFormLoad)
+            dialog.LoadOptions()
+            FormatCommand.SuppressOptionEvents = False
+            Assert.Equal({20D, 20D, 20D, 20D}, PageMargins())
+            Assert.Equal(FormatCommand.Options.LineNumbering.Enabled, dialog.IncludeHeadersCheckBox.Checked)
+        End Using
+    End Sub
+
     ' The page margins the settings hold, in the order top, bottom, left, right.
     Private Shared Function PageMargins() As Decimal()
         With FormatCommand.Options.PageSetup.PageMargins

@@ -86,10 +86,14 @@ Partial Class PrintSettingsForm
 
             ' Each nudge changes Value, so NumericUpDown raises ValueChanged for every margin even
             ' when the loaded value equals the value the control already held.
+            ' Value may not pass Maximum, so each range is widened by the nudge while it runs; a margin at the
+            ' top of its range then loads like any other, and the rest of the dialog after it.
+            BottomMarginInput.Maximum += 0.1D : PointSizeNumeric.Maximum += 0.1D : RightMarginInput.Maximum += 0.1D : BottomMarginUpDown.Maximum += 0.1D
             BottomMarginInput.Value += 0.1D : BottomMarginInput.Value -= 0.1D
             PointSizeNumeric.Value += 0.1D : PointSizeNumeric.Value -= 0.1D
             RightMarginInput.Value += 0.1D : RightMarginInput.Value -= 0.1D
             BottomMarginUpDown.Value += 0.1D : BottomMarginUpDown.Value -= 0.1D
+            BottomMarginInput.Maximum -= 0.1D : PointSizeNumeric.Maximum -= 0.1D : RightMarginInput.Maximum -= 0.1D : BottomMarginUpDown.Maximum -= 0.1D
             ' Each line logs the control's value next to the stored margin it was loaded from.
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51147), BottomMarginInput.Value, FormatCommand.Options.PageSetup.PageMargins.Top))
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51250), PointSizeNumeric.Value, FormatCommand.Options.PageSetup.PageMargins.Bottom))
