@@ -103,6 +103,22 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' A font chosen in the Options dialog while no font item is selected renames nothing, in colour mode 2 and in the others.
+    <Fact>
+    Public Sub ChoosingAFontWithNoFontItemSelectedRenamesNothing()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
+            FillOptionsDialog(dialog)
+            For Each mode In {enColorUsing.Log, enColorUsing.CUSTOM_FONTS_AND_COLORS}
+                FormatCommand.Options.Fonts.ColorUsing = mode
+                dialog.FontItemList.SelectedIndex = -1
+                dialog.EncodingComboBox.Items.Add(Drawing.FontFamily.GenericMonospace.Name)
+                Assert.Null(Record.Exception(Sub() dialog.EncodingComboBox.SelectedIndex = dialog.EncodingComboBox.Items.Count - 1))
+            Next
+        End Using
+    End Sub
+
     ' The page margins the settings hold, in the order top, bottom, left, right.
     Private Shared Function PageMargins() As Decimal()
         With FormatCommand.Options.PageSetup.PageMargins

@@ -146,6 +146,8 @@ Partial Friend Class PrintSettingsForm
 
         If FormatCommand.SuppressOptionEvents = False Then
             If FormatCommand.IsLoading = False Then
+                ' With no font item selected (LoadOptions selects the first) there is nothing to rename.
+                If FontItemList.SelectedItems.Count = 0 Then Exit Sub
 
                 ' For any ColorUsing other than Log, only the single selected item changes, and both
                 ' its editor and custom font are renamed.
