@@ -264,9 +264,9 @@ Partial Friend Class PrintSettingsForm
                 Next
             End If
 
-            ' Paper sizes are reloaded only when more than one printer is listed. With zero or one
+            ' Paper sizes are reloaded only when a printer is listed. With no
             ' printer, the list is left as it was.
-            If PaperSizeComboBox2.Items.Count > 1 Then
+            If PaperSizeComboBox2.Items.Count > 0 Then
                 FontComboBox.Items.Clear()
                 FormatCommand.Options.PaperSizes.Clear()
                 For Each ps As PaperSize In GetPaperSizes(FormatCommand.Options.Printer.Name)
