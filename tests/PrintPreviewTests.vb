@@ -174,6 +174,25 @@ Public Class PrintPreviewTests
     End Sub
 
     <Fact>
+    Public Sub GridInsertRowAddsAnEmptyRowAfterTheLastRowAndWorksOnAnEmptyGrid()
+        Dim area As New S1RenderArea(New S1PrintDocument())
+        Dim grid As New S1RenderGrid(area)
+        grid.AppendCellText("a", "b")
+        grid.CurrentRowIndex = 1
+        grid.CurrentColumnIndex = 0
+        grid.AppendCellText("c", "d")
+        grid.InsertRow()
+
+        Assert.Equal(3, grid.Rows.Count)
+        Assert.Equal("c", CType(grid.Cells(1, 0).RenderObject, RenderText).Text)
+        Assert.Null(grid.Cells(2, 0).RenderObject)
+
+        Dim empty As New S1RenderGrid(area)
+        empty.InsertRow()
+        Assert.Equal(1, empty.Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub StringHelpersSubstringIgnoresCaseAndGivesEmptyForAMissingNeedleReverseStringReverses()
         Assert.Equal("value", BasPrintPreviewMain.SubstringAfter("key::value", "::"))
         Assert.Equal("b", BasPrintPreviewMain.SubstringAfter("aXb", "x"))

@@ -411,8 +411,8 @@ Namespace BelveNex.PrintPreview
         ''' Inserts a new row at the end of the grid
         ''' </summary>
         Public Sub InsertRow()
-            Dim intRow As Integer = Me.Rows.Count - 1
-            ' Inserting at Count - 1 places the new row before the current last row.
+            Dim intRow As Integer = Me.Rows.Count
+            ' Inserting at Count places the new row after the current last row.
             Me.Rows.Insert(intRow, 1)
             Me.Rows(intRow).SplitBehavior = SplitBehaviorEnum.SplitIfLarge
             ' The current row becomes one past the last row; the next cell access there grows the
