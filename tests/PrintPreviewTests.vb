@@ -121,6 +121,27 @@ Public Class PrintPreviewTests
         Assert.Same(first, again)
     End Sub
 
+    ' The colour overload finds the style SetStyles built with those colours, whatever its font; a hex colour and a
+    ' white background are read as the font items' colours are.
+    <Fact>
+    Public Sub TheColourOverloadOfGetStyleFindsTheStyleBuiltWithThoseColours()
+        Dim fonts As New clsFonts With {.ColorMode = True}
+        fonts.CurrentFontItems.Add(FontItem("TOKEN_RESERVED", 10, "Blue"))
+        fonts.CurrentFontItems.Add(FontItem("Column", 8, "#000080"))
+        Dim doc As New S1PrintDocument(fonts, False)
+        Dim blue As Style = Nothing, navy As Style = Nothing
+
+        Dim dialogs = DialogsShownBy(
+            Sub()
+                blue = doc.getStyle("Blue", "White", False, True)
+                navy = doc.getStyle("#000080", "Default", False, True)
+            End Sub)
+
+        Assert.Empty(dialogs)
+        Assert.Same(doc.getStyle(enFonts.TOKEN_Source_Code), blue) ' no TOKEN_Source_Code item: TOKEN_RESERVED's style
+        Assert.Same(doc.getStyle(enFonts.Column), navy)
+    End Sub
+
     ' Each numbered line asks for the line-number style by its font name (OutlineRenderer.RenderLineNumber). Under a
     ' culture whose upper case of "i" is not "I", the name still finds the style its font item was stored under.
     <Fact>

@@ -479,9 +479,24 @@ Namespace BelveNex.PrintPreview
                     Background = "Transparent"
                 End If
 
+                ' The cache keys name the colours as TranslateColor gives them, with a white
+                ' background stored as transparent.
+                Dim clrBack As Color = TranslateColor(Background)
+                If clrBack = Color.White Then clrBack = Color.Transparent
+                Foreground = TranslateColor(Foreground).Name
+                Background = clrBack.Name
+
                 strStyle = String.Format("{0}|{1}|{2}", Foreground, Background, Bold).ToUpper.Replace("#", "")
 
                 strFunction = String.Format("getStyle({0}) ", strStyle)
+                ' The cache keys begin with a font and a size, which this overload is not given: the
+                ' first cached style with these colours and weight supplies them.
+                For Each sty As C1.C1Preview.Style In colStyles
+                    If String.Format("{0}|{1}|{2}", sty.TextColor.Name, sty.BackColor.Name, sty.FontBold).ToUpper() = strStyle Then
+                        strStyle = String.Format("{0}|{1}|{2}", sty.FontName, sty.FontSize, strStyle).ToUpper()
+                        Exit For
+                    End If
+                Next
                 If colStyles.Contains(strStyle) Then
                     getStyle = colStyles(strStyle)
                 End If
