@@ -98,6 +98,37 @@ Public Class PrintPreviewTests
         Assert.True(tall > 3 * wide, $"bracket {wide} x {tall} px")
     End Sub
 
+    ' An indent that drops or jumps by two levels: each level passed gets its own connecting line, ending at the line
+    ' that closes it (line n owns row 1 + 2n; level L's lines are in column L + 2).
+    <Fact>
+    Public Sub AnIndentThatDropsOrJumpsByTwoLevelsStillDrawsEachLevelsConnectingLine()
+        Dim lineCells = Function(levels As Integer()) As List(Of String)
+                            Dim fonts As New clsFonts With {.ColorMode = True}
+                            fonts.CurrentFontItems.Add(FontItem("TOKEN_RESERVED", 10, "Blue"))
+                            Dim doc As New S1PrintDocument(fonts, False)
+                            Dim found As New List(Of String)
+                            found.AddRange(DialogsShownBy(
+                                Sub()
+                                    Dim src As New S1RenderSourceCode(doc) With {.DrawConnectingLines = True, .OutlinesByStartLineNumber = New SortedList}
+                                    For i = 0 To levels.Length - 1
+                                        src.CurrentLineNumber = i + 1
+                                        src.CurrentIndentLevel = levels(i)
+                                        src.AppendText("x", doc.getStyle(enFonts.TOKEN_Source_Code))
+                                        src.NewLine()
+                                    Next
+                                    src.Generate(doc)
+                                End Sub))
+                            Dim table = CType(doc.Body.Children(0), RenderTable)
+                            For Each rc In {(4, 3), (6, 4)}
+                                If TypeOf table.Cells(rc.Item1, rc.Item2).RenderObject Is S1RenderConnectionLine Then found.Add($"{rc.Item1},{rc.Item2}:{table.Cells(rc.Item1, rc.Item2).SpanRows}")
+                            Next
+                            Return found
+                        End Function
+
+        Assert.Equal({"4,3:6", "6,4:4"}, lineCells({0, 1, 2, 0})) ' line 4 closes levels 2 and 1
+        Assert.Equal({"4,3:6", "6,4:2"}, lineCells({0, 2, 1, 0})) ' line 2 opens levels 1 and 2, line 3 closes 2
+    End Sub
+
     ' The rich-text path restyles one font item per word with the colours the code window's copy names (RgbColor):
     ' the editor's white background is printed as no background, and the style built for it is found again.
     <Fact>

@@ -478,6 +478,9 @@ Public Class S1RenderSourceCode
             ' collLineConnectionRows holds, per indent level, the last row seen at that level; its
             ' count minus one is the previous line's level. With an empty list the level is -1, so
             ' the first line always pushes.
+            ' A level that jumps or drops by more than one is reached one level at a time, so each
+            ' level passed is pushed, or closed with its own line.
+            Do
             iLastIndentLevel = collLineConnectionRows.Count - 1
             If CurrentIndentLevel > iLastIndentLevel Then
                 'Starting a new child
@@ -499,6 +502,7 @@ Public Class S1RenderSourceCode
             If iLastIndentLevel > miMaximumDrawnConnectingLineLevel Then
                 miMaximumDrawnConnectingLineLevel = iLastIndentLevel
             End If
+            Loop Until collLineConnectionRows.Count - 1 = CurrentIndentLevel
         End If
 
         MergeTextColumns()
