@@ -129,6 +129,31 @@ Public Class PrintPreviewTests
         Assert.Equal({"4,3:6", "6,4:2"}, lineCells({0, 2, 1, 0})) ' line 2 opens levels 1 and 2, line 3 closes 2
     End Sub
 
+    ' Printing that starts inside an outline (its start line is not printed): the lines within it still get the
+    ' Connection kind.
+    <Fact>
+    Public Sub LinesInsideAnOutlineWhoseStartIsNotPrintedGetTheConnectionKind()
+        Dim fonts As New clsFonts With {.ColorMode = True}
+        fonts.CurrentFontItems.Add(FontItem("TOKEN_RESERVED", 10, "Blue"))
+        Dim doc As New S1PrintDocument(fonts, False)
+        Dim kinds As New List(Of BasPrintPreviewMain.enOutlineKind)
+
+        Dim dialogs = DialogsShownBy(
+            Sub()
+                Dim src As New S1RenderSourceCode(doc)
+                src.OutlinesByStartLineNumber = New SortedList From {{1, New Outline With {.StartLine = 1, .EndLine = 6, .IsExpanded = True}}}
+                For line = 3 To 4
+                    src.CurrentLineNumber = line
+                    src.AppendText("x", doc.getStyle(enFonts.TOKEN_Source_Code))
+                    kinds.Add(src.CurrentOutlineKind)
+                    src.NewLine()
+                Next
+            End Sub)
+
+        Assert.Empty(dialogs)
+        Assert.Equal({"Connection", "Connection"}, kinds.Select(Function(k) k.ToString()))
+    End Sub
+
     ' The rich-text path restyles one font item per word with the colours the code window's copy names (RgbColor):
     ' the editor's white background is printed as no background, and the style built for it is found again.
     <Fact>

@@ -1059,7 +1059,7 @@ Public Class S1RenderSourceCode
 
     ''' <summary>Sets the Outline kind of the current line.</summary>
     Friend Sub UpdateOutlineState()
-        Dim iLine As Integer
+        Dim iLine As Integer = CurrentLineNumber
         ' The non-generic SortedList returns Nothing for a missing key, so lines where no outline
         ' starts fall to the End and Connection checks. OutlinesByStartLineNumber must be set
         ' before any line is appended, because this lookup has no null check.
@@ -1094,7 +1094,7 @@ Public Class S1RenderSourceCode
 
         If varOutlineKind = BasPrintPreviewMain.enOutlineKind.None Then
             For iIndex = 0 To saOutlinesByStartLineNumber.Count - 1
-                objOtherOutline = CType(saOutlinesByStartLineNumber(iIndex), Outline)
+                objOtherOutline = CType(saOutlinesByStartLineNumber.GetByIndex(iIndex), Outline)
                 If Not objOtherOutline Is Nothing Then
                     If iLine > objOtherOutline.StartLine And iLine < objOtherOutline.EndLine Then
                         varOutlineKind = BasPrintPreviewMain.enOutlineKind.Connection
