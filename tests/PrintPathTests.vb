@@ -161,6 +161,27 @@ Public Class PrintPathTests
         End Try
     End Sub
 
+    ' A print request made while a job is printing, here with that job's Cancel pending, stops at once and leaves the
+    ' running job's state as it was: its printing flag and the cancel request it has still to read.
+    <Fact>
+    Public Sub ARequestDuringARunningJobLeavesThatJobsStateAlone()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        FormatCommand.Dte = New VsHost.HostDte(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample", "Sample.sln"))
+        Dim printing = GetType(CodeElementPrinter).GetField("_isPrinting", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Using printer As New CodeElementPrinter()
+            printing.SetValue(printer, True)
+            FormatCommand.CancelRequested = True
+            Try
+                printer.RunPrintPreview(FormatCommand.ScopeKind.ActiveDocument, Nothing, False)
+                Assert.True(CBool(printing.GetValue(printer)))
+                Assert.True(FormatCommand.CancelRequested)
+            Finally
+                FormatCommand.CancelRequested = False
+            End Try
+        End Using
+    End Sub
+
     ' The host with a document table that holds no document.
     Private Class DocumentTableHost
         Inherits VsHost.HostDte

@@ -27,7 +27,9 @@ Partial Friend Class CodeElementPrinter
         Dim l_progress As String = ""
         Dim l_ErrNumber As Integer = 0
         Dim l_failed As Boolean
-        Dim l_busy As Boolean = False
+        ' A request made while another job is printing leaves that job's state alone at every
+        ' early exit, the cancel exit included.
+        Dim l_busy As Boolean = _isPrinting
 
         ' Set first so that later branches, the TOC and ResetNodeTags all use this run's tree
         ' loader.
