@@ -303,7 +303,7 @@ Partial Friend Class CodeElementPrinter
 
                         Dim bIn As Boolean = True
 
-                        For chSource = 0 To pchSourceArray.Length
+                        For chSource = 0 To pchSourceArray.Length - 1
 
                             _cssRenderer.RenderTokens( _
                                 pchSourceArray, _
