@@ -182,6 +182,67 @@ Public Class PrintPathTests
         End Using
     End Sub
 
+    ' With line numbering restarting per member, a printed class's lines are numbered by their line in the file until
+    ' its property, which is numbered 1, and the lines after it count on from there (CodeElementPrinter.PrintCodeElement).
+    ' Each line lies in a collapsed outline and prints as its banner, so the Basic parser, which splits on hidden
+    ' characters, is not reached.
+    <Fact>
+    Public Sub PerMemberNumberingRestartsAtAProperty()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        FormatCommand.Options.Entries = New FormatCommand.ElementFormat(15) {}
+        For Each font In [Enum].GetNames(GetType(enFonts))
+            FormatCommand.Options.Fonts.CurrentFontItems.Add(New clsFontItem(font, 0, font, "DejaVu Sans Mono", 10, "Black", "Transparent", False, False, False, True, False, False))
+        Next
+        With FormatCommand.Options.LineNumbering
+            .Enabled = True
+            .Interval = 1
+            .isLineNumberRendered = True
+            .RestartMode = FormatCommand.TextAlignment.PerMember
+        End With
+        Dim dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "permember-" & Guid.NewGuid().ToString("N"))
+        My.Computer.FileSystem.CopyDirectory(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample"), dir)
+        Try
+            System.IO.File.WriteAllLines(System.IO.Path.Combine(dir, "VbLib", "Shapes.vb"), {"Namespace Shapes", "Public Class Area",
+                "    Public Width As Integer", "    Public Property Size As Integer", "    Public Height As Integer", "End Class", "End Namespace"})
+            Dim dte As New VsHost.HostDte(System.IO.Path.Combine(dir, "Sample.sln"))
+            FormatCommand.Dte = dte
+            Dim item As EnvDTE.ProjectItem = dte.Solution.Projects.Item(1).ProjectItems.Item("Shapes.vb")
+            Dim area As EnvDTE.CodeElement = CType(item.FileCodeModel.CodeElements.Item(1), EnvDTE.CodeNamespace).Members.Item(1)
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Using printer As New CodeElementPrinter(), progress As New ProgressForm()
+                Dim members As New VScodePrint.clsProjectItemMembers()
+                printer.ProjectMembers = members
+                GetType(CodeElementPrinter).GetProperty("Logger", flags).SetValue(printer, progress)
+                ' RebuildCache opens the file's window by a hidden view name first, which the host refuses (README); the
+                ' cache is filled by the member walk it runs after that.
+                For Each element As EnvDTE.CodeElement In item.FileCodeModel.CodeElements
+                    GetType(VScodePrint.clsProjectItemMembers).GetMethod("ResolveMemberData", flags).Invoke(members, {element, item})
+                Next
+                Dim outlines = CType(GetType(CodeElementPrinter).GetField("_outlinesByLine", flags).GetValue(printer), SortedList)
+                For line = 2 To 6
+                    outlines.Add(line, New Outline With {.StartLine = line, .EndLine = line, .IsCollapsed = True, .BannerText = "Line" & line})
+                Next
+                Dim doc As New S1PrintDocument(FormatCommand.Options.Fonts, False)
+                Dim source As New S1RenderSourceCode(doc)
+                printer.BuildDocument(doc, source)
+                printer.PrintCodeElement(area, 0, True, Nothing, False)
+                source.Generate(doc)
+                Dim numbers As New List(Of String)
+                For Each table In doc.Body.Children.OfType(Of RenderTable)()
+                    For row = 0 To table.Rows.Count - 1
+                        For col = 0 To table.Cols.Count - 1
+                            If TypeOf table.Cells(row, col).RenderObject Is RenderText Then numbers.Add(CType(table.Cells(row, col).RenderObject, RenderText).Text)
+                        Next
+                    Next
+                Next
+                Assert.Equal({2, 3, 1, 2, 3}.Select(Function(n) n.ToString(StringTable.ReadString(1071))), numbers)
+            End Using
+        Finally
+            System.IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
     ' The host with a document table that holds no document.
     Private Class DocumentTableHost
         Inherits VsHost.HostDte

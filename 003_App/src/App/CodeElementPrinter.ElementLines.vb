@@ -49,6 +49,9 @@ Partial Friend Class CodeElementPrinter
         Dim TrimmedLine As String
         Dim TrimmedLower As String
         Dim CurrentElement As EnvDTE.CodeElement
+        ' The source line before the member where per-member numbering last restarted; 0 while
+        ' numbers follow the source lines.
+        Dim LineNumberBase As Integer = 0
 
         Try
             FormatCommand.Logger.BeginAction(StringTable.ReadString(1242), StringTable.ReadString(8312), "")
@@ -257,6 +260,7 @@ Partial Friend Class CodeElementPrinter
                                             ' With per-member numbering, line numbers restart at 1
                                             ' at this member.
                                             FormatCommand.CurrentLineNumber = 1
+                                            LineNumberBase = FormatCommand.CurrentSourceLine - 1
                                         End If
                                     End If
                             End Select
@@ -287,7 +291,7 @@ Partial Friend Class CodeElementPrinter
                         End If
                     End If
 
-                    FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine
+                    FormatCommand.CurrentLineNumber = FormatCommand.CurrentSourceLine - LineNumberBase
 
                     ' Bookmarks are made only for lines whose member entry has a declaration,
                     ' anchoring the member's signature to the current render position.
