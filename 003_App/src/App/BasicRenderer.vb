@@ -9,6 +9,7 @@ Namespace App
 ''' Renders one editor line at a time into the preview document through the inherited
 ''' OutlineRenderer. Two kinds of line group are held back and replayed later as a block: lines
 ''' matching the 10782 test, and directive lines with the line that follows them.
+''' A 10782 line that follows a directive run replays the run first and does not join it.
 ''' </summary>
 Friend Class BasicRenderer
     Inherits OutlineRenderer
@@ -321,6 +322,13 @@ Friend Class BasicRenderer
                 ' (already buffering and the line is blank)". Blank lines therefore join a group
                 ' only after one has started.
                 If strTest.StartsWith(StringTable.ReadString(10782)) Or mblnAddFromPostStyleConversion And strTest = "" Then
+
+                    ' A directive run still open is replayed before this group starts, so the run
+                    ' prints ahead of the lines that follow it.
+                    If mblnAddFromPreColon Then
+                        mblnAddFromPreColon = False
+                        Call AddToS1SourceCodePreColon(mcolPreColonLines, eSortOrder, blnCollapseEnabled, objParser)
+                    End If
 
                     Call mcolPostStyleConversionLines.Add(FormatCommand.CurrentSourceLine & StringTable.ReadString(3272) & eElementKind & StringTable.ReadString(3272) & CStr(0) & StringTable.ReadString(3272) & strLine)
                     mblnAddFromPostStyleConversion = True
