@@ -103,6 +103,18 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ' The size the Options dialog stored (actual size, as its size buttons store it) is the one it shows when opened again.
+    <Fact>
+    Public Sub TheOptionsDialogShowsTheStoredActualSize()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        FormatCommand.Options.PageSetup.SizeMode = FormatCommand.MeasureUnit.ActualSize
+        Using timer As Timer = StartClosingModalForms(), dialog As New PrintSettingsForm()
+            FillOptionsDialog(dialog)
+            Assert.True(dialog.ActualSizeRadioButton.Checked)
+        End Using
+    End Sub
+
     ' A font chosen in the Options dialog while no font item is selected renames nothing, in colour mode 2 and in the others.
     <Fact>
     Public Sub ChoosingAFontWithNoFontItemSelectedRenamesNothing()

@@ -101,10 +101,10 @@ Partial Class PrintSettingsForm
             FormatCommand.Logger.AppendLog(String.Format(StringTable.ReadString(51456), BottomMarginUpDown.Value, FormatCommand.Options.PageSetup.PageMargins.Right))
 
             FormatCommand.ProcessMessages()
-            ' Only 1 selects actual size. Zero and any other value select fit to width.
+            ' Only ActualSize, as the size handler stores it, selects actual size. Any other value selects fit to width.
             Select Case FormatCommand.Options.PageSetup.SizeMode
                 Case 0 : FitToWidthRadioButton.Checked = True
-                Case 1 : ActualSizeRadioButton.Checked = True
+                Case FormatCommand.MeasureUnit.ActualSize : ActualSizeRadioButton.Checked = True
                 Case Else : FitToWidthRadioButton.Checked = True
             End Select
             FormatCommand.ProcessMessages()
