@@ -161,6 +161,34 @@ Public Class PrintPathTests
         End Try
     End Sub
 
+    ' The member cache keeps an element that starts on a line already taken (a type and its first procedure on one
+    ' line): it is stored, with its name, under the line that the cache's search gives it.
+    <Fact>
+    Public Sub TheMemberCacheKeepsAProcedureOnItsTypesLine()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Messages = New VScodePrint.clsMessages()
+        Dim dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "sameline-" & Guid.NewGuid().ToString("N"))
+        My.Computer.FileSystem.CopyDirectory(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample"), dir)
+        Try
+            System.IO.File.WriteAllLines(System.IO.Path.Combine(dir, "VbLib", "Shapes.vb"), {"Namespace Shapes",
+                "Public Class Area : Public Sub Go()", "    End Sub", "End Class", "End Namespace"})
+            Dim dte As New VsHost.HostDte(System.IO.Path.Combine(dir, "Sample.sln"))
+            FormatCommand.Dte = dte
+            Dim item As EnvDTE.ProjectItem = dte.Solution.Projects.Item(1).ProjectItems.Item("Shapes.vb")
+            FormatCommand.ActiveProjectItem = item
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim members As New VScodePrint.clsProjectItemMembers()
+            ' RebuildCache opens the file's window by a hidden view name first, which the host refuses (README).
+            For Each element As EnvDTE.CodeElement In item.FileCodeModel.CodeElements
+                GetType(VScodePrint.clsProjectItemMembers).GetMethod("ResolveMemberData", flags).Invoke(members, {element, item})
+            Next
+            Dim cache = CType(GetType(VScodePrint.clsProjectItemMembers).GetField("m_htMembers", flags).GetValue(members), SortedList)
+            Assert.Contains("Go", cache.Values.Cast(Of FormatCommand.CodeElementInfo).Select(Function(entry) entry.strItemName))
+        Finally
+            System.IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
     ' A print request made while a job is printing, here with that job's Cancel pending, stops at once and leaves the
     ' running job's state as it was: its printing flag and the cancel request it has still to read.
     <Fact>
