@@ -85,11 +85,7 @@ Public Class PrintPathTests
             "\pard\f0\fs20 \cf1 Module\cf0  A\par" & vbCrLf & "End Module\par" & vbCrLf & "}"
         Dim parser As New CodeWindowRtfParser()
         parser.ParseRtfText(rtf)
-        Dim lines As New List(Of String)
-        For Each line As VScodePrint.clsLine In parser.TokenLines.Lines
-            lines.Add(String.Concat(line.LineTokens.Cast(Of VScodePrint.clsLineToken).Select(Function(token) token.GetContent(True, 0))))
-        Next
-        Assert.Equal({"Module A", "End Module"}, lines.Where(Function(line) line <> "").Select(Function(line) line.Trim()))
+        Assert.Equal({"Module A", "End Module"}, TextLines(parser))
         Dim first As VScodePrint.clsLineToken = CType(parser.TokenLines.Lines(0), VScodePrint.clsLine).LineTokens.Cast(Of VScodePrint.clsLineToken).First(Function(token) token.HasContent)
         Assert.Equal(New RgbColor(0, 0, 255).ToString(), parser.GetColorTable().GetColor(first.ForegroundColor).ToString())
     End Sub
@@ -102,11 +98,7 @@ Public Class PrintPathTests
             "\viewkind4\uc1\pard\f0\fs20 Module A\par" & vbCrLf & "End Module\par" & vbCrLf & "}"
         Dim parser As New CodeWindowRtfParser()
         parser.ParseRtfText(rtf)
-        Dim lines As New List(Of String)
-        For Each line As VScodePrint.clsLine In parser.TokenLines.Lines
-            lines.Add(String.Concat(line.LineTokens.Cast(Of VScodePrint.clsLineToken).Select(Function(token) token.GetContent(True, 0))))
-        Next
-        Assert.Equal({"Module A", "End Module"}, lines.Where(Function(line) line <> "").Select(Function(line) line.Trim()))
+        Assert.Equal({"Module A", "End Module"}, TextLines(parser))
     End Sub
 
     ' The copied rich text's colours are named as the print path writes them: each channel is two hex digits, so black,
@@ -272,6 +264,13 @@ Public Class PrintPathTests
     End Sub
 
     ' The host with a document table that holds no document.
+    ' The parser's lines as text, the empty ones left out, each trimmed.
+    Private Shared Function TextLines(parser As CodeWindowRtfParser) As IEnumerable(Of String)
+        Return parser.TokenLines.Lines.Cast(Of VScodePrint.clsLine).
+            Select(Function(line) String.Concat(line.LineTokens.Cast(Of VScodePrint.clsLineToken).Select(Function(token) token.GetContent(True, 0)))).
+            Where(Function(line) line <> "").Select(Function(line) line.Trim())
+    End Function
+
     Private Class DocumentTableHost
         Inherits VsHost.HostDte
         Implements Microsoft.VisualStudio.OLE.Interop.IServiceProvider, IVsRunningDocumentTable

@@ -41,29 +41,7 @@ Public Class RenderTests
     ' banner, so the parser, which splits on hidden characters, is not reached.
     <Fact>
     Public Sub TheBasicRendererPrintsADirectiveRunAndTheLineThatEndsIt()
-        FormatCommand.Options = New DocumentPropertySync()
-        FormatCommand.Options.Entries = New FormatCommand.ElementFormat(15) {}
-        For Each font In [Enum].GetNames(GetType(enFonts))
-            FormatCommand.Options.Fonts.CurrentFontItems.Add(New clsFontItem(font, 0, font, "DejaVu Sans Mono", 10, "Black", "Transparent", False, False, False, True, False, False))
-        Next
-        Dim doc As New S1PrintDocument(FormatCommand.Options.Fonts, False)
-        Dim source As New S1RenderSourceCode(doc)
-        Dim outlines As New SortedList
-        Dim renderer As New BasicRenderer(Nothing, source, New SortedList, Nothing, outlines)
-        Dim lines = {"#Const A = 1 " & StringTable.ReadString(8464), "x = 1", "y = 2"}
-        For i = 1 To lines.Length
-            outlines.Add(i, New Outline With {.StartLine = i, .EndLine = i, .IsCollapsed = True, .BannerText = "Line" & i})
-            FormatCommand.CurrentSourceLine = i
-            renderer.RenderLine(lines(i - 1), EnvDTE.vsCMElement.vsCMElementOther, "", False, False, False, False, False, False, FormatCommand.SortOrder.None2, False, Nothing)
-        Next
-        source.Generate(doc)
-        Dim table = doc.Body.Children.OfType(Of RenderTable)().Single(), printed = ""
-        For row = 0 To table.Rows.Count - 1
-            For col = 0 To table.Cols.Count - 1
-                If TypeOf table.Cells(row, col).RenderObject Is RenderParagraph Then printed &= CType(table.Cells(row, col).RenderObject, RenderParagraph).Text
-            Next
-        Next
-        Assert.Equal({"Line1", "Line2", "Line3"}, printed.Split({StringTable.ReadString(465)}, StringSplitOptions.RemoveEmptyEntries))
+        Assert.Equal({"Line1", "Line2", "Line3"}, PrintedBanners({"#Const A = 1 " & StringTable.ReadString(8464), "x = 1", "y = 2"}, False))
     End Sub
 
     ' A directive line, then a line the renderer holds back as a group (starting with hidden entry 10782), then a plain
@@ -71,29 +49,7 @@ Public Class RenderTests
     ' outline's banner, as above.
     <Fact>
     Public Sub TheBasicRendererPrintsADirectiveRunAheadOfAHeldBackGroupAfterIt()
-        FormatCommand.Options = New DocumentPropertySync()
-        FormatCommand.Options.Entries = New FormatCommand.ElementFormat(15) {}
-        For Each font In [Enum].GetNames(GetType(enFonts))
-            FormatCommand.Options.Fonts.CurrentFontItems.Add(New clsFontItem(font, 0, font, "DejaVu Sans Mono", 10, "Black", "Transparent", False, False, False, True, False, False))
-        Next
-        Dim doc As New S1PrintDocument(FormatCommand.Options.Fonts, False)
-        Dim source As New S1RenderSourceCode(doc)
-        Dim outlines As New SortedList
-        Dim renderer As New BasicRenderer(Nothing, source, New SortedList, Nothing, outlines)
-        Dim lines = {"#Const A = 1 " & StringTable.ReadString(8464), StringTable.ReadString(10782) & " note", "x = 1"}
-        For i = 1 To lines.Length
-            outlines.Add(i, New Outline With {.StartLine = i, .EndLine = i, .IsCollapsed = True, .BannerText = "Line" & i})
-            FormatCommand.CurrentSourceLine = i
-            renderer.RenderLine(lines(i - 1), EnvDTE.vsCMElement.vsCMElementOther, "", False, False, False, False, False, False, FormatCommand.SortOrder.None2, True, Nothing)
-        Next
-        source.Generate(doc)
-        Dim table = doc.Body.Children.OfType(Of RenderTable)().Single(), printed = ""
-        For row = 0 To table.Rows.Count - 1
-            For col = 0 To table.Cols.Count - 1
-                If TypeOf table.Cells(row, col).RenderObject Is RenderParagraph Then printed &= CType(table.Cells(row, col).RenderObject, RenderParagraph).Text
-            Next
-        Next
-        Assert.Equal({"Line1", "Line2", "Line3"}, printed.Split({StringTable.ReadString(465)}, StringSplitOptions.RemoveEmptyEntries))
+        Assert.Equal({"Line1", "Line2", "Line3"}, PrintedBanners({"#Const A = 1 " & StringTable.ReadString(8464), StringTable.ReadString(10782) & " note", "x = 1"}, True))
     End Sub
 
     ' An If statement's condition is parsed and rendered in the kind its own text names (FormatCommand.ParseVersionKind;
@@ -124,5 +80,32 @@ Public Class RenderTests
             AddElements(AddNode(nodes, element, element.Name).Nodes, element.Children)
         Next
     End Sub
+
+    ' Renders each line through the Basic renderer, each in a collapsed outline so that it prints as its banner
+    ' (LineN), with the flag that replays held-back groups as given, and returns the banners in the order printed.
+    Private Shared Function PrintedBanners(lines As String(), replayGroups As Boolean) As String()
+        FormatCommand.Options = New DocumentPropertySync()
+        FormatCommand.Options.Entries = New FormatCommand.ElementFormat(15) {}
+        For Each font In [Enum].GetNames(GetType(enFonts))
+            FormatCommand.Options.Fonts.CurrentFontItems.Add(New clsFontItem(font, 0, font, "DejaVu Sans Mono", 10, "Black", "Transparent", False, False, False, True, False, False))
+        Next
+        Dim doc As New S1PrintDocument(FormatCommand.Options.Fonts, False)
+        Dim source As New S1RenderSourceCode(doc)
+        Dim outlines As New SortedList
+        Dim renderer As New BasicRenderer(Nothing, source, New SortedList, Nothing, outlines)
+        For i = 1 To lines.Length
+            outlines.Add(i, New Outline With {.StartLine = i, .EndLine = i, .IsCollapsed = True, .BannerText = "Line" & i})
+            FormatCommand.CurrentSourceLine = i
+            renderer.RenderLine(lines(i - 1), EnvDTE.vsCMElement.vsCMElementOther, "", False, False, False, False, False, False, FormatCommand.SortOrder.None2, replayGroups, Nothing)
+        Next
+        source.Generate(doc)
+        Dim table = doc.Body.Children.OfType(Of RenderTable)().Single(), printed = ""
+        For row = 0 To table.Rows.Count - 1
+            For col = 0 To table.Cols.Count - 1
+                If TypeOf table.Cells(row, col).RenderObject Is RenderParagraph Then printed &= CType(table.Cells(row, col).RenderObject, RenderParagraph).Text
+            Next
+        Next
+        Return printed.Split({StringTable.ReadString(465)}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
 
 End Class
