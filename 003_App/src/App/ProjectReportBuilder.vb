@@ -248,10 +248,9 @@ Friend Class ProjectReportBuilder : Implements IDisposable
 
                         Dim keyProject As String = FormatCommand.GetTextBefore(FormatCommand.CurrentProject.FullName, FormatCommand.CurrentProject.UniqueName)
 
-                        ' Each file of a multi-file item replaces lineCount, so the stored count
-                        ' comes from the item's last file.
+                        ' The lines of each file of a multi-file item are added together.
                         For t As Int16 = 0 To FormatCommand.ActiveProjectItem.FileCount - 1
-                            lineCount = CountLines(FormatCommand.ActiveProjectItem.FileNames(t))
+                            lineCount += CountLines(FormatCommand.ActiveProjectItem.FileNames(t))
                         Next
                         treeNodeTag.LineNumber = lineCount
                         node.Tag = treeNodeTag
@@ -340,17 +339,18 @@ Friend Class ProjectReportBuilder : Implements IDisposable
             End With
             Dim projProperties As Properties = targetProject.Properties
             UniqueProjName = targetProject.UniqueName & StringTable.ReadString(3822)
-            ' A property whose Value throws or is Nothing ends the listing. The rows filled so far
+            ' A property whose Value throws or is Nothing is logged and gets no row; the other rows
             ' are still added below.
-            Try
-                For Each prop As EnvDTE.Property In projProperties
+            For Each prop As EnvDTE.Property In projProperties
+                Try
                     grid.FillCells(New String() {prop.Name, prop.Value.ToString, prop.Value.GetType.ToString})
                     grid.CurrentRowIndex += 1
                     ' Moves to the start of the next row before the next FillCells call.
                     grid.CurrentColumnIndex = 0
-                Next
-            Catch ex As Exception
-            End Try
+                Catch ex As Exception
+                    FormatCommand.Logger.AppendLog(ex.ToString)
+                End Try
+            Next
 
             reportArea.Children.Add(grid)
         Catch ex As Exception
