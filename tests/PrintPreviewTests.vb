@@ -44,6 +44,7 @@ Public Class PrintPreviewTests
                     .OutlinesByStartLineNumber = New SortedList From {{1, New Outline With {.StartLine = 1, .EndLine = 4, .IsExpanded = True}}}
                 End With
                 Dim lines = {"Sub A()", "If x Then", "x = 1", "End Sub"}, levels = {0, 1, 1, 0}
+                src.CheckForLineWrap(lines(0)) ' a wrap check before any text sets up the first line
                 For i = 0 To 3
                     src.CurrentLineNumber = i + 1
                     src.CurrentIndentLevel = levels(i)

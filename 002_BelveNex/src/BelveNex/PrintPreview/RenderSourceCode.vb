@@ -735,7 +735,7 @@ Public Class S1RenderSourceCode
             Dim dblIndentation As Double = 0
 
             If tBlockText Is Nothing Then
-                PrepareNextLine()
+                Initialise()
             End If
 
             dblIndentation = ContinuationLineIndentation()
