@@ -230,6 +230,12 @@ Public Class PrintPreviewTests
         grid.CurrentRowIndex += 1 ' as ProjectReportBuilder moves on to the next row
         grid.CurrentColumnIndex = 0
         grid.FillCells("d|e|f" & vbLf & "g|h|i") ' one row per RowSeparator piece
+        ' Another ColumnSeparator joins and splits the texts of AppendCellText and FillCells.
+        Dim other As New S1RenderGrid(area) With {.ColumnSeparator = ";"c}
+        other.AppendCellText("a", "b")
+        other.CurrentColumnIndex = 0
+        other.FillCells("c", "d")
+        Assert.Equal({"a", "b", "c", "d"}, From r In {0, 1} From c In {0, 1} Select CType(other.Cells(r, c).RenderObject, RenderText).Text)
 
         Assert.Equal({2.0, 1.5, 0.5}, {0, 1, 2}.Select(Function(c) Math.Round(grid.Cols(c).Width.ConvertUnit(UnitTypeEnum.Cm), 6)))
         Assert.Equal({"Left", "Right", "Center"}, {0, 1, 2}.Select(Function(c) grid.Cols(c).Style.TextAlignHorz.ToString()))

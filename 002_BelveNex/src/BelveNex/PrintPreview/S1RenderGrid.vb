@@ -104,9 +104,9 @@ Namespace BelveNex.PrintPreview
                 End If
             Next
 
-            ' Any | inside a text also starts a new cell. An empty argument list still yields one
+            ' A separator in a text starts a new cell too. An empty argument list still yields one
             ' empty cell.
-            aryCells = strTexts.Split("|"c)
+            aryCells = strTexts.Split(ColumnSeparator)
 
             For n As Integer = 0 To aryCells.Length - 1
 
@@ -386,7 +386,7 @@ Namespace BelveNex.PrintPreview
             Dim firstCol As Integer = CurrentColumnIndex
             For row As Integer = cntrow To cntrow + aryRows.Length - 1
 
-                Dim aryCols As String() = aryRows(row - cntrow).Split("|"c)
+                Dim aryCols As String() = aryRows(row - cntrow).Split(Me.ColumnSeparator)
 
                 ' Columns before the starting CurrentColumnIndex are left empty in every added row.
                 For col = firstCol To aryCols.Length - 1
