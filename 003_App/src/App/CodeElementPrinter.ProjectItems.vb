@@ -154,7 +154,7 @@ Partial Friend Class CodeElementPrinter
                                 ' blWindowWasOpen records whether the document was already open
                                 ' before this call; the close in the fallback branch depends on
                                 ' it. In Outline and Summary modes no window is opened,
-                                ' wndDocument stays Nothing, and that close does nothing.
+                                ' and the fallback branch opens one for a file that is not open.
                                 wndDocument = FormatCommand.OpenDocumentWindow(prjItem, blWindowWasOpen)
                             End If
                         Catch exOpen As Exception
@@ -471,6 +471,9 @@ Partial Friend Class CodeElementPrinter
                                                                     _indexBuilder.Reset()
                                                                 End If
 
+                                                                ' Outline and Summary modes opened no window above, so a file that is not
+                                                                ' open is opened here; the close after this branch closes it again.
+                                                                If prjItem.Document Is Nothing Then wndDocument = FormatCommand.OpenDocumentWindow(prjItem, blWindowWasOpen)
                                                                 objTextDocument = prjItem.Document.Object(StringTable.ReadString(12602))
                                                                 objEditPoint = objTextDocument.EndPoint.CreateEditPoint
                                                                 intEndLine = objEditPoint.Line
