@@ -714,7 +714,8 @@ Friend Class BasicRenderer
                                     strImagePath = FormatCommand.Options.PrintOptions.ImageFolder & StringTable.ReadString(1236) & strImagePath
                                 End If
 
-                                rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
+                                ' With blnCollapseEnabled the title was already printed word by word above.
+                                If Not blnCollapseEnabled Then rcrdRenderObject = RenderText(recItem.Title, mstlCurrentStyle)
 
                                 ' Without an existing file, only the text is printed.
                                 ' FinaliseSourceCodeLines runs first so that lines already
