@@ -76,9 +76,7 @@ Public Class FormsTests
             With FormatCommand.Options.PageSetup.PageMargins
                 .Top = 6 : .Bottom = 7 : .Left = 8 : .Right = 9 : .Unit = StringTable.ReadString(32393)
             End With
-            FormatCommand.SuppressOptionEvents = True   ' as the dialog's Load fills it (OnFormLoad)
-            dialog.LoadOptions()
-            FormatCommand.SuppressOptionEvents = False
+            LoadOptionsAsTheDialogsLoadDoes(dialog)
             dialog.ColorNameCombo.SelectedIndex = 0     ' inches
             Assert.Equal({6 * 0.394D, 7 * 0.394D, 8 * 0.394D, 9 * 0.394D}, PageMargins())
         End Using
@@ -95,9 +93,7 @@ Public Class FormsTests
                 .Top = 20 : .Bottom = 20 : .Left = 20 : .Right = 20
             End With
             FormatCommand.Options.LineNumbering.Enabled = Not dialog.IncludeHeadersCheckBox.Checked
-            FormatCommand.SuppressOptionEvents = True   ' as the dialog's Load fills it (OnFormLoad)
-            dialog.LoadOptions()
-            FormatCommand.SuppressOptionEvents = False
+            LoadOptionsAsTheDialogsLoadDoes(dialog)
             Assert.Equal({20D, 20D, 20D, 20D}, PageMargins())
             Assert.Equal(FormatCommand.Options.LineNumbering.Enabled, dialog.IncludeHeadersCheckBox.Checked)
         End Using

@@ -21,4 +21,11 @@ Friend Module ModalForms
         dialog.PopulateControls(False)
     End Sub
 
+    ' Loads the options into the dialog with its handlers held off, as the dialog's Load does (OnFormLoad).
+    Friend Sub LoadOptionsAsTheDialogsLoadDoes(ByVal dialog As PrintSettingsForm)
+        FormatCommand.SuppressOptionEvents = True
+        dialog.LoadOptions()
+        FormatCommand.SuppressOptionEvents = False
+    End Sub
+
 End Module
