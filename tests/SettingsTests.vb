@@ -5,11 +5,7 @@ Public Class SettingsTests
     ' looked at. A full LoadPrintSettings stops here at hidden default numbers (README).
     <Fact>
     Public Sub OptionsOkSavesTheExtensionListCleanedWhereTheLoadReadsIt()
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "settings-" & Guid.NewGuid().ToString("N"))
-        Dim previous As String = Environment.CurrentDirectory
-        IO.Directory.CreateDirectory(folder)
-        Environment.CurrentDirectory = folder
-        Try
+        InATempFolder(Sub(folder)
             Dim file As String = FormatCommand.BuildAppDataFolderPath()
             IO.File.WriteAllText(file, "<" & StringTable.ReadString(29966) & "/>")
             FormatCommand.PageDocument = New Xml.XmlDocument()
@@ -29,21 +25,14 @@ Public Class SettingsTests
             FormatCommand.PageDocument.Load(file)
             Assert.Equal(".vb" & StringTable.ReadString(12872) & ".cs",
                          FormatCommand.Options.ReadAttributeValue(StringTable.ReadString(29966), StringTable.ReadString(36089), ""))
-        Finally
-            Environment.CurrentDirectory = previous
-            IO.Directory.Delete(folder, True)
-        End Try
+        End Sub)
     End Sub
 
     ' Restoring the options (RestoreOptionsForm's Apply) from a file that is not a settings file writes nothing: the
     ' dialog stays open instead of closing with OK, on which the Options dialog reloads and reports a restore.
     <Fact>
     Public Sub RestoreFromAFileThatIsNotASettingsFileKeepsTheDialogOpen()
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "restore-" & Guid.NewGuid().ToString("N"))
-        Dim previous As String = Environment.CurrentDirectory
-        IO.Directory.CreateDirectory(folder)
-        Environment.CurrentDirectory = folder
-        Try
+        InATempFolder(Sub(folder)
             FormatCommand.Messages = New VScodePrint.clsMessages()
             Dim notes As String = IO.Path.Combine(folder, "notes.txt")
             IO.File.WriteAllText(notes, "notes")
@@ -55,10 +44,7 @@ Public Class SettingsTests
                 dialog.ApplyButton.PerformClick()
                 Assert.Equal(DialogResult.None, dialog.DialogResult)
             End Using
-        Finally
-            Environment.CurrentDirectory = previous
-            IO.Directory.Delete(folder, True)
-        End Try
+        End Sub)
     End Sub
 
     ' Restoring (the Options dialog's restore button) settings the program saved in centimetres keeps their unit and
@@ -66,28 +52,24 @@ Public Class SettingsTests
     ' The load here stops before the margins (README), so the settings keep the ones saved.
     <Fact>
     Public Sub RestoringCentimetreSettingsKeepsTheirMargins()
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "restore-" & Guid.NewGuid().ToString("N"))
-        Dim previous As String = Environment.CurrentDirectory
-        IO.Directory.CreateDirectory(folder)
-        Environment.CurrentDirectory = folder
-        Dim saved As String = IO.Path.Combine(folder, "saved.xml")
-        ' The timer applies the restore dialog to the saved file and closes every other modal form. Mono closes a modal
-        ' form as soon as a button gives it a result, before the button's Click runs, so Apply's own Click gives it.
-        Using timer As New Timer With {.Interval = 200}
-            AddHandler timer.Tick, Sub()
-                                       For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
-                                           If TypeOf form Is RestoreOptionsForm Then
-                                               CType(form.Controls.Find("chkDefaultOptions", True)(0), CheckBox).Checked = False
-                                               form.Controls.Find("txtFilename", True)(0).Text = saved
-                                               CType(form, RestoreOptionsForm).ApplyButton.DialogResult = DialogResult.None
-                                               form.BeginInvoke(New Action(AddressOf CType(form, RestoreOptionsForm).ApplyButton.PerformClick))
-                                           ElseIf form.Modal Then
-                                               form.Close()
-                                           End If
-                                       Next
-                                   End Sub
-            timer.Start()
-            Try
+        InATempFolder(Sub(folder)
+            Dim saved As String = IO.Path.Combine(folder, "saved.xml")
+            ' The timer applies the restore dialog to the saved file and closes every other modal form. Mono closes a modal
+            ' form as soon as a button gives it a result, before the button's Click runs, so Apply's own Click gives it.
+            Using timer As New Timer With {.Interval = 200}
+                AddHandler timer.Tick, Sub()
+                                           For Each form As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                               If TypeOf form Is RestoreOptionsForm Then
+                                                   CType(form.Controls.Find("chkDefaultOptions", True)(0), CheckBox).Checked = False
+                                                   form.Controls.Find("txtFilename", True)(0).Text = saved
+                                                   CType(form, RestoreOptionsForm).ApplyButton.DialogResult = DialogResult.None
+                                                   form.BeginInvoke(New Action(AddressOf CType(form, RestoreOptionsForm).ApplyButton.PerformClick))
+                                               ElseIf form.Modal Then
+                                                   form.Close()
+                                               End If
+                                           Next
+                                       End Sub
+                timer.Start()
                 FormatCommand.Messages = New VScodePrint.clsMessages()
                 FormatCommand.Options = New DocumentPropertySync()
                 Dim margins As Decimal() = {3D, 4D, 2.5D, 2D}
@@ -109,11 +91,23 @@ Public Class SettingsTests
                         Assert.Equal({StringTable.ReadString(32393), margins(0), margins(1), margins(2), margins(3)}, {.Unit, .Top, .Bottom, .Left, .Right})
                     End With
                 End Using
-            Finally
-                Environment.CurrentDirectory = previous
-                IO.Directory.Delete(folder, True)
-            End Try
-        End Using
+            End Using
+        End Sub)
+    End Sub
+
+    ' Runs the test in a new temporary folder made the current directory, where the settings file's path leads, and
+    ' afterwards restores the current directory and deletes the folder.
+    Private Shared Sub InATempFolder(test As Action(Of String))
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "settings-" & Guid.NewGuid().ToString("N"))
+        Dim previous As String = Environment.CurrentDirectory
+        IO.Directory.CreateDirectory(folder)
+        Environment.CurrentDirectory = folder
+        Try
+            test(folder)
+        Finally
+            Environment.CurrentDirectory = previous
+            IO.Directory.Delete(folder, True)
+        End Try
     End Sub
 
 End Class
